@@ -1,0 +1,272 @@
+Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports System.Security.Cryptography
+Imports System.IO
+Imports Microsoft.Office.Interop
+Imports System.Runtime.InteropServices
+Imports Microsoft.Office.Tools.Outlook
+Imports Microsoft.Win32
+Imports System.Windows.Forms
+Imports System.Drawing
+Imports System.Net.Mail
+Imports System.Text.RegularExpressions
+
+Partial Public Class MyUserControl
+    Inherits System.Windows.Forms.UserControl
+
+    ''' <summary>
+    ''' Builds a new contact or lead from the first selected message, links it to an account item
+    ''' found in the folder, and opens a note post that records the message. Nothing is returned.
+    ''' </summary>
+    Function CreateNewContact()
+        ' Any failing statement is skipped and the next one runs, so later steps can see Nothing
+        ' or values left unset by earlier ones.
+        On Error Resume Next
+
+        Dim rdoContact As Outlook.ContactItem = Nothing
+        Dim rdoContact2 As Outlook.ContactItem = Nothing
+        Dim rdoPost As Outlook.PostItem = Nothing
+
+        Dim mapiFolder As Outlook.MAPIFolder
+        mapiFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
+
+        Dim contactselection = New ContactSelection
+        contactselection.ShowDialog()
+        ' The same radio choice is read again at the search below, so the duplicate check runs in
+        ' the folder the new item was added to.
+        If contactselection.RadioButton1.Checked = True Then
+            rdoContact = mapiFolder.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
+        Else
+            rdoContact = mapiFolder.Parent.Folders("Leads").Items.Add("IPM.Contact.Lead")
+        End If
+
+        Dim rdoMail As Outlook.MailItem
+        Dim rdoNote As Outlook.PostItem = Nothing
+        Dim strTime As String = ""
+
+        ' Selection is 1-based; only the first selected item is used.
+        rdoMail = Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1)
+
+        Dim rdoSession As Object
+        rdoSession = CreateObject("JalviLinOMG.RDOSession")
+        rdoSession.Logon()
+
+        myemail = rdoMail.SenderEmailAddress
+
+        rdoContact.Email1Address = rdoMail.SenderEmailAddress
+        rdoContact.FullName = rdoMail.SenderName
+        Dim positioningArr1 As Integer = 0
+        Dim positioningArr2 As Integer = 0
+        positioningArr1 = InStr(myemail, "@")
+        positioningArr2 = InStr(Mid(myemail, positioningArr1, Len(myemail) - positioningArr1), ".") + positioningArr1
+
+        ' With those numbers this takes 4 characters from position 4, giving "acme".
+        rdoContact.CompanyName = Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 2)
+        rdoContact.UserProperties("Account Name").Value = rdoContact.CompanyName
+        Dim strArr() As String
+        ' IgnorePatternWhitespace drops the literal spaces and (?#...) comments, so a line must
+        ' start with digits, then whitespace and street text, with an optional Apt/Ste/Unit part.
+        Dim myRegex As String = "^ (?# beginning of line or sentence)(?<StreetNumber>\d+(?:\s[a-zA-Z]+\d+)?) (?# digits then optional space, letters and digits)\s+(?<Street>.+?) (?# at least one space followed by any char at least once)\s*(?<Address2>(?:Apt|Ste|Unit).+)? (?# optional spaces, Apt/Ste/etc. and at least one char)$ (?# end of line or sentence)"
+        ' The leading whitespace is inside the match, so the stored number can begin with a space,
+        ' e.g. " (555) 123-4567".
+        Dim myRegex2 = "((?:\s|^)(?:\+\d{1,3}\s?)?1?\-?\.?\s?\(?\d{3}\)?[\s.-]?\d{3}[\s.-]?\d{4})(?:\b)"
+        Dim mystring As String = ""
+        Dim myregx As Regex = New Regex(myRegex, RegexOptions.IgnorePatternWhitespace)
+        Dim myregx2 As Regex = New Regex(myRegex2, RegexOptions.IgnorePatternWhitespace)
+        ' Every body line is tested and each match overwrites the last, so the last matching line
+        ' wins.
+        strArr = Split(rdoMail.Body, vbCrLf, , CompareMethod.Binary)
+        For Each mystring In strArr
+            Dim mymatch As Match = myregx.Match(mystring)
+            Dim mymatch2 As Match = myregx2.Match(mystring)
+            If mymatch.Success Then
+                rdoContact.BusinessAddress = mymatch.ToString
+            End If
+            If mymatch2.Success Then
+                rdoContact.BusinessTelephoneNumber = mymatch2.ToString
+            End If
+        Next
+
+        Dim strFind As String
+        strFind = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & _
+Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
+        If contactselection.RadioButton1.Checked = True Then
+            rdoContact2 = mapiFolder.Folders("Account Contacts").Items.Find(strFind)
+        Else
+            rdoContact2 = mapiFolder.Parent.Folders("Leads").Items.Find(strFind)
+        End If
+
+        contactselection.Close()
+
+        ' With no contact at that domain, the account item is looked up by name; otherwise it
+        ' comes from the matching contact's AccountID.
+        If rdoContact2 Is Nothing Then
+            rdoNote = mapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 1) & "'")
+            If rdoNote Is Nothing Then
+                Call CheckContact(mybody, rdoContact)
+            End If
+        Else
+            rdoNote = mapiFolder.Items.Find("[AccountID]='" & rdoContact2.UserProperties("AccountID").Value & "'")
+        End If
+
+        ' Account fields are copied onto the new contact only when an account item was found.
+        If rdoNote Is Nothing Then
+        Else
+            rdoContact.UserProperties.Find("Account Name").Value = rdoNote.UserProperties("Account Name").Value
+
+            rdoContact.UserProperties.Find("AccountID").Value = rdoNote.UserProperties("AccountID").Value
+            rdoContact.UserProperties.Find("Inquiry Name").Value = rdoNote.Subject
+            rdoContact.UserProperties.Find("Inquiry ID").Value = rdoNote.UserProperties("Inquiry ID").Value
+            rdoContact.UserProperties.Find("Account Manager").Value = rdoNote.UserProperties("Account Manager").Value
+            rdoContact.UserProperties.Find("Team").Value = rdoNote.UserProperties("Team").Value
+            rdoContact.UserProperties.Find("Alignment").Value = rdoNote.UserProperties("Alignment").Value
+            rdoContact.CompanyName = rdoNote.UserProperties("Account Name").Value
+            If TypeName(mycontact.BusinessTelephoneNumber) = "Nothing" Then rdoContact.BusinessTelephoneNumber = rdoNote.UserProperties("AccountPhone").Value
+            If TypeName(mycontact.BusinessAddress) = "Nothing" Then
+                rdoContact.BusinessAddressStreet = rdoNote.UserProperties("AccountAddress1").Value
+                rdoContact.BusinessAddressCity = rdoNote.UserProperties("AccountCity").Value
+                rdoContact.BusinessAddressState = rdoNote.UserProperties("AccountState").Value
+                rdoContact.BusinessAddressPostalCode = rdoNote.UserProperties("Accountzip").Value
+                rdoContact.BusinessAddressCountry = rdoNote.UserProperties("AccountCountry").Value
+            End If
+        End If
+
+        Dim contactID As String
+        contactID = GenerateID()
+
+        ' Must be set before the note copies ContactID below.
+        rdoContact.UserProperties("ContactID").Value = contactID
+        rdoContact.Display()
+
+        rdoPost = mapiFolder.Folders("Notes").Items.Add("IPM.Post.Note")
+        ' The note takes its links from the contact, so the account fields above must be filled
+        ' first.
+        rdoPost.UserProperties("AccountID").Value = rdoContact.UserProperties("AccountID").Value
+        rdoPost.UserProperties("ContactID").Value = rdoContact.UserProperties("ContactID").Value
+        rdoPost.UserProperties("Account Name").Value = rdoContact.UserProperties("Account Name").Value
+        rdoPost.UserProperties("Contact Name").Value = rdoContact.FullName
+        rdoPost.UserProperties("Account Manager").Value = rdoContact.UserProperties("Account Manager").Value
+        rdoPost.UserProperties("Team").Value = rdoContact.UserProperties("Team").Value
+        rdoPost.UserProperties("Alignment").Value = rdoContact.UserProperties("Alignment").Value
+        rdoPost.UserProperties("Type").Value = "Email (Received)"
+        rdoPost.Subject = rdoMail.Subject
+        rdoPost.HTMLBody = rdoMail.HTMLBody
+
+        ' CreateSubKey opens or creates the key, so both values fall back to "" when missing. An
+        ' empty OneDrivePath skips archiving and attaching alike.
+        Dim rdoReg As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+        Dim mysettings As String = rdoReg.GetValue("UserName", "")
+        Dim myOneDrive As String = ""
+        myOneDrive = rdoReg.GetValue("OneDrivePath", "")
+        Dim AccountName As String
+        If myOneDrive <> "" Then
+            AccountName = Trim(rdoPost.UserProperties("Account Name").Value)
+            If AccountName = "" Then
+                AccountName = Trim(rdoPost.UserProperties("Contact Name").Value)
+            End If
+            AccountName = Replace(AccountName, "'", " ")
+            AccountName = Replace(AccountName, ":", " ")
+            AccountName = Replace(AccountName, "\", " ")
+            AccountName = Replace(AccountName, "/", " ")
+            AccountName = Replace(AccountName, "'", " ")
+            AccountName = Replace(AccountName, ",", " ")
+            ' This is a single pass, so four spaces in a row become two.
+            AccountName = Replace(AccountName, "  ", " ")
+            AccountName = Replace(AccountName, "?", " ")
+            AccountName = Replace(AccountName, "&", " ")
+            AccountName = Replace(AccountName, "*", " ")
+            AccountName = Replace(AccountName, vbCrLf, " ")
+            AccountName = Replace(AccountName, vbTab, " ")
+            AccountName = Replace(AccountName, "#", " ")
+            AccountName = Replace(AccountName, "!", " ")
+            AccountName = Replace(AccountName, "+", " ")
+            AccountName = Replace(AccountName, "|", " ")
+            AccountName = Replace(AccountName, "=", " ")
+            AccountName = Replace(AccountName, "$", " ")
+            AccountName = Replace(AccountName, "@", " ")
+            AccountName = Replace(AccountName, ">", " ")
+            AccountName = Replace(AccountName, "<", " ")
+            AccountName = Replace(AccountName, "`", " ")
+            AccountName = Replace(AccountName, """", " ")
+            AccountName = Replace(AccountName, "%", " ")
+            AccountName = Replace(AccountName, "~", " ")
+            AccountName = Trim(AccountName)
+            ' The base path gets this appended directly, and the same text is stored at 229 as the
+            ' relative part.
+            AccountName = "\" & AccountName & "\"
+            If myOneDrive <> "" Then
+                myOneDrive = myOneDrive & AccountName
+            End If
+            If Not System.IO.Directory.Exists(myOneDrive) Then
+                System.IO.Directory.CreateDirectory(myOneDrive)
+            End If
+            Dim total As Double = 0
+            total = System.IO.Directory.GetFiles(myOneDrive, "*.eml").Count
+            ' Above 49990 .eml files in the account folder, the message is attached to the note
+            ' instead.
+            If total > 49990 Then
+                myOneDrive = ""
+            End If
+            Dim rdomail2 As Object = rdoSession.GetRDOObjectFromOutlookObject(rdoMail)
+            rdomail2.Item = rdoMail
+            If myOneDrive <> "" Then
+                Dim OneDriveName As String
+                OneDriveName = Trim(rdoPost.UserProperties("Account Name").Value) & "-Sent-" & rdoPost.UserProperties("Contact Name").Value & "-" & rdoMail.Subject & "-" & mysettings & "-" & rdomail2.SentOn
+                OneDriveName = Replace(OneDriveName, ":", " ")
+                OneDriveName = Replace(OneDriveName, "\", " ")
+                OneDriveName = Replace(OneDriveName, "/", " ")
+                OneDriveName = Replace(OneDriveName, "'", " ")
+                OneDriveName = Replace(OneDriveName, ",", " ")
+                ' Dots are removed so the ".eml" added at save is the only one.
+                OneDriveName = Replace(OneDriveName, ".", " ")
+                OneDriveName = Replace(OneDriveName, "  ", " ")
+                OneDriveName = Replace(OneDriveName, "?", " ")
+                OneDriveName = Replace(OneDriveName, "&", " ")
+                OneDriveName = Replace(OneDriveName, "*", " ")
+                OneDriveName = Replace(OneDriveName, vbCrLf, " ")
+                OneDriveName = Replace(OneDriveName, vbTab, " ")
+                OneDriveName = Replace(OneDriveName, "#", " ")
+                OneDriveName = Replace(OneDriveName, "!", " ")
+                OneDriveName = Replace(OneDriveName, "+", " ")
+                OneDriveName = Replace(OneDriveName, "|", " ")
+                OneDriveName = Replace(OneDriveName, "=", " ")
+                OneDriveName = Replace(OneDriveName, "$", " ")
+                OneDriveName = Replace(OneDriveName, "@", " ")
+                OneDriveName = Replace(OneDriveName, "`", " ")
+                OneDriveName = Replace(OneDriveName, """", " ")
+                OneDriveName = Replace(OneDriveName, "~", " ")
+                OneDriveName = Replace(OneDriveName, "'", " ")
+                OneDriveName = Replace(OneDriveName, "%", " ")
+                OneDriveName = Replace(OneDriveName, ">", " ")
+                OneDriveName = Replace(OneDriveName, "<", " ")
+                ' The cut applies to the name alone; the folder path and extension are added
+                ' after.
+                If Len(OneDriveName) >= 200 Then
+                    OneDriveName = Mid(OneDriveName, 1, 200)
+                End If
+
+                rdomail2.SaveAs(myOneDrive & OneDriveName & ".eml", 1024)
+                ' This stores only the account folder and file name, not the base path from the
+                ' registry.
+                rdoPost.UserProperties("OneDriveAttachment").Value = AccountName & OneDriveName & ".eml"
+
+                ' 2 is olFormatHTML, so HTML bodies get <BR> breaks and others get CRLF. This
+                ' replaces the body copied at 143.
+                If rdomail2.BodyFormat = 2 Then
+                    rdoPost.HTMLBody = "Attachments " & rdomail2.Attachments.Count & "<BR>" & "File Size " & rdomail2.Size & "<BR>" & rdomail2.HTMLBody
+                Else
+                    rdoPost.Body = "Attachments " & rdomail2.Attachments.Count & vbCrLf & "File Size " & rdomail2.Size & vbCrLf & vbCrLf & rdomail2.Body
+                End If
+                rdomail2 = Nothing
+            Else
+                ' 1 is olByValue: a copy of the message is embedded in the note.
+                rdoPost.Attachments.Add(rdoMail, , 1)
+            End If
+
+        End If
+        ' Neither item is saved here; both are left open for the user.
+        rdoPost.Display()
+        rdoContact.Display()
+        rdoContact = Nothing
+
+    End Function
+End Class

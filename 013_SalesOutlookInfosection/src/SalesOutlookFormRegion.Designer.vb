@@ -1,0 +1,6 @@
+<System.ComponentModel.ToolboxItem(False)>
+<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Public Class SalesOutlookFormRegion
+    Inherits Microsoft.Office.Tools.Outlook.FormRegionBase
+
+End Class

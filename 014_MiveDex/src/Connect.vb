@@ -1,0 +1,105 @@
+Imports System.Windows.Forms
+Imports Outlook = Microsoft.Office.Interop.Outlook
+Public Class Connect
+
+    Public WithEvents olapp As Outlook.Application = Globals.SalesOutlook_AddIn.Application
+    Public myfolder As Outlook.MAPIFolder
+    Public SystemItem As Outlook.Items
+    Public Hostfolder As Outlook.Folder
+    Public SearchFolder As Outlook.Folder
+    ' The following object is used to handle open inspectors and explorers
+    Public WithEvents inpector As Outlook.Inspector
+    Public WithEvents inpectors As Outlook.Inspectors
+    Public WithEvents explorers As Outlook.ExplorerEvents
+
+    'in order to override the outlook default display folder such as search result
+    Public Function BuildDASL(fieldName, MyID, MyCompany, ByRef MyInspector, ByRef MyList, ByVal MyViewName, ByRef myFolder)
+        Dim victoryArray As String
+        Dim filterd As Boolean
+
+        Dim T_regkey As Microsoft.Win32.RegistryKey
+        Dim T_FolderIDFilter As String
+        Dim T_RESULTFOLDER As String
+        Dim MFolder As Outlook.MAPIFolder
+
+        ' CreateSubKey creates the key when it is absent, so missing values read back as Nothing
+        ' and Convert.ToString turns them into "".
+        T_regkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        T_FolderIDFilter = Convert.ToString(T_regkey.GetValue("AccountProfileFolderID")) 'on stock MAPI folder SearchFolders\Quick Views\To Me
+        T_RESULTFOLDER = Convert.ToString(T_regkey.GetValue("SalesOutlookStoreID"))
+
+        ' From here any failing statement, such as GetFolderFromID with empty IDs, is skipped
+        ' silently and the next line runs.
+        On Error Resume Next
+
+        MFolder = olapp.Session.GetFolderFromID(T_FolderIDFilter, T_RESULTFOLDER)
+
+        filterd = False
+
+        Dim T_STRINGFILTER As String
+
+        T_STRINGFILTER = ""
+
+        T_STRINGFILTER = Convert.ToString(T_regkey.GetValue("EnableDesktopSearch"))
+        If T_STRINGFILTER = "1" Then
+            filterd = True
+
+        End If
+
+        ' Doubling single quotes keeps the ID inside its quoted DASL literal, e.g. O'Neil becomes
+        ' O''Neil.
+        MyID = Replace(MyID, "'", "''")
+
+        If filterd = True And MyCompany <> "" Then
+            MyCompany = Replace(MyCompany, "'", "''")
+            ' An ID starting with "{" is matched alone, without the company clause.
+            If Left(MyID, 1) = "{" Then
+                victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'"
+            Else
+                victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'" & " AND ""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name"" ci_phrasematch '" & MyCompany & "'"
+            End If
+        Else
+            victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ Like '" & MyID & "'"
+        End If
+
+        MyList.filter = ""
+
+        MyList.filterappend = ""
+        MyList.Folder = (myFolder)
+        MyList.View = (MyViewName)
+
+        ' Read only after Folder and View are set; whatever filter the list then holds is kept and
+        ' the ID clause is ANDed onto it.
+        Dim ff As String
+
+        ff = MyList.filter
+
+        If ff <> "" Then
+
+            victoryArray = victoryArray & " AND " & ff
+
+            MyList.filterappend = (victoryArray)
+
+        Else
+
+            MyList.filter = (victoryArray)
+
+        End If
+
+        BuildDASL = victoryArray
+
+        MFolder = Nothing
+
+    End Function
+
+    Private Sub inpector_Activate()
+
+    End Sub
+
+    Private Sub inpector_Close()
+
+    End Sub
+
+    Private Sub inpectors_NewInspector(ByVal Inspector As Microsoft.Office.Interop.Outlook.Inspector)
+    End Sub
+End Class

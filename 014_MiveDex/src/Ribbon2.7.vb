@@ -1,0 +1,14 @@
+Imports Microsoft.Office.Core
+Imports Microsoft.VisualBasic.FileIO
+
+Partial Public Class Ribbon2
+	Implements IRibbonExtensibility
+
+	Public Function GetSpecialFolderLocation() As String
+		' An unset APPDATA gives just "\SalesOutlook"; this never creates the folder.
+		Dim sSpecialFolderLocation = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
+
+		Return sSpecialFolderLocation
+	End Function
+
+End Class

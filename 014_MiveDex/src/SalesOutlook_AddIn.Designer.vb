@@ -1,0 +1,2 @@
+Partial Public Class SalesOutlook_AddIn
+End Class
