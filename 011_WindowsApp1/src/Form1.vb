@@ -149,16 +149,17 @@ Public Class Form1
                     ' Re-read after every write so each replacement works on the current command
                     ' text.
                     Connect = wb.Connections(i).ODBCConnection.CommandText.ToString
-                    If id <> "" Then
-                        If InStr(Connect, "MyID") > 0 Then
-                            Dim newstr As String = Connect.Replace("MyID", id)
+                    ' MyID1 goes first: replacing MyID first would turn it into <id>1.
+                    If id1 <> "" Then
+                        If InStr(Connect, "MyID1") > 0 Then
+                            Dim newstr As String = Connect.Replace("MyID1", id1)
                             wb.Connections(i).ODBCConnection.CommandText = newstr
                         End If
                     End If
                     Connect = wb.Connections(i).ODBCConnection.CommandText.ToString
-                    If id1 <> "" Then
-                        If InStr(Connect, "MyID1") > 0 Then
-                            Dim newstr As String = Connect.Replace("MyID1", id1)
+                    If id <> "" Then
+                        If InStr(Connect, "MyID") > 0 Then
+                            Dim newstr As String = Connect.Replace("MyID", id)
                             wb.Connections(i).ODBCConnection.CommandText = newstr
                         End If
                     End If
@@ -220,7 +221,6 @@ Public Class Form1
             ReleaseComObject(excApp)
             excApp = Nothing
             With olapp
-                .DisplayAlerts = False
                 .Quit()
             End With
         Catch

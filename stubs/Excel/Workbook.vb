@@ -1,0 +1,131 @@
+' Stand-in for Excel's Workbooks, Workbook and workbook connections: a workbook is the real .xlsx
+' file; its connections are read from xl/connections.xml (ODBC connection string, command text).
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Xml.Linq
+
+Namespace Microsoft.Office.Interop.Excel
+
+    Public Class Workbooks
+        Implements IEnumerable
+        Private ReadOnly _app As Application
+        Private ReadOnly _list As New List(Of Workbook)
+
+        Friend Sub New(app As Application)
+            _app = app
+        End Sub
+
+        Friend ReadOnly Property Active As Workbook
+            Get
+                Return If(_list.Count = 0, Nothing, _list(_list.Count - 1))
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _list.Count
+            End Get
+        End Property
+
+        Public Function Open(Filename As String) As Workbook
+            Dim wb As New Workbook(_app, Filename)
+            _list.Add(wb)
+            _app.ShowWindow()
+            Return wb
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _list.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Workbook
+        Private ReadOnly _app As Application
+
+        Friend Sub New(app As Application, path As String)
+            _app = app
+            FullName = path
+            Connections = New Connections()
+            Using zip = ZipFile.OpenRead(path)
+                Dim entry = zip.GetEntry("xl/connections.xml")
+                If entry Is Nothing Then Exit Sub
+                Using s = entry.Open()
+                    Dim doc = XDocument.Load(s)
+                    For Each c In doc.Root.Elements()
+                        Connections.Add(New WorkbookConnection(c))
+                    Next
+                End Using
+            End Using
+        End Sub
+
+        Public ReadOnly Property FullName As String
+        Public ReadOnly Property Connections As Connections
+        Public Property ConnectionsEnabled As Boolean
+
+        Public Sub EnableConnections()
+            ConnectionsEnabled = True
+        End Sub
+
+        ' Refreshing needs the data source's driver, which only real Excel has: the count of
+        ' refreshes is kept so a caller can see it happened.
+        Public Sub RefreshAll()
+            Refreshed += 1
+            _app.ShowWindow()
+        End Sub
+
+        Public Property Refreshed As Integer
+    End Class
+
+    Public Class Connections
+        Implements IEnumerable
+        Private ReadOnly _list As New List(Of WorkbookConnection)
+
+        Friend Sub Add(c As WorkbookConnection)
+            _list.Add(c)
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _list.Count
+            End Get
+        End Property
+
+        ' 1-based, as in Excel
+        Default Public ReadOnly Property Item(Index As Object) As WorkbookConnection
+            Get
+                If TypeOf Index Is String Then Return _list.Find(Function(c) c.Name = CStr(Index))
+                Return _list(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _list.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class WorkbookConnection
+        Friend Sub New(c As XElement)
+            Name = CStr(c.Attribute("name"))
+            ' type 1 is ODBC in the file format
+            Dim kind = CInt(If(CStr(c.Attribute("type")), "0"))
+            Dim dbPr = c.Elements().FirstOrDefault(Function(e) e.Name.LocalName = "dbPr")
+            If kind = 1 AndAlso dbPr IsNot Nothing Then
+                Type = XlConnectionType.xlConnectionTypeODBC
+                ODBCConnection = New ODBCConnection With {
+                    .Connection = CStr(dbPr.Attribute("connection")),
+                    .CommandText = CStr(dbPr.Attribute("command"))}
+            Else
+                Type = XlConnectionType.xlConnectionTypeOLEDB
+            End If
+        End Sub
+
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Type As XlConnectionType
+        Public ReadOnly Property ODBCConnection As ODBCConnection
+    End Class
+
+    Public Class ODBCConnection
+        Public Property Connection As Object
+        Public Property CommandText As Object
+    End Class
+End Namespace
