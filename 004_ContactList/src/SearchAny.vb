@@ -76,10 +76,10 @@ Public Class SearchAny
 
 
     ''' <summary>
-    ''' Shared, so it keeps the names added by every instance of the form. GetRestricted and
-    ''' AutoSearch take a list's index from it.
+    ''' The names of the lists this window loaded, at the same index as the per-list settings.
+    ''' GetRestricted and AutoSearch take a list's index from it.
     ''' </summary>
-    Private Shared SearchDropDowns As New ArrayList
+    Private SearchDropDowns As New ArrayList
 
     Private Sub SearchAny_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Closing the form counts as a cancel for the caller.

@@ -95,7 +95,7 @@ Public Class Class1
             oProgress.Show()
             oFile.WriteLine("Starting Process: " & Now)
         Else
-            oFile.WriteLine("Auto Archive Process not turned off.")
+            oFile.WriteLine("Auto Archive Process turned off.")
             GoTo SkipArchive    'skip to close process
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -443,7 +443,7 @@ StartUp:
             oProgress.Show()
             oFile.WriteLine("Starting Process: " & Now)
         Else
-            oFile.WriteLine("Auto Archive Process not turned off.")
+            oFile.WriteLine("Auto Archive Process turned off.")
             GoTo SkipArchive    'skip to close process
         End If
         System.Windows.Forms.Application.DoEvents()

@@ -65,7 +65,7 @@ Public NotInheritable Class SplashScreen1
         AutoFileSent = (mykey.GetValue("AutoFileSentEmails"))
         AutoFileIn = mykey.GetValue("AutoFileEmails")
         WebmailFileInbox = Convert.ToString(mykey.GetValue("AutoFileAtStartup"))
-        AutoArchive = Convert.ToString(mykey.GetValue("AutoNotesArchive"))
+        AutoArchive = Convert.ToString(Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").GetValue("AutoNotesArchive"))
         MyProfileID = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
         ' CreateSubKey opens the key or creates it if missing, so absent settings read as empty
         ' rather than failing.
