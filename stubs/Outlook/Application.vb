@@ -5,7 +5,7 @@ Imports System.Runtime.CompilerServices
 Imports System.Runtime.InteropServices
 
 <Assembly: InternalsVisibleTo("Outlook")>
-<Assembly: InternalsVisibleTo("Redemption")>
+<Assembly: InternalsVisibleTo("Interop.Redemption")>
 
 Namespace Microsoft.Office.Interop.Outlook
 

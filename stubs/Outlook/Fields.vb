@@ -389,7 +389,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property EntryID As String
             Get
-                Return "SMTP:" & Address
+                Return "SMTP:" & Address & "|" & Name
             End Get
         End Property
 
@@ -444,7 +444,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property ID As String
             Get
-                Return "SMTP:" & Address
+                Return "SMTP:" & Address & "|" & Name
             End Get
         End Property
 
