@@ -547,7 +547,7 @@ Partial Public Class Form1
                                     Debug.Print(rs.Fields("CustomerRefFullName").Value)
                                     Debug.Print(rs.Fields("RefNumber").Value)
                                     Debug.Print(oLineRetGroupSingle.InvoiceLineGroupRet.TxnLineID.GetValue())
-                                    Debug.Print(oLineRetGroupSingle.InvoiceLineGroupRet.ItemRef.ListID.GetValue())
+                                    Debug.Print(oLineRetGroupSingle.InvoiceLineGroupRet.ItemGroupRef.ListID.GetValue())
                                 End If
 
                                 .Update()

@@ -33,7 +33,9 @@ Partial Public Class Form1
         ' An empty QBAccounts table starts at EOF, so no query is sent.
         While rsCUST.EOF = False
             Debug.Print(rsCUST.Fields("FullName").Value)
+            req.ClearRequests()
             z = req.AppendSalesReceiptQueryRq
+            z.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(rsCUST.Fields("FullName").Value)
             resp = smgr.DoRequests(req)
             squResp = resp.ToXMLString
             xmlTR = New XmlDocument

@@ -382,7 +382,7 @@ Partial Public Class Form1
 
 
         End If
-        GetAccounts()
+        GetAccountsSQL()
 
 
     End Sub

@@ -6,7 +6,7 @@ Public Class Settings
     ''' WritePrivateProfileString creates the INI file but not this folder, so the folder must
     ''' already exist for saves to take effect.
     ''' </summary>
-    Private SpecialFolderPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin\"
+    Private SpecialFolderPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
     Private QBSettings As String = SpecialFolderPath & "QBSettings.ini"
     Private SyncInvoice As String
 
