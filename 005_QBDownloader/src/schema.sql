@@ -1,4 +1,4 @@
--- The database SalesOutlookQB that QBDownloader (005) fills: sqlite3 $ADODB_DATA/SalesOutlookQB.db < schema.sql
+-- The database SalesOutlookQB that QBDownloader (005) fills: sqlite3 $ADODB_DATA/SalesOutlookQB.db < 005_QBDownloader/src/schema.sql
 CREATE TABLE QBAccounts (ListID TEXT, AccountNumber TEXT, FullName TEXT, BillAddressAddr1 TEXT, BillAddressAddr2 TEXT,
   BillAddressAddr3 TEXT, BillAddressAddrCity TEXT, BillAddressState TEXT, BillAddressPostalCode TEXT, Phone TEXT, Fax TEXT,
   [Account Name] TEXT, FirstName TEXT, LastName TEXT, [Account Manager] TEXT, Email TEXT);

@@ -52,7 +52,7 @@ Partial Public Class Form1
         ' session is valid.
         If Not Err.Number = 0 Then
             Cursor = Cursors.Default
-            MessageBox.Show("QuickBooks is NOT Currently Running or failed to load!", "JalviLin", 0, 16)
+            MessageBox.Show("QuickBooks is NOT Currently Running or failed to load!", "JalviLin", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             Label1.Text = "Removing All QuickBooks Accounts..."
             dbConnection = New ADODB.Connection
@@ -582,7 +582,7 @@ Partial Public Class Form1
 
             dbTimer.Stop()
             ' Elapsed minutes are rounded to two places, e.g. 3.456 shows as 3.46.
-            MessageBox.Show("All QuickBooks Transactions Loaded..." & Chr(13) & "Time Elapsed: " & Math.Round(dbTimer.Elapsed.TotalMinutes, 2, MidpointRounding.AwayFromZero) & " Minutes", "JalviLin", 0, 64)
+            MessageBox.Show("All QuickBooks Transactions Loaded..." & Chr(13) & "Time Elapsed: " & Math.Round(dbTimer.Elapsed.TotalMinutes, 2, MidpointRounding.AwayFromZero) & " Minutes", "JalviLin", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
         ' This cleanup runs on both the success and the failure path. On the failure path no

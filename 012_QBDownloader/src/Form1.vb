@@ -297,12 +297,12 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        ' The dialog offers only OK, so it warns but cannot cancel; GetAccounts always runs after
+        ' The dialog offers only OK, so it warns but cannot cancel; GetAccountsSQL always runs after
         ' it.
         MessageBox.Show("Process All QuickBooks Transactions" & vbCr & _
                         "Clearing Old Transactions First", "SalesOutlook", _
                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
-        Call GetAccounts()
+        Call GetAccountsSQL()
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click

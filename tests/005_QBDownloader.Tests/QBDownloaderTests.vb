@@ -1,56 +1,14 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.Xml.Linq
 Imports Xunit
 
-' The jobs of QBDownloader.exe (005) on the starter company file (its transactions changed
-' yesterday, invoice 1002 sixty days ago) and a fresh SalesOutlookQB database. Form1's constructor
-' reads the command line and ends with End, so the program runs as its own process, on a display
-' of its own, driven with xdotool (each control is a window named by its text under Mono).
+' The jobs of QBDownloader.exe (005), each from the program's start (see ProgramRun).
 Public Class QBDownloaderTests
-    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t005-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly Here As String = AppContext.BaseDirectory
+    Inherits ProgramRun
 
     Public Sub New()
-        Directory.CreateDirectory(Path.Combine(Dir, "SalesOutlook"))
-        Sql(".read '" & Path.Combine(Here, "schema.sql") & "'")
-        Dim company = XElement.Load(Path.Combine(Here, "company.xml"))
-        For Each modified In company.Descendants("TimeModified")
-            modified.Value = Now.AddDays(If(modified.Value.StartsWith("2026-11"), -1, -60)).ToString("s")
-        Next
-        company.Save(Path.Combine(Dir, "company.xml"))
+        MyBase.New("QBDownloader.exe", "SalesOutlookQB")
     End Sub
-
-    ' sqlite3 on the test's database; the rows as "a|b|c"
-    Private Function Sql(command As String) As String()
-        Dim psi As New ProcessStartInfo("sqlite3", """" & Path.Combine(Dir, "SalesOutlookQB.db") & """ """ & command & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p = Process.Start(psi)
-            Dim out = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return out.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
-        End Using
-    End Function
-
-    ' runs the program with the arguments and the xdotool steps ("click Text" clicks the control
-    ' showing Text); says whether it ended by itself within 10 seconds after them
-    Private Function RunProgram(args As String, ParamArray steps As String()) As Boolean
-        Dim script As New Text.StringBuilder("mono '" & Path.Combine(Here, "QBDownloader.exe") & "' " & args & " &" & vbLf & "P=$!" & vbLf)
-        For Each s In steps
-            script.AppendLine(If(s.StartsWith("click "), "xdotool mousemove --window $(timeout 30 xdotool search --sync --name '^" & s.Substring(6) & "$' | head -1) 5 5 click 1; sleep 0.3", s))
-        Next
-        script.AppendLine("for i in $(seq 50); do kill -0 $P 2>/dev/null || { echo ENDED; exit; }; sleep 0.2; done; kill $P")
-        File.WriteAllText(Path.Combine(Dir, "run.sh"), script.ToString())
-        Dim psi As New ProcessStartInfo("xvfb-run", "-a bash '" & Path.Combine(Dir, "run.sh") & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        psi.EnvironmentVariables("APPDATA") = Dir
-        psi.EnvironmentVariables("ADODB_DATA") = Dir
-        psi.EnvironmentVariables("QBFC_COMPANY_FILE") = Path.Combine(Dir, "company.xml")
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using p = Process.Start(psi)
-            Dim out = p.StandardOutput.ReadToEnd()
-            Assert.True(p.WaitForExit(120000))
-            Return out.Contains("ENDED")
-        End Using
-    End Function
 
     ' Process: the tables are emptied, then hold the active customers whose name contains
     ' "Harborview Trading Co", their invoices with the lines that name an item (lines inside a group
@@ -96,8 +54,7 @@ Public Class QBDownloaderTests
     ' the settings turn sales orders off), replacing the rows held for them, however often it runs.
     <Fact>
     Public Sub TimerSyncCopiesTheRecentSalesOrders()
-        RunProgram("", "click 1000000", "xdotool key --delay 30 End BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace 3 0 0",
-                   "click Run Timer", "sleep 3", "kill $P")
+        RunProgram("", StartTimer)
         Assert.Equal({"8001|Sales Order|94.5"}, Sql("SELECT RefNumber, TxnType, [Invoice Total] FROM QBInvoices"))
         Assert.Equal({"8001|8A-L1|0"}, Sql("SELECT RefNumber, TxnLineID, InvoiceLineSeqNo FROM QBInvoiceLineitems"))
     End Sub
