@@ -24,7 +24,7 @@ Public Class Connection
         Db.Open()
     End Sub
 
-    Public Function Execute(CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional Options As Integer = -1) As Recordset
+    Public Function Execute(CommandText As String, <Out> Optional ByRef RecordsAffected As Object = Nothing, Optional Options As Integer = -1) As Recordset
         Dim rs As New Recordset
         Using cmd As New SqliteCommand(CommandText, Db), reader = cmd.ExecuteReader()
             If reader.FieldCount > 0 Then rs.Load(reader, Me, Nothing)
