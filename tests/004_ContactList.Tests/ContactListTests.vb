@@ -98,11 +98,12 @@ Public Class ContactListTests
         Assert.Equal(Ids("Acme West"), list.slist(0, 7))
     End Sub
 
+    ' (spelt as the C# callers of 015 spell the members)
     <Fact>
     Public Sub ClosingTheWindowCancels()
         Dim list As Object = CreateObject("ContactList.List")
-        list.storeid = Store
-        list.folderid = Accounts
+        list.StoreID = Store
+        list.FolderID = Accounts
         WhenShown(Sub(f) f.Close())
         list.searchany("Search Accounts", "Account List")
         Assert.True(list.DialogCancel)
