@@ -10,13 +10,17 @@ Public Class SarchiveTests
     Private Const Accounts = "FACCOUNTPROFILES000000000000000000000000"
     Private Const NotesHistory = "FACCNOTESHISTORY000000000000000000000000"
 
-    ' a fresh mailbox and log folder for one run, and the options the archiver reads
+    Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t006-" & Guid.NewGuid().ToString("N"))
+
+    Shared Sub New()
+        Directory.CreateDirectory(Path.Combine(Dir, "SalesOutlook"))
+        Environment.SetEnvironmentVariable("APPDATA", Dir)
+        Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "store.xml"))
+    End Sub
+
+    ' a fresh mailbox for one run, and the options the archiver reads; returns the log's path
     Private Shared Function Prepare(onOff As String, keep As Integer, limit As Integer) As String
-        Dim dir = Path.Combine(Path.GetTempPath(), "t006-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Path.Combine(dir, "SalesOutlook"))
-        Environment.SetEnvironmentVariable("APPDATA", dir)
-        Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(dir, "store.xml"))
-        File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"), Path.Combine(dir, "store.xml"))
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"), Path.Combine(Dir, "store.xml"), True)
         Dim app As New Outlook.Application
         Dim profile = app.Session.GetFolderFromID(Accounts, Store)
         profile.Folders.Add("Notes 2024")
@@ -38,7 +42,7 @@ Public Class SarchiveTests
         key.SetValue("ArchiveAmount", keep.ToString())
         key.SetValue("ArchiveLimit", limit.ToString())
         key.Flush()
-        Return Path.Combine(dir, "SalesOutlook", "AutoArchive.log")
+        Return Path.Combine(Dir, "SalesOutlook", "AutoArchive.log")
     End Function
 
     Private Shared Function Subjects(folder As String) As String()
