@@ -256,6 +256,7 @@ StartUp:
                                 olMail.Move(archfolder)
                                 oFile.WriteLine(i & " Archive Folder     " & archfolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)
                             Else
+                                Err.Clear()     'clear errors
                                 olMail.Move(objMMFolder)
                                 oFile.WriteLine(i & " Archive Folder     " & objMMFolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)
                             End If
