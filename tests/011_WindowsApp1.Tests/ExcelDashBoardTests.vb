@@ -26,6 +26,10 @@ Public Class ExcelDashBoardTests
         store = store.Replace("name=""Reports"" class=""IPF.Post"" />", "name=""Reports"" class=""IPF.Post""><item kind=""DocumentItem""><p n=""Subject"" t=""String"">Opp Report.xlsx</p>" &
                               "<a n=""Opp Report.xlsx"">" & Convert.ToBase64String(workbook.ToArray()) & "</a></item></folder>")
         File.WriteAllText(Path.Combine(Dir, "store.xml"), store)
+    End Sub
+
+    ' the CRM folder of the mailbox, where the program looks for it
+    Public Sub New()
         Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
         key.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
