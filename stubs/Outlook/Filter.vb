@@ -11,13 +11,16 @@ Namespace Microsoft.Office.Interop.Outlook
     Friend Class ItemFilter
         Private ReadOnly _tokens As New List(Of String)
         Private ReadOnly _dasl As Boolean
+        Private ReadOnly _sql As Boolean
         Private _pos As Integer
         Private _item As ItemBase
 
-        Friend Sub New(filter As String)
+        ' sql: a WHERE clause (MAPITable.ExecSQL), where bare names on the left are fields too
+        Friend Sub New(filter As String, Optional sql As Boolean = False)
             Dim text = If(filter, "").Trim()
-            _dasl = text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase)
-            If _dasl Then text = text.Substring(5)
+            _sql = sql
+            _dasl = sql OrElse text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase)
+            If text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase) Then text = text.Substring(5)
             For Each m As Match In Regex.Matches(text, "%\w+\(\s*(""[^""]*""|\[[^\]]*\])\s*\)%|\[[^\]]*\]|""[^""]*""|'(?:[^']|'')*'|<>|<=|>=|[=<>()]|[^\s=<>()]+")
                 _tokens.Add(m.Value)
             Next
@@ -138,6 +141,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Dim name = tok.Substring(1, tok.Length - 2)
                 Return _item.FieldValue(DaslName(name), IsNamed(name))
             End If
+            If _sql AndAlso isLeft AndAlso Not IsNumeric(tok) AndAlso Not tok.StartsWith("'") Then Return _item.FieldValue(JetName(tok))
             If tok.StartsWith("'") OrElse tok.StartsWith("""") Then Return tok.Substring(1, tok.Length - 2).Replace(tok.Substring(0, 1) & tok.Substring(0, 1), tok.Substring(0, 1))
             Return tok
         End Function

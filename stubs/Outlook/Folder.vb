@@ -617,4 +617,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Return _table.Columns.Names.Select(Function(n) Item(n)).ToArray()
         End Function
     End Class
+    ' the results of a search (the parts only declare the type)
+    Public Class Results
+    End Class
 End Namespace

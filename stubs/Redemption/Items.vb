@@ -42,17 +42,25 @@ Namespace Redemption
         End Property
 
         ' ---- the wrapped item's members that are not named here
+        ' members of the wrapper itself are left to Visual Basic's own late binding
+        Private Function Own(name As String) As Boolean
+            Return [GetType]().GetMember(name, System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.IgnoreCase).Length > 0
+        End Function
+
         Public Overrides Function TryGetMember(binder As GetMemberBinder, ByRef result As Object) As Boolean
+            If Own(binder.Name) Then Return False
             result = Wrap(NewLateBinding.LateGet(It, Nothing, binder.Name, New Object() {}, Nothing, Nothing, Nothing))
             Return True
         End Function
 
         Public Overrides Function TryInvokeMember(binder As InvokeMemberBinder, args() As Object, ByRef result As Object) As Boolean
+            If Own(binder.Name) Then Return False
             result = Wrap(NewLateBinding.LateGet(It, Nothing, binder.Name, args.Select(AddressOf Unwrap).ToArray(), Nothing, Nothing, Nothing))
             Return True
         End Function
 
         Public Overrides Function TrySetMember(binder As SetMemberBinder, value As Object) As Boolean
+            If Own(binder.Name) Then Return False
             NewLateBinding.LateSet(It, Nothing, binder.Name, {Unwrap(value)}, Nothing, Nothing)
             Return True
         End Function
@@ -79,16 +87,10 @@ Namespace Redemption
             Return ItemFilter.DaslName(name)
         End Function
 
-        Public Property Fields(PropTag As Object) As Object
+        Public ReadOnly Property Fields As RDOFields
             Get
-                Dim userFirst As Boolean
-                Return It.FieldValue(FieldOf(PropTag, userFirst), userFirst)
+                Return New RDOFields(It)
             End Get
-            Set(value As Object)
-                Dim userFirst As Boolean
-                Dim name = FieldOf(PropTag, userFirst)
-                If userFirst OrElse It.GetType().GetProperty(name) IsNot Nothing OrElse It.FindUser(name) IsNot Nothing Then It.SetField(name, value, userFirst) Else It.SetProp(name, value)
-            End Set
         End Property
 
         ' named properties get tags from &H8000 up, for this process
@@ -231,6 +233,69 @@ Namespace Redemption
             End Set
         End Property
 
+        Public Property Sensitivity As Integer
+            Get
+                Return CInt(If(G(), 0))
+            End Get
+            Set(v As Integer)
+                S(v)
+            End Set
+        End Property
+
+        Public Property [To] As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
+
+        Public Property FlagStatus As Integer
+            Get
+                Return CInt(If(G(), 0))
+            End Get
+            Set(v As Integer)
+                S(v)
+            End Set
+        End Property
+
+        Public Property FlagRequest As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
+
+        Public Property BillingInformation As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
+
+        Public Property UnRead As Boolean
+            Get
+                Return CBool(If(G(), False))
+            End Get
+            Set(v As Boolean)
+                S(v)
+            End Set
+        End Property
+
+        Public Property Importance As Integer
+            Get
+                Return CInt(If(G(), 1))
+            End Get
+            Set(v As Integer)
+                S(v)
+            End Set
+        End Property
+
         Public ReadOnly Property Size As Integer
             Get
                 Return It.Size
@@ -339,6 +404,27 @@ Namespace Redemption
         End Function
     End Class
 
+    ' an item's MAPI properties by tag, DASL name or field name
+    Public Class RDOFields
+        Private ReadOnly _it As ItemBase
+
+        Friend Sub New(it As ItemBase)
+            _it = it
+        End Sub
+
+        Default Public Property Item(PropTag As Object) As Object
+            Get
+                Dim userFirst As Boolean
+                Return _it.FieldValue(MessageItem.FieldOf(PropTag, userFirst), userFirst)
+            End Get
+            Set(value As Object)
+                Dim userFirst As Boolean
+                Dim name = MessageItem.FieldOf(PropTag, userFirst)
+                If userFirst OrElse _it.GetType().GetProperty(name) IsNot Nothing OrElse _it.FindUser(name) IsNot Nothing Then _it.SetField(name, value, userFirst) Else _it.SetProp(name, value)
+            End Set
+        End Property
+    End Class
+
     Public Class RDOMail
         Inherits MessageItem
     End Class
@@ -370,6 +456,25 @@ Namespace Redemption
             Set(value As Object)
                 Target = CType(Unwrap(value), ItemBase)
             End Set
+        End Property
+
+        ' the Outlook item's own collections and sender, as Safe*Item hands them on
+        Public Shadows ReadOnly Property Attachments As Object
+            Get
+                Return It.Attachments
+            End Get
+        End Property
+
+        Public Shadows ReadOnly Property Recipients As Object
+            Get
+                Return NewLateBinding.LateGet(It, Nothing, "Recipients", New Object() {}, Nothing, Nothing, Nothing)
+            End Get
+        End Property
+
+        Public Shadows ReadOnly Property Sender As Object
+            Get
+                Return NewLateBinding.LateGet(It, Nothing, "Sender", New Object() {}, Nothing, Nothing, Nothing)
+            End Get
         End Property
 
         Public Sub Close(Optional SaveMode As Object = 1)

@@ -210,6 +210,11 @@ Namespace Redemption
     End Class
 
     Public Class RDOAddressEntry
+        ' an SMTP entry: no Exchange user behind it
+        Public Function GetExchangeUser() As Object
+            Return Nothing
+        End Function
+
         Friend Sub New(name As String, address As String)
             Me.Name = name
             Me.Address = address
