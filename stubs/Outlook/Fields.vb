@@ -70,6 +70,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Name As String
         Public ReadOnly Property Type As OlUserPropertyType
 
+        <Dynamic>
         Public Property Value As Object
             Get
                 Return Raw
@@ -160,6 +161,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        <Dynamic>
         Public Property Value As Object
             Get
                 Return _item.FieldValue(Name)
@@ -268,7 +270,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property PathName As String = ""
         Public ReadOnly Property Type As OlAttachmentType
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 Return _item
             End Get

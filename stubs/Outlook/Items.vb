@@ -181,7 +181,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get
@@ -502,6 +503,25 @@ Namespace Microsoft.Office.Interop.Outlook
             If toSender AndAlso SenderEmailAddress <> "" Then m.Recipients.Add(SenderEmailAddress)
             Return m
         End Function
+
+        Public Sub MarkAsTask(MarkInterval As OlMarkInterval)
+            SetProp("IsMarkedAsTask", MarkInterval <> OlMarkInterval.olMarkComplete)
+            SetProp("FlagStatus", If(MarkInterval = OlMarkInterval.olMarkComplete, 1, 2))
+            Dim due = Date.Today
+            Select Case MarkInterval
+                Case OlMarkInterval.olMarkTomorrow : due = Date.Today.AddDays(1)
+                Case OlMarkInterval.olMarkThisWeek : due = Date.Today.AddDays(5 - Math.Min(5, Weekday(Date.Today, FirstDayOfWeek.Monday) - 1))
+                Case OlMarkInterval.olMarkNextWeek : due = Date.Today.AddDays(7)
+                Case OlMarkInterval.olMarkNoDate : due = NoDate
+            End Select
+            SetProp("TaskDueDate", due)
+            SetProp("TaskStartDate", If(due = NoDate, NoDate, Date.Today))
+        End Sub
+
+        Public Sub ClearTaskFlag()
+            SetProp("IsMarkedAsTask", False)
+            SetProp("FlagStatus", 0)
+        End Sub
     End Class
 
     Partial Public Class MailItem
@@ -560,24 +580,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Move(Folder.Store.DefaultFolder(OlDefaultFolders.olFolderSentMail))
         End Sub
 
-        Public Sub MarkAsTask(MarkInterval As OlMarkInterval)
-            SetProp("IsMarkedAsTask", MarkInterval <> OlMarkInterval.olMarkComplete)
-            SetProp("FlagStatus", If(MarkInterval = OlMarkInterval.olMarkComplete, 1, 2))
-            Dim due = Date.Today
-            Select Case MarkInterval
-                Case OlMarkInterval.olMarkTomorrow : due = Date.Today.AddDays(1)
-                Case OlMarkInterval.olMarkThisWeek : due = Date.Today.AddDays(5 - Math.Min(5, Weekday(Date.Today, FirstDayOfWeek.Monday) - 1))
-                Case OlMarkInterval.olMarkNextWeek : due = Date.Today.AddDays(7)
-                Case OlMarkInterval.olMarkNoDate : due = NoDate
-            End Select
-            SetProp("TaskDueDate", due)
-            SetProp("TaskStartDate", If(due = NoDate, NoDate, Date.Today))
-        End Sub
-
-        Public Sub ClearTaskFlag()
-            SetProp("IsMarkedAsTask", False)
-            SetProp("FlagStatus", 0)
-        End Sub
     End Class
 
     Partial Public Class _PostItem

@@ -166,6 +166,84 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
+        Public Property ReminderSet As Boolean
+            Get
+                Return Bool()
+            End Get
+            Set(v As Boolean)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property ReminderTime As Date
+            Get
+                Return Dat()
+            End Get
+            Set(v As Date)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property ReminderPlaySound As Boolean
+            Get
+                Return Bool()
+            End Get
+            Set(v As Boolean)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property TaskDueDate As Date
+            Get
+                Return Dat()
+            End Get
+            Set(v As Date)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property TaskStartDate As Date
+            Get
+                Return Dat()
+            End Get
+            Set(v As Date)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property TaskSubject As String
+            Get
+                Return Str()
+            End Get
+            Set(v As String)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property TaskCompletedDate As Date
+            Get
+                Return Dat()
+            End Get
+            Set(v As Date)
+                Put(v)
+            End Set
+        End Property
+
+        Public Property ToDoTaskOrdinal As Date
+            Get
+                Return Dat()
+            End Get
+            Set(v As Date)
+                Put(v)
+            End Set
+        End Property
+
+        Public ReadOnly Property IsMarkedAsTask As Boolean
+            Get
+                Return Bool()
+            End Get
+        End Property
+
     End Class
 
     Partial Public Class MailItem
@@ -229,33 +307,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property ReminderSet As Boolean
-            Get
-                Return Bool()
-            End Get
-            Set(v As Boolean)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ReminderTime As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ReminderPlaySound As Boolean
-            Get
-                Return Bool()
-            End Get
-            Set(v As Boolean)
-                Put(v)
-            End Set
-        End Property
-
         Public Property SentOnBehalfOfName As String
             Get
                 Return Str()
@@ -266,57 +317,6 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public ReadOnly Property Sent As Boolean
-            Get
-                Return Bool()
-            End Get
-        End Property
-
-        Public Property TaskDueDate As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property TaskStartDate As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property TaskSubject As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property TaskCompletedDate As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ToDoTaskOrdinal As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public ReadOnly Property IsMarkedAsTask As Boolean
             Get
                 Return Bool()
             End Get

@@ -234,7 +234,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
+        <Dynamic>
+        Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 Return _list(CInt(Index) - 1)
             End Get
@@ -415,6 +416,29 @@ Namespace Microsoft.Office.Interop.Outlook
                 w.Close()
             End If
             RaiseEvent Close()
+        End Sub
+    End Class
+
+    ' Outlook's events sink of an explorer (the parts only declare variables of it)
+    Public Interface ExplorerEvents
+    End Interface
+
+    ' a form region in an inspector: OfficeHost makes one per region it shows
+    Public Class FormRegion
+        Friend Sub New(inspector As Inspector)
+            Me.Inspector = inspector
+        End Sub
+
+        Public ReadOnly Property Inspector As Inspector
+
+        Public ReadOnly Property Item As Object
+            Get
+                Return Inspector.CurrentItem
+            End Get
+        End Property
+
+        ' lays the region out again: the plain window does that itself
+        Public Sub Reflow()
         End Sub
     End Class
 
