@@ -336,7 +336,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
-            _sortKey = [Property].Trim().Trim("["c, "]"c)
+            _sortKey = ItemFilter.JetName([Property].Trim().Trim("["c, "]"c))
             _sortDesc = CBool(Descending)
             _viewVersion = -1
         End Sub

@@ -394,12 +394,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Shared Function FromXml(x As XElement, folder As MAPIFolder) As ItemBase
             Dim kind = CStr(x.Attribute("kind"))
             Dim cls = x.Elements("p").Where(Function(e) CStr(e.Attribute("n")) = "MessageClass").Select(Function(e) e.Value).FirstOrDefault()
-            Dim it As ItemBase
-            If kind = "ContactItem" OrElse kind = "PostItem" OrElse kind = "MailItem" OrElse kind = "AppointmentItem" Then
-                it = Create(If(KindOf(cls) = 0 AndAlso kind <> "MailItem", ClassOfKind(If(kind = "ContactItem", 2, If(kind = "PostItem", 6, 1))), cls), folder)
-            Else
-                it = Create(If(cls, "IPM." & kind.Replace("Item", "")), folder)
-            End If
+            ' the kind follows the message class, as when Outlook opens an item
+            Dim it = Create(If(cls, "IPM." & kind.Replace("Item", "")), folder)
             it.ReadXml(x)
             it.SavedXml = x
             Return it
