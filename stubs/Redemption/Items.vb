@@ -415,11 +415,14 @@ Namespace Redemption
         Default Public Property Item(PropTag As Object) As Object
             Get
                 Dim userFirst As Boolean
-                Return _it.FieldValue(MessageItem.FieldOf(PropTag, userFirst), userFirst)
+                Dim name = MessageItem.FieldOf(PropTag, userFirst)
+                Return _it.FieldValue(name, userFirst OrElse (TypeOf PropTag Is String AndAlso Not CStr(PropTag).Contains(":")))
             End Get
             Set(value As Object)
                 Dim userFirst As Boolean
                 Dim name = MessageItem.FieldOf(PropTag, userFirst)
+                ' a plain name (no DASL name) is a named property: a user property
+                If TypeOf PropTag Is String AndAlso Not CStr(PropTag).Contains(":") Then userFirst = True
                 If userFirst OrElse _it.GetType().GetProperty(name) IsNot Nothing OrElse _it.FindUser(name) IsNot Nothing Then _it.SetField(name, value, userFirst) Else _it.SetProp(name, value)
             End Set
         End Property
