@@ -396,8 +396,14 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim cls = x.Elements("p").Where(Function(e) CStr(e.Attribute("n")) = "MessageClass").Select(Function(e) e.Value).FirstOrDefault()
             ' the kind follows the message class, as when Outlook opens an item
             Dim it = Create(If(cls, "IPM." & kind.Replace("Item", "")), folder)
+            Dim id = it.EntryID
             it.ReadXml(x)
             it.SavedXml = x
+            ' an item written without an EntryID (by hand) gets one, kept from the next write on
+            If it.GetProp("EntryID") Is Nothing Then
+                it.Props("EntryID") = id
+                it.SavedXml = it.ToXml()
+            End If
             Return it
         End Function
 

@@ -121,7 +121,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Dim list As New List(Of ItemBase)
                 For Each ix In fx.Elements("item")
                     Dim it As ItemBase = Nothing
-                    If mem.TryGetValue(ItemBase.IdOf(ix), it) Then
+                    If mem.TryGetValue(If(ItemBase.IdOf(ix), ""), it) Then
                         If it.Dirty Then
                             If it.Folder Is f Then list.Add(it)
                             Continue For
