@@ -231,10 +231,8 @@ Namespace Microsoft.Office.Interop.Outlook
         ' the mailbox's user: the store file's "user"/"address", else the account of this machine
         Public ReadOnly Property CurrentUser As Recipient
             Get
-                Dim doc = If(IO.File.Exists(Data.FilePath), Xml.Linq.XDocument.Load(Data.FilePath).Root, Nothing)
-                Dim name = If(CStr(doc?.Attribute("user")), Environment.UserName)
-                Dim address = If(CStr(doc?.Attribute("address")), Environment.UserName & "@" & Environment.MachineName)
-                Return New Recipient(Nothing, name, address, 0)
+                Data.Sync()
+                Return New Recipient(Nothing, If(Data.UserName, Environment.UserName), If(Data.UserAddress, Environment.UserName & "@" & Environment.MachineName), 0)
             End Get
         End Property
 

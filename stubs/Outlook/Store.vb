@@ -42,6 +42,9 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend DisplayName As String
         Friend Root As Folder
         Friend Version As Integer
+        ' the mailbox's user as the file names it ("user", "address"), else Nothing
+        Friend UserName As String
+        Friend UserAddress As String
         Private _stamp As String = ""
 
         Friend Sub New(file As String, displayName As String)
@@ -89,6 +92,8 @@ Namespace Microsoft.Office.Interop.Outlook
             If doc Is Nothing Then Return
             StoreID = CStr(doc.Root.Attribute("id"))
             DisplayName = If(CStr(doc.Root.Attribute("name")), "Personal Folders")
+            UserName = CStr(doc.Root.Attribute("user"))
+            UserAddress = CStr(doc.Root.Attribute("address"))
             If Root Is Nothing Then Root = New Folder(Me, Nothing, DisplayName, "IPF.Note", 0, If(CStr(doc.Root.Attribute("root")), "R" & StoreID.Substring(1)))
             Root.Name = DisplayName
             Dim mem As New Dictionary(Of String, ItemBase)
@@ -154,6 +159,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Private Sub Write()
             Dim doc = New XElement("store", New XAttribute("id", StoreID), New XAttribute("name", DisplayName), New XAttribute("root", Root.EntryID))
+            If UserName IsNot Nothing Then doc.Add(New XAttribute("user", UserName))
+            If UserAddress IsNot Nothing Then doc.Add(New XAttribute("address", UserAddress))
             WriteFolders(doc, Root)
             Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FilePath)))
             Dim tmp = FilePath & "." & Process.GetCurrentProcess().Id & ".tmp"
