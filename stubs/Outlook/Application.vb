@@ -281,22 +281,12 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property DefaultStore As Store
-            Get
-                Return New Store(Data)
-            End Get
-        End Property
-
         ' opens (or makes) a data file of the stand-in's form and adds its folders to the session
         Public Sub AddStore(Store As Object)
             Dim path = IO.Path.GetFullPath(CStr(Store))
             Dim main = Data
             If MailStore.Stores.Exists(Function(s) String.Equals(IO.Path.GetFullPath(s.FilePath), path, StringComparison.OrdinalIgnoreCase)) Then Return
             MailStore.Stores.Add(New MailStore(path, IO.Path.GetFileNameWithoutExtension(path)))
-        End Sub
-
-        Public Sub AddStoreEx(Store As Object, Type As Object)
-            AddStore(Store)
         End Sub
 
         Public Sub RemoveStore(Folder As MAPIFolder)
@@ -319,19 +309,9 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub Logoff()
         End Sub
 
-        Public Function CreateRecipient(RecipientName As String) As Recipient
-            Return New Recipient(Nothing, RecipientName, Nothing, 1)
-        End Function
-
         Public ReadOnly Property Accounts As Accounts
             Get
                 Return New Accounts(CurrentUser)
-            End Get
-        End Property
-
-        Public ReadOnly Property SyncObjects As SyncObjects
-            Get
-                Return New SyncObjects()
             End Get
         End Property
     End Class
@@ -384,16 +364,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return Data.StoreID
             End Get
         End Property
-
-        Public ReadOnly Property FilePath As String
-            Get
-                Return Data.FilePath
-            End Get
-        End Property
-
-        Public Function GetRootFolder() As MAPIFolder
-            Return Data.Root
-        End Function
 
         Public Function GetDefaultFolder(FolderType As OlDefaultFolders) As MAPIFolder
             Return Data.DefaultFolder(FolderType)
@@ -460,42 +430,9 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Delegate Sub SyncObjectEvents_SyncEndEventHandler()
 
-    ' send/receive groups: nothing to synchronise with, so they end at once
+    ' a send/receive group (the parts only declare one, with its SyncEnd event)
     Public Class SyncObject
         Public Event SyncEnd As SyncObjectEvents_SyncEndEventHandler
-
-        Public ReadOnly Property Name As String
-            Get
-                Return "All Accounts"
-            End Get
-        End Property
-
-        Public Sub Start()
-            RaiseEvent SyncEnd()
-        End Sub
-
-        Public Sub [Stop]()
-        End Sub
     End Class
 
-    Public Class SyncObjects
-        Implements IEnumerable
-        Private Shared ReadOnly _one As New SyncObject()
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return 1
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(Index As Object) As SyncObject
-            Get
-                Return _one
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return New List(Of SyncObject) From {_one}.GetEnumerator()
-        End Function
-    End Class
 End Namespace

@@ -155,12 +155,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property Name As String
 
-        Public ReadOnly Property IsUserProperty As Boolean
-            Get
-                Return _item.FindUser(Name) IsNot Nothing
-            End Get
-        End Property
-
         <Dynamic>
         Public Property Value As Object
             Get
@@ -191,16 +185,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub SetProperty(SchemaName As String, Value As Object)
             _item.SetField(ItemFilter.DaslName(SchemaName), Value, ItemFilter.IsNamed(SchemaName))
         End Sub
-
-        Public Sub DeleteProperty(SchemaName As String)
-            Dim name = ItemFilter.DaslName(SchemaName)
-            Dim u = _item.FindUser(name)
-            If u IsNot Nothing Then u.Delete() Else _item.SetProp(name, Nothing)
-        End Sub
-
-        Public Function GetProperties(SchemaNames As Object) As Object
-            Return CType(SchemaNames, IEnumerable).Cast(Of Object).Select(Function(n) GetProperty(CStr(n))).ToArray()
-        End Function
     End Class
 
     Public Class Attachments
@@ -235,7 +219,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Dim path = CStr(Source)
                 If Not File.Exists(path) Then Throw New COMException("Cannot find this file. Verify the path and file name are correct.")
                 a = New Attachment(_item, IO.Path.GetFileName(path), File.ReadAllBytes(path), If(DisplayName, IO.Path.GetFileName(path)), If(Type Is Nothing, 1, CInt(Type)))
-                a.PathName = path
             End If
             If DisplayName IsNot Nothing AndAlso CStr(DisplayName) <> "" Then a.DisplayName = CStr(DisplayName)
             _item.AttachmentList.Add(a)
@@ -267,7 +250,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property FileName As String
         Public Property DisplayName As String
-        Public Property PathName As String = ""
         Public ReadOnly Property Type As OlAttachmentType
 
         <Dynamic>
@@ -280,12 +262,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Size As Integer
             Get
                 Return Data.Length
-            End Get
-        End Property
-
-        Public ReadOnly Property Index As Integer
-            Get
-                Return _item.AttachmentList.IndexOf(Me) + 1
             End Get
         End Property
 
@@ -384,12 +360,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Resolved As Boolean
-            Get
-                Return Not String.IsNullOrEmpty(_address) OrElse Resolve()
-            End Get
-        End Property
-
         Public ReadOnly Property EntryID As String
             Get
                 Return "SMTP:" & Address & "|" & Name
@@ -455,10 +425,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Return If(Type = "EX", New ExchangeUser(Me), Nothing)
         End Function
 
-        Public Function GetContact() As ContactItem
-            Return Nothing
-        End Function
-
         ' PR_ADDRTYPE, PR_EMAIL_ADDRESS, PR_SMTP_ADDRESS, PR_DISPLAY_NAME
         Public Function GetProperty(SchemaName As String) As Object
             Select Case SchemaName.ToLowerInvariant().Substring(SchemaName.Length - 8, 4)
@@ -480,12 +446,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property PrimarySmtpAddress As String
             Get
                 Return _entry.Address
-            End Get
-        End Property
-
-        Public ReadOnly Property Name As String
-            Get
-                Return _entry.Name
             End Get
         End Property
     End Class

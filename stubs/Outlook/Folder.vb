@@ -167,14 +167,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End While
             Return False
         End Function
-
-        Public Sub MoveTo(DestinationFolder As MAPIFolder)
-            Store.Commit(Sub()
-                             ParentFolder.SubFolders.Remove(CType(Me, Folder))
-                             DestinationFolder.SubFolders.Add(CType(Me, Folder))
-                             ParentFolder = CType(DestinationFolder, Folder)
-                         End Sub)
-        End Sub
     End Class
 
     Public Class Folder
@@ -367,16 +359,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Return If(_pos >= 1 AndAlso _pos <= View.Count, View(_pos - 1), Nothing)
         End Function
 
-        Public Function GetLast() As <Dynamic> Object
-            _pos = View.Count
-            Return If(_pos > 0, View(_pos - 1), Nothing)
-        End Function
-
-        Public Function GetPrevious() As <Dynamic> Object
-            _pos -= 1
-            Return If(_pos >= 1 AndAlso _pos <= View.Count, View(_pos - 1), Nothing)
-        End Function
-
         Public Sub Remove(Index As Integer)
             View(Index - 1).Delete()
         End Sub
@@ -508,9 +490,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Sub Apply()
         End Sub
-
-        Public Sub Save()
-        End Sub
     End Class
 
     Public Class Views
@@ -560,18 +539,10 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function GetRowCount() As Integer
-            Return _items.Count
-        End Function
-
         Public Function GetNextRow() As Row
             _pos += 1
             Return If(_pos <= _items.Count, New Row(Me, _items(_pos - 1)), Nothing)
         End Function
-
-        Public Sub MoveToStart()
-            _pos = 0
-        End Sub
     End Class
 
     Public Class Columns
@@ -615,10 +586,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return _item.FieldValue(ItemFilter.DaslName(name))
             End Get
         End Property
-
-        Public Function GetValues() As Object()
-            Return _table.Columns.Names.Select(Function(n) Item(n)).ToArray()
-        End Function
     End Class
     ' the results of a search (the parts only declare the type)
     Public Class Results

@@ -350,9 +350,6 @@ Namespace Microsoft.Office.Interop.Outlook
             InspectorClass.Forget(Me)
         End Sub
 
-        Public Sub PrintOut()
-        End Sub
-
         ' olTXT: the body; olHTML: the HTML body; otherwise (.msg, .oft …) the item as the store
         ' keeps it, which CreateItemFromTemplate reads back
         Public Sub SaveAs(Path As String, Optional Type As Object = Nothing)
@@ -486,26 +483,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function Reply() As MailItem
-            Return Answer("RE: ", True)
-        End Function
-
-        Public Function ReplyAll() As MailItem
-            Return Answer("RE: ", True)
-        End Function
-
-        Public Function Forward() As MailItem
-            Return Answer("FW: ", False)
-        End Function
-
-        Private Function Answer(prefix As String, toSender As Boolean) As MailItem
-            Dim m As New MailItem(Folder.Store.DefaultFolder(OlDefaultFolders.olFolderDrafts))
-            m.Subject = prefix & Subject
-            m.Body = vbCrLf & vbCrLf & "From: " & SenderName & vbCrLf & "Subject: " & Subject & vbCrLf & vbCrLf & Body
-            If toSender AndAlso SenderEmailAddress <> "" Then m.Recipients.Add(SenderEmailAddress)
-            Return m
-        End Function
-
         Public Sub MarkAsTask(MarkInterval As OlMarkInterval)
             SetProp("IsMarkedAsTask", MarkInterval <> OlMarkInterval.olMarkComplete)
             SetProp("FlagStatus", If(MarkInterval = OlMarkInterval.olMarkComplete, 1, 2))
@@ -518,11 +495,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Select
             SetProp("TaskDueDate", due)
             SetProp("TaskStartDate", If(due = NoDate, NoDate, Date.Today))
-        End Sub
-
-        Public Sub ClearTaskFlag()
-            SetProp("IsMarkedAsTask", False)
-            SetProp("FlagStatus", 0)
         End Sub
     End Class
 
@@ -773,40 +745,12 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property PatternEndDate As Date
-            Get
-                Return CDate(GetV("PatternEndDate", ItemBase.NoDate))
-            End Get
-            Set(v As Date)
-                _item.SetProp("Recurrence.PatternEndDate", v)
-                _item.SetProp("Recurrence.NoEndDate", False)
-            End Set
-        End Property
-
         Public Property NoEndDate As Boolean
             Get
                 Return CBool(GetV("NoEndDate", True))
             End Get
             Set(v As Boolean)
                 _item.SetProp("Recurrence.NoEndDate", v)
-            End Set
-        End Property
-
-        Public Property Interval As Integer
-            Get
-                Return CInt(GetV("Interval", 1))
-            End Get
-            Set(v As Integer)
-                _item.SetProp("Recurrence.Interval", v)
-            End Set
-        End Property
-
-        Public Property Occurrences As Integer
-            Get
-                Return CInt(GetV("Occurrences", 0))
-            End Get
-            Set(v As Integer)
-                _item.SetProp("Recurrence.Occurrences", v)
             End Set
         End Property
     End Class

@@ -31,15 +31,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property Companies As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
         Public Property Mileage As String
             Get
                 Return Str()
@@ -153,15 +144,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return Str()
             End Get
             Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ExpiryTime As Date
-            Get
-                Return Dat()
-            End Get
-            Set(v As Date)
                 Put(v)
             End Set
         End Property
@@ -952,24 +934,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property TotalWork As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ActualWork As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
     End Class
 
     Partial Public Class _AppointmentItem
@@ -1033,33 +997,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property RequiredAttendees As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property OptionalAttendees As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Organizer As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
-                Put(v)
-            End Set
-        End Property
-
         Public Property ReminderSet As Boolean
             Get
                 Return Bool()
@@ -1069,29 +1006,11 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property ReminderMinutesBeforeStart As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
         Public Property ReminderPlaySound As Boolean
             Get
                 Return Bool()
             End Get
             Set(v As Boolean)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property BusyStatus As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
                 Put(v)
             End Set
         End Property
@@ -1115,42 +1034,6 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Public Property Color As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Height As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Width As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Top As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Left As Integer
             Get
                 Return Int()
             End Get
@@ -1191,24 +1074,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return Dat()
             End Get
             Set(v As Date)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property Duration As Integer
-            Get
-                Return Int()
-            End Get
-            Set(v As Integer)
-                Put(v)
-            End Set
-        End Property
-
-        Public Property ContactNames As String
-            Get
-                Return Str()
-            End Get
-            Set(v As String)
                 Put(v)
             End Set
         End Property

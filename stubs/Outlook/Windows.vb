@@ -16,7 +16,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Delegate Sub ExplorerEvents_10_CloseEventHandler()
     Public Delegate Sub InspectorEvents_10_CloseEventHandler()
     Public Delegate Sub InspectorEvents_10_ActivateEventHandler()
-    Public Delegate Sub InspectorEvents_10_DeactivateEventHandler()
 
     Public Class Explorers
         Implements IEnumerable
@@ -68,7 +67,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Sub SelectAllItems()
         Sub ClearSelection()
         Sub AddToSelection(Item As Object)
-        Sub RemoveFromSelection(Item As Object)
     End Interface
 
     Public Interface ExplorerEvents_10_Event
@@ -213,11 +211,6 @@ Namespace Microsoft.Office.Interop.Outlook
             _selected.Add(CType(Item, ItemBase))
             RaiseEvent SelectionChange()
         End Sub
-
-        Public Sub RemoveFromSelection(Item As Object) Implements _Explorer.RemoveFromSelection
-            _selected.Remove(CType(Item, ItemBase))
-            RaiseEvent SelectionChange()
-        End Sub
     End Class
 
     Public Class Selection
@@ -301,7 +294,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Interface InspectorEvents_10_Event
         Event Close As InspectorEvents_10_CloseEventHandler
         Event Activate As InspectorEvents_10_ActivateEventHandler
-        Event Deactivate As InspectorEvents_10_DeactivateEventHandler
     End Interface
 
     <ComImport, Guid("00063005-0000-0000-C000-000000000046"), CoClass(GetType(InspectorClass))>
@@ -341,7 +333,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Event Close As InspectorEvents_10_CloseEventHandler Implements InspectorEvents_10_Event.Close
         Public Event Activate As InspectorEvents_10_ActivateEventHandler Implements InspectorEvents_10_Event.Activate
-        Public Event Deactivate As InspectorEvents_10_DeactivateEventHandler Implements InspectorEvents_10_Event.Deactivate
 
         Public ReadOnly Property CurrentItem As Object Implements _Inspector.CurrentItem
             Get
@@ -397,7 +388,6 @@ Namespace Microsoft.Office.Interop.Outlook
                     Next
                 End If
                 AddHandler _window.Activated, Sub() RaiseEvent Activate()
-                AddHandler _window.Deactivate, Sub() RaiseEvent Deactivate()
                 AddHandler _window.FormClosed, Sub()
                                                    _window = Nothing
                                                    DoClose(OlInspectorClose.olDiscard)

@@ -50,12 +50,6 @@ Namespace Redemption
             End Get
         End Property
 
-        Public ReadOnly Property FolderPath As String
-            Get
-                Return Folder.FolderPath
-            End Get
-        End Property
-
         Public ReadOnly Property Parent As RDOFolder
             Get
                 Return If(Folder.ParentFolder Is Nothing, Nothing, New RDOFolder2(Folder.ParentFolder))
@@ -104,10 +98,6 @@ Namespace Redemption
 
         Public Sub Delete()
             Folder.Delete()
-        End Sub
-
-        Public Sub MoveTo(DestFolder As Object)
-            Folder.MoveTo(CType(MessageItem.Unwrap(DestFolder), MAPIFolder))
         End Sub
     End Class
 
@@ -184,20 +174,8 @@ Namespace Redemption
             Return MessageItem.Wrap(Items.Find(Filter))
         End Function
 
-        Public Function FindNext() As Object
-            Return MessageItem.Wrap(Items.FindNext())
-        End Function
-
         Public Function GetFirst() As Object
             Return MessageItem.Wrap(Items.GetFirst())
-        End Function
-
-        Public Function GetNext() As Object
-            Return MessageItem.Wrap(Items.GetNext())
-        End Function
-
-        Public Function GetLast() As Object
-            Return MessageItem.Wrap(Items.GetLast())
         End Function
 
         Public Sub Remove(Index As Integer)

@@ -62,12 +62,6 @@ Namespace Redemption
             _logged = False
         End Sub
 
-        Public ReadOnly Property LoggedOn As Boolean
-            Get
-                Return _logged
-            End Get
-        End Property
-
         ' handing over Outlook's session logs this one on to the same mailbox
         Public Property MAPIOBJECT As Object
             Get
@@ -152,12 +146,6 @@ Namespace Redemption
             End Get
         End Property
 
-        Public ReadOnly Property DefaultStore As RDOStore
-            Get
-                Return New RDOStore(_ns.DefaultStore)
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _ns.Stores.Cast(Of Store)().Select(Function(s) New RDOStore(s)).ToList().GetEnumerator()
         End Function
@@ -179,18 +167,6 @@ Namespace Redemption
         Public ReadOnly Property EntryID As String
             Get
                 Return _store.StoreID
-            End Get
-        End Property
-
-        Public ReadOnly Property IPMRootFolder As RDOFolder
-            Get
-                Return New RDOFolder2(_store.GetRootFolder())
-            End Get
-        End Property
-
-        Public ReadOnly Property RootFolder As RDOFolder
-            Get
-                Return IPMRootFolder
             End Get
         End Property
 
@@ -273,7 +249,7 @@ Namespace Redemption
                            Next
                            For Each sf As MAPIFolder In f.Folders : walk(sf) : Next
                        End Sub
-                walk(s.GetRootFolder())
+                walk(s.Data.Root)
             Next
             Using f As New Windows.Forms.Form With {.Text = CStr(Title), .Width = 400, .Height = 500}
                 Dim list As New Windows.Forms.ListBox With {.Dock = Windows.Forms.DockStyle.Fill, .SelectionMode = If(CBool(OneAddress), Windows.Forms.SelectionMode.One, Windows.Forms.SelectionMode.MultiExtended)}
