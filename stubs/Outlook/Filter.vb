@@ -174,6 +174,7 @@ Namespace Microsoft.Office.Interop.Outlook
             {"8084", "Email1Address"}, {"8094", "Email2Address"}, {"80a4", "Email3Address"}, {"8080", "Email1DisplayName"}, {"8082", "Email1AddressType"},
             {"8045", "BusinessAddressStreet"}, {"8046", "BusinessAddressCity"}, {"8047", "BusinessAddressState"}, {"8048", "BusinessAddressPostalCode"},
             {"8049", "BusinessAddressCountry"}, {"804a", "BusinessAddressPostOfficeBox"}, {"801b", "BusinessAddress"}, {"8005", "FileAs"},
+            {"801a", "HomeAddress"}, {"801c", "OtherAddress"}, {"804f", "User1"}, {"8050", "User2"}, {"8051", "User3"}, {"8052", "User4"}, {"811f", "Owner"},
             {"811c", "Complete"}, {"8105", "DueDate"}, {"8104", "StartDate"}, {"8101", "Status"}, {"8102", "PercentComplete"}, {"810f", "DateCompleted"},
             {"8503", "ReminderSet"}, {"8502", "ReminderTime"}, {"820d", "Start"}, {"820e", "End"}, {"8208", "Location"}, {"8215", "AllDayEvent"},
             {"8535", "BillingInformation"}, {"8534", "Mileage"}, {"8539", "Companies"}, {"9000", "Categories"},
