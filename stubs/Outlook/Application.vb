@@ -145,7 +145,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         ' the explorer last activated; Outlook running without a window has one on the Inbox
         Public Function ActiveExplorer() As Explorer Implements _Application.ActiveExplorer
-            If Explorers.Count = 0 Then Explorers.Add(Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox))
+            If Explorers.Count = 0 Then Explorers.All.Open(Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox))
             Return Explorers.Active
         End Function
 

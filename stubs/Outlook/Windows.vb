@@ -38,10 +38,16 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public Function Add(Folder As Object, Optional DisplayMode As OlFolderDisplayMode = OlFolderDisplayMode.olFolderDisplayNormal) As Explorer
-            Dim e As New ExplorerClass(CType(Folder, MAPIFolder))
+            Dim e = Open(CType(Folder, MAPIFolder))
+            RaiseEvent NewExplorer(e)
+            Return e
+        End Function
+
+        ' the explorer Outlook starts with (no NewExplorer for it)
+        Friend Function Open(folder As MAPIFolder) As ExplorerClass
+            Dim e As New ExplorerClass(folder)
             List.Add(e)
             Active = e
-            RaiseEvent NewExplorer(e)
             Return e
         End Function
 
