@@ -204,8 +204,9 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim m = Regex.Match(name, "/mapi/(proptag/0x|id/\{[^}]*\}/)([0-9a-f]{4})[0-9a-f]{4}$", RegexOptions.IgnoreCase)
             If m.Success AndAlso DaslNames.TryGetValue(m.Groups(2).Value, known) Then Return known
             If IsNamed(name) Then
-                Dim i = name.LastIndexOf("/"c)
-                Return Uri.UnescapeDataString(name.Substring(i + 1))
+                ' …/string/{guid}/Name, or …/Name/0x0000001F with the type after it
+                Dim n = Regex.Replace(name, "/0x[0-9a-f]{8}$", "", RegexOptions.IgnoreCase)
+                Return Uri.UnescapeDataString(n.Substring(n.LastIndexOf("/"c) + 1))
             End If
             Return name
         End Function
