@@ -92,7 +92,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Try
                 Select Case type
                     Case OlUserPropertyType.olNumber, OlUserPropertyType.olCurrency, OlUserPropertyType.olPercent, OlUserPropertyType.olDuration
-                        Return If(empty, 0.0, Convert.ToDouble(v, If(TypeOf v Is String, CultureInfo.CurrentCulture, CultureInfo.InvariantCulture)))
+                        Return If(empty, 0.0, If(TypeOf v Is String, Double.Parse(CStr(v), NumberStyles.Any, CultureInfo.CurrentCulture), Convert.ToDouble(v, CultureInfo.InvariantCulture)))
                     Case OlUserPropertyType.olInteger
                         Return If(empty, 0, CInt(v))
                     Case OlUserPropertyType.olDateTime
