@@ -255,7 +255,7 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class _Items
         Implements IEnumerable
         Friend ReadOnly Folder As MAPIFolder
-        Private ReadOnly _filter As ItemFilter
+        Private ReadOnly _filters As New List(Of ItemFilter)
         Private _sortKey As String
         Private _sortDesc As Boolean
         Private _view As List(Of ItemBase)
@@ -266,7 +266,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Friend Sub New(folder As MAPIFolder, filter As ItemFilter)
             Me.Folder = folder
-            _filter = filter
+            If filter IsNot Nothing Then _filters.Add(filter)
         End Sub
 
         ' the items that fit the filter, in sort order, as last saved
@@ -274,7 +274,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Get
                 Folder.Store.Sync()
                 If _view Is Nothing OrElse _viewVersion <> Folder.Store.Version Then
-                    _view = Folder.ItemList.Where(Function(i) _filter Is Nothing OrElse _filter.Matches(i)).ToList()
+                    _view = Folder.ItemList.Where(Function(i) _filters.All(Function(f) f.Matches(i))).ToList()
                     If _sortKey IsNot Nothing Then
                         Dim keyed = _view.Select(Function(i) New KeyValuePair(Of ItemBase, Object)(i, i.FieldValue(_sortKey))).ToList()
                         Dim sorted = keyed.OrderBy(Function(k) k.Value, New ItemFilter.ValueComparer())
@@ -324,7 +324,9 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Function Restrict(Filter As String) As Items
-            Return New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
+            Dim r = New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
+            r._filters.AddRange(_filters)
+            Return r
         End Function
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
