@@ -181,7 +181,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get
@@ -349,9 +350,6 @@ Namespace Microsoft.Office.Interop.Outlook
             InspectorClass.Forget(Me)
         End Sub
 
-        Public Sub PrintOut()
-        End Sub
-
         ' olTXT: the body; olHTML: the HTML body; otherwise (.msg, .oft …) the item as the store
         ' keeps it, which CreateItemFromTemplate reads back
         Public Sub SaveAs(Path As String, Optional Type As Object = Nothing)
@@ -393,14 +391,16 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Shared Function FromXml(x As XElement, folder As MAPIFolder) As ItemBase
             Dim kind = CStr(x.Attribute("kind"))
             Dim cls = x.Elements("p").Where(Function(e) CStr(e.Attribute("n")) = "MessageClass").Select(Function(e) e.Value).FirstOrDefault()
-            Dim it As ItemBase
-            If kind = "ContactItem" OrElse kind = "PostItem" OrElse kind = "MailItem" OrElse kind = "AppointmentItem" Then
-                it = Create(If(KindOf(cls) = 0 AndAlso kind <> "MailItem", ClassOfKind(If(kind = "ContactItem", 2, If(kind = "PostItem", 6, 1))), cls), folder)
-            Else
-                it = Create(If(cls, "IPM." & kind.Replace("Item", "")), folder)
-            End If
+            ' the kind follows the message class, as when Outlook opens an item
+            Dim it = Create(If(cls, "IPM." & kind.Replace("Item", "")), folder)
+            Dim id = it.EntryID
             it.ReadXml(x)
             it.SavedXml = x
+            ' an item written without an EntryID (by hand) gets one, kept from the next write on
+            If it.GetProp("EntryID") Is Nothing Then
+                it.Props("EntryID") = id
+                it.SavedXml = it.ToXml()
+            End If
             Return it
         End Function
 
@@ -483,25 +483,19 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function Reply() As MailItem
-            Return Answer("RE: ", True)
-        End Function
-
-        Public Function ReplyAll() As MailItem
-            Return Answer("RE: ", True)
-        End Function
-
-        Public Function Forward() As MailItem
-            Return Answer("FW: ", False)
-        End Function
-
-        Private Function Answer(prefix As String, toSender As Boolean) As MailItem
-            Dim m As New MailItem(Folder.Store.DefaultFolder(OlDefaultFolders.olFolderDrafts))
-            m.Subject = prefix & Subject
-            m.Body = vbCrLf & vbCrLf & "From: " & SenderName & vbCrLf & "Subject: " & Subject & vbCrLf & vbCrLf & Body
-            If toSender AndAlso SenderEmailAddress <> "" Then m.Recipients.Add(SenderEmailAddress)
-            Return m
-        End Function
+        Public Sub MarkAsTask(MarkInterval As OlMarkInterval)
+            SetProp("IsMarkedAsTask", MarkInterval <> OlMarkInterval.olMarkComplete)
+            SetProp("FlagStatus", If(MarkInterval = OlMarkInterval.olMarkComplete, 1, 2))
+            Dim due = Date.Today
+            Select Case MarkInterval
+                Case OlMarkInterval.olMarkTomorrow : due = Date.Today.AddDays(1)
+                Case OlMarkInterval.olMarkThisWeek : due = Date.Today.AddDays(5 - Math.Min(5, Weekday(Date.Today, FirstDayOfWeek.Monday) - 1))
+                Case OlMarkInterval.olMarkNextWeek : due = Date.Today.AddDays(7)
+                Case OlMarkInterval.olMarkNoDate : due = NoDate
+            End Select
+            SetProp("TaskDueDate", due)
+            SetProp("TaskStartDate", If(due = NoDate, NoDate, Date.Today))
+        End Sub
     End Class
 
     Partial Public Class MailItem
@@ -560,24 +554,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Move(Folder.Store.DefaultFolder(OlDefaultFolders.olFolderSentMail))
         End Sub
 
-        Public Sub MarkAsTask(MarkInterval As OlMarkInterval)
-            SetProp("IsMarkedAsTask", MarkInterval <> OlMarkInterval.olMarkComplete)
-            SetProp("FlagStatus", If(MarkInterval = OlMarkInterval.olMarkComplete, 1, 2))
-            Dim due = Date.Today
-            Select Case MarkInterval
-                Case OlMarkInterval.olMarkTomorrow : due = Date.Today.AddDays(1)
-                Case OlMarkInterval.olMarkThisWeek : due = Date.Today.AddDays(5 - Math.Min(5, Weekday(Date.Today, FirstDayOfWeek.Monday) - 1))
-                Case OlMarkInterval.olMarkNextWeek : due = Date.Today.AddDays(7)
-                Case OlMarkInterval.olMarkNoDate : due = NoDate
-            End Select
-            SetProp("TaskDueDate", due)
-            SetProp("TaskStartDate", If(due = NoDate, NoDate, Date.Today))
-        End Sub
-
-        Public Sub ClearTaskFlag()
-            SetProp("IsMarkedAsTask", False)
-            SetProp("FlagStatus", 0)
-        End Sub
     End Class
 
     Partial Public Class _PostItem
@@ -769,40 +745,12 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property PatternEndDate As Date
-            Get
-                Return CDate(GetV("PatternEndDate", ItemBase.NoDate))
-            End Get
-            Set(v As Date)
-                _item.SetProp("Recurrence.PatternEndDate", v)
-                _item.SetProp("Recurrence.NoEndDate", False)
-            End Set
-        End Property
-
         Public Property NoEndDate As Boolean
             Get
                 Return CBool(GetV("NoEndDate", True))
             End Get
             Set(v As Boolean)
                 _item.SetProp("Recurrence.NoEndDate", v)
-            End Set
-        End Property
-
-        Public Property Interval As Integer
-            Get
-                Return CInt(GetV("Interval", 1))
-            End Get
-            Set(v As Integer)
-                _item.SetProp("Recurrence.Interval", v)
-            End Set
-        End Property
-
-        Public Property Occurrences As Integer
-            Get
-                Return CInt(GetV("Occurrences", 0))
-            End Get
-            Set(v As Integer)
-                _item.SetProp("Recurrence.Occurrences", v)
             End Set
         End Property
     End Class
