@@ -2,7 +2,8 @@ Imports System.IO
 Imports System.Xml.Linq
 Imports Xunit
 
-' A QuickBooks copier run as the program runs: its own process on a display of its own, driven with
+' A QuickBooks copier run as the program runs: its own process on a display of its own (a free one
+' from a random number on, so that test runs started together don't meet), driven with
 ' xdotool (under Mono each control is a window named by its text), on the starter company file
 ' (transactions changed yesterday, invoice 1002 sixty days ago) and a fresh SQLite database. Form1's
 ' constructor reads the command line and ends with End, so the form is not made in the test process.
@@ -41,7 +42,7 @@ Public MustInherit Class ProgramRun
         Next
         script.AppendLine("for i in $(seq 50); do kill -0 $P 2>/dev/null || { echo ENDED; exit; }; sleep 0.2; done; kill $P")
         File.WriteAllText(Path.Combine(Dir, "run.sh"), script.ToString())
-        Dim psi As New ProcessStartInfo("xvfb-run", "-a bash '" & Path.Combine(Dir, "run.sh") & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim psi As New ProcessStartInfo("xvfb-run", "-a -n " & New Random().Next(100, 30000) & " bash '" & Path.Combine(Dir, "run.sh") & "'") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("APPDATA") = Dir
         psi.EnvironmentVariables("ADODB_DATA") = Dir
         psi.EnvironmentVariables("QBFC_COMPANY_FILE") = Path.Combine(Dir, "company.xml")
@@ -54,5 +55,5 @@ Public MustInherit Class ProgramRun
     End Function
 
     ' the steps that set the timer to 300 ms and start it
-    Protected Shared ReadOnly StartTimer As String() = {"click 1000000", "xdotool key --delay 30 End BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace 3 0 0", "click Run Timer", "sleep 3", "kill $P"}
+    Protected Shared ReadOnly StartTimer As String() = {"click 1000000", "sleep 1", "xdotool key --delay 30 End BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace BackSpace 3 0 0", "click Run Timer", "sleep 6", "kill $P"}
 End Class
