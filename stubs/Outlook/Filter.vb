@@ -11,13 +11,16 @@ Namespace Microsoft.Office.Interop.Outlook
     Friend Class ItemFilter
         Private ReadOnly _tokens As New List(Of String)
         Private ReadOnly _dasl As Boolean
+        Private ReadOnly _sql As Boolean
         Private _pos As Integer
         Private _item As ItemBase
 
-        Friend Sub New(filter As String)
+        ' sql: a WHERE clause (MAPITable.ExecSQL), where bare names on the left are fields too
+        Friend Sub New(filter As String, Optional sql As Boolean = False)
             Dim text = If(filter, "").Trim()
-            _dasl = text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase)
-            If _dasl Then text = text.Substring(5)
+            _sql = sql
+            _dasl = sql OrElse text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase)
+            If text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase) Then text = text.Substring(5)
             For Each m As Match In Regex.Matches(text, "%\w+\(\s*(""[^""]*""|\[[^\]]*\])\s*\)%|\[[^\]]*\]|""[^""]*""|'(?:[^']|'')*'|<>|<=|>=|[=<>()]|[^\s=<>()]+")
                 _tokens.Add(m.Value)
             Next
@@ -138,6 +141,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Dim name = tok.Substring(1, tok.Length - 2)
                 Return _item.FieldValue(DaslName(name), IsNamed(name))
             End If
+            If _sql AndAlso isLeft AndAlso Not IsNumeric(tok) AndAlso Not tok.StartsWith("'") Then Return _item.FieldValue(JetName(tok))
             If tok.StartsWith("'") OrElse tok.StartsWith("""") Then Return tok.Substring(1, tok.Length - 2).Replace(tok.Substring(0, 1) & tok.Substring(0, 1), tok.Substring(0, 1))
             Return tok
         End Function
@@ -170,6 +174,7 @@ Namespace Microsoft.Office.Interop.Outlook
             {"8084", "Email1Address"}, {"8094", "Email2Address"}, {"80a4", "Email3Address"}, {"8080", "Email1DisplayName"}, {"8082", "Email1AddressType"},
             {"8045", "BusinessAddressStreet"}, {"8046", "BusinessAddressCity"}, {"8047", "BusinessAddressState"}, {"8048", "BusinessAddressPostalCode"},
             {"8049", "BusinessAddressCountry"}, {"804a", "BusinessAddressPostOfficeBox"}, {"801b", "BusinessAddress"}, {"8005", "FileAs"},
+            {"801a", "HomeAddress"}, {"801c", "OtherAddress"}, {"804f", "User1"}, {"8050", "User2"}, {"8051", "User3"}, {"8052", "User4"}, {"811f", "Owner"},
             {"811c", "Complete"}, {"8105", "DueDate"}, {"8104", "StartDate"}, {"8101", "Status"}, {"8102", "PercentComplete"}, {"810f", "DateCompleted"},
             {"8503", "ReminderSet"}, {"8502", "ReminderTime"}, {"820d", "Start"}, {"820e", "End"}, {"8208", "Location"}, {"8215", "AllDayEvent"},
             {"8535", "BillingInformation"}, {"8534", "Mileage"}, {"8539", "Companies"}, {"9000", "Categories"},
@@ -199,8 +204,9 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim m = Regex.Match(name, "/mapi/(proptag/0x|id/\{[^}]*\}/)([0-9a-f]{4})[0-9a-f]{4}$", RegexOptions.IgnoreCase)
             If m.Success AndAlso DaslNames.TryGetValue(m.Groups(2).Value, known) Then Return known
             If IsNamed(name) Then
-                Dim i = name.LastIndexOf("/"c)
-                Return Uri.UnescapeDataString(name.Substring(i + 1))
+                ' …/string/{guid}/Name, or …/Name/0x0000001F with the type after it
+                Dim n = Regex.Replace(name, "/0x[0-9a-f]{8}$", "", RegexOptions.IgnoreCase)
+                Return Uri.UnescapeDataString(n.Substring(n.LastIndexOf("/"c) + 1))
             End If
             Return name
         End Function
