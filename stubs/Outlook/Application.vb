@@ -190,13 +190,17 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Sub DoQuit() Implements _Application.Quit
+            If Quitting Then Return ' called again from a Quit handler: Outlook quits once
+            Quitting = True
             For Each a In Instances.ToList()
                 a.RaiseQuit()
             Next
             SyncLock Instances
                 Instances.Clear()
             End SyncLock
+            Quitting = False
         End Sub
+        Private Shared Quitting As Boolean
 
         Private Sub RaiseQuit()
             RaiseEvent Quit()
