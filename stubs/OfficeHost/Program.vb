@@ -1,0 +1,29 @@
+' Stand-in for Outlook, Word or Excel as a program: mono Outlook.exe <add-in.dll>… [--click <id>]…
+' loads the add-ins, shows the host window and presses the given ribbon controls after start-up.
+Imports System.Windows.Forms
+
+Public Module Program
+    <STAThread>
+    Public Sub Main(args As String())
+        Application.EnableVisualStyles()
+        Dim host As New Host()
+        Dim clicks As New List(Of String)
+        Dim i = 0
+        While i < args.Length
+            If args(i) = "--click" AndAlso i + 1 < args.Length Then
+                clicks.Add(args(i + 1))
+                i += 1
+            Else
+                host.Load(args(i))
+            End If
+            i += 1
+        End While
+        host.ShowExplorer()
+        AddHandler host.Window.Shown, Sub()
+                                          For Each id In clicks
+                                              host.Click(id)
+                                          Next
+                                      End Sub
+        Application.Run(host.Window)
+    End Sub
+End Module
