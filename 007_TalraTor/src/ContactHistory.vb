@@ -15,6 +15,7 @@ Partial Public Class ContactHistory
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Shared Sub InitializeManifest(ByVal manifest As Microsoft.Office.Tools.Outlook.FormRegionManifest, ByVal factory As Microsoft.Office.Tools.Outlook.Factory)
         manifest.FormRegionName = "Constant Contact History"
+        manifest.FormRegionType = Microsoft.Office.Tools.Outlook.FormRegionType.Adjoining
 
         manifest.LoadLegacyForm = True
     End Sub
@@ -95,7 +96,7 @@ Partial Public Class ContactHistory
         SaveToken.Visible = False
     End Sub
 
-    <Microsoft.Office.Tools.Outlook.FormRegionMessageClassAttribute(Microsoft.Office.Tools.Outlook.FormRegionMessageClasses.Contact)>
+    <Microsoft.Office.Tools.Outlook.FormRegionMessageClassAttribute(Microsoft.Office.Tools.Outlook.FormRegionMessageClassAttribute.Contact)>
     <Microsoft.Office.Tools.Outlook.FormRegionNameAttribute("JalviLin ConstantContact History.ConstactHistory")>
     Public Class ConstactHistoryFactory
         Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory
@@ -141,8 +142,8 @@ Partial Public Class ContactHistory
         <System.Diagnostics.DebuggerNonUserCode()> _
         Public ReadOnly Property Kind As Microsoft.Office.Tools.Outlook.FormRegionKindConstants Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory.Kind
             Get
-                ' An adjoining region is added below the contact form's default page.
-                Return Microsoft.Office.Tools.Outlook.FormRegionKindConstants.Adjoining
+                ' A Windows Forms region; the manifest makes it adjoining, below the contact form's default page.
+                Return Microsoft.Office.Tools.Outlook.FormRegionKindConstants.WindowsForms
             End Get
         End Property
 

@@ -21,6 +21,8 @@ Public Class Host
     Private ReadOnly _actions As New Dictionary(Of String, Action)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _regionFactories As New List(Of RegionFactory)
     Private _excel As Microsoft.Office.Interop.Excel.Application
+    ' the application the host plays: Outlook, or Excel/Word for their add-ins
+    Private _kind As String = "Outlook"
 
     Private Class RegionFactory
         Public Factory As OutlookTools.IFormRegionFactory
@@ -30,11 +32,13 @@ Public Class Host
 
     Public Sub New()
         Application = New OutlookInterop.Application()
+        ' Outlook starts with its main window, an explorer on the Inbox
+        Application.ActiveExplorer()
         Window.Controls.Add(_content)
         Window.Controls.Add(_ribbon)
         AddHandler Window.FormClosed, Sub() Shutdown()
-        ' an item window opened by Display() gets the regions of the loaded add-ins
-        OutlookInterop.FormRegionHosting.Show = AddressOf ShowRegions
+        ' an item's window (inspector) gets the regions of the loaded add-ins
+        OutlookInterop.InspectorClass.FormRegions = AddressOf CreateRegions
     End Sub
 
     ' the Outlook stand-in's Application (Outlook is always there, as for a Word or Excel add-in
@@ -58,7 +62,7 @@ Public Class Host
         Dim kind = ctor.GetParameters()(0).ParameterType
         If kind Is GetType(Microsoft.Office.Tools.Excel.ApplicationFactory) Then
             If _excel Is Nothing Then _excel = New Microsoft.Office.Interop.Excel.Application()
-            Window.Text = "Excel"
+            _kind = "Excel"
         ElseIf kind Is GetType(Microsoft.Office.Tools.Word.ApplicationFactory) Then
             ' the place for Word: reference stubs/Word here and make its Application like Excel's
             Throw New NotSupportedException("No Word stand-in yet for " & addInType.FullName)
@@ -67,7 +71,7 @@ Public Class Host
         Dim addIn = CType(ctor.Invoke({factory, Me}), AddInBase)
         AddIns.Add(addIn)
         addIn.HostInitialize()
-        LoadRibbon(addIn, factory, If(Window.Text = "Outlook", "Microsoft.Outlook.Explorer", "Microsoft." & Window.Text & ".Document"))
+        LoadRibbon(addIn, factory, If(_kind = "Outlook", "Microsoft.Outlook.Explorer", "Microsoft." & _kind & ".Document"))
         addIn.HostFinishInitialization()
         If TypeOf addIn Is OutlookTools.OutlookAddInBase Then
             For Each t In asm.GetTypes().Where(Function(x) GetType(OutlookTools.IFormRegionFactory).IsAssignableFrom(x) AndAlso Not x.IsAbstract)
@@ -155,34 +159,43 @@ Public Class Host
         End Try
     End Function
 
-    ' Form regions: for an item displayed in a window, every registered factory whose message class
-    ' is the item's (or its base) and that does not cancel in FormRegionInitializing creates its
-    ' region, which shows in the window (adjoining: below the item) with FormRegionShowing.
-    Public Function ShowRegions(item As Object, container As Control) As List(Of OutlookTools.FormRegionBase)
-        Dim shown As New List(Of OutlookTools.FormRegionBase)
+    ' Form regions: for an item displayed in an inspector, every registered factory whose message
+    ' class is the item's (or its base) and that does not cancel in FormRegionInitializing creates
+    ' its region; the inspector places it below the item, which raises FormRegionShowing; closing
+    ' the inspector raises FormRegionClosed.
+    Private Function CreateRegions(inspector As OutlookInterop.Inspector) As IEnumerable(Of Control)
+        Dim shown As New List(Of Control)
+        Dim item = inspector.CurrentItem
         Dim messageClass = CStr(item.MessageClass)
         For Each f In _regionFactories
             If Not f.MessageClasses.Any(Function(mc) messageClass.Equals(mc, StringComparison.OrdinalIgnoreCase) OrElse messageClass.StartsWith(mc & ".", StringComparison.OrdinalIgnoreCase)) Then Continue For
             If Not f.Factory.IsDisplayedForItem(item, OutlookInterop.OlFormRegionMode.olFormRegionRead, OutlookInterop.OlFormRegionSize.olFormRegionTypeAdjoining) Then Continue For
-            Dim region = CType(f.Factory.CreateFormRegion(New HostFormRegion(item, container)), OutlookTools.FormRegionBase)
-            region.Dock = If(f.Factory.Manifest.FormRegionType = OutlookTools.FormRegionType.Adjoining, DockStyle.Bottom, DockStyle.Fill)
-            container.Controls.Add(region)
-            f.AddIn.OpenRegions.Add(region)
-            shown.Add(region)
-            region.HostShowing()
+            Dim region = CType(f.Factory.CreateFormRegion(New HostFormRegion(item)), OutlookTools.FormRegionBase)
             Dim addIn = f.AddIn
-            AddHandler container.Disposed, Sub()
-                                               addIn.OpenRegions.Remove(region)
-                                               region.HostClosed()
-                                           End Sub
+            region.Window = inspector
+            addIn.OpenRegions.Add(region)
+            shown.Add(region)
+            Dim showing = False
+            AddHandler region.ParentChanged, Sub()
+                                                 If region.Parent Is Nothing OrElse showing Then Return
+                                                 showing = True
+                                                 region.HostShowing()
+                                             End Sub
+            AddHandler CType(inspector, OutlookInterop.InspectorEvents_10_Event).Close, Sub()
+                                                                                          addIn.OpenRegions.Remove(region)
+                                                                                          region.HostClosed()
+                                                                                      End Sub
         Next
         Return shown
     End Function
 
-    ' Outlook's main window: the folder tree and the items of the chosen folder; double-clicking an
-    ' item displays it (its window, with the form regions of the add-ins).
+    ' Outlook's main window plays the active explorer: its folder tree switches the explorer's
+    ' folder, its item list is the explorer's selection, and double-clicking an item displays it
+    ' (the item's window, with the add-ins' form regions).
     Public Sub ShowExplorer()
-        If Window.Text <> "Outlook" Then Return
+        Window.Text = _kind
+        If _kind <> "Outlook" Then Return
+        Dim explorer = Application.ActiveExplorer()
         Dim folders As New TreeView With {.Dock = DockStyle.Left, .Width = 250}
         Dim items As New ListBox With {.Dock = DockStyle.Fill}
         _content.Controls.Add(items)
@@ -198,11 +211,16 @@ Public Class Host
                                                                  End Sub
         addFolders(folders.Nodes, Application.Session)
         AddHandler folders.AfterSelect, Sub(s, e)
+                                            explorer.CurrentFolder = e.Node.Tag
                                             items.Items.Clear()
                                             For Each it In e.Node.Tag.Items
                                                 items.Items.Add(New ItemEntry With {.Item = it})
                                             Next
                                         End Sub
+        AddHandler items.SelectedIndexChanged, Sub()
+                                                   explorer.ClearSelection()
+                                                   If items.SelectedItem IsNot Nothing Then explorer.AddToSelection(CType(items.SelectedItem, ItemEntry).Item)
+                                               End Sub
         AddHandler items.DoubleClick, Sub() If items.SelectedItem IsNot Nothing Then CType(items.SelectedItem, ItemEntry).Item.Display()
     End Sub
 
@@ -223,19 +241,17 @@ Public Class Host
         Application.Quit()
     End Sub
 
+    ' the region object an add-in's factory gets; the inspector lays its window out itself
     Private Class HostFormRegion
         Implements OutlookInterop.FormRegion
-        Private ReadOnly _container As Control
 
-        Public Sub New(item As Object, container As Control)
+        Public Sub New(item As Object)
             Me.Item = item
-            _container = container
         End Sub
 
         Public ReadOnly Property Item As Object Implements OutlookInterop.FormRegion.Item
 
         Public Sub Reflow() Implements OutlookInterop.FormRegion.Reflow
-            _container.PerformLayout()
         End Sub
     End Class
 
