@@ -23,6 +23,7 @@ Public Class Host
     Private _excel As Microsoft.Office.Interop.Excel.Application
     ' the application the host plays: Outlook, or Excel/Word for their add-ins
     Private _kind As String = "Outlook"
+    Private _shutDown As Boolean
 
     Private Class RegionFactory
         Public Factory As OutlookTools.IFormRegionFactory
@@ -189,10 +190,12 @@ Public Class Host
         Return shown
     End Function
 
-    ' Outlook's main window plays the active explorer: its folder tree switches the explorer's
-    ' folder, its item list is the explorer's selection, and double-clicking an item displays it
-    ' (the item's window, with the add-ins' form regions).
-    Public Sub ShowExplorer()
+    ' After the add-ins are loaded: Outlook's Startup and MAPILogonComplete, and its main window,
+    ' which plays the active explorer: its folder tree switches the explorer's folder, its item list
+    ' is the explorer's selection, and double-clicking an item displays it (the item's window, with
+    ' the add-ins' form regions).
+    Public Sub Start()
+        CType(Application, OutlookInterop.ApplicationClass).OnStartup()
         Window.Text = _kind
         If _kind <> "Outlook" Then Return
         Dim explorer = Application.ActiveExplorer()
@@ -234,6 +237,8 @@ Public Class Host
 
     ' Closing the window: Shutdown of every add-in, then Outlook's Quit.
     Public Sub Shutdown()
+        If _shutDown Then Return
+        _shutDown = True
         For Each addIn In AddIns
             addIn.HostStop()
         Next

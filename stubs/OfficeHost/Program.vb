@@ -18,12 +18,13 @@ Public Module Program
             End If
             i += 1
         End While
-        host.ShowExplorer()
+        host.Start()
         AddHandler host.Window.Shown, Sub()
                                           For Each id In clicks
                                               host.Click(id)
                                           Next
                                       End Sub
         Application.Run(host.Window)
+        host.Shutdown()
     End Sub
 End Module
