@@ -72,7 +72,7 @@ Public Class Host
         Dim addIn = CType(ctor.Invoke({factory, Me}), AddInBase)
         AddIns.Add(addIn)
         addIn.HostInitialize()
-        LoadRibbon(addIn, factory, If(_kind = "Outlook", "Microsoft.Outlook.Explorer", "Microsoft." & _kind & ".Document"))
+        LoadRibbon(addIn, If(_kind = "Outlook", "Microsoft.Outlook.Explorer", If(_kind = "Excel", "Microsoft.Excel.Workbook", "Microsoft.Word.Document")))
         addIn.HostFinishInitialization()
         If TypeOf addIn Is OutlookTools.OutlookAddInBase Then
             For Each t In asm.GetTypes().Where(Function(x) GetType(OutlookTools.IFormRegionFactory).IsAssignableFrom(x) AndAlso Not x.IsAbstract)
@@ -86,7 +86,7 @@ Public Class Host
 
     ' Ribbon XML from IRibbonExtensibility (one button per control with onAction), else the
     ' designer ribbons (one button per button or dialog launcher, a text box per edit box).
-    Private Sub LoadRibbon(addIn As AddInBase, factory As HostFactory, ribbonId As String)
+    Private Sub LoadRibbon(addIn As AddInBase, ribbonId As String)
         Dim ui As New HostRibbonUI()
         Dim ext = addIn.HostRibbonExtensibility()
         If ext IsNot Nothing Then
@@ -231,7 +231,7 @@ Public Class Host
         Public Item As Object
 
         Public Overrides Function ToString() As String
-            Return CStr(Item.Subject)
+            Return CStr(If(TypeOf Item Is OutlookInterop.ContactItem, Item.FullName, Item.Subject))
         End Function
     End Class
 
@@ -276,8 +276,7 @@ Public Class Host
 
         Public ReadOnly Property Context As Object Implements IRibbonControl.Context
             Get
-                Dim app As Object = _host.Application
-                Return If(app.ActiveInspector(), app.ActiveExplorer())
+                Return _host.Application.ActiveWindow()
             End Get
         End Property
     End Class
