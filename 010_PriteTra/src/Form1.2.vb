@@ -317,7 +317,7 @@ ErrNet:
     ''' <summary>
     ''' When Outlook quits, this helper ends with it.
     ''' </summary>
-    Private Sub olapp_Quit()
+    Private Sub olapp_Quit() Handles olapp.Quit
 
         ProgramEnd()
     End Sub
@@ -325,14 +325,14 @@ ErrNet:
         Dim regKey As Microsoft.Win32.RegistryKey
         ' CreateSubKey also creates the key if it is absent, so a first run gets an empty string
         ' here instead of an error.
-        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\JalviLin")
+        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         GetUserName = Convert.ToString(regKey.GetValue("UserName"))
     End Function
     Public Function GetFolderId(FolderOption As String) As String
         On Error Resume Next
         Dim regKey As Microsoft.Win32.RegistryKey
         Dim SystemFolderID As String
-        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\JalviLin")
+        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
 
         SystemFolderID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
 
@@ -347,7 +347,7 @@ ErrNet:
     End Function
     Function GetStoreID() As String
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\JalviLin")
+        regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         GetStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
     End Function
 End Class

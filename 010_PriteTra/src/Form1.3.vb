@@ -28,7 +28,7 @@ Partial Public Class Form1
         Dim cFileName As String = ""
         Dim Filecnt As Double = 0
         Dim OldOneDrivePath As String = ""
-        Dim f As New fmWait
+        Dim f As New frmWait
         Dim sEmail As String
         Dim bError As Boolean
         Dim DoDupTitle As String
@@ -51,7 +51,7 @@ Partial Public Class Form1
         Dim insp As Outlook.Inspector
         Dim mymail As Redemption.SafeMailItem
         Dim objView As Object
-        Dim newNote As Outlook.PostItem
+        Dim newNote As Redemption.RDOPostItem
         Dim att As Outlook.Attachments
         Dim oAttchmnt As Outlook.Attachment
         Dim AccountProfileFolder, sFolder, mystoreid, SaveAllEmails, SaveExchangeEmail, myemailfolder As String

@@ -55,9 +55,8 @@ Partial Public Class Form1
 
         InitializeComponent()
 
-        ' GetObject with no path attaches to an Outlook instance that is already running; it does
-        ' not start one.
-        olapp = Microsoft.VisualBasic.GetObject(, "Outlook.Application")
+        ' Outlook runs as a single instance, so this attaches to the one already running.
+        olapp = Microsoft.VisualBasic.CreateObject("Outlook.Application")
 
         Me.Visible = False
         ' Command() is the text after the program name, so a count of 0 characters means no

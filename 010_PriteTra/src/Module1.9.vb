@@ -42,7 +42,7 @@ Partial Module Module1
         Dim regKey As Microsoft.Win32.RegistryKey ' declare variable to store registry information
         ' CreateSubKey creates the key if it is missing. A missing value comes back as an empty
         ' string, not Nothing.
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Return Convert.ToString(regKey.GetValue("UserName"))
     End Function
 
@@ -50,7 +50,7 @@ Partial Module Module1
         ' Registry errors are skipped, and the function returns Nothing.
         On Error Resume Next
         Dim regKey As Microsoft.Win32.RegistryKey ' declare variable to store registry information
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim AcctPrfFolderID As String
         AcctPrfFolderID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         ' Any other option returns Nothing.
@@ -68,7 +68,7 @@ Partial Module Module1
     '''' similar to IMAP that has subfolders.get StoreID from the registry.
     Public Function GetStoreID() As String
         Dim regKey As Microsoft.Win32.RegistryKey ' declare variable to store registry information
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         GetStoreID = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
     End Function
 

@@ -1,5 +1,7 @@
 Partial Module Module1
     Const HKEY_CURRENT_USER = -2147483647
+    Const SCA_PR_SENDER_ADDRTYPE = &HC1E001E
+    Const SCA_PR_SENDER_EMAIL_ADDRESS = &HC1F001E
     Public MyViewer As frmDispRpt11
 
     Public Sub RunReports(ByVal FileName As String)
