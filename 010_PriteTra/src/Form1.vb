@@ -71,7 +71,7 @@ Partial Public Class Form1
         End If
         ' Fields are positional; "Alerts;x;ContactID;C42" gives myParam(2) = "ContactID" and
         ' myParam(3) = "C42". Reading past the last field raises an error that Resume Next skips.
-        myParam = Split(Microsoft.VisualBasic.Command(), ";")
+        myParam = Split(Replace(Microsoft.VisualBasic.Command(), """", ""), ";")
 
         Dim i As Integer = 0
 

@@ -325,7 +325,12 @@ Namespace Microsoft.Office.Interop.Outlook
             Else
                 cls = ItemBase.ClassOfKind(CInt(Type))
             End If
-            Return ItemBase.Create(cls, Folder)
+            Dim it = ItemBase.Create(cls, Folder)
+            ' a new item carries the fields its folder defines, as an item of the folder's form does
+            For Each f In Folder.UserFields
+                it.UserProperties.Add(f.Name, f.Type, False)
+            Next
+            Return it
         End Function
 
         Public Function Restrict(Filter As String) As Items

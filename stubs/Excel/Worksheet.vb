@@ -1,0 +1,149 @@
+' Stand-in for Excel's new workbooks, worksheets and ranges (Microsoft.Office.Interop.Excel): a
+' workbook made by Workbooks.Add has one sheet, "Sheet1"; cells keep their values and formats in
+' memory.
+Imports System.Text.RegularExpressions
+
+Namespace Microsoft.Office.Interop.Excel
+
+    Partial Public Class Application
+        Public ReadOnly Property Version As String = "16.0"
+
+        Public Sub Quit()
+            Visible = False
+        End Sub
+    End Class
+
+    Partial Public Class Workbooks
+        Public Function Add(Optional Template As Object = Nothing) As Workbook
+            Dim wb As New Workbook(_app)
+            _list.Add(wb)
+            _app.ShowWindow()
+            Return wb
+        End Function
+    End Class
+
+    Partial Public Class Workbook
+        Private _sheets As Sheets
+
+        ' a new, unsaved workbook
+        Friend Sub New(app As Application)
+            _app = app
+            FullName = "Book" & (app.Workbooks.Count + 1)
+            Connections = New Connections()
+        End Sub
+
+        Public ReadOnly Property Worksheets As Sheets
+            Get
+                If _sheets Is Nothing Then _sheets = New Sheets({New Worksheet("Sheet1")})
+                Return _sheets
+            End Get
+        End Property
+    End Class
+
+    Public Class Sheets
+        Implements IEnumerable
+        Private ReadOnly _list As List(Of Worksheet)
+
+        Friend Sub New(sheets As IEnumerable(Of Worksheet))
+            _list = sheets.ToList()
+        End Sub
+
+        ' by name or 1-based index
+        Default Public ReadOnly Property Item(Index As Object) As Object
+            Get
+                If TypeOf Index Is String Then Return _list.First(Function(s) String.Equals(s.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                Return _list(CInt(Index) - 1)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _list.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Worksheet
+        Friend ReadOnly CellList As New Dictionary(Of Long, Range)
+
+        Friend Sub New(name As String)
+            Me.Name = name
+        End Sub
+
+        Public Property Name As String
+        Friend Property Active As Boolean
+
+        Public Sub Activate()
+            Active = True
+        End Sub
+
+        ' the whole sheet; Cells(row, column) is one cell
+        Public ReadOnly Property Cells As Range
+            Get
+                Return New Range(Me, 1, 1)
+            End Get
+        End Property
+
+        ' one cell in A1 notation
+        Public ReadOnly Property Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
+            Get
+                Dim m = Regex.Match(CStr(Cell1).ToUpperInvariant().Replace("$", ""), "^([A-Z]+)(\d+)$")
+                If Not m.Success Then Throw New ArgumentException("Not a cell reference: " & CStr(Cell1))
+                Dim col = 0
+                For Each ch In m.Groups(1).Value
+                    col = col * 26 + (AscW(ch) - AscW("A"c) + 1)
+                Next
+                Return Cell(CInt(m.Groups(2).Value), col)
+            End Get
+        End Property
+
+        Friend Function Cell(row As Integer, col As Integer) As Range
+            Dim key = CLng(row) * 100000 + col
+            Dim r As Range = Nothing
+            If Not CellList.TryGetValue(key, r) Then
+                r = New Range(Me, row, col)
+                CellList(key) = r
+            End If
+            Return r
+        End Function
+    End Class
+
+    Public Class Range
+        Private ReadOnly _sheet As Worksheet
+        Private ReadOnly _row As Integer
+        Private ReadOnly _col As Integer
+
+        Friend Sub New(sheet As Worksheet, row As Integer, col As Integer)
+            _sheet = sheet
+            _row = row
+            _col = col
+        End Sub
+
+        ' the cell at (row, column) counted from this range's top-left cell
+        Default Public ReadOnly Property Item(RowIndex As Object, Optional ColumnIndex As Object = Nothing) As Object
+            Get
+                Return _sheet.Cell(_row + CInt(RowIndex) - 1, _col + CInt(If(ColumnIndex, 1)) - 1)
+            End Get
+        End Property
+
+        Public Property Value As Object
+        Public Property ColumnWidth As Object = 8.43
+        Public Property HorizontalAlignment As Object = 1
+        Public ReadOnly Property Font As New Font()
+
+        ' the recordset's rows from its current one on, one row per sheet row from this cell
+        Public Function CopyFromRecordset(Data As Object, Optional MaxRows As Object = Nothing, Optional MaxColumns As Object = Nothing) As Integer
+            Dim n = 0
+            While Not CBool(Data.EOF) AndAlso (MaxRows Is Nothing OrElse n < CInt(MaxRows))
+                For c = 0 To CInt(Data.Fields.Count) - 1
+                    _sheet.Cell(_row + n, _col + c).Value = Data.Fields(c).Value
+                Next
+                n += 1
+                Data.MoveNext()
+            End While
+            Return n
+        End Function
+    End Class
+
+    Public Class Font
+        Public Property Bold As Object = False
+    End Class
+End Namespace
