@@ -80,6 +80,7 @@ Partial Module Module1
 		Dim MAPINameSpace As Outlook.NameSpace
 
 		appOL = CreateObject("Outlook.Application")
+		MAPINameSpace = appOL.Session
 
 		Dim rdo As Object
 		Err.Clear()

@@ -14,6 +14,11 @@ Public Class JalviLinUtilityTests
     Private Const AP As String = "FACCOUNTPROFILES000000000000000000000000"
     Private Const StoreID As String = "CRMSTORE0000000000000000000000000001"
 
+    ' the test process holds the X display, so that Xvfb does not reset between the programs started
+    Shared Sub New()
+        Dim size = SystemInformation.PrimaryMonitorSize
+    End Sub
+
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(Dir, "appdata", "SalesOutlook"))
         SetReg("jalvilin", "AccountProfileFolderID", AP)
@@ -244,5 +249,84 @@ Public Class JalviLinUtilityTests
         Dim rpt = Path.Combine(Dir, "Sales.rpt")
         File.WriteAllText(rpt, "report")
         Assert.Equal(0, Run("Crystal;" & rpt & ";Sales;server;A1;A1;C1;O1;Q1;Notes;IPM.Post", program:=GetType(Child).Assembly.Location))
+    End Sub
+    ' a read mail received at this time from this sender
+    Private Shared Function Mail(id As String, from As String, received As Date, subject As String, ParamArray more() As String) As XElement
+        Dim x = Item("MailItem", id, "IPM.Note", {"Subject=" & subject, "SenderEmailAddress=" & from, "SenderEmailType=SMTP", "SenderName=" & from,
+                     "d:ReceivedTime=" & received.ToString("o"), "d:SentOn=" & received.ToString("o"), "b:UnRead=False", "HTMLBody=<p>" & subject & "</p>"}.Concat(more).ToArray())
+        x.Add(New XElement("r", New XAttribute("n", "Bob"), New XAttribute("a", "bob@jalvilin.com"), New XAttribute("t", 1)))
+        Return x
+    End Function
+
+    Private Shared ReadOnly Tom As XElement = Item("ContactItem", "CONT1", "IPM.Contact", "FullName=Tom Smith", "CompanyName=Acme Inc", "Email1Address=tom@acme.com",
+                                                  "u:AccountID=A1", "u:ContactID=C1", "u:Account Manager=Jane", "u:Team=East", "u:Alignment=Key")
+
+    ' the Email folder defines the fields of the notes filed in it
+    Private Sub NoteFields()
+        Dim doc = Store()
+        For Each f In {"AccountID", "ContactID", "Account Name", "Contact Name", "Account Manager", "Team", "Alignment", "Type", "NoteID", "Creator", "Last Changed By",
+                       "OppID", "Opportunity Name", "Activity Date", "Original Sender", "Original Sent Time", "OneDriveAttachment"}
+            Folder(doc, "Email").Add(New XElement("field", New XAttribute("n", f), New XAttribute("t", 1)))
+        Next
+        doc.Save(Path.Combine(Dir, "store.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub AutoCreateNoteFilesTheMailAsANoteOfItsSendersContact()
+        Mailbox(("Account Contacts", Tom), ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")))
+        NoteFields()
+        Assert.Equal(0, Run("AutoCreateNote;MAIL1"))
+        Dim doc = Store()
+        Dim note = Folder(doc, "Email").Elements("item").Single()
+        Assert.Equal("IPM.Post.Note", Field(note, "MessageClass"))
+        Assert.Equal("Pricing", Field(note, "Subject"))
+        Assert.Equal("MAIL1", Field(note, "NoteID"))
+        Assert.Equal("Email (Received)", Field(note, "Type"))
+        Assert.Equal("A1", Field(note, "AccountID"))
+        Assert.Equal("C1", Field(note, "ContactID"))
+        Assert.Equal("Acme Inc", Field(note, "Account Name"))
+        Assert.Equal("Tom Smith", Field(note, "Contact Name"))
+        Assert.Single(note.Elements("a"))
+        Dim filed = Find(doc, "Inbox", "MAIL1")
+        Assert.Equal("SO Auto Filed", Field(filed, "BillingInformation"))
+        ' filed once: a second run finds its note and adds none
+        Assert.Equal(0, Run("AutoCreateNote;MAIL1"))
+        Assert.Single(Folder(Store(), "Email").Elements("item"))
+    End Sub
+
+    ' FileInbox files the read Inbox mail, then the Sent Items, received since the day of the last
+    ' run, of senders (recipients) found among the account contacts or else the leads
+    <Fact>
+    Public Sub FileInboxFilesTheInboxAndSentItemsSinceTheLastRun()
+        SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "FileSentRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "SaveExchangeEmail", "1")
+        Dim lead = Item("ContactItem", "LEAD1", "IPM.Contact", "FullName=Lou Lead", "Email1Address=lou@lead.com", "u:ContactID=L1")
+        Dim sent = Item("MailItem", "SENT1", "IPM.Note", "Subject=Quote", "SenderEmailAddress=bob@jalvilin.com", "SenderEmailType=SMTP", "SenderName=Bob",
+                        "d:ReceivedTime=" & Date.Now.ToString("o"), "d:SentOn=" & Date.Now.ToString("o"), "HTMLBody=<p>Quote</p>")
+        sent.Add(New XElement("r", New XAttribute("n", "Tom Smith"), New XAttribute("a", "tom@acme.com"), New XAttribute("t", 1)))
+        Mailbox(("Account Contacts", Tom), ("Leads", lead),
+                ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")),
+                ("Inbox", Mail("MAIL2", "lou@lead.com", Date.Now, "Hello")),
+                ("Inbox", Mail("MAIL3", "tom@acme.com", Date.Now.AddDays(-3), "Old news")),
+                ("Inbox", Mail("MAIL4", "nobody@else.com", Date.Now, "Spam")),
+                ("Inbox", Mail("MAIL5", "tom@acme.com", Date.Now, "Unread", "b:UnRead=True")),
+                ("Sent Items", sent))
+        NoteFields()
+        Assert.Equal(0, Run("FileInbox"))
+        Dim doc = Store()
+        Dim notes = Folder(doc, "Email").Elements("item").ToDictionary(Function(n) Field(n, "NoteID"))
+        Assert.Equal({"MAIL1", "MAIL2", "SENT1"}, notes.Keys.OrderBy(Function(k) k))
+        Assert.Equal("Email (Received)(STARTUP)", Field(notes("MAIL1"), "Type"))
+        Assert.Equal("A1", Field(notes("MAIL1"), "AccountID"))
+        Assert.Equal("L1", Field(notes("MAIL2"), "ContactID"))
+        Assert.Equal("Email (Sent)(STARTUP)", Field(notes("SENT1"), "Type"))
+        Assert.Equal("C1", Field(notes("SENT1"), "ContactID"))
+        Assert.Equal("SO Auto Filed (STARTUP)", Field(Find(doc, "Inbox", "MAIL1"), "BillingInformation"))
+        Assert.Equal("SO Auto Filed (SENT STARTUP)", Field(Find(doc, "Sent Items", "SENT1"), "BillingInformation"))
+        Assert.Null(Field(Find(doc, "Inbox", "MAIL3"), "BillingInformation"))
+        Assert.Equal(Date.Today, CDate(GetReg("salesoutlook", "FileInboxRunDate")).Date)
+        Assert.Equal(Date.Today, CDate(GetReg("salesoutlook", "FileSentRunDate")).Date)
+        Assert.Contains("Contact NOT Found: nobody@else.com", File.ReadAllText(Path.Combine(Dir, "appdata", "SalesOutlook", "FileInboxItems.log")))
     End Sub
 End Class
