@@ -23,7 +23,7 @@ Partial Public Class Form1
         Dim NewFileName As String = ""
         Dim LargeSize As Double = 0
         Dim OneDriveName As String = ""
-        Dim MyWait As fmWait = New fmWait
+        Dim MyWait As frmWait = New frmWait
         Dim SenderEMailAddress As String
         Dim Found As Boolean
         Dim str As String = ""

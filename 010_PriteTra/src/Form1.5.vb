@@ -35,7 +35,7 @@ Partial Public Class Form1
         'how to use 1 level of OR in a SQL query
 
         'creates a note
-        Dim fm As New fmWait
+        Dim fm As New frmWait
         Dim srcDirectory As String
         Dim ba As String
         Dim PrimarySMTPAddress As String

@@ -74,10 +74,10 @@ Partial Module Module1
             strMonth = Month(RunDate)
         End If
         Dim strDay As String
-        If Day(RunDate) < 10 Then
-            strDay = "0" & Day(RunDate)
+        If DateAndTime.Day(RunDate) < 10 Then
+            strDay = "0" & DateAndTime.Day(RunDate)
         Else
-            strDay = Day(RunDate)
+            strDay = DateAndTime.Day(RunDate)
         End If
         strRunDate = strMonth & "/" & strDay & "/" & strYear
         fLog.WriteLine("Date: " & strRunDate)

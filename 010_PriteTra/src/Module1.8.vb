@@ -53,10 +53,10 @@ Partial Module Module1
             lngMonth = Month(dteFirstDate)
         End If
         Dim lngDay As String
-        If Day(dteFirstDate) < 10 Then
-            lngDay = "0" & Day(dteFirstDate)
+        If DateAndTime.Day(dteFirstDate) < 10 Then
+            lngDay = "0" & DateAndTime.Day(dteFirstDate)
         Else
-            lngDay = Day(dteFirstDate)
+            lngDay = DateAndTime.Day(dteFirstDate)
         End If
         ' Rebuilds the date as MM/DD/YYYY with zero padding. A month of 3 and a day of 7 give
         ' "03/07/" followed by the four-digit year, matching the string compared in the DASL
@@ -211,7 +211,7 @@ Partial Module Module1
                                 ' For contacts flagged "Private Folder", the note goes to the
                                 ' folder named by PrivateEntryID and PrivateStoreID. If that
                                 ' folder cannot be opened, the "Notes" subfolder is used.
-                                oInboxFolder = oApp.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
+                                oInboxFolder = oApp.Session.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
                                 If TypeName(oInboxFolder) = "Nothing" Then
                                     oInboxFolder = oAccountsFolder.Folders("Notes")
                                 End If
@@ -404,7 +404,7 @@ Partial Module Module1
                             blnAccountsStartup = False
                             blnAccountsStartup = oContactItem.UserProperties.Item("Private Folder").Value
                             If blnAccountsStartup = True Then
-                                oInboxFolder = oApp.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
+                                oInboxFolder = oApp.Session.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
                                 If TypeName(oInboxFolder) = "Nothing" Then
                                     oInboxFolder = oAccountsFolder.Folders("Notes")
                                 End If
