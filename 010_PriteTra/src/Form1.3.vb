@@ -84,7 +84,7 @@ Partial Public Class Form1
         Dim objRDOSession As Redemption.RDOSession = CreateObject("SalesOutlookOMG.RDOSession")
         objRDOSession.Logon(, , , True, , True)
         Dim aCreateNote As String = ""
-        aCreateNote = Convert.ToString(appReg.GetValue("AutoFIleEmails"))
+        aCreateNote = Convert.ToString(appReg.GetValue("AutoFileEmails"))
         SaveAllEmails = Convert.ToDouble(appReg.GetValue("SaveAllEmails"))
         Dim SaveEmailOpp As String = "0"
         Dim dontallow As String = ""
@@ -94,8 +94,7 @@ Partial Public Class Form1
         SaveEmailOpp = Convert.ToString(appReg.GetValue("SaveEmailOpportunity"))
         LargeAttachmentSizeLimit = Convert.ToDouble(appReg.GetValue("LargeAttachmentSizeLimit"))
         ' Only an explicit "0" turns auto-filing off. A missing value reads as "" and filing goes
-        ' ahead. Registry value names are case-insensitive, so "AutoFIleEmails" reads
-        ' "AutoFileEmails".
+        ' ahead.
         If aCreateNote = "0" Then
             GoTo NoteExists
         End If
@@ -472,7 +471,7 @@ Partial Public Class Form1
                 End If
                 ' An empty OneDrivepath means no file copy is made, and the mail is attached to
                 ' the note instead.
-                OneDrivePath = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivepath", "")
+                OneDrivePath = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivePath", "")
                 sFolder = ""
                 ' The folder name is the account name, or the contact name if there is none. The
                 ' listed characters become spaces and the result is wrapped in backslashes. The
@@ -756,7 +755,7 @@ Partial Public Class Form1
             If Err.Number > 0 Then
                 MsgBox("Note was not saved " & Err.Description)
             End If
-            OneDrivePath = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivepath", "")
+            OneDrivePath = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivePath", "")
             sFolder = ""
             sFolder = Trim(newNote.UserProperties("Account Name").Value)
             If sFolder = "" Then sFolder = Trim(newNote.UserProperties("Contact Name").Value)

@@ -32,7 +32,7 @@ Partial Public Class Form1
     Public args() As String = New String(5) {}
     Public APFolderid As String
     Public storeid As String
-    Private OneDrivePath As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivepath", "")
+    Private OneDrivePath As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivePath", "")
 
 
     Private Const StickyColor As String = "{0E20060000000000C000000000000046}0x8B00"

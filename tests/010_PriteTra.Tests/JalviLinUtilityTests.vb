@@ -294,6 +294,32 @@ Public Class JalviLinUtilityTests
         Assert.Single(Folder(Store(), "Email").Elements("item"))
     End Sub
 
+    ' with a OneDrive folder the mail is saved there under the account's name; a contact marked Do
+    ' Not Autofile and a private mail are not filed
+    <Fact>
+    Public Sub AutoCreateNoteSavesToOneDriveAndHonoursDoNotAutofileAndSensitivity()
+        SetReg("salesoutlook", "OneDrivePath", Path.Combine(Dir, "OneDrive"))
+        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "CompanyName=Acme Inc", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3")
+        ann.Add(New XElement("u", New XAttribute("n", "Do Not Autofile"), New XAttribute("t", 6), "True"))
+        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann),
+                ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")),
+                ("Inbox", Mail("MAIL2", "ann@acme.com", Date.Now, "Hi")),
+                ("Inbox", Mail("MAIL3", "tom@acme.com", Date.Now, "Personal", "Sensitivity=2")))
+        NoteFields()
+        For Each id In {"MAIL1", "MAIL2", "MAIL3"}
+            Assert.Equal(0, Run("AutoCreateNote;" & id))
+        Next
+        Dim doc = Store()
+        Dim note = Folder(doc, "Email").Elements("item").Single()
+        Assert.Equal("MAIL1", Field(note, "NoteID"))
+        Assert.Empty(note.Elements("a"))
+        Dim saved = Field(note, "OneDriveAttachment")
+        Assert.StartsWith("\Acme Inc\Acme Inc-Received-Tom Smith-Pricing-Bob-", saved)
+        Assert.True(File.Exists(Path.Combine(Dir, "OneDrive", saved.Replace("\", "/").TrimStart("/"c))))
+        Assert.Null(Field(Find(doc, "Inbox", "MAIL2"), "BillingInformation"))
+        Assert.Null(Field(Find(doc, "Inbox", "MAIL3"), "BillingInformation"))
+    End Sub
+
     ' FileInbox files the read Inbox mail, then the Sent Items, received since the day of the last
     ' run, of senders (recipients) found among the account contacts or else the leads
     <Fact>
