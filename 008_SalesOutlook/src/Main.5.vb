@@ -215,6 +215,8 @@ Partial Public Class Main
         ' A step that raises an error does not stop the later steps; its error stays in Err until
         ' the next Err.Clear.
         On Error Resume Next
+        If Syncing Then Exit Sub
+        Syncing = True
 
         ProcessText.Text = ("Checking Changed Items " & Now())
         ProcessText.Refresh()
@@ -260,5 +262,6 @@ Partial Public Class Main
         ProcessText.Text = ("Ready ... " & Now())
         ProcessText.Refresh()
         Application.DoEvents()
+        Syncing = False
     End Sub
 End Class

@@ -326,6 +326,8 @@ nextrow:
     Private Sub SynNow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SynNow.Click
         ' A failing step does not stop the sequence; the next step still runs.
         On Error Resume Next
+        If Syncing Then Exit Sub
+        Syncing = True
 
         ' New accounts are pulled before contacts, notes and transactions, because GetEmail and
         ' GetTransactions skip ERP rows whose contact or account is not yet in Outlook. Changed
@@ -431,6 +433,7 @@ nextrow:
         Please.Hide()
         Please.Close()
         Please = Nothing
+        Syncing = False
 
     End Sub
 

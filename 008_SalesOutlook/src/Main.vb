@@ -61,6 +61,8 @@ Partial Public Class Main
     Private MyNSPassword As String
     Private MyNSOffice As String
     Private NSRoleID As String
+    ' set while a sync runs, so that a timer tick or Sync Now meanwhile does not start another
+    Private Syncing As Boolean
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()>

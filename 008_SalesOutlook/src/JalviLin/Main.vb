@@ -3,24 +3,8 @@ Imports Microsoft.Office.Interop
 Imports NSClient
 Imports Microsoft.Win32
 
-Namespace Global.JalviLin
 Partial Public Class Main
     Inherits MetroFramework.Forms.MetroForm
-
-    Public Olapp As Outlook.Application
-    Public Hostfolder As Outlook.Folder
-    Public MyItem As Outlook.PostItem
-    Private Masterkey As RegistryKey
-    Private WhoAmI As String
-
-    Friend WithEvents MyID As MetroFramework.Controls.MetroLabel
-    Friend WithEvents NSID As MetroFramework.Controls.MetroLabel
-    Friend WithEvents AccountID As MetroFramework.Controls.MetroLabel
-    Friend WithEvents ItemType As MetroFramework.Controls.MetroLabel
-    Private WithEvents ItemGrid As MetroFramework.Controls.MetroGrid
-    Private WithEvents Account As DataGridViewTextBoxColumn
-    Friend WithEvents MainOffice As MetroFramework.Controls.MetroLabel
-    Friend WithEvents ProcessText As MetroFramework.Controls.MetroLabel
 
     Private Sub SearchExistingAccount(ByVal AccountName As String)
         ' With Resume Next, any step that fails is skipped. If the result has fewer columns than
@@ -145,12 +129,12 @@ Partial Public Class Main
         Hospath = Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin\"
 
     End Sub
-    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles JalviLinNetSuiteTaskBar.MouseDoubleClick
+    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles SalesOutlookNetSuiteTaskBar.MouseDoubleClick
         Me.Activate()
         Me.Show()
         Me.WindowState = FormWindowState.Normal
     End Sub
-    Private Sub JalviLinNetSuite_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles JalviLinNetSuiteTaskBar.MouseClick
+    Private Sub JalviLinNetSuite_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles SalesOutlookNetSuiteTaskBar.MouseClick
         Me.Activate()
         Me.WindowState = FormWindowState.Normal
     End Sub
@@ -191,10 +175,12 @@ Partial Public Class Main
         ' With Resume Next, a failure in one check does not stop the later checks. Err.Description
         ' is passed on to CheckOutlook after each step.
         On Error Resume Next
+        If Syncing Then Exit Sub
+        Syncing = True
         ProcessText.Text = "Checking Items " + CStr(Now)
         ProcessText.Refresh()
-        ' DoEvents pumps the message queue. If the interval elapses during a long run, a further
-        ' Tick can start this handler again before it has finished.
+        ' DoEvents pumps the message queue. A Tick that comes meanwhile finds Syncing set and
+        ' leaves the running sync alone.
         Application.DoEvents()
 
         CheckOutlook(" Timer1 New items " + Err.Description)
@@ -245,6 +231,7 @@ Partial Public Class Main
         ProcessText.Text = "Ready ... Last Run " + CStr(Now)
         ProcessText.Refresh()
         Application.DoEvents()
+        Syncing = False
 
     End Sub
     Private Sub CheckAccounts()
@@ -273,7 +260,7 @@ Partial Public Class Main
 
         ' CreateSubKey opens the key, or creates it if it is absent. Missing values come back as
         ' Nothing, which Convert.ToString turns into an empty string.
-        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin\\" + "NetSuite")
+        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook\\" + "NetSuite")
         Dim MySubsidiaryID As String = Convert.ToString(Masterkey.GetValue("NetSuite SubsidiaryID"))
         Dim myEmployeeID As String = Convert.ToString(Masterkey.GetValue("NetSuiteEmployeeID"))
         ' Until a subsidiary is chosen, no accounts are uploaded; they stay pending and are
@@ -475,4 +462,3 @@ Partial Public Class Main
         End If
     End Sub
 End Class
-End Namespace

@@ -1,0 +1,9 @@
+' Stand-in for MetroFramework's MetroForm: a Windows Forms form; its style and theme are kept, not drawn.
+Namespace MetroFramework.Forms
+    Public Class MetroForm
+        Inherits System.Windows.Forms.Form
+
+        Public Property Style As MetroColorStyle
+        Public Property Theme As MetroThemeStyle
+    End Class
+End Namespace

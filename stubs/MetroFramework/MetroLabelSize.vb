@@ -1,0 +1,8 @@
+' Stand-in for MetroFramework's MetroLabelSize enum.
+Namespace MetroFramework
+    Public Enum MetroLabelSize
+        Small
+        Medium
+        Tall
+    End Enum
+End Namespace
