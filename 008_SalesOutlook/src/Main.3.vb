@@ -54,7 +54,7 @@ Partial Public Class Main
         End If
         ' CreateSubKey opens the key or creates it empty. Missing values then come back as
         ' Nothing, which Convert.ToString turns into "".
-        Masterkey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        Masterkey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
 
 
         folderID = Convert.ToString(Masterkey.GetValue("AccountProfileFolderID"))
@@ -65,7 +65,7 @@ Partial Public Class Main
         WhoAmI = Convert.ToString(Masterkey.GetValue("UserName"))
 
         ' Masterkey now points to the NetSuite key, so every read below comes from there.
-        Masterkey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook\\NetSuite")
+        Masterkey = My.Computer.Registry.CurrentUser.CreateSubKey("SOFTWARE\SalesOutlook\NetSuite")
         MyNSCompany = Convert.ToString(Masterkey.GetValue("NetSuiteCompanyID", ""))
         MyNSLogin = Convert.ToString(Masterkey.GetValue("NetSuiteUserName", ""))
         ' The password is stored encrypted and is shown decrypted in the password box.

@@ -65,7 +65,7 @@ Partial Public Class Main
                     Dim rkApp As Microsoft.Win32.RegistryKey
                     ' CreateSubKey opens the key if it exists and creates it otherwise, so
                     ' GetValue works on a first run and returns "" when no OneDrivePath is set.
-                    rkApp = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+                    rkApp = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
                     Dim strDefault As String = ""
                     strDefault = rkApp.GetValue("OneDrivePath", "")
                     Dim myContact As Outlook.ContactItem

@@ -37,7 +37,7 @@ Public Class NSImport
 
         ' CreateSubKey opens the key, or creates it if absent, so the reads below run even on a
         ' first launch.
-        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
 
         folderID = Convert.ToString(Masterkey.GetValue("AccountProfileFolderID"))
         StoreID = Convert.ToString(Masterkey.GetValue("SalesOutlookStoreID"))

@@ -260,7 +260,7 @@ Partial Public Class Main
 
         ' CreateSubKey opens the key, or creates it if it is absent. Missing values come back as
         ' Nothing, which Convert.ToString turns into an empty string.
-        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook\\" + "NetSuite")
+        Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\SalesOutlook\" + "NetSuite")
         Dim MySubsidiaryID As String = Convert.ToString(Masterkey.GetValue("NetSuite SubsidiaryID"))
         Dim myEmployeeID As String = Convert.ToString(Masterkey.GetValue("NetSuiteEmployeeID"))
         ' Until a subsidiary is chosen, no accounts are uploaded; they stay pending and are

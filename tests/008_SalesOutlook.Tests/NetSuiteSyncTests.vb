@@ -1,0 +1,163 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Xml.Linq
+Imports Microsoft.Win32
+Imports Xunit
+Imports Outlook = Microsoft.Office.Interop.Outlook
+
+' The jobs of the NetSuite tray program (JalviLin.exe) through its Main form as the program starts
+' it, on a small CRM mailbox and a small NetSuite file made per test.
+Public Class NetSuiteSyncTests
+    Implements IDisposable
+
+    Private Const Host = "FACCOUNTPROFILES000000000000000000000000"
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t008-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly App As Outlook.Application
+    Private ReadOnly NetSuite As New XElement("NetSuite")
+    Private Form As SalesOutlook.Main
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(Dir, "SalesOutlook"))
+        Environment.SetEnvironmentVariable("APPDATA", Dir)
+        Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "store.xml"))
+        Environment.SetEnvironmentVariable("NETSUITE_DATA", Path.Combine(Dir, "netsuite.xml"))
+        ' the CRM mailbox with the NS Transactions folder under Account Profiles, where this part keeps it
+        Dim store = File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"))
+        File.WriteAllText(Path.Combine(Dir, "store.xml"), store.Replace("<folder id=""FACCNOTES0", "<folder id=""FACCNSTX"" name=""NS Transactions"" class=""IPF.Post"" /><folder id=""FACCNOTES0"))
+        Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
+        key.SetValue("AccountProfileFolderID", Host)
+        key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
+        key.SetValue("UserName", "Bob")
+        key.SetValue("OneDrivePath", "")
+        Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\SalesOutlook\NetSuite", False)
+        Dim ns = Registry.CurrentUser.CreateSubKey("SOFTWARE\SalesOutlook\NetSuite")
+        ns.SetValue("NetSuite SubsidiaryID", "1")
+        ns.SetValue("NetSuiteEmployeeID", "2")
+        App = New Outlook.Application()
+        Record("subsidiaries", "NetSuiteID=1", "Name=East", "Address=1 Main St")
+        Record("subsidiaries", "NetSuiteID=3", "Name=West", "Address=9 Bay Rd")
+        Record("employees", "NetSuiteID=2", "Name=Bob", "Email=bob@acme.test", "SubsidiaryID=3")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Form IsNot Nothing Then Form.Dispose()
+        DirectCast(App, Outlook._Application).Quit()
+    End Sub
+
+    ' a NetSuite record ("Column=value" pairs) in the NetSuite file
+    Private Sub Record(table As String, ParamArray fields As String())
+        NetSuite.Add(New XElement(table, fields.Select(Function(f) New XElement(Xml.XmlConvert.EncodeName(f.Split("="c)(0)), f.Substring(f.IndexOf("="c) + 1)))))
+        NetSuite.Save(Path.Combine(Dir, "netsuite.xml"))
+    End Sub
+
+    Private Function Rows(table As String) As List(Of XElement)
+        Return XElement.Load(Path.Combine(Dir, "netsuite.xml")).Elements(table).ToList()
+    End Function
+
+    ' a CRM folder as the mailbox file holds it now
+    Private Function Saved(Optional name As String = Nothing) As Outlook.MAPIFolder
+        Dim f = New Outlook.Application().Session.GetFolderFromID(Host)
+        Return If(name Is Nothing, f, f.Folders(name))
+    End Function
+
+    Private Function Folder(Optional name As String = Nothing) As Outlook.MAPIFolder
+        Dim f = App.Session.GetFolderFromID(Host)
+        Return If(name Is Nothing, f, f.Folders(name))
+    End Function
+
+    ' an item with its user properties ("Name=value"), saved
+    Private Function Item(items As Outlook.Items, messageClass As String, ParamArray props As String()) As Object
+        Dim it As Object = items.Add(messageClass)
+        For Each p In props
+            it.UserProperties(p.Split("="c)(0)).Value = p.Substring(p.IndexOf("="c) + 1)
+        Next
+        it.Save()
+        Return it
+    End Function
+
+    Private Function Prop(it As Object, name As String) As String
+        Return Convert.ToString(it.UserProperties(name).Value)
+    End Function
+
+    ' the program's start: Main loaded, with the command line given (none: the tray)
+    Private Function Start(Optional commandLine As String = "") As SalesOutlook.Main
+        Form = New SalesOutlook.Main()
+        Form.myParam = Split(commandLine, ";")
+        Form.Show()
+        Return Form
+    End Function
+
+    Private Sub Run(name As String, ParamArray args As Object())
+        GetType(SalesOutlook.Main).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(Form, args)
+    End Sub
+
+    ' a control (WithEvents) of the form
+    Private Function Field(Of T)(name As String) As T
+        Return CType(GetType(SalesOutlook.Main).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(Form), T)
+    End Function
+
+    <Fact>
+    Public Sub StartsInTheTrayAndTheIconRestoresTheWindow()
+        Start()
+        Assert.True(Field(Of NotifyIcon)("SalesOutlookNetSuiteTaskBar").Visible)
+        Assert.False(Form.ShowInTaskbar)
+        ' losing the focus hides the window; the tray icon brings it back
+        Run("Main_Deactivate", Nothing, EventArgs.Empty)
+        Assert.False(Form.Visible)
+        Run("NotifyIcon1_MouseDoubleClick", Nothing, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+        Assert.True(Form.Visible)
+        Assert.Equal(FormWindowState.Normal, Form.WindowState)
+    End Sub
+
+    <Fact>
+    Public Sub SavesTheCredentialsAndTheUsersSubsidiary()
+        Start()
+        Field(Of Control)("NSCompany").Text = "TSTDRV1"
+        Field(Of Control)("NSLogin").Text = "bob@acme.test"
+        Field(Of Control)("NSPassword").Text = "s3cret"
+        Run("MetroButton1_Click", Nothing, EventArgs.Empty)
+        Dim key = Registry.CurrentUser.OpenSubKey("SOFTWARE\SalesOutlook\NetSuite")
+        Assert.NotEqual("s3cret", key.GetValue("NetSuitePassword"))
+        Assert.Equal("3", key.GetValue("NetSuite SubsidiaryID"))
+        Assert.Equal("West", key.GetValue("NetSuite Subsidiary"))
+        Assert.Equal("2", key.GetValue("NetSuiteEmployeeID"))
+        ' the next start shows the password as typed
+        Form.Dispose()
+        Start()
+        Assert.Equal("s3cret", Field(Of Control)("NSPassword").Text)
+    End Sub
+
+    <Fact>
+    Public Sub PicksTheSubsidiaryFromTheGrid()
+        Registry.CurrentUser.CreateSubKey("SOFTWARE\SalesOutlook\NetSuite").SetValue("NetSuite Subsidiary", "East")
+        Start()
+        Dim grid = Field(Of DataGridView)("ItemGrid")
+        grid.Rows(1).Selected = True
+        Run("ItemGrid_DoubleClick", Nothing, EventArgs.Empty)
+        Assert.Equal("West", Field(Of Control)("MainOffice").Text)
+        Assert.Equal("3", Field(Of Control)("NSID").Text)
+    End Sub
+
+    <Fact>
+    Public Sub LinksAnAccountToTheChosenCustomer()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme")
+        Record("customers", "NetSuiteID=7", "Company=Acme Corp", "Phone=555")
+        Record("customers", "NetSuiteID=8", "Company=Other", "Phone=556")
+        Start("Account;;A1;Acme")
+        Dim grid = Field(Of DataGridView)("ItemGrid")
+        Assert.Equal(1, grid.Rows.Count)
+        grid.Rows(0).Selected = True
+        Run("ItemGrid_DoubleClick", Nothing, EventArgs.Empty)
+        Assert.Equal("7", Prop(Saved().Items.Find("[AccountID] = 'A1'"), "NSAccountID"))
+    End Sub
+
+    <Fact>
+    Public Sub CreatesTheOpportunityInNetSuite()
+        Record("customers", "NetSuiteID=7", "Company=Acme", "AccountManager=Bob")
+        Item(Folder("Opportunities").Items, "IPM.Post.Opportunity", "OppID=O1")
+        Start("Opportunity;7;O1")
+        Dim opp = Rows("opportunities").Single()
+        Assert.Equal("7", opp.Element("NSAccountID").Value)
+        Assert.Equal(opp.Element("NSOppID").Value, Prop(Saved("Opportunities").Items.Find("[OppID] = 'O1'"), "NSOppID"))
+    End Sub
+End Class
