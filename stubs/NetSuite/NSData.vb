@@ -53,7 +53,7 @@ Namespace NSClient
         End Sub
 
         Private Shared Function IdColumn(t As DataTable) As String
-            Return {"NetSuiteID", "NSOppID", "NSID", "NSTXID"}.First(Function(c) t.Columns.Contains(c))
+            Return {"NetSuiteID", "NSID", "NSTXID", "NSOppID"}.First(Function(c) t.Columns.Contains(c))
         End Function
 
         Friend Shared Function Id(r As DataRow) As String

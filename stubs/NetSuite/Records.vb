@@ -9,7 +9,7 @@ Namespace NSClient.com.netsuite.webservices
 
         Friend Sub Load(r As DataRow)
             Row = r
-            internalId = CStr(r("NetSuiteID"))
+            internalId = NSClient.NSData.Id(r)
         End Sub
     End Class
 

@@ -65,11 +65,17 @@ Public Class NetSuiteSyncTests
         Return If(name Is Nothing, f, f.Folders(name))
     End Function
 
-    ' an item with its user properties ("Name=value"), saved
+    ' an item with its user properties ("Name=value") and built-in ones (".Name=value"), saved
     Private Function Item(items As Outlook.Items, messageClass As String, ParamArray props As String()) As Object
         Dim it As Object = items.Add(messageClass)
         For Each p In props
-            it.UserProperties(p.Split("="c)(0)).Value = p.Substring(p.IndexOf("="c) + 1)
+            Dim name = p.Split("="c)(0), value As Object = p.Substring(p.IndexOf("="c) + 1)
+            If name.StartsWith(".") Then
+                If IsDate(value) AndAlso Not IsNumeric(value) Then value = CDate(value)
+                CallByName(it, name.Substring(1), CallType.Let, value)
+            Else
+                it.UserProperties(name).Value = value
+            End If
         Next
         it.Save()
         Return it
@@ -159,5 +165,106 @@ Public Class NetSuiteSyncTests
         Dim opp = Rows("opportunities").Single()
         Assert.Equal("7", opp.Element("NSAccountID").Value)
         Assert.Equal(opp.Element("NSOppID").Value, Prop(Saved("Opportunities").Items.Find("[OppID] = 'O1'"), "NSOppID"))
+    End Sub
+
+    ' Jobs 7-13 (the 100-second timer): what has no NetSuite id yet and belongs to a linked record is
+    ' uploaded once and gets its id; the rest stays as it is.
+    <Fact>
+    Public Sub UploadsAccountsFlaggedForSync()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "AccountAddress1=1 Elm St", "AccountCity=Springfield",
+             "AccountState=IL", "Accountzip=62701", "AccountCountry=US", "AccountPhone=555-1234", "Account Status=Prospect", "Sync to NetSuite=1")
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A2", "Account Name=Not flagged")
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A3", "Account Name=Linked", "NSAccountID=99", "Sync to NetSuite=1")
+        Start()
+        Run("CheckAccounts")
+        Dim customer = Rows("customers").Single()
+        Assert.Equal("Acme", customer.Element("Company").Value)
+        Assert.Equal("Acme<br>1 Elm St<br>Springfield IL 62701<br>US", customer.Element("Address").Value)
+        Assert.Equal("East", customer.Element("Subsidiary").Value)
+        Assert.Equal(customer.Element("NetSuiteID").Value, Prop(Saved().Items.Find("[AccountID] = 'A1'"), "NSAccountID"))
+        Assert.Equal("", Prop(Saved().Items.Find("[AccountID] = 'A2'"), "NSAccountID"))
+    End Sub
+
+    <Fact>
+    Public Sub UploadsContactsOfLinkedAccountsAndLinksTheirNotes()
+        Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", "ContactID=C1", "NSAccountID=7", ".FirstName=Ann", ".LastName=Lee",
+             ".CompanyName=Acme", ".Email1Address=ann@acme.test", ".BusinessAddressCity=Springfield")
+        Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", "ContactID=C2", ".FirstName=No", ".LastName=Account")
+        Item(Folder("Notes").Items, "IPM.Post.Note", "ContactID=C1")
+        Start()
+        Run("CheckContacts")
+        Dim contact = Rows("contacts").Single()
+        Assert.Equal("7", contact.Element("NSAccountID").Value)
+        Assert.Equal("ann@acme.test", contact.Element("Email").Value)
+        Dim id = contact.Element("NetSuiteID").Value
+        Assert.Equal(id, Prop(Saved("Account Contacts").Items.Find("[ContactID] = 'C1'"), "NSContactID"))
+        Assert.Equal(id, Prop(Saved("Notes").Items.Find("[ContactID] = 'C1'"), "NSContactID"))
+    End Sub
+
+    <Fact>
+    Public Sub UploadsOpportunitiesOfLinkedAccounts()
+        Item(Folder("Opportunities").Items, "IPM.Post.Opportunity", "OppID=O1", "NSAccountID=7", "Opportunity Name=Big deal", "Opportunity Status=Open",
+             "Probability=0.5", "TotalPurchase=1200", "Expected Close Date=2027-03-01")
+        Item(Folder("Opportunities").Items, "IPM.Post.Opportunity", "OppID=O2", "Opportunity Name=No account")
+        Start()
+        Run("CheckOpportunities")
+        Dim opp = Rows("opportunities").Single()
+        Assert.Equal("Big deal", opp.Element("OppName").Value)
+        Assert.Equal("1200", opp.Element("TotalAmount").Value)
+        Assert.Equal(opp.Element("NSOppID").Value, Prop(Saved("Opportunities").Items.Find("[OppID] = 'O1'"), "NSOppID"))
+    End Sub
+
+    ' notes of a linked contact go up as contact notes, e-mails as messages; notes of an account alone as account notes
+    <Fact>
+    Public Sub UploadsNotesAndEmails()
+        Record("contacts", "NetSuiteID=5", "NSAccountID=7", "FirstName=Ann", "LastName=Lee")
+        Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", "ContactID=C1", "NSContactID=5", ".Email1Address=ann@acme.test")
+        Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Call", ".Body=Talked about the renewal", "NoteID=N1", "Type=Phone Call", "NSAccountID=7", "NSContactID=5")
+        Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Re: offer", "NoteID=N2", "Type=Email", "ContactID=C1", "NSAccountID=7", "NSContactID=5")
+        Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Visit", ".Body=Met the buyer", "NoteID=N3", "Type=Meeting", "NSAccountID=7", "NSOppID=12")
+        Start()
+        Run("CheckContactNotes")
+        Run("CheckNotes")
+        Dim notes = Rows("notes")
+        Assert.Equal({"Call", "Visit"}, notes.Select(Function(n) n.Element("Subject").Value))
+        Assert.Equal("5", notes(0).Element("NSContactID").Value)
+        Assert.Equal("12", notes(1).Element("NSOppID").Value)
+        Dim mail = Rows("messages").Single()
+        Assert.Equal("ann@acme.test", mail.Element("Email").Value)
+        Assert.Equal(mail.Element("NSID").Value, Prop(Saved("Notes").Items.Find("[NoteID] = 'N2'"), "NSNoteID"))
+    End Sub
+
+    <Fact>
+    Public Sub UploadsTasksAndAppointmentsOfLinkedAccounts()
+        Item(App.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items, "IPM.Task", ".Subject=Send quote", ".Body=Prices for 2027",
+             ".StartDate=2026-12-16", ".DueDate=2026-12-18", "NSAccountID=7", "NSContactID=5")
+        Item(App.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items, "IPM.Task", ".Subject=Private")
+        Item(App.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items, "IPM.Appointment", ".Subject=Demo",
+             ".Start=2026-12-17 10:00", ".End=2026-12-17 11:00", ".Location=Acme HQ", "NSAccountID=7")
+        Start()
+        Run("CheckTasks")
+        Run("CheckAppts")
+        Dim task = Rows("tasks").Single()
+        Assert.Equal("Send quote", task.Element("Title").Value)
+        Assert.Equal("_notStarted", task.Element("Status").Value)
+        Dim appt = Rows("events").Single()
+        Assert.Equal("Acme HQ", appt.Element("Location").Value)
+        Dim saved = New Outlook.Application().Session
+        Assert.Equal(task.Element("NetSuiteID").Value, Prop(saved.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Find("[Subject] = 'Send quote'"), "NSTaskID"))
+        Assert.Equal(appt.Element("NetSuiteID").Value, Prop(saved.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Find("[Subject] = 'Demo'"), "NSApptID"))
+    End Sub
+
+    ' a transaction post of a type takes the id, date, amount and status of that customer's NetSuite transaction
+    <Fact>
+    Public Sub LinksTransactionPostsToNetSuiteTransactions()
+        Record("transactions", "NSTXID=20", "Type=_invoice", "NSAccountID=7", "TSDate=2026-12-01T00:00:00", "TSAmount=150.5", "TSStatus=Open")
+        Record("transactions", "NSTXID=21", "Type=_salesOrder", "NSAccountID=7", "TSDate=2026-12-01T00:00:00", "TSAmount=99", "TSStatus=Billed")
+        Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "TXID=T1", "AccountID=A1", "NSAccountID=7", "NSTransaction=Invoice")
+        Start()
+        Run("CheckNSTransactions")
+        Dim post = Saved("NS Transactions").Items.Find("[TXID] = 'T1'")
+        Assert.Equal("20", Prop(post, "NSTXID"))
+        Assert.Equal("150.5", Prop(post, "TSAmount"))
+        Assert.Equal("Open", Prop(post, "TSStatus"))
     End Sub
 End Class

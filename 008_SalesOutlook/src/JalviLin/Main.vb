@@ -316,12 +316,12 @@ Partial Public Class Main
                         ' The utility receives one semicolon-separated argument: Update; EntryID;
                         ' key field; key value; folder; comma-separated field list. A value
                         ' containing a semicolon would therefore shift the fields that follow.
-                        Shell("c:\program files (x86)\jalvilin\JalviLinUtility.exe Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
+                        Shell("""" & IO.Path.Combine(Environment.GetEnvironmentVariable("ProgramFiles(x86)"), "JalviLin", "JalviLinUtility.exe") & """ Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
                     Else
                         Dim MySearch As com.netsuite.webservices.SearchResult = NSEntity.GetCustomerByName(HosItem.UserProperties("Account Name").Value)
                         HosItem.UserProperties("NSAccountID").Value = CType(MySearch.recordList(0), com.netsuite.webservices.Customer).internalId
                         HosItem.Save()
-                        Shell("c:\program files (x86)\jalvilin\JalviLinUtility.exe Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
+                        Shell("""" & IO.Path.Combine(Environment.GetEnvironmentVariable("ProgramFiles(x86)"), "JalviLin", "JalviLinUtility.exe") & """ Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
 
                     End If
 
