@@ -81,10 +81,9 @@ Partial Public Class Main
                     If InStr(UCase(NSCustrow.Item("Status")), "LEAD") > 0 Then aStatus = "Lead"
                     If InStr(UCase(NSCustrow.Item("Status")), "CUSTOMER") > 0 Then aStatus = "Customer"
                     If aStatus <> "" Then
-                        ' InStr looks for the Outlook value inside the list, so a partial value
-                        ' such as "Lead" matches. An empty Outlook value also matches, because
-                        ' InStr returns 1 for an empty search string.
-                        If InStr("Customer, Prospect, Lead", MyItem.UserProperties("Account Status").Value) > 0 Then
+                        ' An Outlook status other than the one NetSuite's status stands for
+                        ' marks the account for an update.
+                        If MyItem.UserProperties("Account Status").Value <> aStatus Then
                             MoreRecords = True
                         End If
                     End If
@@ -93,10 +92,10 @@ Partial Public Class Main
                     aphone = ""
                     aphone = MyItem.UserProperties("AccountPhone").Value
                     ' Only the first 7 characters are kept, e.g. "555-123-4567" becomes "555-123".
-                    ' That prefix is then compared with the full ERP phone.
+                    ' That prefix is then compared with the same prefix of the ERP phone.
                     If Len(aphone) > 7 Then aphone = Mid(aphone, 1, 7)
                     If aphone <> "" Then
-                        If NSCustrow.Item("Phone") <> aphone Then MoreRecords = True
+                        If Mid(NSCustrow.Item("Phone"), 1, 7) <> aphone Then MoreRecords = True
                     End If
 
                     'need to build the address and compare

@@ -267,4 +267,115 @@ Public Class NetSuiteSyncTests
         Assert.Equal("150.5", Prop(post, "TSAmount"))
         Assert.Equal("Open", Prop(post, "TSStatus"))
     End Sub
+
+    Private Shared ReadOnly HourAgo As String = Date.Now.AddHours(-1).ToString("s")
+
+    ' whether the customer was written in the last minutes
+    Private Function Changed(id As String) As Boolean
+        Return CDate(Rows("customers").Single(Function(r) r.Element("NetSuiteID").Value = id).Element("Modified").Value) > Date.Now.AddMinutes(-5)
+    End Function
+
+    ' Jobs 15-19 (the 1,100-second timer): a linked record edited in Outlook at least 15 minutes after
+    ' NetSuite's last change is pushed when a compared field differs, and only then.
+    <Fact>
+    Public Sub PushesChangedAccountsOnly()
+        Dim acme = "Acme<br>1 Elm St<br>Springfield IL 62701<br>US"
+        Record("customers", "NetSuiteID=7", "Company=Acme", "Phone=555-1234", "Address=" & acme, "Status=CUSTOMER-Closed Won", "Modified=" & HourAgo)
+        Record("customers", "NetSuiteID=8", "Company=Same", "Phone=555-1234", "Address=" & acme, "Status=CUSTOMER-Closed Won", "Modified=" & HourAgo)
+        Record("customers", "NetSuiteID=9", "Company=Fresh", "Phone=555-1234", "Address=" & acme, "Status=CUSTOMER-Closed Won", "Modified=" & Date.Now.ToString("s"))
+        For Each a In {"7=Acme=555-9999", "8=Same=555-1234", "9=Fresh=555-9999"}
+            Dim f = a.Split("="c)
+            Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "NSAccountID=" & f(0), "Account Name=" & f(1), "AccountPhone=" & f(2), "Account Status=Customer",
+                 "AccountAddress1=1 Elm St", "AccountCity=Springfield", "AccountState=IL", "Accountzip=62701", "AccountCountry=US")
+        Next
+        Start()
+        Run("SearchOutlookAccounts")
+        Assert.Equal("555-9999", Rows("customers").First().Element("Phone").Value)
+        Assert.False(Changed("8"))
+        Assert.Equal("555-1234", Rows("customers").Last().Element("Phone").Value)
+    End Sub
+
+    <Fact>
+    Public Sub PushesChangedContacts()
+        Record("contacts", "NetSuiteID=5", "NSAccountID=7", "FirstName=Ann", "LastName=Lee", "Company=Acme", "City=Springfield", "Modified=" & HourAgo)
+        Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", "NSContactID=5", "Account Name=Acme", ".FirstName=Ann", ".LastName=Lee",
+             ".BusinessAddressCity=Chicago", ".Email1Address=ann@acme.test")
+        Start()
+        Run("SearchOutlookContacts")
+        Dim contact = Rows("contacts").Single()
+        Assert.Equal("Chicago", contact.Element("City").Value)
+        Assert.Equal("ann@acme.test", contact.Element("Email").Value)
+    End Sub
+
+    <Fact>
+    Public Sub PushesChangedTasksAndAppointments()
+        Record("tasks", "NetSuiteID=40", "Title=Send quote", "Status=_notStarted", "Modified=" & HourAgo)
+        Record("events", "NetSuiteID=41", "Title=Demo", "StartDate=2026-12-17T10:00:00", "EndDate=2026-12-17T11:00:00", "Modified=" & HourAgo)
+        Item(App.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items, "IPM.Task", ".Subject=Send quote", ".Status=2", "NSTaskID=40")
+        Item(App.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items, "IPM.Appointment", ".Subject=Demo at HQ",
+             ".Start=2026-12-17 10:00", ".End=2026-12-17 11:00", "NSApptID=41")
+        Start()
+        Run("SearchTasks")
+        Run("SearchAppts")
+        Assert.Equal("_completed", Rows("tasks").Single().Element("Status").Value)
+        Assert.Equal("Demo at HQ", Rows("events").Single().Element("Title").Value)
+    End Sub
+
+    ' Job 17: NetSuite transactions of the last days become posts under their account, opportunities
+    ' opportunity posts; known ones take NetSuite's status and amount.
+    <Fact>
+    Public Sub PullsTransactionsFromNetSuite()
+        Dim now = Date.Now.ToString("s")
+        Record("transactions", "NSTXID=30", "Type=_salesOrder", "NSAccountID=7", "TSDate=2026-12-10T00:00:00", "TSAmount=99", "TSStatus=Pending", "Modified=" & now)
+        Record("transactions", "NSTXID=31", "Type=_opportunity", "NSAccountID=7", "TSDate=2027-01-10T00:00:00", "TSAmount=5000", "TSStatus=In Progress", "Modified=" & now)
+        Record("transactions", "NSTXID=32", "Type=_invoice", "NSAccountID=7", "TSDate=2026-12-01T00:00:00", "TSAmount=150", "TSStatus=Paid", "Modified=" & now)
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "NSAccountID=7")
+        Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "NSTXID=32", "NSAccountID=7", "TSStatus=Open", "TSAmount=150")
+        Start()
+        Run("SearchOutlookTranactions")
+        Dim order = Saved("NS Transactions").Items.Find("[NSTXID] = '30'")
+        Assert.Equal("Sales Order", Prop(order, "NSTransaction"))
+        Assert.Equal("A1", Prop(order, "AccountID"))
+        Assert.Equal("Paid", Prop(Saved("NS Transactions").Items.Find("[NSTXID] = '32'"), "TSStatus"))
+        Dim opp = Saved("Opportunities").Items.Find("[NSOppID] = '31'")
+        Assert.Equal("Acme", Prop(opp, "Opportunity Name"))
+        Assert.Equal("5000", Prop(opp, "TotalPurchase"))
+    End Sub
+
+    ' Job 20: Sync Now uploads the new and pushes the changed in one go
+    <Fact>
+    Public Sub SyncNowUploadsAndPushes()
+        Record("customers", "NetSuiteID=7", "Company=Acme", "Address=Acme<br>1 Elm St<br>Springfield IL 62701<br>US", "Modified=" & HourAgo)
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme Inc", "NSAccountID=7",
+             "AccountAddress1=1 Elm St", "AccountCity=Springfield", "AccountState=IL", "Accountzip=62701")
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A2", "Account Name=Newco", "Sync to NetSuite=1")
+        Start()
+        Run("SynNow_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({"Acme Inc", "Newco"}, Rows("customers").Select(Function(c) c.Element("Company").Value))
+        Assert.NotEqual("", Prop(Saved().Items.Find("[AccountID] = 'A2'"), "NSAccountID"))
+    End Sub
+
+    ' Job 21: Import (All Items) copies NetSuite's records under their accounts, once
+    <Fact>
+    Public Sub ImportsNetSuiteRecords()
+        Record("customers", "NetSuiteID=7", "Company=Acme", "Phone=555-1234", "Address=Acme<br>1 Elm St<br>Springfield IL 62701<br>US", "AccountManager=Bob")
+        Record("contacts", "NetSuiteID=5", "NSAccountID=7", "FirstName=Ann", "LastName=Lee", "Email=ann@acme.test", "Address=Ann Lee<br>1 Elm St<br>Springfield IL 62701")
+        Record("opportunities", "NSOppID=12", "NSAccountID=7", "OppName=Big deal", "Probability=50", "AccountManager=Bob")
+        Record("transactions", "NSTXID=20", "Type=_invoice", "NSAccountID=7", "TSDate=2026-12-01T00:00:00", "TSAmount=150", "AccountManager=Bob")
+        Record("notes", "NSID=30", "NSAccountID=7", "Subject=Call", "Body=Renewal", "Type=Phone Call")
+        Record("messages", "NSID=31", "NSAccountID=7", "Subject=Offer", "Body=Attached", "Email=ann@acme.test")
+        Dim import As New SalesOutlook.NSImport()
+        import.Show()
+        CType(GetType(SalesOutlook.NSImport).GetProperty("AllItems", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(import), RadioButton).Checked = True
+        For i = 1 To 2
+            GetType(SalesOutlook.NSImport).GetMethod("Import_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(import, {Nothing, EventArgs.Empty})
+        Next
+        import.Dispose()
+        Assert.Equal("Springfield", Prop(Saved().Items.Find("[NSAccountID] = '7'"), "AccountCity"))
+        Assert.Equal("Ann", Saved("Account Contacts").Items.Find("[NSContactID] = '5'").FirstName)
+        Assert.Equal("0.5", Prop(Saved("Opportunities").Items.Find("[NSOppID] = '12'"), "Probability"))
+        Assert.Equal("Invoice", Prop(Saved("NS Transactions").Items.Find("[NSTXID] = '20'"), "NSTransaction"))
+        Assert.Equal({"Phone Call", "Email"}, Saved("Notes").Items.Cast(Of Object).Select(Function(n) Prop(n, "Type")))
+        Assert.Equal(1, Saved().Items.Count)
+    End Sub
 End Class
