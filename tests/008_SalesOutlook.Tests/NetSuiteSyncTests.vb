@@ -21,9 +21,7 @@ Public Class NetSuiteSyncTests
         Environment.SetEnvironmentVariable("APPDATA", Dir)
         Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "store.xml"))
         Environment.SetEnvironmentVariable("NETSUITE_DATA", Path.Combine(Dir, "netsuite.xml"))
-        ' the CRM mailbox with the NS Transactions folder under Account Profiles, where this part keeps it
-        Dim store = File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"))
-        File.WriteAllText(Path.Combine(Dir, "store.xml"), store.Replace("<folder id=""FACCNOTES0", "<folder id=""FACCNSTX"" name=""NS Transactions"" class=""IPF.Post"" /><folder id=""FACCNOTES0"))
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"), Path.Combine(Dir, "store.xml"))
         Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
         key.SetValue("AccountProfileFolderID", Host)
         key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
@@ -377,5 +375,19 @@ Public Class NetSuiteSyncTests
         Assert.Equal("Invoice", Prop(Saved("NS Transactions").Items.Find("[NSTXID] = '20'"), "NSTransaction"))
         Assert.Equal({"Phone Call", "Email"}, Saved("Notes").Items.Cast(Of Object).Select(Function(n) Prop(n, "Type")))
         Assert.Equal(1, Saved().Items.Count)
+    End Sub
+
+    ' Job 6: the timer's tick runs the uploads, but not while another sync runs
+    <Fact>
+    Public Sub TimerTickUploadsUnlessASyncRuns()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "Sync to NetSuite=1")
+        Start()
+        Dim syncing = GetType(SalesOutlook.Main).GetField("Syncing", BindingFlags.NonPublic Or BindingFlags.Instance)
+        syncing.SetValue(Form, True)
+        Run("Timer1_Tick", Nothing, EventArgs.Empty)
+        Assert.Empty(Rows("customers"))
+        syncing.SetValue(Form, False)
+        Run("Timer1_Tick", Nothing, EventArgs.Empty)
+        Assert.Equal("Acme", Rows("customers").Single().Element("Company").Value)
     End Sub
 End Class
