@@ -72,6 +72,7 @@ Public Class NetSuiteSyncTests
                 If IsDate(value) AndAlso Not IsNumeric(value) Then value = CDate(value)
                 CallByName(it, name.Substring(1), CallType.Let, value)
             Else
+                If it.UserProperties(name) Is Nothing Then it.UserProperties.Add(name, Outlook.OlUserPropertyType.olText)
                 it.UserProperties(name).Value = value
             End If
         Next
