@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 Imports System.Text
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-Namespace Global.JalviLin
 <ClassInterface(ClassInterfaceType.AutoDispatch)> _
 Public Class Connect
 
@@ -124,7 +123,7 @@ Public Class Connect
             If Thismonth > Month(Now()) Then
                 iskeyvalid = True
             ElseIf Thismonth = Month(Now()) Then
-                If Thisday >= Day(Now()) Then
+                If Thisday >= DateAndTime.Day(Now()) Then
                     iskeyvalid = True
                 Else
                     MsgBox("JalviLin License key expired on " & sKeySig)
@@ -199,7 +198,7 @@ Public Class Connect
                         If Thismonth > Month(Now()) Then
                             iskeyvalid = True
                         ElseIf Thismonth = Month(Now()) Then
-                            If Thisday >= Day(Now()) Then
+                            If Thisday >= DateAndTime.Day(Now()) Then
                                 iskeyvalid = True
                             Else
                                 MsgBox("JalviLin License key expired On " & sKeySig)
@@ -1023,4 +1022,3 @@ GoOn2:
         getweather = MyResult
     End Function
 End Class
-End Namespace
