@@ -22,13 +22,23 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        ' by name (Nothing where the item has none) or 1-based index
+        ' by name (Nothing where neither the item nor its folder's fields have it) or 1-based index
         Default Public ReadOnly Property Item(Index As Object) As UserProperty
             Get
-                If TypeOf Index Is String Then Return _item.FindUser(CStr(Index))
+                If TypeOf Index Is String Then Return If(_item.FindUser(CStr(Index)), FolderField(CStr(Index)))
                 Return _item.UserProps(CInt(Index) - 1)
             End Get
         End Property
+
+        ' a field of the item's folder (the fields of the folder's forms) that the item has not stored
+        ' yet: empty, and no change of the item
+        Private Function FolderField(name As String) As UserProperty
+            Dim f = If(_item.Folder Is Nothing, Nothing, _item.Folder.UserDefinedProperties.Find(name))
+            If f Is Nothing Then Return Nothing
+            Dim dirty = _item.Dirty
+            FolderField = Add(f.Name, f.Type, False)
+            _item.Dirty = dirty
+        End Function
 
         Public Function Find(Name As String, Optional Custom As Object = True) As UserProperty
             Return _item.FindUser(Name)

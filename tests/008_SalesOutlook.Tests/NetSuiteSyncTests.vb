@@ -11,7 +11,8 @@ Public Class NetSuiteSyncTests
     Implements IDisposable
 
     Private Const Host = "FACCOUNTPROFILES000000000000000000000000"
-    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t008-" & Guid.NewGuid().ToString("N"))
+    ' the Outlook stand-in keeps the mailbox file of the process's first use: one folder for all tests
+    Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t008-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly App As Outlook.Application
     Private ReadOnly NetSuite As New XElement("NetSuite")
     Private Form As SalesOutlook.Main
@@ -21,7 +22,7 @@ Public Class NetSuiteSyncTests
         Environment.SetEnvironmentVariable("APPDATA", Dir)
         Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "store.xml"))
         Environment.SetEnvironmentVariable("NETSUITE_DATA", Path.Combine(Dir, "netsuite.xml"))
-        File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-store.xml"), Path.Combine(Dir, "store.xml"))
+        File.WriteAllText(Path.Combine(Dir, "store.xml"), File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "crm-store.xml")))
         Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
         key.SetValue("AccountProfileFolderID", Host)
         key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
