@@ -134,7 +134,7 @@ Partial Public Class MyUserControl
 
     End Function
 
-    Private Sub olExplore_SelectionChange()
+    Private Sub olExplore_SelectionChange() Handles olExplore.SelectionChange
         ' On Error Resume Next makes any failing statement skip only itself. A missing user
         ' property, folder or recipient leaves that variable at the blank set below, and the rest
         ' of the handler still runs.

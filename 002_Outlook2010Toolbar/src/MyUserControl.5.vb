@@ -279,7 +279,7 @@ Partial Public Class MyUserControl
         getweather = ""
     End Function
 
-    Private Sub Note_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Note_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox3.MouseHover
         Dim MyToolTip As New ToolTip()
         MyToolTip.Show("New Note", PictureBox3)
     End Sub
@@ -372,22 +372,22 @@ Partial Public Class MyUserControl
         Marshal.ReleaseComObject(NewItem)
     End Sub
 
-    Private Sub Opp_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Opp_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Opp.MouseHover
         Dim MyToolTip As New ToolTip()
         MyToolTip.Show("New Opportuntiy", Opp)
     End Sub
 
-    Private Sub Inquiry_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Inquiry_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Inquiry.MouseHover
         Dim MyToolTip As New ToolTip()
         MyToolTip.Show("New Customer Inquiry", Inquiry)
     End Sub
 
-    Private Sub Appt_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Appt_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Appt.MouseHover
         Dim MyToolTip As New ToolTip()
         MyToolTip.Show("New Meeting", Appt)
     End Sub
 
-    Private Sub Task_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Task_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Task.MouseHover
         Dim MyToolTip As New ToolTip()
         MyToolTip.Show("New Task", Task)
     End Sub

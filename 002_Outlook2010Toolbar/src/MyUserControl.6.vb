@@ -153,7 +153,7 @@ Partial Public Class MyUserControl
     ''' Creates an appointment pre-filled from the linked record, with the selected mail's body
     ''' copied and the mail attached.
     ''' </summary>
-    Private Sub PictureBox6_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub PictureBox6_Click(sender As System.Object, e As System.EventArgs) Handles Appt.Click
         On Error Resume Next
         Dim myID As String = ""
         Dim myItem As Object = Nothing

@@ -10,10 +10,10 @@ Partial Public NotInheritable Class ThisAddIn
     Inherits Microsoft.Office.Tools.Outlook.OutlookAddInBase
 
     Private WithEvents explorers As Outlook.Explorers
-    Private myCustomTaskPane As Microsoft.Office.Tools.CustomTaskPane
+    Friend Shared myCustomTaskPane As Microsoft.Office.Tools.CustomTaskPane
     Private myUserControl1 As MyUserControl
     Private myUserControl2 As MyUserControl
-    Private explorerWrappersValue As New Dictionary(Of Outlook.Explorer, ExplorerWrapper)
+    Friend explorerWrappersValue As New Dictionary(Of Outlook.Explorer, ExplorerWrapper)
 
     Friend WithEvents CustomTaskPanes As Microsoft.Office.Tools.CustomTaskPaneCollection
     Friend WithEvents Application As Microsoft.Office.Interop.Outlook.Application

@@ -58,6 +58,12 @@ Public Class Host
     ' ribbon, FinishInitialization (Startup), then its form-region factories.
     Public Function Load(path As String) As AddInBase
         Dim asm = Assembly.LoadFrom(IO.Path.GetFullPath(path))
+        ' as VSTO runs an add-in from its own folder: the assemblies it names are found there
+        Dim folder = IO.Path.GetDirectoryName(asm.Location)
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(s, e)
+                                                                Dim file = IO.Path.Combine(folder, New AssemblyName(e.Name).Name & ".dll")
+                                                                Return If(IO.File.Exists(file), Assembly.LoadFrom(file), Nothing)
+                                                            End Function
         Dim addInType = asm.GetTypes().First(Function(t) GetType(AddInBase).IsAssignableFrom(t) AndAlso Not t.IsAbstract)
         Dim ctor = addInType.GetConstructors().First(Function(c) c.GetParameters().Length = 2)
         Dim kind = ctor.GetParameters()(0).ParameterType
