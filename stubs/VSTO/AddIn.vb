@@ -172,9 +172,23 @@ Namespace Microsoft.Office.Tools
             Me.Title = title
             Me.Window = window
             control.Dock = DockStyle.Fill
+            If host IsNot Nothing AndAlso host.TaskPaneHost IsNot Nothing Then host.TaskPaneHost.Controls.Add(_panel)
+            ' a control whose window the add-in already made (CreateGraphics in its constructor) goes
+            ' into the pane's window only if that and the windows around it exist (Mono leaves it
+            ' outside otherwise): they are made from the host's window down
+            If control.IsHandleCreated Then
+                Dim around As New Stack(Of Control)
+                Dim c As Control = _panel
+                While c IsNot Nothing
+                    around.Push(c)
+                    c = c.Parent
+                End While
+                For Each c In around
+                    c.Handle.ToString()
+                Next
+            End If
             _panel.Controls.Add(control)
             _panel.Controls.Add(New Label With {.Text = title, .Dock = DockStyle.Top, .Height = 18})
-            If host IsNot Nothing AndAlso host.TaskPaneHost IsNot Nothing Then host.TaskPaneHost.Controls.Add(_panel)
         End Sub
 
         Public ReadOnly Property Control As UserControl
