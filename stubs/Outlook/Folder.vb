@@ -76,7 +76,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -166,14 +167,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End While
             Return False
         End Function
-
-        Public Sub MoveTo(DestinationFolder As MAPIFolder)
-            Store.Commit(Sub()
-                             ParentFolder.SubFolders.Remove(CType(Me, Folder))
-                             DestinationFolder.SubFolders.Add(CType(Me, Folder))
-                             ParentFolder = CType(DestinationFolder, Folder)
-                         End Sub)
-        End Sub
     End Class
 
     Public Class Folder
@@ -262,7 +255,7 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class _Items
         Implements IEnumerable
         Friend ReadOnly Folder As MAPIFolder
-        Private ReadOnly _filter As ItemFilter
+        Private ReadOnly _filters As New List(Of ItemFilter)
         Private _sortKey As String
         Private _sortDesc As Boolean
         Private _view As List(Of ItemBase)
@@ -273,7 +266,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Friend Sub New(folder As MAPIFolder, filter As ItemFilter)
             Me.Folder = folder
-            _filter = filter
+            If filter IsNot Nothing Then _filters.Add(filter)
         End Sub
 
         ' the items that fit the filter, in sort order, as last saved
@@ -281,7 +274,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Get
                 Folder.Store.Sync()
                 If _view Is Nothing OrElse _viewVersion <> Folder.Store.Version Then
-                    _view = Folder.ItemList.Where(Function(i) _filter Is Nothing OrElse _filter.Matches(i)).ToList()
+                    _view = Folder.ItemList.Where(Function(i) _filters.All(Function(f) f.Matches(i))).ToList()
                     If _sortKey IsNot Nothing Then
                         Dim keyed = _view.Select(Function(i) New KeyValuePair(Of ItemBase, Object)(i, i.FieldValue(_sortKey))).ToList()
                         Dim sorted = keyed.OrderBy(Function(k) k.Value, New ItemFilter.ValueComparer())
@@ -294,7 +287,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get
@@ -308,7 +302,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property IncludeRecurrences As Boolean
 
-        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
+        <Dynamic>
+        Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)
@@ -329,11 +324,13 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Function Restrict(Filter As String) As Items
-            Return New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
+            Dim r = New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
+            r._filters.AddRange(_filters)
+            Return r
         End Function
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
-            _sortKey = [Property].Trim().Trim("["c, "]"c)
+            _sortKey = ItemFilter.JetName([Property].Trim().Trim("["c, "]"c))
             _sortDesc = CBool(Descending)
             _viewVersion = -1
         End Sub
@@ -361,16 +358,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Function GetNext() As <Dynamic> Object
             _pos += 1
-            Return If(_pos >= 1 AndAlso _pos <= View.Count, View(_pos - 1), Nothing)
-        End Function
-
-        Public Function GetLast() As <Dynamic> Object
-            _pos = View.Count
-            Return If(_pos > 0, View(_pos - 1), Nothing)
-        End Function
-
-        Public Function GetPrevious() As <Dynamic> Object
-            _pos -= 1
             Return If(_pos >= 1 AndAlso _pos <= View.Count, View(_pos - 1), Nothing)
         End Function
 
@@ -505,9 +492,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Sub Apply()
         End Sub
-
-        Public Sub Save()
-        End Sub
     End Class
 
     Public Class Views
@@ -557,18 +541,10 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function GetRowCount() As Integer
-            Return _items.Count
-        End Function
-
         Public Function GetNextRow() As Row
             _pos += 1
             Return If(_pos <= _items.Count, New Row(Me, _items(_pos - 1)), Nothing)
         End Function
-
-        Public Sub MoveToStart()
-            _pos = 0
-        End Sub
     End Class
 
     Public Class Columns
@@ -612,9 +588,8 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return _item.FieldValue(ItemFilter.DaslName(name))
             End Get
         End Property
-
-        Public Function GetValues() As Object()
-            Return _table.Columns.Names.Select(Function(n) Item(n)).ToArray()
-        End Function
+    End Class
+    ' the results of a search (the parts only declare the type)
+    Public Class Results
     End Class
 End Namespace
