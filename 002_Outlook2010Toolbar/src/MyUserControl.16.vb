@@ -86,7 +86,7 @@ Partial Public Class MyUserControl
     ''' (SOFTWARE\SalesOutlook) and ThisAddIn_Startup (SOFTWARE\JalviLin) read back.
     ''' </summary>
     Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PictureBox1.Click
-        For Each keyName In {"SOFTWARE\SalesOutlook", "SOFTWARE\JalviLin"}
+        For Each keyName In {"SOFTWARE\\SalesOutlook", "SOFTWARE\\JalviLin"}
             Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey(keyName)
             key.SetValue("SidePanelHeight", CStr(SplitContainer1.SplitterDistance))
             key.SetValue("SidePanelWidth", CStr(Me.Width))

@@ -177,7 +177,7 @@ Public Class Host
         For Each f In _regionFactories
             If Not f.MessageClasses.Any(Function(mc) messageClass.Equals(mc, StringComparison.OrdinalIgnoreCase) OrElse messageClass.StartsWith(mc & ".", StringComparison.OrdinalIgnoreCase)) Then Continue For
             If Not f.Factory.IsDisplayedForItem(item, OutlookInterop.OlFormRegionMode.olFormRegionRead, OutlookInterop.OlFormRegionSize.olFormRegionTypeAdjoining) Then Continue For
-            Dim region = CType(f.Factory.CreateFormRegion(New HostFormRegion(item)), OutlookTools.FormRegionBase)
+            Dim region = CType(f.Factory.CreateFormRegion(New OutlookInterop.FormRegion(inspector)), OutlookTools.FormRegionBase)
             Dim addIn = f.AddIn
             region.Window = inspector
             addIn.OpenRegions.Add(region)
@@ -251,20 +251,6 @@ Public Class Host
         AddIns.Clear()
         Application.Quit()
     End Sub
-
-    ' the region object an add-in's factory gets; the inspector lays its window out itself
-    Private Class HostFormRegion
-        Implements OutlookInterop.FormRegion
-
-        Public Sub New(item As Object)
-            Me.Item = item
-        End Sub
-
-        Public ReadOnly Property Item As Object Implements OutlookInterop.FormRegion.Item
-
-        Public Sub Reflow() Implements OutlookInterop.FormRegion.Reflow
-        End Sub
-    End Class
 
     ' the control a ribbon callback gets: Context is the active inspector, else the active explorer
     Private Class HostRibbonControl

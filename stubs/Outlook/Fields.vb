@@ -40,8 +40,9 @@ Namespace Microsoft.Office.Interop.Outlook
             _item.Dirty = dirty
         End Function
 
+        ' as Item: a field of the item's form (its folder's fields) is found too
         Public Function Find(Name As String, Optional Custom As Object = True) As UserProperty
-            Return _item.FindUser(Name)
+            Return If(_item.FindUser(Name), FolderField(Name))
         End Function
 
         ' a new property of the item (and, with AddToFolderFields, a field of its folder)

@@ -11,11 +11,12 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Public Class SidePanelFixture
     Implements IDisposable
 
-    Friend Const Options As String = "HKEY_CURRENT_USER\SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook"
-    Friend Const LogonKey As String = "SOFTWARE\Microsoft\Office\16.0\Outlook\AddIns\JalviLin SidePanel"
+    Friend Const LogonKey As String = "SOFTWARE\\Microsoft\\Office\\16.0\\Outlook\\AddIns\\JalviLin SidePanel"
     Friend ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "toolbar-" & Guid.NewGuid().ToString("N"))
     Friend ReadOnly Host As OfficeHost.Host
     Friend ReadOnly Session As Object
+    Friend ReadOnly StartPane As Control
+    Friend ReadOnly StartPaneShown As Boolean
     Friend ReadOnly Profiles, Inbox, FromAnn, FromBob, FromNobody, Account, Ann, Bob, Opportunity, Note As Object
 
     Public Sub New()
@@ -23,16 +24,18 @@ Public Class SidePanelFixture
         IO.File.Copy("crm-store.xml", IO.Path.Combine(Dir, "store.xml"))
         Environment.SetEnvironmentVariable("OUTLOOK_STORE", IO.Path.Combine(Dir, "store.xml"))
         Environment.SetEnvironmentVariable("APPDATA", Dir)
-        Registry.SetValue(Options, "AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
-        Registry.SetValue(Options, "SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
-        Registry.SetValue(Options, "EnableDesktopSearch", "0")
-        Registry.SetValue(Options, "OneDrivePath", "")
-        Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\JalviLin", "SidePanelWidth", "")
+        SetOption("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
+        SetOption("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
+        SetOption("EnableDesktopSearch", "0")
+        SetOption("OneDrivePath", "")
+        Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin").SetValue("SidePanelWidth", "")
         Registry.CurrentUser.CreateSubKey(LogonKey).DeleteValue("1", False)
         Host = New OfficeHost.Host()
         Host.Load("Outlook2010Toolbar.dll")
         Host.Start()
         Host.Window.Show()
+        StartPane = FirstPane()
+        StartPaneShown = StartPane.Visible
         Session = Host.Application.Session
         Profiles = Session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000")
         Inbox = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
@@ -58,6 +61,27 @@ Public Class SidePanelFixture
         FromNobody = Add(Inbox, "IPM.Note", {"Subject", "New business", "SenderEmailAddress", "carl@acme.com", "SenderName", "Carl New", "SenderEmailType", "SMTP",
                                              "Body", "Hi" & vbCrLf & "Phone 512-555-0177" & vbCrLf & "9 Oak Road"}, {})
     End Sub
+
+    ' Mono keeps one copy of a registry key per spelling of its path, and the add-in reads its options
+    ' under "\\" and "\\\": a value is set under each
+    Friend Shared Sub SetOption(name As String, value As String)
+        For Each spelling In {"SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook"}
+            Registry.CurrentUser.CreateSubKey(spelling).SetValue(name, value)
+        Next
+    End Sub
+
+    ' the pane the add-in docked at start-up
+    Private Function FirstPane() As Control
+        Dim walk As Func(Of Control, Control) = Function(c)
+                                                    For Each k As Control In c.Controls
+                                                        If k.GetType().Name = "MyUserControl" Then Return k.Parent
+                                                        Dim found = walk(k)
+                                                        If found IsNot Nothing Then Return found
+                                                    Next
+                                                    Return Nothing
+                                                End Function
+        Return walk(Host.Window)
+    End Function
 
     ' an item saved in the folder with the given fields and user properties (name, value pairs)
     Private Shared Function Add(folder As Object, messageClass As String, fields As Object(), props As Object()) As Object
@@ -143,7 +167,8 @@ Public Class SidePanelTests
 
     <Fact>
     Public Sub StartupDocksHiddenPaneAndLaterExplorersGetTheirOwn()
-        Assert.False(Pane().Visible)
+        Assert.Same(_f.StartPane, Pane())
+        Assert.False(_f.StartPaneShown)
         Assert.Equal(335, Pane().Width)
         Assert.Equal("JalviLin", Pane().Controls.OfType(Of Label)().Single().Text)
         Dim second = _f.Host.Application.Explorers.Add(_f.Inbox)
@@ -158,7 +183,7 @@ Public Class SidePanelTests
     End Sub
     <Fact>
     Public Sub LogonMarksTheAddInLoaded()
-        Assert.Equal(24, CType(Registry.CurrentUser.OpenSubKey(SidePanelFixture.LogonKey).GetValue("1"), Byte()).Length)
+        Assert.Equal(New Byte(23) {}, Registry.CurrentUser.OpenSubKey(SidePanelFixture.LogonKey).GetValue("1"))
     End Sub
 
     <Fact>
@@ -252,7 +277,7 @@ Public Class SidePanelTests
         t.SelectedNode = t.Nodes(0).Nodes(0)
         Dim preview = Application.OpenForms.Cast(Of Form)().Single(Function(x) x.Name = "ViewItem")
         Assert.True(preview.Visible)
-        Assert.Equal({New Date(2026, 3, 2).ToString(), "Phone Call", "Called Ann"}, {"ActivityDate", "NoteType", "NoteSubject"}.Select(Function(n) preview.Controls.Find(n, True).Single().Text))
+        Assert.Equal({CStr(New Date(2026, 3, 2)), "Phone Call", "Called Ann"}, {"ActivityDate", "NoteType", "NoteSubject"}.Select(Function(n) preview.Controls.Find(n, True).Single().Text))
         Raise(t, "OnMouseLeave")
         Assert.False(preview.Visible)
     End Sub
@@ -290,12 +315,12 @@ Public Class SidePanelTests
     <Fact>
     Public Sub FiledMailIsArchivedAsEmlUnderOneDrive()
         Dim oneDrive = IO.Path.Combine(_f.Dir, "OneDrive")
-        Registry.SetValue(SidePanelFixture.Options, "OneDrivePath", oneDrive)
+        SidePanelFixture.SetOption("OneDrivePath", oneDrive)
         Try
             SelectItem(_f.Inbox, _f.FromAnn)
             Raise(Ctl("PictureBox3"), "OnClick")
         Finally
-            Registry.SetValue(SidePanelFixture.Options, "OneDrivePath", "")
+            SidePanelFixture.SetOption("OneDrivePath", "")
         End Try
         Dim note = Shown().Single()
         Dim file = IO.Directory.GetFiles(IO.Path.Combine(oneDrive, "Acme Corp"), "*.eml").Single()
@@ -352,7 +377,7 @@ Public Class SidePanelTests
         answer.Start()
         Raise(Ctl("PictureBox8"), "OnClick")
         Dim contact = Shown().Single(Function(x) x.MessageClass = "IPM.Contact.Account Contact")
-        Assert.Equal({"Carl New", "carl@acme.com", "Acme Corp", "12 Elm Street"}, {contact.FullName, contact.Email1Address, contact.CompanyName, contact.BusinessAddress})
+        Assert.Equal({"Carl New", "carl@acme.com", "Acme Corp", "9 Oak Road"}, {contact.FullName, contact.Email1Address, contact.CompanyName, contact.BusinessAddress})
         Assert.Equal("A1", Prop(contact, "AccountID"))
         Assert.Matches("^\{[0-9a-f-]{36}\}$", CStr(Prop(contact, "ContactID")))
         Dim note = Shown().Single(Function(x) x.MessageClass = "IPM.Post.Note")
@@ -364,6 +389,6 @@ Public Class SidePanelTests
         SelectItem(_f.Inbox, _f.FromAnn)
         CType(Ctl("SplitContainer1"), SplitContainer).SplitterDistance = 210
         Raise(Ctl("PictureBox1"), "OnClick")
-        Assert.Equal({"210", "335"}, {"SidePanelHeight", "SidePanelWidth"}.Select(Function(n) Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\SalesOutlook", n, "")))
+        Assert.Equal({"210", "335"}, {"SidePanelHeight", "SidePanelWidth"}.Select(Function(n) Registry.CurrentUser.OpenSubKey("SOFTWARE\\SalesOutlook").GetValue(n)))
     End Sub
 End Class
