@@ -7,7 +7,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 <Global.Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0),  _
  Global.System.Security.Permissions.PermissionSetAttribute(Global.System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>  _
-Partial Public NotInheritable Class JalviLin_AddIn
+Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Microsoft.Office.Tools.Outlook.OutlookAddInBase
     
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -71,18 +71,37 @@ Partial Public NotInheritable Class JalviLin_AddIn
     End Sub
     
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-    Private Sub StartCaching(ByVal MemberName As String)
-        Me.DataHost.StartCaching(Me, MemberName)
+     System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "16.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>  _
+    Private Sub InitializeControls()
+        Me.CustomTaskPanes = Globals.Factory.CreateCustomTaskPaneCollection(Nothing, Nothing, "CustomTaskPanes", "CustomTaskPanes", Me)
     End Sub
     
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "16.0.0.0"),  _
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>  _
-    Friend WithEvents CustomTaskPanes As Microsoft.Office.Tools.CustomTaskPaneCollection
+    Private Sub InitializeComponents()
+    End Sub
     
     <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "16.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>  _
+    Protected Overrides Sub OnShutdown()
+        Me.CustomTaskPanes.Dispose
+        MyBase.OnShutdown
+    End Sub
+    
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
+    Private Sub StartCaching(ByVal MemberName As String)
+        Me.DataHost.StartCaching(Me, MemberName)
+    End Sub
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "16.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>  _
+    Friend WithEvents CustomTaskPanes As Microsoft.Office.Tools.CustomTaskPaneCollection
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Tools.Office.ProgrammingModel.dll", "16.0.0.0"),  _
      System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)>  _
     Friend WithEvents Application As Global.Microsoft.Office.Interop.Outlook.Application
 End Class

@@ -24,7 +24,7 @@ Imports System.Net.Mime.MediaTypeNames
 Imports System.Diagnostics.Eventing
 Imports System.Diagnostics
 
-Partial Public Class JalviLin_AddIn
+Partial Public Class SalesOutlook_AddIn
 
     ''' <summary>
     ''' Turns a planner task (class IPM.Task.JalviLinTask) into an ordinary task when the

@@ -3,14 +3,11 @@ Imports System.IO
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Microsoft.Win32
 
-Partial Public Class JalviLin_AddIn
+Partial Public Class SalesOutlook_AddIn
 
     Public SetDatabase As Boolean = True
     Public MyRibbon As New Ribbon2
     Public IsKeyValid As Boolean = False
-    Dim goAlternateInbox As Outlook.Items
-    Dim goSentItems As Outlook.Items
-    Dim explorers As Outlook.Explorers
     Public Event SyncEnd()
     Dim myform As New frmWait
     Public PersonalContactUpdated As Boolean = False
@@ -26,7 +23,7 @@ Partial Public Class JalviLin_AddIn
 
 #Region "Events"
 
-    Private Sub goAlternateInbox_ItemChange(ByVal Item As Object)
+    Private Sub goAlternateInbox_ItemChange(ByVal Item As Object) Handles goAlternateInbox.ItemChange
 
         On Error Resume Next
 
@@ -207,19 +204,19 @@ Partial Public Class JalviLin_AddIn
 
     End Function
 
-    Private Sub goSentItems_ItemChange(ByVal Item As Object)
+    Private Sub goSentItems_ItemChange(ByVal Item As Object) Handles goSentItems.ItemChange
 
     End Sub
 
-    Private Sub Application_BeforeFolderSharingDialog(FolderToShare As Microsoft.Office.Interop.Outlook.MAPIFolder, ByRef Cancel As Boolean)
+    Private Sub Application_BeforeFolderSharingDialog(FolderToShare As Microsoft.Office.Interop.Outlook.MAPIFolder, ByRef Cancel As Boolean) Handles Application.BeforeFolderSharingDialog
 
     End Sub
 
-    Private Sub explorers_NewExplorer(ByVal Explorer As Outlook.Explorer)
+    Private Sub explorers_NewExplorer(ByVal Explorer As Outlook.Explorer) Handles explorers.NewExplorer
 
     End Sub
 
-    Private Sub CurrentExplorer_FolderSwitch()
+    Private Sub CurrentExplorer_FolderSwitch() Handles CurrentExplorer.FolderSwitch
         On Error Resume Next
 
         Mapping.MyContactUI.InvalidateControl(Mapping.MyContactID.Id)
@@ -318,11 +315,11 @@ Partial Public Class JalviLin_AddIn
     End Sub
 
 
-    Private Sub CurrentExplorer_ViewSwitch()
+    Private Sub CurrentExplorer_ViewSwitch() Handles CurrentExplorer.ViewSwitch
 
     End Sub
 
-    Private Sub mySync_SyncEnd()
+    Private Sub mySync_SyncEnd() Handles mySync.SyncEnd
 
 
     End Sub

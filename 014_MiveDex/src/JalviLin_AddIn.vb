@@ -4,7 +4,7 @@ Imports Microsoft.Office.Interop.Outlook
 Imports MadMilkman.Ini
 Imports Microsoft.Win32
 
-Partial Public Class JalviLin_AddIn
+Partial Public Class SalesOutlook_AddIn
 
 #Region "TaskEvents"
 
@@ -227,11 +227,7 @@ Partial Public Class JalviLin_AddIn
         pi = Nothing
     End Sub
 
-    Private Sub goTasks_ItemAdd(ByVal Item As Object)
-
-
-    End Sub
-    Private Sub goTasks_ItemChange(ByVal Item As TaskItem)
+    Private Sub goTasks_ItemChange(ByVal Item As TaskItem) Handles goTasks.ItemChange
 
         If Item.MessageClass = "IPM.Task.JalviLinTask" Then
             ' CreateSubKey opens the key under the current user, creating it if it does not

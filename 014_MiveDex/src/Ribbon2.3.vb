@@ -163,7 +163,7 @@ Partial Public Class Ribbon2
             Case "JalviLinSetup"
                 ' Keeps the parent folder's Items collection on the add-in before the setup post
                 ' is searched.
-                Globals.JalviLin_AddIn.goJalviLinSetup = saFolderApp.Parent.Items
+                Globals.JalviLin_AddIn.goSalesOutlookSetup = saFolderApp.Parent.Items
                 ' The setup form is the post under the parent of Account Profiles whose message
                 ' class is IPM.Post.JalviLinSetup. Find returns only the first such item.
                 Dim strFilter As String = "@SQL=""http://schemas.microsoft.com/mapi/proptag/0x001a001e"" = 'IPM.Post.JalviLinSetup'"

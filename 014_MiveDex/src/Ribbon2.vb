@@ -192,6 +192,10 @@ Partial Public Class Ribbon2
 
 #End Region
 
+    Public Function GetCustomUI(ByVal ribbonID As String) As String Implements Microsoft.Office.Core.IRibbonExtensibility.GetCustomUI
+        Return GetResourceText("MiveDex.Ribbon.xml")
+    End Function
+
     Public Sub ComboBox_OnGetEnabled(ByRef control As Microsoft.Office.Core.IRibbonControl, ByRef Enabled As Boolean)
 
         Select Case control.Id

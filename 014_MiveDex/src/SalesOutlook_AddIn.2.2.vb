@@ -18,7 +18,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
     ''' standard tasks, then files standard tasks as account notes and copies them to the shared
     ''' task folder.
     ''' </summary>
-    Private Sub goTasks_ItemAdd(Item As Object)
+    Private Sub goTasks_ItemAdd(Item As Object) Handles goTasks.ItemAdd
         ' With this, any failing line is skipped and the next one runs, so a missing property or
         ' folder never stops the handler partway.
         On Error Resume Next

@@ -10,7 +10,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
     ''' <summary>
     ''' Item is typed as Object, so MessageClass, Save and subject are resolved late, at run time.
     ''' </summary>
-    Private Sub goCalendar_ItemChange(ByVal Item As Object)
+    Private Sub goCalendar_ItemChange(ByVal Item As Object) Handles goCalendar.ItemChange
         Try
             Dim keyValue As String
             'Check that this is actually a SalesOutlook Appointment

@@ -28,8 +28,6 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Exception = System.Exception
 Imports System.Runtime.InteropServices
 Imports System.Threading.ThreadState
-<Global.Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0),
- Global.System.Security.Permissions.PermissionSet(Global.System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>
 Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Global.Microsoft.Office.Tools.Outlook.OutlookAddInBase
 

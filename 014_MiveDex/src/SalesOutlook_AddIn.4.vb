@@ -10,8 +10,6 @@ Imports MetroFramework
 Imports Microsoft.Office.Tools
 Imports Microsoft.Win32
 
-<Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0)>
-<System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>
 Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Microsoft.Office.Tools.Outlook.OutlookAddInBase
 
@@ -33,7 +31,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
     End Function
 
-    Private Sub goAccountContacts_ItemAdd(ByVal Item As Object)
+    Private Sub goAccountContacts_ItemAdd(ByVal Item As Object) Handles goAccountContacts.ItemAdd
         On Error Resume Next
 
         If Item.messageclass = "IPM.Contact" Then
@@ -179,7 +177,7 @@ LABELMyMethodExitPoint:
 
     End Sub
 
-    Private Sub goPersonalContacts_ItemChange(ByVal Item As Outlook.ContactItem)
+    Private Sub goPersonalContacts_ItemChange(ByVal Item As Outlook.ContactItem) Handles goPersonalContacts.ItemChange
         On Error Resume Next
         ' A personal-to-account write sets this flag, and the next personal change event is then
         ' skipped and clears it, so one sync pass is not answered by another.

@@ -1,6 +1,5 @@
 Imports System.Threading
 Imports Microsoft.Office.Interop
-<Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0), System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>
 Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Microsoft.Office.Tools.Outlook.OutlookAddInBase
 
@@ -8,7 +7,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
     ''' Runs each time an item window opens. CurrentItem is used late-bound, so the same property
     ''' names work for tasks, appointments and posts.
     ''' </summary>
-    Private Sub inspectors_NewInspector(ByVal Inspector As Outlook.Inspector)
+    Private Sub inspectors_NewInspector(ByVal Inspector As Outlook.Inspector) Handles inspectors.NewInspector
 
         ' Any failing call, such as a missing shared folder or a property that is already present,
         ' is skipped and the handler carries on with the next statement, so later steps can run on

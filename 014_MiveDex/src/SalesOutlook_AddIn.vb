@@ -33,6 +33,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
     Public WithEvents CurrentExplorer As Microsoft.Office.Interop.Outlook.Explorer
     Private WithEvents explorers As Microsoft.Office.Interop.Outlook.Explorers
 
+    Public Hostfolder As Microsoft.Office.Interop.Outlook.Folder
+    Public CurrentEmailID As String = ""
+    Public ProgramFilesFolder As String
+    Public SalesOutlookFolder As String
+    Public MyRibbonReset As Ribbon2
+    Private SplashScreen As SplashScreen1
+
 #End Region
 
     Protected Overrides Function CreateRibbonExtensibilityObject() As Microsoft.Office.Core.IRibbonExtensibility
@@ -44,7 +51,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 
 #Region "Startup"
-    Private Sub ThisAddIn_Startup()
+    Private Sub ThisAddIn_Startup() Handles Me.Startup
 
         On Error Resume Next
 
@@ -72,6 +79,20 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
             Next i
         End If
+
+        'Hook the folders and windows the handlers listen to
+        Dim ns As Outlook.NameSpace = Me.Application.Session
+        goInbox = ns.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items
+        goCalendar = ns.GetDefaultFolder(OlDefaultFolders.olFolderCalendar).Items
+        goTasks = ns.GetDefaultFolder(OlDefaultFolders.olFolderTasks).Items
+        goPersonalContacts = ns.GetDefaultFolder(OlDefaultFolders.olFolderContacts).Items
+        inspectors = Me.Application.Inspectors
+        explorers = Me.Application.Explorers
+        CurrentExplorer = Me.Application.ActiveExplorer
+        Dim optionsKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        Hostfolder = ns.GetFolderFromID(Convert.ToString(optionsKey.GetValue("AccountProfileFolderID")), Convert.ToString(optionsKey.GetValue("SalesOutlookStoreID")))
+        goAccountContacts = Hostfolder.Folders.Item("Account Contacts").Items
+        SplashScreen = New SplashScreen1
 
         Dim sokey As Microsoft.Win32.RegistryKey
         sokey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
@@ -145,8 +166,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
             End If
 
             If NewSalesOutlookFound = True Then
-                Dim frmNewVersion As SalesOutlookUpdate
-                frmNewVersion = New SalesOutlookUpdate
+                Dim frmNewVersion As JalviLinUpdate
+                frmNewVersion = New JalviLinUpdate
                 frmNewVersion.Show()
 
             End If
@@ -179,7 +200,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 #Region "Shutdown"
 
-    Private Sub ThisAddIn_Shutdown()
+    Private Sub ThisAddIn_Shutdown() Handles Me.Shutdown
         On Error Resume Next
 
         Dim currProc As Process
