@@ -20,6 +20,16 @@ Partial Public Class SalesOutlook_AddIn
     Public OneDrivePath As String = ""
     Dim OneDriveIsLoaded As Boolean = False
     Public messageid As String = ""
+    Dim whoami As String
+    Public GlobalTask As Boolean
+    Public GlobalCalendar As Boolean
+    Public NoGCNeeded As Integer
+    Dim CurrentTaskSec As Integer
+    Dim CurrentTaskMin As Integer
+    Dim CurrentTaskHour As Integer
+    Dim CurrentTaskSubject As String
+    Dim CurrentApptMin As Integer
+    Private Declare Ansi Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
 #Region "Events"
 
@@ -68,10 +78,10 @@ Partial Public Class SalesOutlook_AddIn
 
             If MyImportance <> "1" Then
                 If Item.Sensitivity = 0 Then
-                    AutomaticCreateNote(Item)
+                    MyRibbon.AutomaticCreateNote(Item)
                 End If
             ElseIf Item.Sensitivity = 0 And Item.Importance = Outlook.OlImportance.olImportanceNormal Then
-                AutomaticCreateNote(Item)
+                MyRibbon.AutomaticCreateNote(Item)
             End If
 
             Dim AccountProfileFolderID As String = Convert.ToString(MyKey.GetValue("AccountProfileFolderID"))

@@ -6,7 +6,6 @@ Imports Microsoft.Office.Interop
 
 Partial Public Class Ribbon2
     Implements IRibbonExtensibility
-    Public Declare Sub Sleep Lib "kernel32" (ByVal milliseconds As Long)
 
     ''' <summary>
     ''' Both menus call the same MenuSelected_onAction, so the leading "a" on the ids is the
@@ -167,7 +166,7 @@ Partial Public Class Ribbon2
                         ' Single quotes in the topic are doubled so they stay inside the
                         ' quoted Like pattern.
                         sFilter = "@SQL=""urn:schemas:httpmail:subject"" Like '%" & Replace(myActive.ConversationTopic, "'", "''") & "%'"
-                        myMail = olSentfolder.restrict(sFilter)
+                        myMail = olSentfolder.Items.Find(sFilter)
                     End If
                     myMail.ReadReceiptRequested = True
                     myMail.OriginatorDeliveryReportRequested = True

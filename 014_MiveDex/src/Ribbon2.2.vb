@@ -13,7 +13,7 @@ Partial Public Class Ribbon2
     ''' Files go first and child folders next because Directory.Delete without the recursive flag
     ''' only removes an empty folder. A path that does not exist is left alone.
     ''' </summary>
-    Private Sub DeleteDirectory(ByVal path As String)
+    Friend Sub DeleteDirectory(ByVal path As String)
         If Directory.Exists(path) Then
             'Delete all files from the Directory
             For Each filename As String In Directory.GetFiles(path)

@@ -538,7 +538,7 @@ Partial Public Class SalesOutlookAppt
     Public Class SalesOutlookApptFactory
         Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory
 
-        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler
+        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory.FormRegionInitializing
 
         Private _Manifest As Microsoft.Office.Tools.Outlook.FormRegionManifest
 

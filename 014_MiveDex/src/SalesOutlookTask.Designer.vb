@@ -207,7 +207,7 @@ Partial Class SalesOutlookTask
     Partial Public Class SalesOutlookTaskFactory
         Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory
 
-        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler
+        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory.FormRegionInitializing
 
         Private _Manifest As Microsoft.Office.Tools.Outlook.FormRegionManifest
 

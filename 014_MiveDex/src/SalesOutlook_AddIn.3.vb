@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
             ' AccountID and ContactID are joined, so the item goes on if either one is set and is
             ' skipped only when both are blank.
-            acctID = Trim(item.UserProperties("AccountID").Value & item.UserProperties("ContactID").Value)
+            acctID = Strings.Trim(item.UserProperties("AccountID").Value & item.UserProperties("ContactID").Value)
             If acctID <> "" Then
 
 ' The retry at AllowBlankGC jumps back here.

@@ -100,7 +100,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
             If Not oContactItem Is Nothing Then
                 'This is an existing contact - update the fields only
-                ContactUpdated = CheckContactFields(Item, oContactItem, "Account Contacts")
+                ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
             Else
                 'Contact does not exist - try to find it by first and last name
                 If Item.FirstName <> "" Or Item.LastName <> "" Then
@@ -138,7 +138,7 @@ LabelContactNotFound:
                 ' messageid holds the source entry ID only while CopyItem runs and is cleared
                 ' afterwards.
                 messageid = Item.EntryID
-                target = CopyItem(goAccountContacts, DestFolder, Item)
+                target = CopyItem(goAccountContacts.Parent, DestFolder, Item)
                 messageid = ""
             End If
         Else
@@ -155,14 +155,14 @@ LabelContactNotFound:
                 oContactItem = oItems.GetFirst
                 If Not oContactItem Is Nothing Then
                     'This is an existing contact - update the fields 
-                    ContactUpdated = CheckContactFields(Item, oContactItem, "Account Contacts")
+                    ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
                     If ContactUpdated Then
                         PersonalContactUpdated = True
 
                     End If
                 Else
                     messageid = Item.EntryID
-                    target = CopyItem(goAccountContacts, DestFolder, Item)
+                    target = CopyItem(goAccountContacts.Parent, DestFolder, Item)
                     messageid = ""
                 End If
 
@@ -244,7 +244,7 @@ LABELMyMethodExitPoint:
             oContactItem = oItems.GetFirst
             If Not oContactItem Is Nothing Then
                 'This is an existing contact - update the fields
-                ContactUpdated = CheckContactFields(Item, oContactItem, "Personal Contacts")
+                ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
                 If ContactUpdated Then
                     AccountCOntactUpdated = True
 

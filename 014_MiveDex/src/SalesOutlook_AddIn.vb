@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         LocalAppFolderPath = System.Environment.GetEnvironmentVariable("LOCALAPPDATA") & "\Microsoft\FORMS\"
 
         If NewDetected = False Then
-            DeleteDirectory(LocalAppFolderPath)
+            MyRibbon.DeleteDirectory(LocalAppFolderPath)
 
             'wait for the folder delete to work
             For i = 1 To 30
@@ -72,7 +72,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
                 If System.IO.File.Exists(LocalAppFolderPath & "frmdata64.dat") Or System.IO.File.Exists(LocalAppFolderPath & "frmcache.dat") Then
                     'custom sub sleep
-                    Sleep(1000)
+                    Ribbon2.Sleep(1000)
                 Else
                     Exit For
                 End If
@@ -275,13 +275,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     If UseImportance <> "1" Then
                         MsgBox("Call createnote")
                         If item.Sensitivity = 0 Then
-                            AutomaticCreateNote(item)
+                            MyRibbon.AutomaticCreateNote(item)
                         End If
 
                     Else
 
                         If item.Sensitivity = 0 And item.Importance = Outlook.OlImportance.olImportanceNormal Then
-                            AutomaticCreateNote(item)
+                            MyRibbon.AutomaticCreateNote(item)
                         End If
                     End If
                 End If
@@ -379,7 +379,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     End If
 
                     Dim objEmail As Outlook.MailItem
-                    objEmail = New Outlook.MailItem
+                    objEmail = Globals.SalesOutlook_AddIn.Application.CreateItem(Outlook.OlItemType.olMailItem)
                     objEmail.To = "license@vendor.example"
                     objEmail.Subject = "License key updated for " & PA1
                     objEmail.Body = PA1 & vbCrLf & NU1 & vbCrLf & PA2 & vbCrLf & PA3 & vbCrLf & pmTemp.userproperties("Team").Value ' String for the message body

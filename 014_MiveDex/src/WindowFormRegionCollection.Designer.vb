@@ -20,12 +20,12 @@ Friend NotInheritable Class WindowFormRegionCollection
         End Get
     End Property
     
-    Friend ReadOnly Property SalesOutlookContact() As SalesOutlookContact
+    Friend ReadOnly Property JalviLinContact() As JalviLinContact
         Get
             Dim formRegion As Microsoft.Office.Tools.Outlook.IFormRegion
             For Each formRegion In Me
-                If (TypeOf(formRegion) Is SalesOutlookContact) Then 
-                    Return CType(formRegion,SalesOutlookContact)
+                If (TypeOf(formRegion) Is JalviLinContact) Then 
+                    Return CType(formRegion,JalviLinContact)
                 End If
             Next
             Return Nothing
