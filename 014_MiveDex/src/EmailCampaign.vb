@@ -191,7 +191,7 @@ Public Class EmailCampaign
             Dim NewItem3 As MailItem
             Dim searchtext As String
             objAcctContact2 = TryCast(objItem, ContactItem)
-            NewItem3 = TryCast(objItem, ContactItem)
+            NewItem3 = CObj(TryCast(objItem, ContactItem))
             If TypeName(objAcctContact2) = "Nothing" Then
                 NewItem3 = TryCast(objItem, MailItem)
             End If

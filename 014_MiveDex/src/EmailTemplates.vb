@@ -292,7 +292,7 @@ Public Class EmailTemplates
         ' TryCast yields Nothing when the current item isn't a contact. Only in that case is a
         ' contact looked up further down.
         MailItemConv2ContactItem = TryCast(CurrentMessage, Outlook.ContactItem)
-        MailItemContactItem = TryCast(CurrentMessage, Outlook.ContactItem)
+        MailItemContactItem = CObj(TryCast(CurrentMessage, Outlook.ContactItem))
         If TypeName(MailItemConv2ContactItem) = "Nothing" Then
             MailItemContactItem = TryCast(CurrentMessage, Outlook.MailItem)
         End If

@@ -137,7 +137,6 @@ Partial Public Class JalviLinContact
                 myform.Show()
                 myentry.Close(Outlook.OlInspectorClose.olDiscard)
                 myentry = Nothing
-                myentry.dispose
             Case Else
         End Select
     End Sub

@@ -185,7 +185,7 @@ Partial Public Class SalesOutlook_AddIn
         Select Case myitem.messageclass
             'handle IPM.Contact.Account Contact
             Case "IPM.Contact.Account Contact"
-                Dim myrdoaccount As RDOContactItem = rdoApp
+                Dim myrdoaccount As RDOContactItem = CObj(rdoApp)
 
         End Select
         With rdoItem

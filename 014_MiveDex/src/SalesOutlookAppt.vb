@@ -451,7 +451,7 @@ Partial Public Class SalesOutlookAppt
             Me.OutlookItem.Recipients.ResolveAll()
         End If
 
-        mycontact = "Nothing"
+        mycontact = Nothing
         System.Runtime.InteropServices.Marshal.ReleaseComObject(mycontact)
     End Sub
 
