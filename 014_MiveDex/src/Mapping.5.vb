@@ -102,7 +102,7 @@ Partial Module Mapping
                 ' against the first item.
                 Err.Clear
                 For Each itm In SOItems
-                    recType = item("RecordType")
+                    recType = itm.UserProperties("RecordType").Value
                     Dim FolderName As String
                     Dim SearchFolder As String
                     FolderName = ""

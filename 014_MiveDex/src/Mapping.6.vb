@@ -120,19 +120,19 @@ Partial Module Mapping
         MyWindow.Label1.Refresh()
 
         'Do setup variables
-        LoadSOCache("SOSetup.ini")
+        LoadSOCacheMAPI("SOSetup.ini")
         MyWindow.Label1.Text = "Caching Folder Drop Downs"
         MyWindow.Label1.Refresh()
 
-        LoadSOCache("SOFolderDropDowns.ini")
+        LoadSOCacheMAPI("SOFolderDropDowns.ini")
         MyWindow.Label1.Text = "Caching System Folders"
         MyWindow.Label1.Refresh()
 
-        LoadSOCache("SOSystemFolder.ini")
+        LoadSOCacheMAPI("SOSystemFolder.ini")
         MyWindow.Label1.Text = "Caching Folder Views"
         MyWindow.Label1.Refresh()
 
-        LoadSOCache("SalesOutlookViews.ini")
+        LoadSOCacheMAPI("SalesOutlookViews.ini")
 
         CreateCategories()
 

@@ -19,9 +19,9 @@ Partial Public Class Ribbon2
         Dim evtBody As String, lstring As String
         ' In VB.NET the As clause applies to every name in the list, so these positions are held
         ' as String and converted back to numbers under Option Strict Off.
-        Dim leadSourceHolder, leadSourceEnd As String
-        Dim fieldHolder1, fieldHolder2, fieldHolder3, fieldHolder4, fieldHolder5, fieldHolder6, fieldHolder7, fieldHolder8, fieldHolder9, fieldHolder10, fieldHolder11, fieldHolder12, fieldHolder13, fieldHolder14, fieldHolder15 As String
-        Dim endHolder1, endHolder2, endHolder3, endHolder4, endHolder5, endHolder6, endHolder7, endHolder8, endHolder9, endHolder10, endHolder11, endHolder12, endHolder13, endHolder14, endHolder15 As String
+        Dim leadSourceHolder, leadSourceEnd As Integer
+        Dim fieldHolder1, fieldHolder2, fieldHolder3, fieldHolder4, fieldHolder5, fieldHolder6, fieldHolder7, fieldHolder8, fieldHolder9, fieldHolder10, fieldHolder11, fieldHolder12, fieldHolder13, fieldHolder14, fieldHolder15 As Integer
+        Dim endHolder1, endHolder2, endHolder3, endHolder4, endHolder5, endHolder6, endHolder7, endHolder8, endHolder9, endHolder10, endHolder11, endHolder12, endHolder13, endHolder14, endHolder15 As Integer
         Dim fullName, firstName, lastName, title, email, phone, Company, street, city, State, Zip, country, website As String
 
         Dim waitstring As String
@@ -110,7 +110,7 @@ Partial Public Class Ribbon2
                         ' InStr with an empty search string returns 1, so an empty "Other" value
                         ' matches every subject.
                         If (InStr(evtItem.Subject, o(i).UserProperties("Other").Value) > 0) Then
-                            t.LeadSource.Text = o(i).UserProperties("Other").Value
+                            t.UserProperties("Lead Source").Value = o(i).UserProperties("Other").Value
                         End If
 
                         'ignore blank fields
@@ -399,7 +399,7 @@ Partial Public Class Ribbon2
             fieldHolder15 = InStr(1, evtBody, "Employees:")
 
             If (leadSourceHolder > 0) Then
-                leadSourceEnd = InStr(lstring + 1, evtBody, vbCr)
+                leadSourceEnd = InStr(leadSourceHolder + 1, evtBody, vbCr)
                 If (leadSourceEnd = 1) Then
                     leadSourceEnd = Len(lstring)
                 End If
@@ -507,7 +507,7 @@ Partial Public Class Ribbon2
             t.UserProperties("Account Nam").Value = Trim(Company)
             t.FirstName = Trim(firstName)
             t.LastName = Trim(lastName)
-            t.Email.Text = Trim(email)
+            t.Email1Address = Trim(email)
             t.FullName = Trim(fullName)
             t.BusinessTelephoneNumber = Trim(phone)
             t.UserProperties("Lead Source").Value = Trim(lstring)
@@ -517,7 +517,7 @@ Partial Public Class Ribbon2
             t.BusinessAddressStreet = Trim(street)
             t.BusinessAddressPostalCode = Trim(Zip)
             t.FullName = Trim(fullName)
-            t.company.Text = Trim(Company)
+            t.CompanyName = Trim(Company)
             t.Body = evtBody
         End If
 

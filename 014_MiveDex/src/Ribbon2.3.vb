@@ -286,7 +286,7 @@ Partial Public Class Ribbon2
                 Dim JalviLinFolders As New JalviLinFolderSettings
                 JalviLinFolders.Show()
             Case "UserSelect"
-                Dim JalviLinF As New SelectNamesDialog
+                Dim JalviLinF As SelectNamesDialog = Globals.JalviLin_AddIn.Application.Session.GetSelectNamesDialog
                 JalviLinF.Display()
             Case "ExcelDashBoard"
                 Dim frmspread As New frmSpreadsheet

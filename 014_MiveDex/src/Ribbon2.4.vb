@@ -215,16 +215,16 @@ ErrorCatcher:
         MyWindow.Show()
         MyWindow.Label1.Text = "Caching SalesOutlook Items"
         MyWindow.Label1.Refresh()
-        LoadSOCache("SOSetup.ini")
+        Mapping.LoadSOCacheMAPI("SOSetup.ini")
         MyWindow.Label1.Text = "Caching Folder Drop Downs"
         MyWindow.Label1.Refresh()
-        LoadSOCache("SOFolderDropDowns.ini")
+        Mapping.LoadSOCacheMAPI("SOFolderDropDowns.ini")
         MyWindow.Label1.Text = "Caching System Folders"
         MyWindow.Label1.Refresh()
-        LoadSOCache("SOSystemFolder.ini")
+        Mapping.LoadSOCacheMAPI("SOSystemFolder.ini")
         MyWindow.Label1.Text = "Caching Folder Views"
         MyWindow.Label1.Refresh()
-        LoadSOCache("SalesOutlookViews.ini")
+        Mapping.LoadSOCacheMAPI("SalesOutlookViews.ini")
 
         Mapping.CreateCategories()
 

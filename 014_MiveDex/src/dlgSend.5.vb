@@ -130,8 +130,8 @@ Partial Public Class dlgSend
                 Dim line As String = ""
                 ' IgnorePatternWhitespace makes the spaces and (?# ) notes inside addressPattern
                 ' part of no match.
-                Dim regex_address As New Text.RegularExpressions.Regex(addressPattern, Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace)
-                Dim regex_phone As New Text.RegularExpressions.Regex(phonePattern, Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace)
+                Dim regex_address As New System.Text.RegularExpressions.Regex(addressPattern, System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace)
+                Dim regex_phone As New System.Text.RegularExpressions.Regex(phonePattern, System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace)
 
                 ' Parse the string for a address or phone number
                 For Each line In Embody

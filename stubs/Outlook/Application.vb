@@ -262,6 +262,10 @@ Namespace Microsoft.Office.Interop.Outlook
             Return f
         End Function
 
+        Public Function GetSelectNamesDialog() As SelectNamesDialog
+            Return New SelectNamesDialog()
+        End Function
+
         Public Function GetItemFromID(EntryIDItem As String, Optional EntryIDStore As Object = Nothing) As <Dynamic> Object
             Dim it = MailStore.FindItem(EntryIDItem)
             If it Is Nothing Then Throw New COMException("The operation failed. An object could not be found.")

@@ -238,6 +238,15 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
+        Public Property ReminderOverrideDefault As Boolean
+            Get
+                Return Bool()
+            End Get
+            Set(v As Boolean)
+                Put(v)
+            End Set
+        End Property
+
         Public Property ReminderTime As Date
             Get
                 Return Dat()

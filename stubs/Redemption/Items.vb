@@ -349,6 +349,33 @@ Namespace Redemption
 
     Public Class RDOContactItem
         Inherits RDOMail
+
+        Public Property FirstName As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
+
+        Public Property LastName As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
+
+        Public Property CompanyName As String
+            Get
+                Return CStr(G())
+            End Get
+            Set(v As String)
+                S(v)
+            End Set
+        End Property
     End Class
 
     Public Class RDOTaskItem

@@ -65,6 +65,12 @@ Namespace Microsoft.Office.Tools
         Public Sub EndInit()
         End Sub
 
+        Protected Sub BeginInitialization()
+        End Sub
+
+        Protected Sub EndInitialization()
+        End Sub
+
         ' Nothing: the host then loads the designer ribbons (CreateRibbonObjects)
         Protected Overridable Function CreateRibbonExtensibilityObject() As IRibbonExtensibility
             Return Nothing
