@@ -76,7 +76,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -294,7 +295,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic>
+        Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get
@@ -308,7 +310,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property IncludeRecurrences As Boolean
 
-        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
+        <Dynamic>
+        Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)
@@ -325,7 +328,12 @@ Namespace Microsoft.Office.Interop.Outlook
             Else
                 cls = ItemBase.ClassOfKind(CInt(Type))
             End If
-            Return ItemBase.Create(cls, Folder)
+            Dim it = ItemBase.Create(cls, Folder)
+            ' a new item carries the fields its folder defines, as an item of the folder's form does
+            For Each f In Folder.UserFields
+                it.UserProperties.Add(f.Name, f.Type, False)
+            Next
+            Return it
         End Function
 
         Public Function Restrict(Filter As String) As Items
@@ -616,5 +624,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Function GetValues() As Object()
             Return _table.Columns.Names.Select(Function(n) Item(n)).ToArray()
         End Function
+    End Class
+    ' the results of a search (the parts only declare the type)
+    Public Class Results
     End Class
 End Namespace
