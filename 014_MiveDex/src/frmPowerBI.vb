@@ -136,6 +136,6 @@ Public Class frmPowerBI
 
     Private Sub MapButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapButton.Click
         Dim ofrm As New SalesOutlookFolderSettings
-        ofrm.map(False)
+        Mapping.map(False)
     End Sub
 End Class

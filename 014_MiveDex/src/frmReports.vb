@@ -125,7 +125,7 @@ Public Class frmReports
 
     Private Sub MapButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapButton.Click
         Dim mFolder As New SalesOutlookFolderSettings
-        mFolder.map(False)
+        Mapping.map(False)
 
     End Sub
 

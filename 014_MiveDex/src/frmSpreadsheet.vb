@@ -146,7 +146,7 @@ Public Class frmSpreadsheet
 
     Private Sub MapButton_Click(sender As Object, e As EventArgs) Handles MapButton.Click
         Dim sofs As New SalesOutlookFolderSettings
-        sofs.map(False)
+        Mapping.map(False)
     End Sub
     Private Structure POINTAPI
         Private X As Long

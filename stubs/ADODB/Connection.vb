@@ -8,6 +8,7 @@ Imports Mono.Data.Sqlite
 Public Class Connection
     Public Property ConnectionString As String = ""
     Public Property Mode As ConnectModeEnum
+    Public Property Provider As String = ""
     Friend Db As SqliteConnection
 
     Public ReadOnly Property State As Integer

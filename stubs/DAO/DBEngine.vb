@@ -9,8 +9,20 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Public Function OpenDatabase(Name As String, Optional Options As Object = Nothing, Optional [ReadOnly] As Object = Nothing, Optional Connect As Object = Nothing) As Database
             Dim file = Name.Replace("\"c, "/"c)
             If Not IO.File.Exists(file) Then Throw New FileNotFoundException("Could not find file '" & Name & "'.", Name)
-            Return New Database(file)
+            Dim db = New Database(file)
+            _workspace.OpenDatabases.Add(db)
+            Return db
         End Function
+
+        ' one default workspace, holding the databases this engine opened
+        Private ReadOnly _workspace As New Workspace()
+
+        Public ReadOnly Property Workspaces(Index As Integer) As Workspace
+            Get
+                If Index <> 0 Then Throw New ArgumentOutOfRangeException(NameOf(Index))
+                Return _workspace
+            End Get
+        End Property
     End Class
 
     Public Class Database
@@ -20,6 +32,27 @@ Namespace Microsoft.Office.Interop.Access.Dao
             Db = New SqliteConnection("Data Source=" & file)
             Db.Open()
         End Sub
+
+        Public ReadOnly Property TableDefs As TableDefs
+            Get
+                Return New TableDefs(Me)
+            End Get
+        End Property
+
+        Public Function CreateTableDef(Optional Name As String = "") As TableDef
+            Return New TableDef With {.Name = Name}
+        End Function
+
+        Public Sub Close()
+            Db.Close()
+        End Sub
+
+        ' the database file's path
+        Public ReadOnly Property Name As String
+            Get
+                Return Db.ConnectionString.Substring("Data Source=".Length)
+            End Get
+        End Property
 
         Public Function OpenRecordset(Name As String, Optional Type As Object = Nothing, Optional Options As Object = Nothing, Optional LockEdit As Object = Nothing) As Recordset
             Dim sql = Name.Trim()

@@ -280,6 +280,9 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        ' the master category list (kept for the session)
+        Public ReadOnly Property Categories As New Categories()
+
         Public ReadOnly Property Stores As Stores
             Get
                 Dim main = Data
