@@ -11,7 +11,7 @@ Imports Microsoft.Office.Tools.Ribbon
 Imports OutlookTools = Microsoft.Office.Tools.Outlook
 Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 
-Public Class Host
+Partial Public Class Host
     Implements IServiceProvider
 
     Public ReadOnly Window As New Form With {.Text = "Outlook", .Width = 1000, .Height = 700}
@@ -105,6 +105,7 @@ Public Class Host
                                                                  Callback(ext, action, control, pressed)
                                                              End Sub)
             Next
+            AddXmlControls(ext, doc)
             Return
         End If
         For Each designed In addIn.HostRibbonObjects().OfType(Of RibbonBase)()
@@ -196,6 +197,7 @@ Public Class Host
     ' the add-ins' form regions).
     Public Sub Start()
         CType(Application, OutlookInterop.ApplicationClass).OnStartup()
+        HookVisibility()
         Window.Text = _kind
         If _kind <> "Outlook" Then Return
         Dim explorer = Application.ActiveExplorer()

@@ -176,6 +176,10 @@ Namespace Microsoft.Office.Interop.Outlook
     End Enum
 
     Public Enum OlObjectClass
+        olFolder = 2
+        olExplorer = 34
+        olInspector = 35
+        olSelection = 74
         olAppointment = 26
         olContact = 40
         olDistributionList = 69

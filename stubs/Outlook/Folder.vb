@@ -11,6 +11,9 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class MAPIFolder
         Friend ReadOnly Store As MailStore
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olFolder
+
         Friend ParentFolder As Folder
         Friend ReadOnly SubFolders As New List(Of Folder)
         Friend ReadOnly ItemList As New List(Of ItemBase)

@@ -92,6 +92,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class ExplorerClass
         Implements Explorer, ExplorerEvents_Event
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olExplorer
         Private _folder As MAPIFolder
         Private ReadOnly _selected As New List(Of ItemBase)
         Private _window As Form
@@ -222,6 +224,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class Selection
         Implements IEnumerable
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olSelection
         Private ReadOnly _list As List(Of ItemBase)
 
         Friend Sub New(list As List(Of ItemBase))
@@ -311,6 +315,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class InspectorClass
         Implements Inspector
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olInspector
         Private ReadOnly _item As ItemBase
         Private _window As Form
         Friend Shown As Boolean
