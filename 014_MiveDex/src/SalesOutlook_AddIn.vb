@@ -207,7 +207,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 
         For Each currProc In System.Diagnostics.Process.GetProcesses
-            If currProc.ProcessName = "SalesOutlookCRM" Or currProc.ProcessName = "SalesOutlook" Or currProc.ProcessName = "SalesOutlookUtility" Or currProc.ProcessName = "sarchive" Then
+            If currProc.ProcessName = "JalviLinCRM" Or currProc.ProcessName = "JalviLin" Or currProc.ProcessName = "JalviLinUtility" Or currProc.ProcessName = "sarchive" Then
                 currProc.Kill()
             End If
         Next
