@@ -3,14 +3,11 @@ Imports System.IO
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Microsoft.Win32
 
-Partial Public Class JalviLin_AddIn
+Partial Public Class SalesOutlook_AddIn
 
     Public SetDatabase As Boolean = True
     Public MyRibbon As New Ribbon2
     Public IsKeyValid As Boolean = False
-    Dim goAlternateInbox As Outlook.Items
-    Dim goSentItems As Outlook.Items
-    Dim explorers As Outlook.Explorers
     Public Event SyncEnd()
     Dim myform As New frmWait
     Public PersonalContactUpdated As Boolean = False
@@ -23,10 +20,20 @@ Partial Public Class JalviLin_AddIn
     Public OneDrivePath As String = ""
     Dim OneDriveIsLoaded As Boolean = False
     Public messageid As String = ""
+    Dim whoami As String
+    Public GlobalTask As Boolean
+    Public GlobalCalendar As Boolean
+    Public NoGCNeeded As Integer
+    Dim CurrentTaskSec As Integer
+    Dim CurrentTaskMin As Integer
+    Dim CurrentTaskHour As Integer
+    Dim CurrentTaskSubject As String
+    Dim CurrentApptMin As Integer
+    Private Declare Ansi Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
 #Region "Events"
 
-    Private Sub goAlternateInbox_ItemChange(ByVal Item As Object)
+    Private Sub goAlternateInbox_ItemChange(ByVal Item As Object) Handles goAlternateInbox.ItemChange
 
         On Error Resume Next
 
@@ -71,10 +78,10 @@ Partial Public Class JalviLin_AddIn
 
             If MyImportance <> "1" Then
                 If Item.Sensitivity = 0 Then
-                    AutomaticCreateNote(Item)
+                    MyRibbon.AutomaticCreateNote(Item)
                 End If
             ElseIf Item.Sensitivity = 0 And Item.Importance = Outlook.OlImportance.olImportanceNormal Then
-                AutomaticCreateNote(Item)
+                MyRibbon.AutomaticCreateNote(Item)
             End If
 
             Dim AccountProfileFolderID As String = Convert.ToString(MyKey.GetValue("AccountProfileFolderID"))
@@ -178,7 +185,7 @@ Partial Public Class JalviLin_AddIn
         Select Case myitem.messageclass
             'handle IPM.Contact.Account Contact
             Case "IPM.Contact.Account Contact"
-                Dim myrdoaccount As RDOContactItem = rdoApp
+                Dim myrdoaccount As RDOContactItem = CObj(rdoApp)
 
         End Select
         With rdoItem
@@ -207,19 +214,19 @@ Partial Public Class JalviLin_AddIn
 
     End Function
 
-    Private Sub goSentItems_ItemChange(ByVal Item As Object)
+    Private Sub goSentItems_ItemChange(ByVal Item As Object) Handles goSentItems.ItemChange
 
     End Sub
 
-    Private Sub Application_BeforeFolderSharingDialog(FolderToShare As Microsoft.Office.Interop.Outlook.MAPIFolder, ByRef Cancel As Boolean)
+    Private Sub Application_BeforeFolderSharingDialog(FolderToShare As Microsoft.Office.Interop.Outlook.MAPIFolder, ByRef Cancel As Boolean) Handles Application.BeforeFolderSharingDialog
 
     End Sub
 
-    Private Sub explorers_NewExplorer(ByVal Explorer As Outlook.Explorer)
+    Private Sub explorers_NewExplorer(ByVal Explorer As Outlook.Explorer) Handles explorers.NewExplorer
 
     End Sub
 
-    Private Sub CurrentExplorer_FolderSwitch()
+    Private Sub CurrentExplorer_FolderSwitch() Handles CurrentExplorer.FolderSwitch
         On Error Resume Next
 
         Mapping.MyContactUI.InvalidateControl(Mapping.MyContactID.Id)
@@ -318,11 +325,11 @@ Partial Public Class JalviLin_AddIn
     End Sub
 
 
-    Private Sub CurrentExplorer_ViewSwitch()
+    Private Sub CurrentExplorer_ViewSwitch() Handles CurrentExplorer.ViewSwitch
 
     End Sub
 
-    Private Sub mySync_SyncEnd()
+    Private Sub mySync_SyncEnd() Handles mySync.SyncEnd
 
 
     End Sub

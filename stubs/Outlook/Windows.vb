@@ -96,6 +96,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class ExplorerClass
         Implements Explorer, ExplorerEvents_Event
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olExplorer
         Private _folder As MAPIFolder
         Private ReadOnly _selected As New List(Of ItemBase)
         Private _window As Form
@@ -221,6 +223,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class Selection
         Implements IEnumerable
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olSelection
         Private ReadOnly _list As List(Of ItemBase)
 
         Friend Sub New(list As List(Of ItemBase))
@@ -309,6 +313,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class InspectorClass
         Implements Inspector
+
+        Public ReadOnly Property [Class] As OlObjectClass = OlObjectClass.olInspector
         Private ReadOnly _item As ItemBase
         Private _window As Form
         Friend Shown As Boolean
@@ -418,25 +424,6 @@ Namespace Microsoft.Office.Interop.Outlook
     ' Outlook's events sink of an explorer (the parts only declare variables of it)
     Public Interface ExplorerEvents
     End Interface
-
-    ' a form region in an inspector: OfficeHost makes one per region it shows
-    Public Class FormRegion
-        Friend Sub New(inspector As Inspector)
-            Me.Inspector = inspector
-        End Sub
-
-        Public ReadOnly Property Inspector As Inspector
-
-        Public ReadOnly Property Item As Object
-            Get
-                Return Inspector.CurrentItem
-            End Get
-        End Property
-
-        ' lays the region out again: the plain window does that itself
-        Public Sub Reflow()
-        End Sub
-    End Class
 
     ' NameSpace.PickFolder: a plain tree of the session's folders
     Friend Class FolderPicker
