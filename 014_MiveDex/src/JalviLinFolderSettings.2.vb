@@ -2,17 +2,10 @@ Imports MetroFramework
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports System.Data.OleDb
-Partial Public Class JalviLinFolderSettings
+Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents Alignment As System.Windows.Forms.TextBox
-    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
-    Friend WithEvents CheckBox3 As System.Windows.Forms.CheckBox
-    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
-    Friend WithEvents BigButtonPanel As System.Windows.Forms.Panel
-    Friend WithEvents UserInfoPanel As System.Windows.Forms.Panel
 
-    Public Shared gAppPath As String
 
     ''' <summary>
     ''' Builds a display path for the folder's ancestors, not the folder itself, by prepending one
@@ -107,6 +100,7 @@ Partial Public Class JalviLinFolderSettings
         GetFolderParentold = strTemp
     End Function
 
+#If False Then ' Access reports (dead: no control calls them; they need Access members the stand-in lacks), out of the build
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim oApp As Microsoft.Office.Interop.Access.Application
         oApp = New Microsoft.Office.Interop.Access.Application
@@ -184,6 +178,7 @@ Partial Public Class JalviLinFolderSettings
         ' stay up for the user.
         oApp = Nothing
     End Sub
+#End If
 
     Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
@@ -244,7 +239,7 @@ Partial Public Class JalviLinFolderSettings
 
     End Sub
 
-    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Alignment.TextChanged
         Dim oreg As Microsoft.Win32.RegistryKey
         oreg = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         ' The text is stored verbatim, including an empty string.

@@ -1,11 +1,8 @@
 Imports Microsoft.Office.Interop
 Imports Microsoft.Win32
-Partial Public Class JalviLinFolderSettings
+Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents UserName As System.Windows.Forms.TextBox
-    Public Shared whoami As String
     Public Shared SetDatabase As Boolean
     ''' <summary>
     ''' Copies the selected account contacts into the user's contacts folder with Redemption. It
@@ -390,9 +387,13 @@ Foundone:
             regkey.SetValue("AccountProfileFolderID", fFolder.EntryID)
             regkey.SetValue("AccountProfileFolderName", foldername)
             regkey.SetValue("UserName", whoami)
+            ' the SalesOutlook-named readers (add-in start, cache) take the folder from here
+            regkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+            regkey.SetValue("SalesOutlookStoreID", fFolder.StoreID)
+            regkey.SetValue("AccountProfileFolderID", fFolder.EntryID)
 
-            Dim frm = New JalviLinFolderSettings()
-            frm.map(True)
+            Dim frm = New SalesOutlookFolderSettings()
+            Mapping.map(True)
         End If
         If variable = vbCancel Then
             SetDatabase = False

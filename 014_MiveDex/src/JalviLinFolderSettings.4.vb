@@ -1,13 +1,8 @@
 Imports Microsoft.Win32
 
-Partial Public Class JalviLinFolderSettings
+Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents DefaultContactsName As TextBox
-    Friend WithEvents InboxName As TextBox
-    Friend WithEvents CheckBox6 As CheckBox
-    Friend WithEvents LoadCRM As CheckBox
-    Friend WithEvents OneDrivePath As TextBox
 
     Function GetUserName() As String 'not sure where we use this.  we already set the value before
         On Error Resume Next
@@ -90,7 +85,7 @@ Partial Public Class JalviLinFolderSettings
         Dim MyFolder As Object
         MyFolder = Globals.JalviLin_AddIn.Application.Session.PickFolder
         'this Is pretty much the same as Go To, but we could use this same interface go to various folder location in the future
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
+        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         If (TypeName(MyFolder) <> "Nothing") Then 'we can just default back to empty
             regKey.SetValue("DefaultContactsEntryID", MyFolder.EntryID)
             regKey.SetValue("DefaultContactsStoreID", MyFolder.Storeid)
@@ -123,7 +118,7 @@ Partial Public Class JalviLinFolderSettings
         End If
     End Sub
 
-    Private Sub SetDates_Click(sender As Object, e As EventArgs)
+    Private Sub SetDates_Click(sender As Object, e As EventArgs) Handles SetDates.Click
         Me.Hide()
         Me.Close() 'close the settings first to avoid any recursion
         Dim Update = New UpdateDates
@@ -132,7 +127,7 @@ Partial Public Class JalviLinFolderSettings
     End Sub
 
 
-    Private Sub LoadCRM_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub LoadCRM_CheckedChanged(sender As Object, e As EventArgs) Handles LoadCRM.CheckedChanged
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         ' Checked.ToString gives "True" or "False", so this follows the box state. The stored
@@ -172,15 +167,15 @@ Partial Public Class JalviLinFolderSettings
     End Sub
 
 
-    Private Sub Button6_Click_4(sender As Object, e As EventArgs)
-        Using openFolder As New OpenFolderDialog()
+    Private Sub Button6_Click_4(sender As Object, e As EventArgs) Handles Button6.Click
+        Using openFolder As New FolderBrowserDialog()
             If openFolder.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "OneDrivePath", openFolder.Folder)
+                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", openFolder.SelectedPath)
 
-                OneDrivePath.Text = openFolder.Folder
+                OneDrivePath.Text = openFolder.SelectedPath
                 ' The add-in's in-memory path is updated too, so the new folder applies without
                 ' rereading the registry.
-                Globals.JalviLin_AddIn.OneDrivePath = openFolder.Folder
+                Globals.JalviLin_AddIn.OneDrivePath = openFolder.SelectedPath
 
             End If
         End Using
@@ -189,10 +184,10 @@ Partial Public Class JalviLinFolderSettings
     Private Sub BigButtonName6_Click(sender As Object, e As EventArgs) Handles BigButtonName6.Click
 
     End Sub
-    Private Sub OneDrivePath_TextChanged(sender As Object, e As EventArgs)
+    Private Sub OneDrivePath_TextChanged(sender As Object, e As EventArgs) Handles OneDrivePath.TextChanged
         ' Every keystroke writes the path, so partial paths are saved and pushed to the add-in
         ' while typing.
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "OneDrivePath", OneDrivePath.Text)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", OneDrivePath.Text)
         Globals.JalviLin_AddIn.OneDrivePath = OneDrivePath.Text
     End Sub
 End Class

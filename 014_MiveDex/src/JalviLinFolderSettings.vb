@@ -14,7 +14,7 @@ Imports System.Windows.Forms
 Imports MadMilkman.Ini
 Imports System.IO
 
-Partial Public Class JalviLinFolderSettings
+Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 
 

@@ -47,7 +47,7 @@ Partial Public Class Ribbon2
         Dim saFolderApp As MAPIFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(saprofilefolderid, saprofilefolderstore)
         ' From here on regKey points at the add-in's own key. MapIt reads Browser and MappingTool
         ' from this key, not from the Outlook options key.
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
+        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         ' BigButtonFolder1 to 6 override the targets of the Account Profiles, Account Contacts,
         ' Opportunities, Leads, Notes and Customer Service buttons. An empty value keeps the
         ' built-in folder. The exact text "Account Profiles" means saFolderApp, and any other text
@@ -283,7 +283,7 @@ Partial Public Class Ribbon2
             Case "web2lead"
                 ConvertEmail2LeadButton()
             Case "AccountProfilesSelect"
-                Dim JalviLinFolders As New JalviLinFolderSettings
+                Dim JalviLinFolders As New SalesOutlookFolderSettings
                 JalviLinFolders.Show()
             Case "UserSelect"
                 Dim JalviLinF As SelectNamesDialog = Globals.JalviLin_AddIn.Application.Session.GetSelectNamesDialog
