@@ -205,10 +205,10 @@ Partial Public Class SalesOutlook_AddIn
         Dim st As New System.Text.StringBuilder(300)
         Dim cname As String
 
-        Dim ConfigFilePath = String.Format("{0}\JalviLin", System.Environment.GetEnvironmentVariable("APPDATA"))
+        Dim ConfigFilePath = String.Format("{0}\SalesOutlook", System.Environment.GetEnvironmentVariable("APPDATA"))
 
         'Get the company name
-        GetPrivateProfileString("JalviLinSetup Form", "Account Name", "", st, st.Capacity, ConfigFilePath & "\SOSetup.ini")
+        GetPrivateProfileString("SalesOutlookSetup Form", "Account Name", "", st, st.Capacity, ConfigFilePath & "\SOSetup.ini")
         cname = st.ToString()
         Return cname
 

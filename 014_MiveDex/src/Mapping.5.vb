@@ -20,7 +20,7 @@ Partial Module Mapping
 
     ''' <summary>
     ''' Rebuilds one per-user cache file, named by pIniFile, under %APPDATA%\SalesOutlook from items
-    ''' stored in the shared SalesOutlook folders. The recognised names are SOFolderViews.ini,
+    ''' stored in the shared SalesOutlook folders. The recognised names are SalesOutlookViews.ini,
     ''' SOFolderDropDowns.ini, SOSystemFolder.ini and SOSetup.ini. Any other name only deletes the
     ''' matching file and writes nothing. The routine runs under On Error Resume Next, so errors
     ''' never reach the caller.
@@ -86,7 +86,7 @@ Partial Module Mapping
         ' moves on.
         Kill(Profile & "\" & pIniFile)
         Select Case pIniFile
-            Case "SOFolderViews.ini"
+            Case "SalesOutlookViews.ini"
                 ' StuffArray collects folder views starting from the parent of the account profile
                 ' folder.
                 StuffArray(SOFolder.Parent)
@@ -109,6 +109,8 @@ Partial Module Mapping
                     SearchFolder = ""
                     FolderName = itm.Subject
                     SearchFolder = itm.Subject
+                    If info.Sections(recType) Is Nothing Then info.Sections.Add(recType)
+                    info.Sections(recType).Keys.Add(FolderName, SearchFolder)
                     ' Any error raised for this item is appended to the log together with the item
                     ' subject. AppendAllText creates the log file on first use.
                     If Err.Number > 0 Then

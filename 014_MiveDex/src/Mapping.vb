@@ -147,8 +147,8 @@ Partial Module Mapping
         'Update Schema
         MyMessage.Label1.Text = "Updating Schema..."
         MyMessage.Label1.Refresh()
-        Temp = System.Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.JalviLin"
-        ' Clears any earlier schema.JalviLin before UpdateSchemaINI runs; that file is then copied
+        Temp = System.Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.SalesOutlook"
+        ' Clears any earlier schema.SalesOutlook before UpdateSchemaINI runs; that file is then copied
         ' over schema.ini.
         Kill(Temp)
         UpdateSchemaINI(myFolder.Parent, pfProfileName)
@@ -157,11 +157,11 @@ Partial Module Mapping
 
         Dim lPath As String
         lPath = System.Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.ini"
-        ' schema.ini is removed so the File.Copy below can create it from schema.JalviLin.
+        ' schema.ini is removed so the File.Copy below can create it from schema.SalesOutlook.
         Kill(lPath)
 
         ' Replace the schema.ini file with the new modified one -->
-        File.Copy(Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.JalviLin", Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.ini")
+        File.Copy(Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.SalesOutlook", Environment.GetEnvironmentVariable("APPDATA") & "\Microsoft\Access\schema.ini")
 
         ' The database is closed before CacheUpdate runs and before the ODBC entries point at the
         ' same file.

@@ -76,7 +76,7 @@ Partial Public Class dlgSend
         On Error Resume Next
 
         Dim FINIPath As String
-        FINIPath = System.Environment.GetEnvironmentVariable("APPDATA") + "\JalviLin"
+        FINIPath = System.Environment.GetEnvironmentVariable("APPDATA") + "\SalesOutlook"
         Dim oApp As Outlook.Application
         oApp = Globals.JalviLin_AddIn.Application
         Dim iPersonalRegKey As Microsoft.Win32.RegistryKey

@@ -68,6 +68,7 @@ Namespace Microsoft.Office.Interop.Access.Dao
             EnsureLinks()
             Exec("CREATE TABLE [" & [Object].Name.Replace("]", "]]") & "] (EntryID TEXT)")
             If [Object].Connect <> "" Then Exec("INSERT OR REPLACE INTO MSysLinks (Name, Connect, SourceTableName) VALUES (@p0, @p1, @p2)", [Object].Name, [Object].Connect, [Object].SourceTableName)
+            If [Object].Connect.StartsWith("Outlook") OrElse [Object].Connect.StartsWith("Exchange") Then OutlookLink.Fill(_db.Db, [Object].Name, [Object].Connect)
         End Sub
     End Class
 End Namespace

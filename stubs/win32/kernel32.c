@@ -7,6 +7,7 @@
 #include <strings.h>
 #include <ctype.h>
 #include <unistd.h>
+#include <dirent.h>
 
 #define MAXLINES 20000
 typedef struct { int n; char *line[MAXLINES]; } ini_t;
@@ -14,6 +15,18 @@ typedef struct { int n; char *line[MAXLINES]; } ini_t;
 static char *unixpath(const char *p) {
     char *s = strdup(p ? p : ""), *c;
     for (c = s; *c; c++) if (*c == '\\') *c = '/';
+    /* Windows file names ignore case: an existing file whose name differs only in case is the one meant */
+    if (access(s, F_OK) != 0 && (c = strrchr(s, '/')) != NULL) {
+        DIR *d;
+        struct dirent *e;
+        *c = 0;
+        if ((d = opendir(*s ? s : "/")) != NULL) {
+            while ((e = readdir(d)) != NULL)
+                if (!strcasecmp(e->d_name, c + 1)) { strcpy(c + 1, e->d_name); break; }
+            closedir(d);
+        }
+        *c = '/';
+    }
     return s;
 }
 static char *trim(char *s) {
