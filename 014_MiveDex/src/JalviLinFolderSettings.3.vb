@@ -65,13 +65,13 @@ Partial Public Class SalesOutlookFolderSettings
 
         Dim DefaultContactsEntryID As Outlook.MAPIFolder
 
-        ' A non-empty DefaultContactsEntryID under HKCU\SOFTWARE\JalviLin redirects the copy. An
+        ' A non-empty DefaultContactsEntryID under HKCU\SOFTWARE\SalesOutlook redirects the copy. An
         ' empty one means the default Contacts folder.
-        If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsEntryID", "") = "" Then
+        If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", "") = "" Then
 
             DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
         Else
-            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsStoreID", ""))
+            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsStoreID", ""))
         End If
 
         ' If the stored IDs did not resolve, the variable stays Nothing and nothing is copied.

@@ -462,8 +462,11 @@ Namespace Microsoft.Office.Interop.Outlook
                 f.Controls.AddRange({tree, ok, cancel})
                 f.AcceptButton = ok
                 f.CancelButton = cancel
-                If f.ShowDialog() <> DialogResult.OK OrElse tree.SelectedNode Is Nothing Then Return Nothing
-                Return CType(tree.SelectedNode.Tag, MAPIFolder)
+                ' the node picked (under Mono the tree forgets its selection when the dialog closes)
+                Dim picked As TreeNode = Nothing
+                AddHandler tree.AfterSelect, Sub(s, e) picked = e.Node
+                If f.ShowDialog() <> DialogResult.OK OrElse picked Is Nothing Then Return Nothing
+                Return CType(picked.Tag, MAPIFolder)
             End Using
         End Function
     End Class

@@ -1,0 +1,195 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+Imports Outlook = Microsoft.Office.Interop.Outlook
+
+' The settings window (SalesOutlookFolderSettings, with the code it had under its older name) as
+' the ribbon's AccountProfilesSelect opens it, on the starter mailbox.
+Public Class SettingsWindowTests
+    Implements IClassFixture(Of AddInFixture)
+    Private ReadOnly F As AddInFixture
+    Private Const OptionsSO = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook"
+    Private Const OptionsJL = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin"
+
+    Public Sub New(fixture As AddInFixture)
+        F = fixture
+    End Sub
+
+    Private Shared Function Ctl(Of T As Control)(window As Form, name As String) As T
+        Return CType(window.Controls.Find(name, True).Single(), T)
+    End Function
+
+    Private Shared Function Value(key As String, name As String) As String
+        Return Convert.ToString(AddInFixture.Key(key).GetValue(name, ""))
+    End Function
+
+    ' Runs a job that opens Outlook's folder picker and picks the folder named.
+    Private Shared Sub Picking(job As Action, folder As String)
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               Dim picker = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(p) p.Text = "Select Folder")
+                               If picker Is Nothing Then Exit Sub
+                               Dim tree = picker.Controls.OfType(Of TreeView)().Single()
+                               Dim find As Func(Of TreeNodeCollection, TreeNode) = Nothing
+                               find = Function(nodes) nodes.Cast(Of TreeNode)().Select(Function(n) If(n.Text = folder, n, find(n.Nodes))).FirstOrDefault(Function(n) n IsNot Nothing)
+                               tree.SelectedNode = find(tree.Nodes)
+                               picker.Controls.OfType(Of Button)().Single(Function(b) b.Text = "OK").PerformClick()
+                           End Sub
+        t.Start()
+        Try
+            job()
+        Finally
+            t.Stop()
+        End Try
+    End Sub
+
+    ' Job 1: the window shows the stored options; its panels switch; each option is written as it
+    ' changes, under the key its readers use.
+    <Fact>
+    Public Sub OptionsAreShownAndWrittenAsTheyChange()
+        AddInFixture.Key(OptionsJL).SetValue("UserName", "Ann Lee")
+        AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("BigButtonName1", "Deals")
+        AddInFixture.Key(OptionsJL).SetValue("AutoFileEmails", "0")
+        Dim window = MappingTests.Settings()
+        Try
+            Assert.Equal("Ann Lee", Ctl(Of TextBox)(window, "UserName").Text)
+            Assert.Equal("Deals", Ctl(Of TextBox)(window, "BigButtonName1").Text)
+            MappingTests.Click(window, "UserInfo")
+            Assert.True(Ctl(Of Panel)(window, "UserInfoPanel").Visible)
+            MappingTests.Click(window, "BigButton")
+            Assert.True(Ctl(Of Panel)(window, "BigButtonPanel").Visible)
+            Assert.False(Ctl(Of Panel)(window, "UserInfoPanel").Visible)
+            MappingTests.Click(window, "Settings")
+            Assert.False(Ctl(Of Panel)(window, "BigButtonPanel").Visible)
+            Ctl(Of CheckBox)(window, "SaveIncomingEmail").Checked = True
+            Ctl(Of CheckBox)(window, "DesktopSearch").Checked = True
+            Ctl(Of CheckBox)(window, "CheckBox2").Checked = True
+            Ctl(Of CheckBox)(window, "PopOut").Checked = True
+            Ctl(Of TextBox)(window, "TextBox1").Text = "Ann"
+            Ctl(Of TextBox)(window, "Alignment").Text = "East"
+            Ctl(Of TextBox)(window, "BigButtonFolder1").Text = "Account Profiles"
+            Assert.Equal("1", Value(OptionsJL, "AutoFileEmails"))
+            Assert.Equal("1", Value(OptionsSO, "AutoFileEmails"))
+            Assert.Equal("1", Value(OptionsSO, "EnableDesktopSearch"))
+            Assert.Equal("1", Value(OptionsJL, "SyncAllContacts"))
+            Assert.Equal("1", Value("SOFTWARE\\SalesOutlook", "BigButtonPopOut"))
+            Assert.Equal("Ann", Value(OptionsSO, "UserFirstName"))
+            Assert.Equal("East", Value(OptionsJL, "Alignment"))
+            Assert.Equal("Account Profiles", Value("SOFTWARE\\SalesOutlook", "BigButtonFolder1"))
+            MappingTests.Click(window, "Button5")
+            Assert.False(window.Visible)
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
+    ' Job 2: Select finds the Account Profiles folder in the mailbox, keeps its IDs (under both
+    ' product names) and the user's name, and maps it.
+    <Fact>
+    Public Sub SelectFindsTheCrmFolderStoresItAndMaps()
+        MappingTests.Mailbox(F)
+        AddInFixture.Key(OptionsJL).SetValue("AccountProfileFolderID", "")
+        File.Delete(Path.Combine(F.Dir, "appdata/JalviLin/JalviLinReports.mdb"))
+        Dim window = MappingTests.Settings()
+        Try
+            Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "SelectFolder"), "Yes", "OK")
+            Assert.Equal({"Choose JalviLin Database", "JalviLin"}, boxes)
+            Assert.Equal("FACCOUNTPROFILES000000000000000000000000", Value(OptionsJL, "AccountProfileFolderID"))
+            Assert.Equal("CRMSTORE0000000000000000000000000001", Value(OptionsJL, "JalviLinStoreID"))
+            Assert.Equal("CRMSTORE0000000000000000000000000001", Value(OptionsSO, "SalesOutlookStoreID"))
+            Assert.Equal(F.Host.Application.Session.CurrentUser.Name, Value(OptionsJL, "UserName"))
+            Assert.EndsWith("SalesOutlook\Account Profiles", Ctl(Of TextBox)(window, "AccountProfiles").Text)
+            Assert.True(File.Exists(Path.Combine(F.Dir, "appdata/JalviLin/JalviLinReports.mdb")))
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
+    ' Copy Contacts: the account contacts go to the personal Contacts folder, linked by
+    ' CustomerID; contact sync is switched on.
+    <Fact>
+    Public Sub CopyContactsCopiesAccountContactsToPersonalContacts()
+        AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("DefaultContactsEntryID", "")
+        AddInFixture.Key(OptionsJL).SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
+        AddInFixture.Key(OptionsJL).SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
+        Dim contact As Outlook.ContactItem = F.Host.Application.Session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
+        contact.FirstName = "Copy"
+        contact.LastName = "Me"
+        contact.UserProperties("ContactID").Value = "C-COPY"
+        contact.Save()
+        Dim window = MappingTests.Settings()
+        Try
+            Ctl(Of CheckBox)(window, "CheckBox2").Checked = True
+            Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "CopyContacts"), "Yes", "OK")
+            Assert.Equal({"Copy Contacts", "JalviLin"}, boxes)
+            Dim personal = F.Host.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+            Dim copy As Outlook.ContactItem = personal.Items.Find("[CustomerID] = 'C-COPY'")
+            Assert.NotNull(copy)
+            Assert.Equal("Copy", copy.FirstName)
+            ' (written through My.Computer.Registry: in Mono's registry a key opened under another
+            ' spelling of its path keeps its own copy of the values, so it is read the same way)
+            Assert.Equal("1", Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "PDAContactSync", ""))
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
+    ' Publish Forms: the installed Forms.pst is copied to the user's folder, opened as a store for
+    ' its Task and Calendar form folders, and closed again.
+    <Fact>
+    Public Sub PublishFormsOpensAndClosesTheFormsStore()
+        Dim install = Path.Combine(F.Dir, "pf/SalesOutlook")
+        Directory.CreateDirectory(install)
+        File.WriteAllText(Path.Combine(install, "Forms.pst"),
+            "<store id=""FORMSSTORE000000000000000000000000001"" name=""Personal Forms"" root=""FORMSROOT0000000000000000000000000001"">" &
+            "<folder id=""FFORMSTASK0000000000000000000000000000"" name=""Task Folder"" class=""IPF.Task"" />" &
+            "<folder id=""FFORMSCALENDAR0000000000000000000000000"" name=""Calendar Folder"" class=""IPF.Appointment"" /></store>")
+        Environment.SetEnvironmentVariable("ProgramFiles(x86)", Path.Combine(F.Dir, "pf"))
+        Dim stores = F.Host.Application.Session.Stores.Count
+        Dim window = MappingTests.Settings()
+        Try
+            Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "Publish"), "OK")
+            Assert.Single(boxes)
+            Assert.True(File.Exists(Path.Combine(F.Dir, "appdata/SalesOutlook/Forms.pst")))
+            Assert.Equal(stores, F.Host.Application.Session.Stores.Count)
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
+    ' Default personal contacts, alternate inbox and System Folder are picked from the mailbox's
+    ' folders and kept where their readers look.
+    <Fact>
+    Public Sub FoldersArePickedAndKept()
+        Dim window = MappingTests.Settings()
+        Try
+            Picking(Sub() MappingTests.Click(window, "DefaultContacts"), "Leads")
+            Assert.Equal("FLEADS0000000000000000000000000000000000", Value("SOFTWARE\\SalesOutlook", "DefaultContactsEntryID"))
+            Assert.EndsWith("Leads", Ctl(Of TextBox)(window, "DefaultContactsName").Text)
+            Picking(Sub() MappingTests.Click(window, "DefaultInbox"), "Email")
+            Assert.Equal("FACCEMAIL0000000000000000000000000000000", Value("SOFTWARE\\JalviLin", "DefaultInboxEntryID"))
+            Picking(Sub() MappingTests.Click(window, "Button2"), "System Folder")
+            Assert.Equal("FSYSTEMFOLDER000000000000000000000000000", Value(OptionsSO, "SystemFolderID"))
+            Assert.EndsWith("System Folder", Ctl(Of TextBox)(window, "SystemFolder").Text)
+        Finally
+            AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("DefaultContactsEntryID", "")
+            window.Close()
+        End Try
+    End Sub
+
+    ' Set Dates (on the Big Button panel) closes the window and opens the dates utility; Key opens
+    ' the key generator.
+    <Fact>
+    Public Sub SetDatesAndKeyOpenTheirForms()
+        Dim window = MappingTests.Settings()
+        ' the hidden "Key" button
+        window.GetType().GetMethod("Button4_Click_1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(window, {Nothing, EventArgs.Empty})
+        Dim genKey = Application.OpenForms.OfType(Of MiveDex.GenKey)().Single()
+        genKey.Close()
+        MappingTests.Click(window, "BigButton")
+        MappingTests.Click(window, "SetDates")
+        Dim dates = Application.OpenForms.OfType(Of MiveDex.UpdateDates)().Single()
+        Assert.False(window.Visible)
+        dates.Close()
+    End Sub
+End Class
