@@ -45,8 +45,14 @@ Public Class AddInFixture
     End Function
 End Class
 
+' one add-in per process (its Globals are set once): every test class of the add-in shares it
+<CollectionDefinition("MiveDex add-in")>
+Public Class AddInCollection
+    Implements ICollectionFixture(Of AddInFixture)
+End Class
+
+<Collection("MiveDex add-in")>
 Public Class AddInTests
-    Implements IClassFixture(Of AddInFixture)
     Private ReadOnly F As AddInFixture
 
     Public Sub New(fixture As AddInFixture)

@@ -7,23 +7,25 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 ' The reports database and the INI caches (Mapping.map with the cache, from the settings window's
 ' Save) on the starter mailbox with an opportunity, a drop-down record, a System
 ' Folder record, the setup post and the database attachment.
+<Collection("MiveDex add-in")>
 Public Class MappingTests
-    Implements IClassFixture(Of AddInFixture)
     Private ReadOnly F As AddInFixture
 
     Public Sub New(fixture As AddInFixture)
         F = fixture
     End Sub
 
-    ' Runs a job that asks or tells in message boxes (modal: a timer ticking in their loop presses
-    ' the first of the buttons named); returns each box's text.
-    Friend Shared Function Answering(job As Action, ParamArray buttons As String()) As List(Of String)
+    ' Runs a job that asks or tells in message or input boxes (modal: a timer ticking in their loop
+    ' presses the button named for each box in turn, the last name for any later box); returns
+    ' each box's title.
+    Friend Shared Function Answering(job As Action, ParamArray answers As String()) As List(Of String)
         Dim seen As New List(Of String)
         Dim t As New Timer With {.Interval = 300}
         AddHandler t.Tick, Sub()
-                               For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
+                               For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(b) b.Modal AndAlso b.Text <> "Select Folder").ToList()
+                                   Dim answer = answers(Math.Min(seen.Count, answers.Length - 1))
                                    seen.Add(box.Text)
-                                   Dim press = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) buttons.Contains(b.Text.Replace("&", "")))
+                                   Dim press = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = answer)
                                    If press IsNot Nothing Then press.PerformClick() Else box.Close()
                                Next
                            End Sub

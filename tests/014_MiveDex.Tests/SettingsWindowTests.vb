@@ -5,8 +5,8 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ' The settings window (SalesOutlookFolderSettings, with the code it had under its older name) as
 ' the ribbon's AccountProfilesSelect opens it, on the starter mailbox.
+<Collection("MiveDex add-in")>
 Public Class SettingsWindowTests
-    Implements IClassFixture(Of AddInFixture)
     Private ReadOnly F As AddInFixture
     Private Const OptionsSO = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook"
     Private Const OptionsJL = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin"
@@ -173,6 +173,32 @@ Public Class SettingsWindowTests
             Assert.EndsWith("System Folder", Ctl(Of TextBox)(window, "SystemFolder").Text)
         Finally
             AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("DefaultContactsEntryID", "")
+            window.Close()
+        End Try
+    End Sub
+
+    ' Process Notes to One Drive: a note's attached mail is saved as .eml in the account's folder
+    ' under the attachment path; the note keeps that path and drops the attachment.
+    <Fact>
+    Public Sub ProcessNotesMovesAttachedMailToTheAttachmentPath()
+        Dim drive = Path.Combine(F.Dir, "onedrive")
+        AddInFixture.Key(OptionsSO).SetValue("OneDrivePath", drive)
+        Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
+        mail.Subject = "Quote request"
+        Dim note As Outlook.PostItem = F.Host.Application.Session.GetFolderFromID("FACCNOTES0000000000000000000000000000000").Items.Add("IPM.Post.Note")
+        note.Subject = "Quote request"
+        note.UserProperties("Account Name").Value = "Acme, Inc"
+        note.Attachments.Add(mail, , 1)
+        note.Save()
+        Dim window = MappingTests.Settings()
+        Try
+            MappingTests.Click(window, "UserInfo")
+            Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "ProcessNotes"), "Yes", "No", "OK")
+            Assert.Equal(3, boxes.Count)
+            Assert.Single(Directory.GetFiles(Path.Combine(drive, "Acme Inc"), "*.eml"))
+            Assert.StartsWith("\Acme Inc\", CStr(note.UserProperties("OneDriveAttachment").Value))
+            Assert.Equal(0, note.Attachments.Count)
+        Finally
             window.Close()
         End Try
     End Sub
