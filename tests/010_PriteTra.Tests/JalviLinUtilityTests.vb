@@ -261,20 +261,9 @@ Public Class JalviLinUtilityTests
     Private Shared ReadOnly Tom As XElement = Item("ContactItem", "CONT1", "IPM.Contact", "FullName=Tom Smith", "CompanyName=Acme Inc", "Email1Address=tom@acme.com",
                                                   "u:AccountID=A1", "u:ContactID=C1", "u:Account Manager=Jane", "u:Team=East", "u:Alignment=Key")
 
-    ' the Email folder defines the fields of the notes filed in it
-    Private Sub NoteFields()
-        Dim doc = Store()
-        For Each f In {"AccountID", "ContactID", "Account Name", "Contact Name", "Account Manager", "Team", "Alignment", "Type", "NoteID", "Creator", "Last Changed By",
-                       "OppID", "Opportunity Name", "Activity Date", "Original Sender", "Original Sent Time", "OneDriveAttachment"}
-            Folder(doc, "Email").Add(New XElement("field", New XAttribute("n", f), New XAttribute("t", 1)))
-        Next
-        doc.Save(Path.Combine(Dir, "store.xml"))
-    End Sub
-
     <Fact>
     Public Sub AutoCreateNoteFilesTheMailAsANoteOfItsSendersContact()
         Mailbox(("Account Contacts", Tom), ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")))
-        NoteFields()
         Assert.Equal(0, Run("AutoCreateNote;MAIL1"))
         Dim doc = Store()
         Dim note = Folder(doc, "Email").Elements("item").Single()
@@ -305,7 +294,6 @@ Public Class JalviLinUtilityTests
                 ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")),
                 ("Inbox", Mail("MAIL2", "ann@acme.com", Date.Now, "Hi")),
                 ("Inbox", Mail("MAIL3", "tom@acme.com", Date.Now, "Personal", "Sensitivity=2")))
-        NoteFields()
         For Each id In {"MAIL1", "MAIL2", "MAIL3"}
             Assert.Equal(0, Run("AutoCreateNote;" & id))
         Next
@@ -338,7 +326,6 @@ Public Class JalviLinUtilityTests
                 ("Inbox", Mail("MAIL4", "nobody@else.com", Date.Now, "Spam")),
                 ("Inbox", Mail("MAIL5", "tom@acme.com", Date.Now, "Unread", "b:UnRead=True")),
                 ("Sent Items", sent))
-        NoteFields()
         Assert.Equal(0, Run("FileInbox"))
         Dim doc = Store()
         Dim notes = Folder(doc, "Email").Elements("item").ToDictionary(Function(n) Field(n, "NoteID"))
