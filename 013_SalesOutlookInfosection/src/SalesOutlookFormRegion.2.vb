@@ -1,12 +1,10 @@
 Imports Microsoft.Office.Interop.Outlook
 Imports Microsoft.Office.Tools.Outlook
 Imports Microsoft.VisualStudio.Tools.Applications.Runtime
-<System.ComponentModel.ToolboxItem(False)>
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class SalesOutlookFormRegion
 	Inherits Microsoft.Office.Tools.Outlook.FormRegionBase
 
-	Private Sub Task_Click(ByVal sender As Object, ByVal e As EventArgs)
+	Private Sub Task_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Task.Click
 		' Errors do not stop this handler: a failing lookup or property copy is skipped and the
 		' next line runs.
 		On Error Resume Next
@@ -116,7 +114,7 @@ Partial Public Class SalesOutlookFormRegion
 	''' This mirrors Task_Click, but creates the item in the default calendar instead of the task
 	''' list.
 	''' </summary>
-	Private Sub Appt_Click(ByVal sender As Object, ByVal e As EventArgs)
+	Private Sub Appt_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Appt.Click
 		On Error Resume Next
 		Dim CurrentRecordId As String = ""
 		Dim oTarget As Object = Nothing

@@ -6,12 +6,10 @@ Imports System.ComponentModel
 Imports Microsoft.Office.Tools.Outlook
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Microsoft.Office.Tools.Common
-<Global.System.ComponentModel.ToolboxItem(False)>
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class SalesOutlookFormRegion
     Inherits Microsoft.Office.Tools.Outlook.FormRegionBase
 
-    Private Sub Inquiry_Click(sender As Object, e As EventArgs)
+    Private Sub Inquiry_Click(sender As Object, e As EventArgs) Handles Inquiry.Click
         ' With On Error Resume Next every failing statement is skipped silently. If the selection
         ' is not a mail item, or a folder or property name is missing, the inquiry still opens
         ' with those fields left blank.
@@ -85,7 +83,7 @@ Partial Public Class SalesOutlookFormRegion
         ' Clears the reference to the COM item once the form has been shown.
         Inquiry = Nothing
     End Sub
-    Private Sub Opp_Click(sender As Object, e As EventArgs)
+    Private Sub Opp_Click(sender As Object, e As EventArgs) Handles Opp.Click
         On Error Resume Next
         Dim MyCurrentID As String = ""
         Dim mysubfolder As Object = Nothing

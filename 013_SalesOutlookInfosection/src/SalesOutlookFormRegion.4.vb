@@ -3,12 +3,10 @@ Imports Microsoft.Office.Interop.Outlook
 Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Microsoft.Win32
 
-<System.ComponentModel.ToolboxItem(False)>
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class SalesOutlookFormRegion
     Inherits Microsoft.Office.Tools.Outlook.FormRegionBase
 
-    Private Sub Note_Click(sender As Object, e As EventArgs)
+    Private Sub Note_Click(sender As Object, e As EventArgs) Handles Note.Click
         ' Any failing call is skipped and execution continues, so a missing folder, property or
         ' selection leaves values unset instead of stopping the handler.
         On Error Resume Next
@@ -209,7 +207,7 @@ Partial Public Class SalesOutlookFormRegion
 
                     ' This replaces the body copied earlier, prefixing the attachment count and
                     ' size in the mail's own format.
-                    If objThisMailMessage.BodyFormat = olFormatHTML Then
+                    If objThisMailMessage.BodyFormat = OlBodyFormat.olFormatHTML Then
                         objNote.HTMLBody = "Attachments " & objThisMailMessage.Attachments.Count & "<BR>" & "File Size " & objThisMailMessage.Size & "<BR>" & objThisMailMessage.HTMLBody
                     Else
                         objNote.Body = "Attachments " & objThisMailMessage.Attachments.Count & vbCrLf & "File Size " & objThisMailMessage.Size & vbCrLf & vbCrLf & objThisMailMessage.Body

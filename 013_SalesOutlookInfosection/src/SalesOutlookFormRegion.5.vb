@@ -2,14 +2,12 @@ Imports Microsoft.Office.Interop
 Imports Microsoft.Win32
 Imports System.Text.RegularExpressions
 
-<System.ComponentModel.ToolboxItem(False)>
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class SalesOutlookFormRegion
     Inherits Microsoft.Office.Tools.Outlook.FormRegionBase
 
 #Region "Form Region Events"
 
-    Private Sub PictureBox1_Click(sender As Object, e As EventArgs)
+    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
         ' Any error is skipped and the next statement runs, so a failed step leaves its variable
         ' unset instead of ending the handler.
         On Error Resume Next
@@ -224,7 +222,7 @@ Partial Public Class SalesOutlookFormRegion
         End If
     End Sub
 
-    Private Sub TreeView1_DoubleClick(sender As Object, e As EventArgs)
+    Private Sub TreeView1_DoubleClick(sender As Object, e As EventArgs) Handles TreeView1.DoubleClick
         On Error Resume Next
         ' The match is on the parent's path, so only children of top-level nodes named exactly as
         ' below open an item. Each node's Tag holds the entry ID.

@@ -131,8 +131,8 @@ Partial Public Class SalesOutlookFormRegion
                         End If
                     End If
                 End If
-                ' The popup shows myitem, this region's item, not the hovered node, and reads
-                ' "Inquiry Type" instead of "Type".
+                ' The popup shows the hovered inquiry and reads "Inquiry Type" instead of "Type".
+                myitem = Globals.ThisAddIn.Application.Session.GetItemFromID(hti.Node.Tag, StoreID)
                 myform.ActivityDate.Text = myitem.ReceivedTime
                 myform.NoteType.Text = myitem.UserProperties("Inquiry Type").Value
                 myform.NoteSubject.Text = myitem.Subject
@@ -450,7 +450,7 @@ Partial Public Class SalesOutlookFormRegion
     <Microsoft.Office.Tools.Outlook.FormRegionName("SalesOutlook Ribbon.SalesOutlookFormRegion")>
     Partial Public Class SalesOutlookFormRegionFactory
 
-        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler
+        Public Event FormRegionInitializing As Microsoft.Office.Tools.Outlook.FormRegionInitializingEventHandler Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory.FormRegionInitializing
 
         <System.Diagnostics.DebuggerNonUserCode()>
         Public Sub New()
@@ -459,7 +459,7 @@ Partial Public Class SalesOutlookFormRegion
             SalesOutlookFormRegion.InitializeManifest(_Manifest, Globals.Factory)
         End Sub
 
-        Public ReadOnly Property Manifest As Microsoft.Office.Tools.Outlook.FormRegionManifest
+        Public ReadOnly Property Manifest As Microsoft.Office.Tools.Outlook.FormRegionManifest Implements Microsoft.Office.Tools.Outlook.IFormRegionFactory.Manifest
             Get
                 Return _Manifest
             End Get

@@ -8,13 +8,13 @@ Imports Microsoft.VisualBasic.FileIO
 
 Partial Public Class SalesOutlookFormRegion
 
-    Private Sub TreeView1_MouseHover(sender As Object, e As EventArgs)
+    Private Sub TreeView1_MouseHover(sender As Object, e As EventArgs) Handles TreeView1.MouseHover
         ' Any failure (missing image file, missing folder, COM error) silently moves on to the
         ' next statement, so the tree can end up only partly filled.
         On Error Resume Next
         ' The tree is filled once; the flag is set only at the end, so an early exit for empty IDs
         ' lets a later hover try again.
-        If mousehover Then Exit Sub
+        If mousehovered Then Exit Sub
 
         Dim _PF As String
         ' This variable is only present on 64-bit Windows; when it is absent it comes back as
@@ -285,7 +285,7 @@ Partial Public Class SalesOutlookFormRegion
         mycontact = Nothing
 
 
-        mousehover = True
+        mousehovered = True
 
     End Sub
 
