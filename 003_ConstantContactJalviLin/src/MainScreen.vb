@@ -256,7 +256,7 @@ Public Class MainScreen
         End If
 
         SelectList.Visible = True
-        NewList.Visible = False
+        Me.NewList.Visible = False
     End Sub
 
     ''' <summary>
@@ -657,11 +657,10 @@ Public Class MainScreen
     End Sub
 
     ''' <summary>
-    ''' Runs on every repaint of the panel, not once. Each repaint fetches the audiences again,
-    ''' rebuilds array and CTCTLists, and clears any check marks the user has set. Anything that
-    ''' covers the panel, such as a message box, can trigger it.
+    ''' Runs each time the panel is shown or hidden, not on repaints, so the user's check marks
+    ''' stay while the panel is up. It fetches the audiences again and rebuilds array and CTCTLists.
     ''' </summary>
-    Private Sub SelectList_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles SelectList.Paint
+    Private Sub SelectList_Paint(sender As System.Object, e As System.EventArgs) Handles SelectList.VisibleChanged
         On Error Resume Next
 
         ContactsLoading.Text = ""

@@ -5,5 +5,8 @@ Namespace MetroFramework.Controls
 
         Public Property FontSize As MetroLinkSize
         Public Property UseSelectable As Boolean
+        Public Property FontWeight As MetroLinkWeight
+        Public Property ImageSize As Integer
+        Public Property Theme As MetroThemeStyle
     End Class
 End Namespace
