@@ -131,7 +131,7 @@ Namespace MailChimp.Net
                                           el.Elements("merge").Where(Function(m) CStr(m.Attribute("name")) = field.Key).Remove()
                                           el.Add(New XElement("merge", New XAttribute("name", field.Key), New XAttribute("value", If(field.Value, ""))))
                                       Next
-                                      Return New Member With {.Id = email, .ListId = listId, .EmailAddress = CStr(el.Attribute("email")), .EmailType = CStr(el.Attribute("emailType")),
+                                      Return New Member With {.EmailAddress = CStr(el.Attribute("email")), .EmailType = CStr(el.Attribute("emailType")),
                                                               .Status = CType([Enum].Parse(GetType(Status), CStr(el.Attribute("status")), True), Status),
                                                               .MergeFields = el.Elements("merge").ToDictionary(Function(m) CStr(m.Attribute("name")), Function(m) CObj(CStr(m.Attribute("value"))))}
                                   End Function, True)

@@ -45,19 +45,15 @@ Namespace MailChimp.Net.Models
     Public Enum Status
         Undefined
         Subscribed
-        Unsubscribed
-        Cleaned
         Pending
     End Enum
 
     ' a member of an audience, keyed by its e-mail address
     Public Class Member
-        Public Property Id As String
         Public Property EmailAddress As String
         Public Property EmailType As String
         Public Property Status As Status
         Public Property StatusIfNew As Status
         Public Property MergeFields As New Dictionary(Of String, Object)
-        Public Property ListId As String
     End Class
 End Namespace
