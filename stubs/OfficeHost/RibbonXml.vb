@@ -2,8 +2,8 @@
 ' menu when pressed (its buttons then answer --click too); an editBox or comboBox calls onChange with
 ' its text; every control shows only while the getVisible callbacks of its own, its group's and its
 ' tab's say so, asked again when the explorer switches folder or selection and when the window is
-' activated (for controls in a contextMenu, Context is the explorer's selection, or its folder for
-' ContextMenuFolder).
+' activated (a contextMenu's controls get the explorer's selection as Context, and show only while
+' something is selected; ContextMenuFolder's get its folder).
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports System.Xml.Linq
@@ -118,7 +118,9 @@ Partial Public Class Host
             End If
             Dim control As New ContextRibbonControl(id, CStr(v.Element.Attribute("tag")), context)
             Try
-                Dim visible = v.Callbacks.All(Function(name) CBool(Callback(v.Ext, name, control, False)))
+                ' an item context menu opens on a selection only
+                Dim visible = (menu Is Nothing OrElse CStr(menu.Attribute("idMso")) = "ContextMenuFolder" OrElse Application.ActiveExplorer().Selection.Count > 0) AndAlso
+                              v.Callbacks.All(Function(name) CBool(Callback(v.Ext, name, control, False)))
                 For Each c In {_ribbon.Controls(id), _ribbon.Controls(id & ".Label")}
                     If c IsNot Nothing Then c.Visible = visible
                 Next
