@@ -177,6 +177,33 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
+    ' Attachment Path "Select": the folder chosen in the folder dialog is the attachment path (read
+    ' as written, through My.Computer.Registry's spelling of the key).
+    <Fact>
+    Public Sub AttachmentPathIsChosenInTheFolderDialog()
+        Dim window = MappingTests.Settings()
+        Try
+            Dim t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(d) d.Modal)
+                                   If dialog Is Nothing Then Exit Sub
+                                   Dim all As Func(Of Control, IEnumerable(Of Control)) = Nothing
+                                   all = Function(c) c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(all(x)))
+                                   Dim tree = all(dialog).OfType(Of TreeView)().First()
+                                   tree.SelectedNode = tree.Nodes(0)
+                                   all(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                               End Sub
+            t.Start()
+            MappingTests.Click(window, "Button6")
+            t.Stop()
+            Dim chosen = Ctl(Of TextBox)(window, "OneDrivePath").Text
+            Assert.NotEqual("", chosen)
+            Assert.Equal(chosen, Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", ""))
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
     ' Process Notes to One Drive: a note's attached mail is saved as .eml in the account's folder
     ' under the attachment path; the note keeps that path and drops the attachment.
     <Fact>
