@@ -4,9 +4,9 @@
 Public Class UpdateDates
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents DateTimePicker1 As New DateTimePicker With {.Location = New Point(12, 12), .Width = 200}
-    Friend WithEvents CheckBox1 As New CheckBox With {.Text = "All items", .Location = New Point(12, 44), .Width = 200}
-    Friend WithEvents UpdateButton As New Button With {.Text = "Update", .Location = New Point(12, 76)}
+    Friend WithEvents DateTimePicker1 As New DateTimePicker With {.Name = "DateTimePicker1", .Location = New Point(12, 12), .Width = 200}
+    Friend WithEvents CheckBox1 As New CheckBox With {.Name = "CheckBox1", .Text = "All items", .Location = New Point(12, 44), .Width = 200}
+    Friend WithEvents UpdateButton As New Button With {.Name = "UpdateButton", .Text = "Update", .Location = New Point(12, 76)}
 
     Public Sub New()
         Text = "Set Dates"

@@ -245,4 +245,25 @@ Public Class SettingsWindowTests
         Assert.False(window.Visible)
         dates.Close()
     End Sub
+
+    ' The dates utility stamps the date on every item of the folder picked, keeping the item's
+    ' original date as CreatedDate.
+    <Fact>
+    Public Sub SetDatesStampsTheItemsOfThePickedFolder()
+        Dim product As Outlook.PostItem = F.Host.Application.Session.GetFolderFromID("FACCPRODUCTS0000000000000000000000000000").Items.Add("IPM.Post")
+        product.Subject = "Widget"
+        product.Save()
+        Dim dates As New MiveDex.UpdateDates()
+        dates.Show()
+        Try
+            Ctl(Of DateTimePicker)(dates, "DateTimePicker1").Value = #1/2/2030#
+            Ctl(Of CheckBox)(dates, "CheckBox1").Checked = True
+            Picking(Sub() MappingTests.Click(dates, "UpdateButton"), "Products")
+            Dim stamped As Outlook.PostItem = F.Host.Application.Session.GetItemFromID(product.EntryID)
+            Assert.NotNull(stamped.UserProperties.Find("CreatedDate"))
+            Assert.Equal(#1/2/2030#, CDate(stamped.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x0E060040")).Date)
+        Finally
+            dates.Close()
+        End Try
+    End Sub
 End Class
