@@ -10,16 +10,14 @@ namespace SalesOutlookCRM
 
 			public static ADODB.Recordset GetRecords(Microsoft.Office.Interop.Outlook.Items MyItems, string MySQL)
 			{
-				Type MyClass = Type.GetTypeFromProgID("SalesOutlookOMG.MAPITable");
-				dynamic MyObject = Activator.CreateInstance(MyClass);
+				dynamic MyObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.MAPITable");
 
 				MyObject.Item = MyItems;
 
-				ADODB.Recordset MyData = (ADODB.Recordset) Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("00000535-0000-0010-8000-00AA006D2EA4")));
+				ADODB.Recordset MyData = (ADODB.Recordset) Microsoft.VisualBasic.Interaction.CreateObject("ADODB.Recordset");
 				MyData = (ADODB.Recordset) MyObject.ExecSQL((MySQL));
 
 
-				MyClass = null;
 				MyObject = null;
 				return MyData;
 			}
@@ -32,8 +30,7 @@ namespace SalesOutlookCRM
 				// instead of throwing.
 				try
 				{
-					Type MyClass = Type.GetTypeFromProgID("SalesOutlook.Connect");
-					dynamic MyObject = Activator.CreateInstance(MyClass);
+					dynamic MyObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlook.Connect");
 
 					MyWeather = MyObject.getweather((City),  (State),  (Country));
 				}

@@ -124,11 +124,9 @@ namespace SalesOutlookCRM
             }
             // Drops this window out of topmost so the opened item is not hidden behind it.
             this.TopMost = false;
-            // GetTypeFromProgID returns null when the ProgID is not registered, and CreateInstance
-            // then throws. The item is shown through this late-bound COM object rather than by
+            // CreateObject throws when no class is registered under this ProgID. The item is shown through this late-bound COM object rather than by
             // calling Display on it directly.
-            Type type = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            dynamic aa = System.Activator.CreateInstance(type);
+            dynamic aa = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
 
             aa.Item = e15;
             aa.Display();
@@ -261,8 +259,7 @@ namespace SalesOutlookCRM
                     break;
             }
             this.TopMost = false;
-            Type type = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            dynamic aa = System.Activator.CreateInstance(type);
+            dynamic aa = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
 
             aa.Item = e15;
             aa.Display();

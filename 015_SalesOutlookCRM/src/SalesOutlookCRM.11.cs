@@ -120,11 +120,9 @@ namespace SalesOutlookCRM
 
             // if this is not put in the Drafts will not display metroGrid
             TopMost = false;
-            // GetTypeFromProgID returns null if this ProgID is not registered, and CreateInstance
-            // then throws. The new post is shown through this wrapper rather than through its own
+            // CreateObject throws if no class is registered under this ProgID. The new post is shown through this wrapper rather than through its own
             // Display method.
-            Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            Object contactObject = Activator.CreateInstance(postType);
+            Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             dynamic newContact = contactObject;
             // Display opens the item window without saving it. Whether it is kept depends on what
             // the user does in that window.
@@ -229,8 +227,7 @@ namespace SalesOutlookCRM
             TopMost = false;
             // The ProgID must be registered, or CreateInstance throws after the new item has
             // already been added.
-            Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            Object contactObject = Activator.CreateInstance(postType);
+            Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             dynamic newContact = contactObject;
             newContact.Item = newItem;
             newContact.Display();
@@ -270,8 +267,7 @@ namespace SalesOutlookCRM
                         PostItem item = olapp.Session.GetItemFromID(itemid, StoreID);
                         // A service record opens through the SafePostItem ProgID, while the two
                         // new-item links use SafeContactItem.
-                        Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                        Object contactObject = Activator.CreateInstance(postType);
+                        Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                         dynamic newContact = contactObject;
                         newContact.Item = item;
                         newContact.Display();

@@ -38,11 +38,10 @@ namespace SalesOutlookCRM
 
                 // The dialog is a COM object bound late by ProgID. Its members are resolved only
                 // at run time, so a wrong member name throws into the outer catch.
-                Type oType = Type.GetTypeFromProgID("ContactList.List");
                 dynamic oDlg;
                 string OpenFolderID;
 
-                oDlg = Activator.CreateInstance(oType);
+                oDlg = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
 
                 // Tabs 0 and 4 search the account folder. Tab 1 uses Opportunities, 2 Leads, 3
                 // Account Contacts, 5 Notes and 6 Customer Service. Any other index opens no

@@ -261,11 +261,10 @@ namespace SalesOutlookCRM
 
 
                 // The wrapper class must be registered under this ProgID. If it is not,
-                // GetTypeFromProgID returns null, CreateInstance throws, and the catch closes the
+                // CreateObject throws, and the catch closes the
                 // window. The note is shown through the wrapper with lEmail as its item, not by
                 // calling Display on lEmail itself.
-                Type factory = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                var factoryInstance = Activator.CreateInstance(factory);
+                var factoryInstance = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
 
 
                 dynamic SafePostItem = factoryInstance as dynamic;

@@ -1,7 +1,6 @@
 using System;
 using System.Data;
 using System.Windows.Forms;
-using SalesOutlookCRM.Forms;
 using MetroFramework.Forms;
 using Microsoft.Office;
 using Outlookop = Microsoft.Office.Interop.Outlook;

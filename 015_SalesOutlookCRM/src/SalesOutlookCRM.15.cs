@@ -295,8 +295,7 @@ namespace SalesOutlookCRM
                         Outlook.AppointmentItem Appt = olapp.Session.GetItemFromID(srid, Type.Missing) as Outlook.AppointmentItem;
                         // The wrapper is resolved at run time from its ProgID and called through
                         // dynamic, so there is no compile-time reference to it.
-                        Type typeSaleOutDotCom = Type.GetTypeFromProgID("SalesOutlookOMG.SafeAppointmentItem");
-                        dynamic safAppointmentItem = Activator.CreateInstance(typeSaleOutDotCom);
+                        dynamic safAppointmentItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
                         safAppointmentItem.Item = Appt;
                         safAppointmentItem.Display();
                         // Dropping the references lets the COM objects be released once they are

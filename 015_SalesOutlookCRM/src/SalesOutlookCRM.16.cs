@@ -45,8 +45,7 @@ namespace SalesOutlookCRM
                         // The wrapper is bound late through its ProgID and used as dynamic, so
                         // only the registered COM class has to exist at run time, not a
                         // compile-time reference.
-                        Type oExcelApp = Type.GetTypeFromProgID("SalesOutlookOMG.SafeTaskItem");
-                        dynamic ExcelObject = Activator.CreateInstance(oExcelApp);
+                        dynamic ExcelObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
                         ExcelObject.Item = calitem;
                         ExcelObject.Display();
 

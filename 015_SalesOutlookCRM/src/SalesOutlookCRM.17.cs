@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using System.Windows.Forms.DataVisualization.Charting;
 using MetroFramework.Forms;
 using Microsoft.Office.Interop.Outlook;
-using SalesOutlookCRM.Properties;
 using Application = Microsoft.Office.Interop.Outlook.Application;
 using Exception = System.Exception;
 using Thread = System.Threading.Thread;
@@ -405,8 +404,7 @@ private void comboBox4_SelectedIndexChanged(object sender, EventArgs e)
             {
                 olapp =
                     (Application)
-                        Activator.CreateInstance(
-                            Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                        Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 // HostFolder is looked up again by FolderID and StoreID so that it belongs to the
                 // new application object rather than the one that stopped responding.
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Folder;
@@ -428,13 +426,12 @@ private void comboBox4_SelectedIndexChanged(object sender, EventArgs e)
                         // catch below drops it, so nothing opens.
                         prospectingItem = (PostItem)olapp.Session.GetItemFromID(EntryID, StoreID);
                         // The wrapper type is found by ProgID at run time. If it is not
-                        // registered, the type is null, CreateInstance throws, and the inner catch
+                        // registered, CreateObject throws, and the inner catch
                         // drops it silently.
-                        Type opportunityDataType = Type.GetTypeFromProgID("SalesOutlookZENRILIA.SafePostItem");
                         // dynamic binds Item and Display at run time, so no compile-time interface
                         // for the wrapper is needed. A missing member fails only when it is
                         // called.
-                        dynamic opportunityData = Activator.CreateInstance(opportunityDataType);
+                        dynamic opportunityData = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookZENRILIA.SafePostItem");
                         opportunityData.Item = prospectingItem;
                         opportunityData.Display();
                         opportunityData = null;

@@ -10,7 +10,6 @@ using MetroFramework.Components;
 using System.Diagnostics;
 using System.Data.OleDb;
 using ADODB;
-using SALES_OUTLOOK_COMAddIn;
 
 namespace SalesOutlookCRM
 {
@@ -240,8 +239,7 @@ namespace SalesOutlookCRM
         {
             // The add-in is created by ProgID and called late-bound, so GetServerRecordset is only
             // checked at run time.
-            Type myType = Type.GetTypeFromProgID("SalesOutlook.Connect");
-            dynamic ppAddIn = Activator.CreateInstance(myType);
+            dynamic ppAddIn = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlook.Connect");
 
             // Reads the "Notes" subfolder of the folder found by FolderID and StoreID.
             Microsoft.Office.Interop.Outlook.Folder AlSent =
@@ -265,7 +263,7 @@ namespace SalesOutlookCRM
                 Items.MoveFirst();
                 DataTable myRecord1 = new DataTable("Activities");
                 OleDbDataAdapter adapter1 = new OleDbDataAdapter();
-                adapter1.Fill(myRecord1, Items);
+                RecordsetFill(myRecord1, Items);
 
                 ActivityGrid.DataSource = myRecord1;
                 ActivityGrid.Columns[0].HeaderText = "Activity Date";
@@ -321,7 +319,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Microsoft.Office.Interop.Outlook.Application)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Microsoft.Office.Interop.Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
 
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID)
                 as Microsoft.Office.Interop.Outlook.Folder;
@@ -334,7 +332,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Microsoft.Office.Interop.Outlook.Application)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Microsoft.Office.Interop.Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
 
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID)
                 as Microsoft.Office.Interop.Outlook.Folder;

@@ -85,7 +85,7 @@ namespace SalesOutlookCRM
                     MyRecordsR.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Accounts");
                     System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
-                    NorthWindDataAdapter.Fill(MyTable, MyRecordsR);
+                    RecordsetFill(MyTable, MyRecordsR);
                     AccountGrid.DataSource = MyTable;
 
                     //Now we'll set column manipulations.
@@ -185,7 +185,7 @@ namespace SalesOutlookCRM
                     MyRecordsC.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Contacts");
                     System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
-                    NorthWindDataAdapter.Fill(MyTable, MyRecordsC);
+                    RecordsetFill(MyTable, MyRecordsC);
 
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
                     var Theme = masterKey.GetValue("Theme", "Light").ToString();
@@ -304,7 +304,7 @@ namespace SalesOutlookCRM
                     MyRecordsO.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Opportunities");
                     System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
-                    NorthWindDataAdapter.Fill(MyTable, MyRecordsO);
+                    RecordsetFill(MyTable, MyRecordsO);
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
                     var Theme = masterKey.GetValue("Theme", "Light").ToString();
                     if (Theme == "Light")

@@ -23,8 +23,7 @@ namespace SalesOutlookCRM
                 string folderId = key.GetValue("AccountProfileFolderID").ToString();
                 string storeId = key.GetValue("SalesOutlookStoreID").ToString();
                 HostFolder = olapp.Session.GetFolderFromID(folderId, storeId) as Outlook.Folder;
-                Type listType = Type.GetTypeFromProgID("ContactList.List");
-                dynamic list = Activator.CreateInstance(listType);
+                dynamic list = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
                 string itemId = "";
 
                 // The cases must match the combo item text exactly; any other text opens no dialog

@@ -3,8 +3,6 @@ using System.Windows.Forms;
 using Outlook = Microsoft.Office.Interop.Outlook;
 using Excel = Microsoft.Office.Interop.Excel;
 using System.Runtime.InteropServices;
-using CustomExceptionDialog;
-using SalesOutlookSafeClasses;
 
 using MetroFramework.Forms;
 using MetroFramework.Controls;
@@ -13,14 +11,8 @@ namespace SalesOutlookCRM
 {
     public partial class SalesOutlookCRM : MetroForm
     {
-        public Outlook.Application olapp;
-        private string FolderID;
-        private string StoreID;
-        public Outlook.Folder HostFolder;
-
         private MetroTabControl Tabs;
         private MetroGrid LeadGrid;
-        private MetroGrid ContactGrid;
 
         #region GridLoaders
         #region GridDoubleClicks
@@ -53,7 +45,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 // HostFolder is fetched again from the saved FolderID and StoreID so later calls
                 // go through the new session.
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
@@ -66,7 +58,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
             try
@@ -75,7 +67,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
 
@@ -95,8 +87,7 @@ namespace SalesOutlookCRM
                         Outlook.ContactItem oItem = olapp.Session.GetItemFromID(ItemIDStr, StoreID);
                         // Any failure in this block, such as an item that is not a contact or a
                         // missing ProgID, is ignored, so the double-click does nothing.
-                        Type _object = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-                        dynamic o = Activator.CreateInstance(_object);
+                        dynamic o = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
                         o.Item = oItem;
                         o.Display();
                         o = null;
@@ -128,7 +119,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
             try
@@ -137,7 +128,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
             try
@@ -146,7 +137,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
 
@@ -160,8 +151,7 @@ namespace SalesOutlookCRM
                     try
                     {
                         Outlook.ContactItem oItem = olapp.Session.GetItemFromID(ItemIDStr, StoreID);
-                        Type _object = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-                        dynamic o = Activator.CreateInstance(_object);
+                        dynamic o = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
                         o.Item = oItem;
                         o.Display();
                         o = null;

@@ -25,7 +25,7 @@ namespace SalesOutlookCRM
                 // The result is cast to Outlook.Application, so the class id must name a class
                 // implementing it. An exception thrown inside this catch is not handled and leaves
                 // the handler.
-                olapp = (Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 // With as, a result that is not a Folder leaves HostFolder null, and the next
                 // probe fails again.
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
@@ -52,10 +52,9 @@ namespace SalesOutlookCRM
                             Outlook.PostItem FoundPostItem = olapp.Session.GetItemFromID(EntryID, StoreID);
                             // The ProgID is resolved at run time. If it is not registered, t1 is
                             // null, CreateInstance throws, and nothing opens.
-                            Type t1 = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
                             // Declared dynamic so that Item and Display are bound late through
                             // COM.
-                            dynamic sPostItem = Activator.CreateInstance(t1);
+                            dynamic sPostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
 
                             sPostItem.Item = FoundPostItem;
                             sPostItem.Display();
@@ -90,7 +89,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
             try
@@ -108,8 +107,7 @@ namespace SalesOutlookCRM
                     {
                         //use the stored entryid to find that Outlook item
                         Outlook.PostItem FoundPostItem = olapp.Session.GetItemFromID(EntryID, StoreID);
-                        Type t1 = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                        dynamic sPostItem = Activator.CreateInstance(t1);
+                        dynamic sPostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                         // assign the post item to our COM object
                         sPostItem.Item = FoundPostItem;
                         //open form
@@ -140,7 +138,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
 
@@ -154,7 +152,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
 
@@ -166,7 +164,7 @@ namespace SalesOutlookCRM
             }
             catch
             {
-                olapp = (Outlook.Application)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("0006F03A-0000-0000-C000-000000000046")));
+                olapp = (Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Outlook.Folder;
             }
             try
@@ -182,8 +180,7 @@ namespace SalesOutlookCRM
                     {
                         //use the stored entryid to find that Outlook item
                         Outlook.PostItem FoundPostItem = olapp.Session.GetItemFromID(EntryID, StoreID);
-                        Type t1 = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                        dynamic sPostItem = Activator.CreateInstance(t1);
+                        dynamic sPostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                         // assign the post item to our COM object
                         sPostItem.Item = FoundPostItem;
                         //open form

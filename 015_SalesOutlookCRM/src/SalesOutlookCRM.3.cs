@@ -71,7 +71,7 @@ namespace SalesOutlookCRM
                     rs.MoveFirst();
                     DataTable dt = new DataTable("Documents");
                     OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                    dbAdapter.Fill(dt, rs);
+                    RecordsetFill(dt, rs);
 
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
                     // Any stored value other than "Light" gives the dark colours. A missing value
@@ -232,7 +232,7 @@ namespace SalesOutlookCRM
                         rs.MoveFirst();
                         DataTable dt = new DataTable("Contacts");
                         OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                        dbAdapter.Fill(dt, rs);
+                        RecordsetFill(dt, rs);
 
                         masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
                         string vTheme = masterKey.GetValue("Theme", "Light").ToString();
@@ -367,7 +367,7 @@ namespace SalesOutlookCRM
                         CustomerServiceGrid.RowHeadersVisible = false;
                         DataTable dt = new DataTable("CustomerService");
                         OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                        dbAdapter.Fill(dt, rs);
+                        RecordsetFill(dt, rs);
                         CustomerServiceGrid.DataSource = dt;
                         this.CustomerServiceGrid.Columns[0].HeaderText = "Type";
                         this.CustomerServiceGrid.Columns[0].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;

@@ -101,7 +101,7 @@ namespace SalesOutlookCRM
                 DataTable dt = new DataTable("Activities");
                 OleDbDataAdapter da = new OleDbDataAdapter();
                 // This Fill overload copies an ADODB recordset into the DataTable.
-                da.Fill(dt, myRecordset);
+                RecordsetFill(dt, myRecordset);
 
                 // CreateSubKey opens the key, creating it if absent. A missing Theme value counts
                 // as Light, and any value other than "Light" gives the dark style.
@@ -205,8 +205,7 @@ namespace SalesOutlookCRM
                         item = (Outlook.AppointmentItem)olapp.Session.GetItemFromID(opencal, Missing.Value);
                         // The item is shown through a wrapper created late-bound from its ProgID,
                         // so Display runs on the wrapper, not on the raw Outlook item.
-                        var type = Type.GetTypeFromProgID("SalesOutlookOMG.SafeAppointmentItem");
-                        dynamic ret = Activator.CreateInstance(type);
+                        dynamic ret = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
                         ret.Item = item;
                         ret.Display();
 
@@ -236,8 +235,7 @@ namespace SalesOutlookCRM
 
                         Outlook.TaskItem item;
                         item = (Outlook.TaskItem)olapp.Session.GetItemFromID(opentask, Missing.Value);
-                        var type = Type.GetTypeFromProgID("SalesOutlookOMG.SafeTaskItem");
-                        dynamic ret = Activator.CreateInstance(type);
+                        dynamic ret = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
                         ret.Item = item;
                         ret.Display();
 
@@ -269,8 +267,7 @@ namespace SalesOutlookCRM
                         openaccount = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         Outlook.ContactItem item;
                         item = (Outlook.ContactItem)olapp.Session.GetItemFromID(openaccount, StoreID);
-                        var type = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-                        dynamic ret = Activator.CreateInstance(type);
+                        dynamic ret = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
                         ret.Item = item;
                         ret.Display();
 
@@ -299,9 +296,8 @@ namespace SalesOutlookCRM
 
                         openopp = OpportunityGrid.SelectedRows[0].Cells["OppEntryID"].Value.ToString();
 
-                        var type = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
                         var op = (Outlook.PostItem)olapp.Session.GetItemFromID(openopp, StoreID);
-                        dynamic postitem = Activator.CreateInstance(type);
+                        dynamic postitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                         postitem.Item = op;
                         postitem.Display();
 

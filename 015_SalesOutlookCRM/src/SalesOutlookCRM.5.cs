@@ -45,8 +45,7 @@ namespace SalesOutlookCRM
                     this.TopMost = false;
                     // The item is shown through a COM wrapper looked up by ProgID, which must be
                     // registered on the machine.
-                    Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                    dynamic safepostitem = Activator.CreateInstance(postType);
+                    dynamic safepostitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                     safepostitem.Item = post;
                     safepostitem.Display();
                     // Clearing the locals drops this form's references to the wrapper and the item
@@ -88,8 +87,7 @@ namespace SalesOutlookCRM
                     appt.UserProperties.Find("Account Manager").Value = item.UserProperties.Find("Account Manager").Value;
                     appt.UserProperties.Find("Team").Value = item.UserProperties.Find("Team").Value;
                     this.TopMost = false;
-                    Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafeAppointmentItem");
-                    dynamic safeapptitem = Activator.CreateInstance(postType);
+                    dynamic safeapptitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
                     safeapptitem.Item = appt;
                     safeapptitem.Display();
                     safeapptitem = null;
@@ -128,8 +126,7 @@ namespace SalesOutlookCRM
                     task.UserProperties.Find("Account Manager").Value = item.UserProperties.Find("Account Manager").Value;
                     task.UserProperties.Find("Team").Value = item.UserProperties.Find("Team").Value;
                     this.TopMost = false;
-                    Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafeTaskItem");
-                    dynamic safetaskitem = Activator.CreateInstance(postType);
+                    dynamic safetaskitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
                     safetaskitem.Item = task;
                     safetaskitem.Display();
                     safetaskitem = null;
@@ -169,8 +166,7 @@ namespace SalesOutlookCRM
                     post.UserProperties.Find("Account Manager").Value = item.UserProperties.Find("Account Manager").Value;
                     post.UserProperties.Find("Team").Value = item.UserProperties.Find("Team").Value;
                     this.TopMost = false;
-                    Type postType = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                    dynamic safepostitem = Activator.CreateInstance(postType);
+                    dynamic safepostitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                     safepostitem.Item = post;
                     safepostitem.Display();
                     safepostitem = null;

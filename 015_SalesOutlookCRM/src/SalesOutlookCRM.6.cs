@@ -27,8 +27,7 @@ namespace SalesOutlookCRM
             var myParentFolder = HostFolder.Folders["Account Contacts"] as Folder;
 
             string myEntryID = myParentFolder.EntryID;
-            Type typ = Type.GetTypeFromProgID("ContactList.List");
-            dynamic list = Activator.CreateInstance(typ);
+            dynamic list = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
             list.ContactFolderID = FolderID;
             list.StoreID = StoreID;
             list.searchany("Search Contacts", "Contact List");
@@ -88,7 +87,7 @@ namespace SalesOutlookCRM
 
             OleDbDataAdapter adapter = new OleDbDataAdapter();
 
-            adapter.Fill(dt, addedItemsRecords);//copy recordsfrom recordset to datatable
+            RecordsetFill(dt, addedItemsRecords);//copy recordsfrom recordset to datatable
             // The grid is cleared first so Columns[0] to Columns[7] map to the SELECT list in
             // order. Reordering that list would put these headers on the wrong columns.
             ContactGrid.Columns.Clear();

@@ -40,8 +40,7 @@ namespace SalesOutlookCRM
             catch
             {
                 CheckOutlook();
-                Type outlookAppType = Type.GetTypeFromCLSID(new System.Guid(@"0006F03A-0000-0000-C000-000000000046"));
-                olapp = (Microsoft.Office.Interop.Outlook.Application)Activator.CreateInstance(outlookAppType);
+                olapp = (Microsoft.Office.Interop.Outlook.Application)Microsoft.VisualBasic.Interaction.CreateObject("Outlook.Application");
                 HostFolder = (olapp.Session).GetFolderFromID(FolderID, StoreID) as Microsoft.Office.Interop.Outlook.Folder;
             }
 
@@ -190,8 +189,7 @@ namespace SalesOutlookCRM
 
             // The wrapper is resolved by ProgID at run time and late bound through dynamic, so
             // that ProgID must be registered on the machine.
-            Type SOType = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            dynamic SalesOutlookSafeCI = Activator.CreateInstance(SOType);
+            dynamic SalesOutlookSafeCI = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             SalesOutlookSafeCI.Item = NewContactPost;
             SalesOutlookSafeCI.Display();
 
@@ -238,8 +236,7 @@ namespace SalesOutlookCRM
                     TopMost = false;
 
 
-                    Type SOType = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                    dynamic SalesOutlookSafeCI = Activator.CreateInstance(SOType);
+                    dynamic SalesOutlookSafeCI = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                     SalesOutlookSafeCI.Item = NewActPost;
                     SalesOutlookSafeCI.Display();
 
@@ -279,8 +276,7 @@ namespace SalesOutlookCRM
 
 
                     // The mail item is shown through the same SafePostItem wrapper used for posts.
-                    Type SOType = Type.GetTypeFromProgID("SalesOutlookOMG.SafePostItem");
-                    dynamic SalesOutlookSafeCI = Activator.CreateInstance(SOType);
+                    dynamic SalesOutlookSafeCI = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
                     SalesOutlookSafeCI.Item = Email;
                     SalesOutlookSafeCI.Display();
 

@@ -7,7 +7,6 @@ using System.Net.Mail;
 using System.Windows.Forms;
 using System.Windows.Forms.DataVisualization.Charting;
 using MetroFramework;
-using MetroFramework.Drawing;
 using MetroFramework.Forms;
 
 
@@ -36,8 +35,7 @@ namespace SalesOutlookCRM
 
             // The search component is bound late through its ProgID, so its members are resolved
             // only at run time. A misspelt member fails when the call runs, not at build time.
-            Type t = Type.GetTypeFromProgID("ContactList.List");
-            dynamic SalesOutlookCRM = Activator.CreateInstance(t);
+            dynamic SalesOutlookCRM = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
 
             #region Lead New Data
             if (Tabs.SelectedIndex == 2)//  Leads  ////////////////////////////////////////////////////////////////////////////////////

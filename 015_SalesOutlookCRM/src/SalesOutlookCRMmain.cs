@@ -161,8 +161,7 @@ namespace SalesOutlookCRM
             this.TopMost = false;
             // The wrapper is created by ProgID and late bound. If that ProgID is not registered,
             // the type is null and CreateInstance throws.
-            Type Main = Type.GetTypeFromProgID("SalesOutlookOMG.SafeContactItem");
-            dynamic oobj = Activator.CreateInstance(Main);
+            dynamic oobj = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             // The item is assigned before Display, so the wrapper shows the note built above,
             // prefilled or blank.
             oobj.Item = noteinst;
