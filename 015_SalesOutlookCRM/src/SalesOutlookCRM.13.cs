@@ -184,10 +184,10 @@ namespace SalesOutlookCRM
                                 // the window closes.
                                 lEmail.UserProperties.Find("Account Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
                                 lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Opportunity Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("OppID").Value = lEmail2.UserProperties.Find("AccountID").Value;
+                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Contact Name").Value;
+                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("ContactID").Value;
+                                lEmail.UserProperties.Find("Opportunity Name").Value = lEmail2.UserProperties.Find("Opportunity Name").Value;
+                                lEmail.UserProperties.Find("OppID").Value = lEmail2.UserProperties.Find("OppID").Value;
                                 lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
                                 lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;
                                 lEmail.UserProperties.Find("Alignment").Value = lEmail2.UserProperties.Find("Alignment").Value;
@@ -241,8 +241,8 @@ namespace SalesOutlookCRM
                                 entryid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                                 PostItem lEmail2 = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
                                 lEmail.UserProperties.Find("Account Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("AccountID").Value;
+                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Contact Name").Value;
+                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("ContactID").Value;
                                 lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
                                 lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
                                 lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;

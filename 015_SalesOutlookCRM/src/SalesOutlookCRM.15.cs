@@ -46,8 +46,8 @@ namespace SalesOutlookCRM
                             Outlook.PostItem xItemnew = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItemnew.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItemnew.UserProperties.Find("Team", Type.Missing).Value;
                             newActivity.UserProperties.Find("Alignment", Type.Missing).Value = xItemnew.UserProperties.Find("Alignment", Type.Missing).Value;
@@ -92,8 +92,8 @@ namespace SalesOutlookCRM
                             srid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                             Outlook.PostItem xItem = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItem.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItem.UserProperties.Find("Team", Type.Missing).Value;
@@ -175,8 +175,8 @@ namespace SalesOutlookCRM
                             Outlook.PostItem xItemnew = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItemnew.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItemnew.UserProperties.Find("Team", Type.Missing).Value;
                             newActivity.UserProperties.Find("Alignment", Type.Missing).Value = xItemnew.UserProperties.Find("Alignment", Type.Missing).Value;
@@ -215,8 +215,8 @@ namespace SalesOutlookCRM
                             srid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                             Outlook.PostItem xItem = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItem.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItem.UserProperties.Find("Team", Type.Missing).Value;

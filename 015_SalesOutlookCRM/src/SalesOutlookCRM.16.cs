@@ -509,7 +509,7 @@ namespace SalesOutlookCRM
             Microsoft.Win32.RegistryKey keys = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
             // Defaults to "30" when the value is missing. An unknown value matches no case and
             // leaves RecentItems.Text unchanged.
-            string DashboardDefault = System.Convert.ToString(keys.GetValue("DashboardDefault", "30"));
+            string DashboardDefault = System.Convert.ToString(keys.GetValue("DashBoardDefault", "30"));
 
             try
             {

@@ -337,7 +337,7 @@ namespace SalesOutlookCRM
                     myItems.Sort("[Modified]", false);
                     // The SELECT order fixes the indexes below: Type, Status, Subject, AssignedTo,
                     // Company, Contact, EntryID.
-                    string vSql = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Inquiry%20Type\" As Type, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/InquiryStatus\" As Status,Subject,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AssignedTo\" As AssignedTo,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact, EntryID, from Folder order by LastModificationTime desc";
+                    string vSql = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Inquiry%20Type\" As Type, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/InquiryStatus\" As Status,Subject,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AssignedTo\" As AssignedTo,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact, EntryID from Folder order by LastModificationTime desc";
 
                     ADODB.Recordset rs = new ADODB.Recordset();
                     rs = MyTable.GetRecords(myItems, vSql);

@@ -42,9 +42,6 @@ namespace SalesOutlookCRM
             // hours pass the date part of the filter.
             _expiryDate = DateTime.Now - TimeSpan.FromDays(30);
             WhoAmI = massterkey.GetValue("UserName").ToString();
-            // Single quotes delimit the literals in the filter, so each one in the name is
-            // doubled. A name written a'b goes in as a''b and cannot end the Like pattern early.
-            WhoAmI = WhoAmI.Replace("'", "''");
             // The % signs around the name make the Team match a substring test. The date is pasted
             // in with DateTime's default string form, so its layout follows the current culture.
             MyDasl = "@SQL=" + "\""
@@ -63,10 +60,10 @@ namespace SalesOutlookCRM
             string XMyDefault;
             try
             {
-                XMyDefault = Convert.ToString(massterkey.GetValue("DashboardDefault", "30"));
+                XMyDefault = Convert.ToString(massterkey.GetValue("DashBoardDefault", "30"));
                 if (XMyDefault != "")
                 {                    
-                    myKeyValue = Convert.ToInt16(massterkey.GetValue("DashboardDefault", "30"));
+                    myKeyValue = Convert.ToInt16(massterkey.GetValue("DashBoardDefault", "30"));
                 }
             }
             catch 
@@ -310,10 +307,9 @@ namespace SalesOutlookCRM
  
         private void GetCalendar(Folder HostFolder)
         {
-            // These read from masterKey as it stands on entry. The reassignment further down only
-            // affects later calls.
-            FolderID = Convert.ToString(masterKey.GetValue("AccountProfileFolderID"));
-            StoreID = Convert.ToString(masterKey.GetValue("SalesOutlookStoreID"));
+            Microsoft.Win32.RegistryKey optionsKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
+            FolderID = Convert.ToString(optionsKey.GetValue("AccountProfileFolderID"));
+            StoreID = Convert.ToString(optionsKey.GetValue("SalesOutlookStoreID"));
             
             MyDasl = "@SQL=%next7days(" + "\"" + "urn:schemas:calendar:dtstart" + "\"" + ")%"
                 ;
@@ -395,8 +391,9 @@ namespace SalesOutlookCRM
 
         private void GetMyCalendar(Folder HostFolder, DateTime MyDate)
         {
-            FolderID = Convert.ToString(masterKey.GetValue("AccountProfileFolderID"));
-            StoreID = Convert.ToString(masterKey.GetValue("SalesOutlookStoreID"));
+            Microsoft.Win32.RegistryKey optionsKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
+            FolderID = Convert.ToString(optionsKey.GetValue("AccountProfileFolderID"));
+            StoreID = Convert.ToString(optionsKey.GetValue("SalesOutlookStoreID"));
 
             // Today's appointments only, listed without day headings.
             MyDasl = "@SQL=%today(" + "\"" + "urn:schemas:calendar:dtstart" + "\"" + ")%";
