@@ -442,6 +442,12 @@ namespace SalesOutlookCRM
                     case "Range":
                         chart2.Series[0].ChartType = SeriesChartType.Range;
                         break;
+                    case "SplineRange":
+                        chart2.Series[0].ChartType = SeriesChartType.SplineRange;
+                        break;
+                    case "RangeBar":
+                        chart2.Series[0].ChartType = SeriesChartType.RangeBar;
+                        break;
                     case "RangeColumn":
                         chart2.Series[0].ChartType = SeriesChartType.RangeColumn;
                         break;
@@ -548,6 +554,12 @@ namespace SalesOutlookCRM
                         break;
                     case "Range":
                         chart3.Series[0].ChartType = SeriesChartType.Range;
+                        break;
+                    case "SplineRange":
+                        chart3.Series[0].ChartType = SeriesChartType.SplineRange;
+                        break;
+                    case "RangeBar":
+                        chart3.Series[0].ChartType = SeriesChartType.RangeBar;
                         break;
                     case "RangeColumn":
                         chart3.Series[0].ChartType = SeriesChartType.RangeColumn;

@@ -67,8 +67,8 @@ namespace SalesOutlookCRM
         {
             this.InitializeComponent();
 
-            // The startup flag and the user name are kept under the Outlook options key. The other
-            // settings live under SOFTWARE\SalesOutlook.
+            // The user name is kept under the Outlook options key, the startup flag under the
+            // launcher's (JalviLin) options key. The other settings live under SOFTWARE\SalesOutlook.
             RegistryKey rk = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
             string useR = rk.GetValue("UserName", "").ToString();
             // Each single quote is doubled, so a name such as O'Neil becomes O''Neil and stays
@@ -77,7 +77,7 @@ namespace SalesOutlookCRM
             useR = useR.Replace("'", "''");
             // Only the exact string "1" checks the box. A missing value counts as "1", so startup
             // loading is on by default. Any other stored text unchecks it.
-            string strauto = rk.GetValue("LoadCRMAtStartup", "1").ToString();
+            string strauto = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\JalviLin").GetValue("LoadCRMAtStartup", "1").ToString();
             if (strauto == "1")
             {
                 LoadCheckbox.Checked = true;
@@ -291,7 +291,7 @@ namespace SalesOutlookCRM
                 }
                 // Only the startup flag lives under the Outlook options key. It is opened writable
                 // here, after the dashboard default has been written.
-                rk = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32).OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", true);
+                rk = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32).CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\JalviLin");
                 // The flag is saved as "1" or "0", the two strings the constructor tests for.
                 if (LoadCheckbox.Checked == true)
                 {
