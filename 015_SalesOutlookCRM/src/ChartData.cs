@@ -1,5 +1,6 @@
 // The chart data the designer bound (its typed DataSets and table adapters were lost with it):
-// each chart's DataSet holds one table, DataTable1, which its adapter fills with the chart's SQL.
+// each chart's DataSet holds one table, DataTable1, which its adapter fills with the chart's SQL
+// (Chart1SQL..3 of the settings, handed over by LoadCharts).
 using System;
 using System.Data;
 
@@ -19,9 +20,20 @@ namespace SalesOutlookCRM
     {
         public string CommandText { get; set; }
 
+        // the reports database that the add-in's mapping builds
         public int Fill(DataTable dataTable)
         {
-            throw new NotImplementedException();
+            var connection = new ADODB.Connection();
+            connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + Environment.GetEnvironmentVariable("APPDATA") + @"\JalviLin\JalviLinReports.mdb");
+            try
+            {
+                dataTable.Clear();
+                return SalesOutlookCRM.RecordsetFill(dataTable, connection.Execute(CommandText));
+            }
+            finally
+            {
+                connection.Close();
+            }
         }
     }
 }

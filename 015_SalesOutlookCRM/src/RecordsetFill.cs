@@ -7,7 +7,7 @@ namespace SalesOutlookCRM
 {
     public partial class SalesOutlookCRM
     {
-        private static int RecordsetFill(DataTable table, dynamic recordset)
+        internal static int RecordsetFill(DataTable table, dynamic recordset)
         {
             int rows = 0;
             for (; !recordset.EOF; recordset.MoveNext(), rows++)

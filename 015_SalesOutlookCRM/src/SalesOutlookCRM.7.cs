@@ -316,9 +316,12 @@ namespace SalesOutlookCRM
             // Chart1SQL and Chart2SQL must exist; only Chart3SQL is read inside a try.
             string Chart1SQL = OCkey.GetValue("Chart1SQL").ToString();
             string Chart2SQL = OCkey.GetValue("Chart2SQL").ToString();
+            dataTable1TableAdapter.CommandText = Chart1SQL;
+            dataTable1TableAdapter2.CommandText = Chart2SQL;
             try
             {
                 string Chart3SQL = OCkey.GetValue("Chart3SQL").ToString();
+                dataTable1TableAdapter11.CommandText = Chart3SQL;
             }
             catch
             {

@@ -35,6 +35,7 @@ namespace SalesOutlookCRM
                 {
                     // Fill must run before DataBind so the chart binds to the rows just read.
                     // Binding first would show the previous contents of the table.
+                    LoadCharts();
                     dataTable1TableAdapter.Fill(this.dataSet11.DataTable1);
                     chart1.DataBind();
                 }
