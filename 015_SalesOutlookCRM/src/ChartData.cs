@@ -28,7 +28,7 @@ namespace SalesOutlookCRM
             try
             {
                 dataTable.Clear();
-                return SalesOutlookCRM.RecordsetFill(dataTable, connection.Execute(CommandText));
+                return SalesOutlookCRM.RecordsetFill(dataTable, connection.Execute(CommandText, out _));
             }
             finally
             {

@@ -70,7 +70,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Name As String
         Public ReadOnly Property Type As OlUserPropertyType
 
-        Public Property Value As Object
+        <Dynamic> Public Property Value As Object
             Get
                 Return Raw
             End Get
@@ -268,7 +268,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property PathName As String = ""
         Public ReadOnly Property Type As OlAttachmentType
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> Public ReadOnly Property Parent As Object
             Get
                 Return _item
             End Get

@@ -76,7 +76,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> Public ReadOnly Property Parent As Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -294,7 +294,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get
@@ -308,7 +308,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property IncludeRecurrences As Boolean
 
-        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
+        <Dynamic> Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)

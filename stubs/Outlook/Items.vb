@@ -181,7 +181,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property Parent As <Dynamic> Object
+        <Dynamic> Public ReadOnly Property Parent As Object
             Get
                 Return Folder
             End Get

@@ -234,7 +234,7 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
+        <Dynamic> Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 Return _list(CInt(Index) - 1)
             End Get
