@@ -50,7 +50,7 @@ namespace SalesOutlookCRM
         private Panel ShowGraph;
         private TableLayoutPanel tableLayoutPanel2;
         private Chart chart1, chart2, chart3;
-        private ComboBox Chart1Graph, Chart2Graph, Chart3Graph;
+        private ComboBox Chart1Graph, Chart2Graph, Chart3Graph, comboBox1;
         private ChartDataSet dataSet11, dataSet21, dataSet31;
         private ChartTableAdapter dataTable1TableAdapter, dataTable1TableAdapter2, dataTable1TableAdapter11;
         private TabPage DashBoard;
@@ -204,6 +204,10 @@ namespace SalesOutlookCRM
             Tabs.TabPages.Add(Page("Opportunities", "Opportunities", OpportunityGrid));
             Tabs.TabPages.Add(Page("Leads", "Leads", LeadGrid));
             Tabs.TabPages.Add(Page("Contacts", "Contacts", ContactGrid));
+            comboBox1 = new ComboBox { Name = "comboBox1", Dock = DockStyle.Top, DropDownStyle = ComboBoxStyle.DropDownList };
+            comboBox1.Items.Add("All Contacts");
+            comboBox1.SelectedIndexChanged += comboBox1_SelectedIndexChanged_1;
+            Tabs.TabPages[3].Controls.Add(comboBox1);
             Tabs.TabPages.Add(Page("Accounts", "Accounts", AccountGrid));
             Activities.Controls.Add(ActivityGrid);
             Tabs.TabPages.Add(Activities);

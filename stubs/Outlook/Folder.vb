@@ -325,7 +325,15 @@ Namespace Microsoft.Office.Interop.Outlook
             Else
                 cls = ItemBase.ClassOfKind(CInt(Type))
             End If
-            Return ItemBase.Create(cls, Folder)
+            Dim it = ItemBase.Create(cls, Folder)
+            ' an item of a custom form (IPM.Post.Opportunity …) has the form's fields: the
+            ' user-defined fields of the folder it is published to
+            If cls.Split("."c).Length > 2 Then
+                For Each u In Folder.UserFields
+                    it.UserProperties.Add(u.Name, u.Type, False)
+                Next
+            End If
+            Return it
         End Function
 
         Public Function Restrict(Filter As String) As Items
@@ -334,7 +342,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
             _sortKey = [Property].Trim().Trim("["c, "]"c)
-            _sortDesc = CBool(Descending)
+            _sortDesc = Not TypeOf Descending Is System.Reflection.Missing AndAlso CBool(Descending)
             _viewVersion = -1
         End Sub
 
