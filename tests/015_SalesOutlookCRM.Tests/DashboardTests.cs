@@ -1,0 +1,124 @@
+using System;
+using System.Data;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using Microsoft.Win32;
+using Xunit;
+using Outlook = Microsoft.Office.Interop.Outlook;
+
+namespace SalesOutlookCRM.Tests
+{
+    // The Outlook host the user starts before the CRM (the dashboard closes itself without it).
+    public sealed class OutlookHost : IDisposable
+    {
+        public static readonly string Dir = Path.Combine(Path.GetTempPath(), "t015-" + Guid.NewGuid().ToString("N"));
+        public readonly Process Host;
+
+        // the demo mailbox of Bob Smith, a meeting tomorrow and a task due yesterday
+        public OutlookHost()
+        {
+            Directory.CreateDirectory(Path.Combine(Dir, "Outlook"));
+            Environment.SetEnvironmentVariable("APPDATA", Dir);
+            Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "Outlook", "store.xml"));
+            File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"));
+            var options = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
+            options.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000");
+            options.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001");
+            options.SetValue("UserName", "Bob Smith");
+            var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            settings.SetValue("Theme", "Light");
+            settings.SetValue("DashBoardDefault", "400");
+            var session = new Outlook.Application().Session;
+            Outlook.AppointmentItem meeting = session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment.SalesOutlookAppt");
+            meeting.Subject = "Acme review";
+            meeting.Start = DateTime.Today.AddDays(1).AddHours(10);
+            meeting.End = meeting.Start.AddHours(1);
+            meeting.Save();
+            Outlook.TaskItem task = session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add("IPM.Task.SalesOutlookTask");
+            task.Subject = "Send quote";
+            task.DueDate = DateTime.Today.AddDays(-1);
+            task.Save();
+            Host = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false });
+        }
+
+        public void Dispose()
+        {
+            Host.Kill();
+            Host.WaitForExit();
+        }
+    }
+
+    // The dashboard's jobs through the form JalviLinCRM.exe runs, on the demo mailbox.
+    public class DashboardTests : IClassFixture<OutlookHost>
+    {
+        private const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+        private readonly SalesOutlookCRM crm = new SalesOutlookCRM();
+
+        public DashboardTests()
+        {
+            Call("SalesOutlookCRM_Load");
+        }
+
+        private object Call(string handler, params object[] args)
+        {
+            var m = typeof(SalesOutlookCRM).GetMethod(handler, Any);
+            return m.Invoke(crm, m.GetParameters().Length == 2 ? new object[] { crm, EventArgs.Empty } : args);
+        }
+
+        private T Field<T>(string name) => (T)typeof(SalesOutlookCRM).GetField(name, Any).GetValue(crm);
+
+        private DataGridView Grid(string name) => Field<DataGridView>(name);
+
+        private static string[] Column(DataGridView grid, string column) =>
+            grid.Rows.Cast<DataGridViewRow>().Select(r => Convert.ToString(r.Cells[column].Value)).ToArray();
+
+        private void Select(string grid, string entryId)
+        {
+            foreach (DataGridViewRow row in Grid(grid).Rows)
+            {
+                row.Selected = Convert.ToString(row.Cells["EntryID"].Value) == entryId;
+            }
+        }
+
+        private dynamic Opened() => Field<Outlook.Application>("olapp").ActiveInspector().CurrentItem;
+
+        // start: calendar (next 7 days) and overdue tasks, the period from the settings
+        [Fact]
+        public void StartListsCalendarTasksAndPeriod()
+        {
+            Assert.Contains("Acme review", Column(Grid("CalendarGrid"), "ApptSubject"));
+            Assert.Equal(new[] { "Send quote" }, Column(Grid("TaskGrid"), "TaskSubject"));
+            Assert.Equal("All My Items", Field<ComboBox>("RecentItems").Text);
+        }
+
+        // every record grid of the user's items, EntryID kept hidden
+        [Fact]
+        public void LoadGridsFillsEveryList()
+        {
+            Call("LoadGrids");
+            Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+            Assert.Equal(new[] { "Jane Doe" }, Column(Grid("ContactGrid"), "FullName"));
+            Assert.Equal(new[] { "Acme renewal" }, Column(Grid("OpportunityGrid"), "Subject"));
+            Assert.Equal(new[] { "Sam Roe" }, Column(Grid("LeadGrid"), "FullName"));
+            Assert.Equal(new[] { "Invoice question" }, Column(Grid("CustomerServiceGrid"), "Subject"));
+            Assert.Equal(new[] { "Called Jane" }, Column(Grid("ActivityGrid"), "Subject"));
+            Assert.Equal(new[] { "Acme contract.docx" }, Column(Grid("DocumentGrid"), "Subject"));
+            Assert.Equal(new[] { "Opp Report.xlsx" }, Column(Grid("ReportGrid"), "ReportName"));
+            Assert.False(Grid("AccountGrid").Columns["EntryID"].Visible);
+        }
+
+        // the period list: every manager's items, then the user's own again
+        [Fact]
+        public void PeriodChoosesWhoseItems()
+        {
+            typeof(SalesOutlookCRM).GetField("FirstRun", Any).SetValue(crm, false);
+            Field<ComboBox>("RecentItems").Text = "All Items";
+            Assert.Equal(new[] { "Acme Corp", "Globex" }, Column(Grid("AccountGrid"), "Company").OrderBy(c => c));
+            Field<ComboBox>("RecentItems").Text = "All My Items";
+            Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+        }
+    }
+}
