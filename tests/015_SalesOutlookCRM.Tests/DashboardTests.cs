@@ -105,7 +105,7 @@ namespace SalesOutlookCRM.Tests
             Assert.Equal(new[] { "Sam Roe" }, Column(Grid("LeadGrid"), "FullName"));
             Assert.Equal(new[] { "Invoice question" }, Column(Grid("CustomerServiceGrid"), "Subject"));
             Assert.Equal(new[] { "Called Jane" }, Column(Grid("ActivityGrid"), "Subject"));
-            Assert.Equal(new[] { "Acme contract.docx" }, Column(Grid("DocumentGrid"), "Subject"));
+            Assert.Equal(new[] { "Acme contract.docx" }, Column(Grid("DocumentGrid"), "Name"));
             Assert.Equal(new[] { "Opp Report.xlsx" }, Column(Grid("ReportGrid"), "ReportName"));
             Assert.False(Grid("AccountGrid").Columns["EntryID"].Visible);
         }
@@ -119,6 +119,118 @@ namespace SalesOutlookCRM.Tests
             Assert.Equal(new[] { "Acme Corp", "Globex" }, Column(Grid("AccountGrid"), "Company").OrderBy(c => c));
             Field<ComboBox>("RecentItems").Text = "All My Items";
             Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+        }
+
+        // the first tab change loads the grids; typing filters the list of the current tab
+        [Fact]
+        public void TypingFiltersTheCurrentTab()
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 3;
+            Field<TextBox>("txtSearch").Text = "jane";
+            Assert.Equal(1, ((DataTable)Grid("ContactGrid").DataSource).DefaultView.Count);
+            Field<TextBox>("txtSearch").Text = "nobody";
+            Assert.Equal(0, ((DataTable)Grid("ContactGrid").DataSource).DefaultView.Count);
+        }
+
+        // a double click on a row opens its item
+        [Theory]
+        [InlineData(1, "OpportunityGrid", "OpportunityGrid_DoubleClick", "IOPP1")]
+        [InlineData(2, "LeadGrid", "LeadGrid_DoubleClick", "ILEAD1")]
+        [InlineData(3, "ContactGrid", "ContactGrid_DoubleClick", "ICON1")]
+        [InlineData(4, "AccountGrid", "AccountGrid_DoubleClick", "IACC1")]
+        [InlineData(5, "ActivityGrid", "ActivityGrid_DoubleClick", "INOTE1")]
+        [InlineData(6, "CustomerServiceGrid", "CustomerServiceGrid_DoubleClick", "ICS1")]
+        public void DoubleClickOpensTheRecord(int tab, string grid, string handler, string entryId)
+        {
+            Field<TabControl>("Tabs").SelectedIndex = tab;
+            Select(grid, entryId);
+            Call(handler);
+            Assert.Equal(entryId, (string)Opened().EntryID);
+        }
+
+        // New: a blank item of the current tab's form
+        [Fact]
+        public void NewMakesAnItemOfTheTab()
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 2;
+            Call("NewItem_Click");
+            Assert.Equal("IPM.Contact.Lead", (string)Opened().MessageClass);
+        }
+
+        // the New list: an opportunity for the selected account, filled from it
+        [Fact]
+        public void NewListFillsFromTheSelectedAccount()
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 4;
+            Select("AccountGrid", "IACC1");
+            Field<ComboBox>("NewButton").Text = "Opportunity";
+            var opp = Opened();
+            Assert.Equal("IPM.Post.Opportunity", (string)opp.MessageClass);
+            Assert.Equal("A1", (string)opp.UserProperties.Find("AccountID").Value);
+        }
+
+        // the links: a note, appointment, task, opportunity or inquiry for the selected opportunity
+        [Theory]
+        [InlineData("metroLink9_Click_1", "IPM.Post.Note")]
+        [InlineData("metroLink4_Click_2", "IPM.Appointment.SalesOutlookAppt")]
+        [InlineData("metroLink10_Click_1", "IPM.Task.SalesOutlookTask")]
+        [InlineData("metroLink11_Click_1", "IPM.Post.Opportunity")]
+        [InlineData("metroLink5_Click_2", "IPM.Post.CustomerService")]
+        public void LinksFillFromTheSelectedOpportunity(string handler, string messageClass)
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 1;
+            Select("OpportunityGrid", "IOPP1");
+            Call(handler);
+            var item = Opened();
+            Assert.Equal(messageClass, (string)item.MessageClass);
+            Assert.Equal("Acme Corp", (string)item.UserProperties.Find("Account Name").Value);
+            Assert.Equal("C1", (string)item.UserProperties.Find("ContactID").Value);
+        }
+
+        [Fact]
+        public void NewContactOpensAContactForm()
+        {
+            Call("NewContact_Click");
+            Assert.Equal("IPM.Contact.Account Contact", (string)Opened().MessageClass);
+        }
+
+        [Fact]
+        public void EmailGoesToTheSelectedContact()
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 3;
+            Select("ContactGrid", "ICON1");
+            Call("EMAILNew_Click");
+            Assert.Equal("jane@acme.example", (string)Opened().To);
+        }
+
+        // the folder links open an Outlook window on their folder
+        [Theory]
+        [InlineData("metroLink1_Click_2", "Calendar")]
+        [InlineData("metroLink3_Click_2", "Opportunities")]
+        [InlineData("metroLink6_Click_1", "Leads")]
+        [InlineData("metroLink8_Click_1", "Account Profiles")]
+        [InlineData("metroLink13_Click", "Customer Service")]
+        public void FolderLinksOpenTheFolder(string handler, string folder)
+        {
+            Call("LoadGrids");
+            Call(handler);
+            Assert.Equal(folder, Field<Outlook.Application>("olapp").ActiveExplorer().CurrentFolder.Name);
+        }
+
+        // the contact list again in full, whatever the period
+        [Fact]
+        public void ContactListReloadsInFull()
+        {
+            Call("LoadGrids");
+            Field<ComboBox>("comboBox1").SelectedIndex = 0;
+            Assert.Equal(new[] { "Jane Doe" }, Column(Grid("ContactGrid"), "FullName"));
+        }
+
+        [Fact]
+        public void HoverExplainsTheList()
+        {
+            Call("LeadGrid_MouseHover");
+            Assert.StartsWith("This view shows all Leads", Field<ToolTip>("toolTip1").GetToolTip(Grid("LeadGrid")));
         }
     }
 }
