@@ -348,7 +348,7 @@ namespace SalesOutlookCRM
                     {
                         r = ReportGrid.SelectedRows[0].Cells["ReportName"].Value.ToString();
                         // Expects the dashboard program under the 32-bit Program Files folder.
-                        var programPath = Environment.GetEnvironmentVariable("ProgramFiles(x86)") + "\\SalesOutlook\\ExcelDashBoard.exe ";
+                        var programPath = Environment.GetEnvironmentVariable("ProgramFiles(x86)") + "\\SalesOutlook\\ExcelDashBoard.exe";
                         // Spaces become "~" so the report name reaches ExcelDashBoard.exe as one
                         // command-line argument; a name that already holds "~" arrives the same
                         // way.

@@ -24,6 +24,13 @@ namespace SalesOutlookCRM.Tests
             Environment.SetEnvironmentVariable("APPDATA", Dir);
             Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "Outlook", "store.xml"));
             File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"));
+            // the report program where the dashboard starts it, %ProgramFiles(x86)%\SalesOutlook; Mono
+            // takes a program's folder from its path up to the last '/', so the folder named is
+            // pf/bin/.. with the programs in pf/bin (and pf/SalesOutlook)
+            Directory.CreateDirectory(Path.Combine(Dir, "SalesOutlook"));
+            Directory.CreateDirectory(Path.Combine(Dir, "pf", "bin"));
+            Process.Start("bash", "-c 'ln -s \"$0\"/* \"$1/bin\" && ln -s \"$1/bin\" \"$1/SalesOutlook\"' \"" + AppContext.BaseDirectory.TrimEnd('/') + "\" \"" + Path.Combine(Dir, "pf") + "\"").WaitForExit();
+            Environment.SetEnvironmentVariable("ProgramFiles(x86)", Path.Combine(Dir, "pf", "bin") + "/..");
             var options = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
             options.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000");
             options.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001");
@@ -65,7 +72,7 @@ namespace SalesOutlookCRM.Tests
         private object Call(string handler, params object[] args)
         {
             var m = typeof(SalesOutlookCRM).GetMethod(handler, Any);
-            return m.Invoke(crm, m.GetParameters().Length == 2 ? new object[] { crm, EventArgs.Empty } : args);
+            return m.Invoke(crm, m.GetParameters().Length == 2 && args.Length == 0 ? new object[] { crm, EventArgs.Empty } : args);
         }
 
         private T Field<T>(string name) => (T)typeof(SalesOutlookCRM).GetField(name, Any).GetValue(crm);
@@ -224,6 +231,28 @@ namespace SalesOutlookCRM.Tests
             Call("LoadGrids");
             Field<ComboBox>("comboBox1").SelectedIndex = 0;
             Assert.Equal(new[] { "Jane Doe" }, Column(Grid("ContactGrid"), "FullName"));
+        }
+
+        // a report row starts the report program, which saves the workbook into APPDATA\SalesOutlook
+        [Fact]
+        public void ReportRowOpensTheReport()
+        {
+            Call("LoadGrids");
+            Grid("ReportGrid").Rows[0].Selected = true;
+            Call("ReportGrid_CellContentDoubleClick", crm, new DataGridViewCellEventArgs(0, 0));
+            var saved = Path.Combine(OutlookHost.Dir, "SalesOutlook", "Opp Report.xlsx");
+            for (int i = 0; i < 300 && !File.Exists(saved); i++) System.Threading.Thread.Sleep(100);
+            foreach (var p in Process.GetProcessesByName("mono").Concat(Process.GetProcessesByName("ExcelDashBoard")))
+            {
+                try
+                {
+                    if (File.ReadAllText("/proc/" + p.Id + "/cmdline").Contains(OutlookHost.Dir)) p.Kill();
+                }
+                catch (IOException)
+                {
+                }
+            }
+            Assert.True(File.Exists(saved));
         }
 
         [Fact]
