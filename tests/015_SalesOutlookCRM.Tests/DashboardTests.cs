@@ -59,6 +59,7 @@ namespace SalesOutlookCRM.Tests
     }
 
     // The dashboard's jobs through the form JalviLinCRM.exe runs, on the demo mailbox.
+    [Collection("dashboard")]
     public class DashboardTests : IClassFixture<OutlookHost>
     {
         private const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
@@ -260,6 +261,29 @@ namespace SalesOutlookCRM.Tests
         {
             Call("LeadGrid_MouseHover");
             Assert.StartsWith("This view shows all Leads", Field<ToolTip>("toolTip1").GetToolTip(Grid("LeadGrid")));
+        }
+    }
+
+    // The watchdog (CheckOutlook): the dashboard closes itself when no Outlook runs, and stays
+    // while one does. Its own collection keeps the tests' Outlook host out of the way.
+    [Collection("dashboard")]
+    public class WatchdogTests
+    {
+        [Fact]
+        public void DashboardClosesWithoutOutlook()
+        {
+            var start = new ProcessStartInfo("mono", "\"" + typeof(SalesOutlookCRM).Assembly.Location + "\" NoSplash") { UseShellExecute = false };
+            start.EnvironmentVariables["APPDATA"] = OutlookHost.Dir;
+            using (var crm = Process.Start(start))
+            {
+                bool outlook = Process.GetProcessesByName("Outlook").Length > 0;
+                bool exited = crm.WaitForExit(20000);
+                if (!exited)
+                {
+                    crm.Kill();
+                }
+                Assert.Equal(!outlook, exited);
+            }
         }
     }
 }
