@@ -256,6 +256,68 @@ namespace SalesOutlookCRM.Tests
             Assert.True(File.Exists(saved));
         }
 
+        // the charts: each the rows of its settings' SQL in the reports database, with the
+        // settings' title and type
+        [Fact]
+        public void ChartsShowTheirSettingsQuery()
+        {
+            var reports = Path.Combine(OutlookHost.Dir, "JalviLin", "JalviLinReports.mdb");
+            Directory.CreateDirectory(Path.GetDirectoryName(reports));
+            File.WriteAllBytes(reports, new byte[0]);
+            var db = new ADODB.Connection();
+            db.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + reports);
+            db.Execute("CREATE TABLE Opportunities (Probability INTEGER, TotalPurchase REAL, [Opportunity Status] TEXT)", out _);
+            db.Execute("INSERT INTO Opportunities VALUES (50, 1000, 'Open'), (50, 500, 'Open'), (90, 2000, 'Won')", out _);
+            db.Close();
+            var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            settings.SetValue("Chart1SQL", "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities GROUP BY Probability");
+            settings.SetValue("Chart2SQL", "SELECT [Opportunity Status] AS ShowMonth, SUM(TotalPurchase) AS ShowTotal FROM Opportunities GROUP BY [Opportunity Status]");
+            settings.SetValue("Chart3SQL", "SELECT Probability, COUNT(*) AS Expr1001 FROM Opportunities GROUP BY Probability");
+            settings.SetValue("Chart1Title", "Funnel");
+            settings.SetValue("Chart1Type", "Candelstick");
+            Call("LoadOppGraph");
+            var chart1 = Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart1");
+            Assert.Equal("Funnel", chart1.Titles[0].Text);
+            Assert.Equal(System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Candlestick, chart1.Series[0].ChartType);
+            Assert.Equal(new[] { 1500.0, 2000.0 }, chart1.Series[0].Points.Select(p => p.YValues[0]));
+            Assert.Equal(new[] { 1500.0, 2000.0 }, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart2").Series[0].Points.Select(p => p.YValues[0]));
+            Assert.Equal(new[] { 2.0, 1.0 }, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart3").Series[0].Points.Select(p => p.YValues[0]));
+        }
+
+        // a chart type chosen on the dashboard
+        [Fact]
+        public void ChartTypeListChangesTheChart()
+        {
+            Field<ComboBox>("Chart3Graph").Text = "PointAndFigure";
+            Assert.Equal(System.Windows.Forms.DataVisualization.Charting.SeriesChartType.PointAndFigure, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart3").Series[0].ChartType);
+        }
+
+        // the settings dialog saves what the dashboard and the add-in's launcher read
+        [Fact]
+        public void SettingsDialogSavesForTheirReaders()
+        {
+            var launcher = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\JalviLin");
+            var before = launcher.GetValue("LoadCRMAtStartup");
+            var dialog = new UpdateSQL();
+            T Control<T>(string name) => (T)typeof(UpdateSQL).GetField(name, Any).GetValue(dialog);
+            Control<ComboBox>("DefaultDashBoard").Text = "One Year";
+            Control<TextBox>("City").Text = "Springfield";
+            Control<CheckBox>("LoadCheckbox").Checked = false;
+            typeof(UpdateSQL).GetMethod("button1_Click", Any).Invoke(dialog, new object[] { dialog, EventArgs.Empty });
+            try
+            {
+                Assert.Equal("0", launcher.GetValue("LoadCRMAtStartup"));
+                Assert.Equal("Springfield", Registry.CurrentUser.OpenSubKey(@"SOFTWARE\SalesOutlook").GetValue("City"));
+                Call("LoadGrids");
+                Assert.Equal("One Year", Field<ComboBox>("RecentItems").Text);
+            }
+            finally
+            {
+                Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook").SetValue("DashBoardDefault", "400");
+                if (before != null) launcher.SetValue("LoadCRMAtStartup", before); else launcher.DeleteValue("LoadCRMAtStartup");
+            }
+        }
+
         [Fact]
         public void HoverExplainsTheList()
         {
