@@ -16,7 +16,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Delegate Sub ExplorerEvents_10_CloseEventHandler()
     Public Delegate Sub InspectorEvents_10_CloseEventHandler()
     Public Delegate Sub InspectorEvents_10_ActivateEventHandler()
-    Public Delegate Sub InspectorEvents_10_DeactivateEventHandler()
 
     Public Class Explorers
         Implements IEnumerable
@@ -39,10 +38,16 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public Function Add(Folder As Object, Optional DisplayMode As OlFolderDisplayMode = OlFolderDisplayMode.olFolderDisplayNormal) As Explorer
-            Dim e As New ExplorerClass(CType(Folder, MAPIFolder))
+            Dim e = Open(CType(Folder, MAPIFolder))
+            RaiseEvent NewExplorer(e)
+            Return e
+        End Function
+
+        ' the explorer Outlook starts with (no NewExplorer for it)
+        Friend Function Open(folder As MAPIFolder) As ExplorerClass
+            Dim e As New ExplorerClass(folder)
             List.Add(e)
             Active = e
-            RaiseEvent NewExplorer(e)
             Return e
         End Function
 
@@ -68,7 +73,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Sub SelectAllItems()
         Sub ClearSelection()
         Sub AddToSelection(Item As Object)
-        Sub RemoveFromSelection(Item As Object)
     End Interface
 
     Public Interface ExplorerEvents_10_Event
@@ -213,11 +217,6 @@ Namespace Microsoft.Office.Interop.Outlook
             _selected.Add(CType(Item, ItemBase))
             RaiseEvent SelectionChange()
         End Sub
-
-        Public Sub RemoveFromSelection(Item As Object) Implements _Explorer.RemoveFromSelection
-            _selected.Remove(CType(Item, ItemBase))
-            RaiseEvent SelectionChange()
-        End Sub
     End Class
 
     Public Class Selection
@@ -234,7 +233,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        <Dynamic> Default Public ReadOnly Property Item(Index As Object) As Object
+        <Dynamic>
+        Default Public ReadOnly Property Item(Index As Object) As Object
             Get
                 Return _list(CInt(Index) - 1)
             End Get
@@ -300,7 +300,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Interface InspectorEvents_10_Event
         Event Close As InspectorEvents_10_CloseEventHandler
         Event Activate As InspectorEvents_10_ActivateEventHandler
-        Event Deactivate As InspectorEvents_10_DeactivateEventHandler
     End Interface
 
     <ComImport, Guid("00063005-0000-0000-C000-000000000046"), CoClass(GetType(InspectorClass))>
@@ -340,7 +339,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Event Close As InspectorEvents_10_CloseEventHandler Implements InspectorEvents_10_Event.Close
         Public Event Activate As InspectorEvents_10_ActivateEventHandler Implements InspectorEvents_10_Event.Activate
-        Public Event Deactivate As InspectorEvents_10_DeactivateEventHandler Implements InspectorEvents_10_Event.Deactivate
 
         Public ReadOnly Property CurrentItem As Object Implements _Inspector.CurrentItem
             Get
@@ -396,7 +394,6 @@ Namespace Microsoft.Office.Interop.Outlook
                     Next
                 End If
                 AddHandler _window.Activated, Sub() RaiseEvent Activate()
-                AddHandler _window.Deactivate, Sub() RaiseEvent Deactivate()
                 AddHandler _window.FormClosed, Sub()
                                                    _window = Nothing
                                                    DoClose(OlInspectorClose.olDiscard)
@@ -415,6 +412,29 @@ Namespace Microsoft.Office.Interop.Outlook
                 w.Close()
             End If
             RaiseEvent Close()
+        End Sub
+    End Class
+
+    ' Outlook's events sink of an explorer (the parts only declare variables of it)
+    Public Interface ExplorerEvents
+    End Interface
+
+    ' a form region in an inspector: OfficeHost makes one per region it shows
+    Public Class FormRegion
+        Friend Sub New(inspector As Inspector)
+            Me.Inspector = inspector
+        End Sub
+
+        Public ReadOnly Property Inspector As Inspector
+
+        Public ReadOnly Property Item As Object
+            Get
+                Return Inspector.CurrentItem
+            End Get
+        End Property
+
+        ' lays the region out again: the plain window does that itself
+        Public Sub Reflow()
         End Sub
     End Class
 
