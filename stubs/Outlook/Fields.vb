@@ -71,7 +71,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Type As OlUserPropertyType
 
         <Dynamic>
-        Public Property Value As Object
+        Public Property Value As <Dynamic> Object
             Get
                 Return Raw
             End Get
@@ -156,7 +156,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Name As String
 
         <Dynamic>
-        Public Property Value As Object
+        Public Property Value As <Dynamic> Object
             Get
                 Return _item.FieldValue(Name)
             End Get
@@ -253,7 +253,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Type As OlAttachmentType
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return _item
             End Get

@@ -77,7 +77,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -288,7 +288,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return Folder
             End Get
@@ -303,7 +303,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property IncludeRecurrences As Boolean
 
         <Dynamic>
-        Default Public ReadOnly Property Item(Index As Object) As Object
+        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)

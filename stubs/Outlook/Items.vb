@@ -182,7 +182,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return Folder
             End Get

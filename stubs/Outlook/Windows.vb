@@ -234,7 +234,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Default Public ReadOnly Property Item(Index As Object) As Object
+        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
             Get
                 Return _list(CInt(Index) - 1)
             End Get

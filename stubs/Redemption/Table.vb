@@ -32,6 +32,15 @@ Namespace Redemption
             Dim m = Regex.Match(SQL.Trim(), "^SELECT\s+(.+?)\s+FROM\s+\S+(?:\s+WHERE\s+(.+?))?(?:\s+ORDER\s+BY\s+(.+?))?\s*;?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If Not m.Success Then Throw New COMException("Cannot parse the SQL statement: " & SQL)
             Dim cols = Split(m.Groups(1).Value)
+            ' "column As name": the field is called by its name
+            Dim names = cols.Select(Function(c) c.Trim(""""c)).ToList()
+            For c = 0 To cols.Count - 1
+                Dim named = Regex.Match(cols(c), "^(.+?)\s+As\s+(\w+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If named.Success Then
+                    cols(c) = named.Groups(1).Value
+                    names(c) = named.Groups(2).Value
+                End If
+            Next
             Dim rows = _items.View.AsEnumerable()
             If m.Groups(2).Success Then
                 Dim where = New ItemFilter(m.Groups(2).Value, True)
@@ -61,7 +70,7 @@ Namespace Redemption
                 If TypeOf sample Is Boolean Then type = ADODB.DataTypeEnum.adBoolean
                 If TypeOf sample Is Integer Then type = ADODB.DataTypeEnum.adInteger
                 If TypeOf sample Is Double Then type = ADODB.DataTypeEnum.adDouble
-                rs.Fields.Append(cols(c).Trim(""""c), type, 255)
+                rs.Fields.Append(names(c), type, 255)
             Next
             rs.Open()
             For Each r In table

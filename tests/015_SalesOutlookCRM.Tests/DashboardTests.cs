@@ -60,14 +60,19 @@ namespace SalesOutlookCRM.Tests
 
     // The dashboard's jobs through the form JalviLinCRM.exe runs, on the demo mailbox.
     [Collection("dashboard")]
-    public class DashboardTests : IClassFixture<OutlookHost>
+    public class DashboardTests : IClassFixture<OutlookHost>, IDisposable
     {
         private const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
         private readonly SalesOutlookCRM crm = new SalesOutlookCRM();
 
         public DashboardTests()
         {
-            Call("SalesOutlookCRM_Load");
+            crm.Show();
+        }
+
+        public void Dispose()
+        {
+            crm.Dispose();
         }
 
         private object Call(string handler, params object[] args)
@@ -122,7 +127,7 @@ namespace SalesOutlookCRM.Tests
         [Fact]
         public void PeriodChoosesWhoseItems()
         {
-            typeof(SalesOutlookCRM).GetField("FirstRun", Any).SetValue(crm, false);
+            Field<TabControl>("Tabs").SelectedIndex = 4;
             Field<ComboBox>("RecentItems").Text = "All Items";
             Assert.Equal(new[] { "Acme Corp", "Globex" }, Column(Grid("AccountGrid"), "Company").OrderBy(c => c));
             Field<ComboBox>("RecentItems").Text = "All My Items";
