@@ -23,7 +23,7 @@ namespace SalesOutlookCRM.Tests
             Directory.CreateDirectory(Path.Combine(Dir, "Outlook"));
             Environment.SetEnvironmentVariable("APPDATA", Dir);
             Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "Outlook", "store.xml"));
-            File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"));
+            File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"), true);
             // the report program where the dashboard starts it, %ProgramFiles(x86)%\SalesOutlook; Mono
             // takes a program's folder from its path up to the last '/', so the folder named is
             // pf/bin/.. with the programs in pf/bin (and pf/SalesOutlook)
@@ -48,7 +48,11 @@ namespace SalesOutlookCRM.Tests
             task.Subject = "Send quote";
             task.DueDate = DateTime.Today.AddDays(-1);
             task.Save();
-            Host = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false });
+            // Mono names a process after its executable file (/proc/PID/exe), so the host runs
+            // under the runtime linked in as "Outlook"
+            var runtime = Path.Combine(Dir, "Outlook", "Outlook");
+            Process.Start("bash", "-c 'ln -f \"$(readlink -f \"$(which mono)\")\" \"$0\" || cp \"$(readlink -f \"$(which mono)\")\" \"$0\"' \"" + runtime + "\"").WaitForExit();
+            Host = Process.Start(new ProcessStartInfo(runtime, "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false });
         }
 
         public void Dispose()
