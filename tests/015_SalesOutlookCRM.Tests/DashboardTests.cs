@@ -327,6 +327,36 @@ namespace SalesOutlookCRM.Tests
             }
         }
 
+        // Refresh: the grids again, in the theme of the settings
+        [Fact]
+        public void RefreshReloadsInTheTheme()
+        {
+            var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            settings.SetValue("Theme", "Dark");
+            try
+            {
+                Call("Refresh_Click_1");
+            }
+            finally
+            {
+                settings.SetValue("Theme", "Light");
+            }
+            Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+            Assert.Equal(System.Drawing.Color.DarkSlateGray, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart1").BorderSkin.PageColor);
+        }
+
+        // the refresh timer reloads the grids, except while a search is open
+        [Fact]
+        public void TimerRefreshWaitsForAnOpenSearch()
+        {
+            typeof(SalesOutlookCRM).GetField("SearchOpen", Any).SetValue(crm, true);
+            Call("timer1_Tick");
+            Assert.Equal(0, Grid("AccountGrid").Rows.Count);
+            typeof(SalesOutlookCRM).GetField("SearchOpen", Any).SetValue(crm, false);
+            Call("timer1_Tick");
+            Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+        }
+
         [Fact]
         public void HoverExplainsTheList()
         {
