@@ -321,13 +321,10 @@ Namespace Microsoft.Office.Interop.Outlook
                 cls = ItemBase.ClassOfKind(CInt(Type))
             End If
             Dim it = ItemBase.Create(cls, Folder)
-            ' an item of a custom form (IPM.Post.Opportunity …) has the form's fields: the
-            ' user-defined fields of the folder it is published to
-            If cls.Split("."c).Length > 2 Then
-                For Each u In Folder.UserFields
-                    it.UserProperties.Add(u.Name, u.Type, False)
-                Next
-            End If
+            ' a new item carries the fields its folder defines, as an item of the folder's form does
+            For Each f In Folder.UserFields
+                it.UserProperties.Add(f.Name, f.Type, False)
+            Next
             Return it
         End Function
 
