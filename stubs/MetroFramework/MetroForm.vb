@@ -1,10 +1,7 @@
-' Stand-in for MetroFramework's MetroForm: a Windows Forms form that keeps its style, theme and
-' style manager (not drawn).
-Imports System.Windows.Forms
-
+' Stand-in for MetroFramework's MetroForm: a Windows Forms form; its style and theme are kept, not drawn.
 Namespace MetroFramework.Forms
     Public Class MetroForm
-        Inherits Form
+        Inherits System.Windows.Forms.Form
 
         Public Property Style As MetroColorStyle
         Public Property Theme As MetroThemeStyle

@@ -1,8 +1,6 @@
-' Stand-in for MetroFramework's MetroGrid: a plain DataGridView.
-Imports System.Windows.Forms
-
+' Stand-in for MetroFramework's MetroGrid: a Windows Forms DataGridView.
 Namespace MetroFramework.Controls
     Public Class MetroGrid
-        Inherits DataGridView
+        Inherits System.Windows.Forms.DataGridView
     End Class
 End Namespace

@@ -1,15 +1,9 @@
-' Stand-in for MetroFramework's MetroLink: a flat button that looks like a link.
-Imports System.Windows.Forms
-
+' Stand-in for MetroFramework's MetroLink: a Windows Forms button shown as a link.
 Namespace MetroFramework.Controls
     Public Class MetroLink
-        Inherits Button
+        Inherits System.Windows.Forms.Button
 
-        Public Sub New()
-            FlatStyle = FlatStyle.Flat
-            FlatAppearance.BorderSize = 0
-        End Sub
-
+        Public Property FontSize As MetroLinkSize
         Public Property UseSelectable As Boolean
     End Class
 End Namespace
