@@ -74,9 +74,15 @@ namespace SalesOutlookCRM.Tests
             crm.Show();
         }
 
+        // the dashboard and the item windows it opened
         public void Dispose()
         {
             crm.Dispose();
+            var open = new Outlook.Application().Inspectors;
+            while (open.Count > 0)
+            {
+                ((Outlook._Inspector)open[1]).Close(Outlook.OlInspectorClose.olDiscard);
+            }
         }
 
         private object Call(string handler, params object[] args)
@@ -355,6 +361,34 @@ namespace SalesOutlookCRM.Tests
             typeof(SalesOutlookCRM).GetField("SearchOpen", Any).SetValue(crm, false);
             Call("timer1_Tick");
             Assert.Equal(new[] { "Acme Corp" }, Column(Grid("AccountGrid"), "Company"));
+        }
+
+        // Search: the contact list picker over the tab's folder; the pick opens
+        [Fact]
+        public void SearchOpensThePick()
+        {
+            const string named = "{00020329-0000-0000-C000-000000000046},";
+            File.WriteAllText(Path.Combine(OutlookHost.Dir, "SalesOutlook", "sosystemfolder.ini"),
+                "[Contact List]\r\nColumnName1=Name\r\nFieldName1=" + named + "Contact Name\r\n" +
+                "Folderpath=Account Profiles\\Account Contacts\r\n" +
+                "RestrictionClause=[Contact Name] >= '<<mString>>' AND [Contact Name] < '<<UpperLimit>>'\r\n");
+            Field<TabControl>("Tabs").SelectedIndex = 3;
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                var picker = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "SearchAny" && f.Visible);
+                if (picker == null) return;
+                timer.Dispose();
+                picker.Controls.Find("SearchString", true)[0].Text = "Jane";
+                ((Button)picker.Controls.Find("SearchButton", true)[0]).PerformClick();
+                var list = (DataGridView)picker.Controls.Find("lstItem", true)[0];
+                list.ClearSelection();
+                list.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == "Jane Doe").Selected = true;
+                ((Button)picker.Controls.Find("Button1", true)[0]).PerformClick();
+            };
+            timer.Start();
+            Call("SearchTab_Click");
+            Assert.Equal("ICON1", (string)Opened().EntryID);
         }
 
         [Fact]
