@@ -45,9 +45,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
     End Class
 
     Public Class Title
-        Public Sub New()
-        End Sub
-
         Public Sub New(text As String)
             Me.Text = text
         End Sub
