@@ -285,12 +285,24 @@ namespace SalesOutlookCRM.Tests
             db.Execute("INSERT INTO Opportunities VALUES (50, 1000, 'Open'), (50, 500, 'Open'), (90, 2000, 'Won')", out _);
             db.Close();
             var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            var names = new[] { "Chart1SQL", "Chart2SQL", "Chart3SQL", "Chart1Title", "Chart1Type" };
+            var before = names.Select(n => settings.GetValue(n)).ToArray();
             settings.SetValue("Chart1SQL", "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities GROUP BY Probability");
             settings.SetValue("Chart2SQL", "SELECT [Opportunity Status] AS ShowMonth, SUM(TotalPurchase) AS ShowTotal FROM Opportunities GROUP BY [Opportunity Status]");
             settings.SetValue("Chart3SQL", "SELECT Probability, COUNT(*) AS Expr1001 FROM Opportunities GROUP BY Probability");
             settings.SetValue("Chart1Title", "Funnel");
             settings.SetValue("Chart1Type", "Candelstick");
-            Call("LoadOppGraph");
+            try
+            {
+                Call("LoadOppGraph");
+            }
+            finally
+            {
+                for (int i = 0; i < names.Length; i++)
+                {
+                    if (before[i] == null) settings.DeleteValue(names[i]); else settings.SetValue(names[i], before[i]);
+                }
+            }
             var chart1 = Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart1");
             Assert.Equal("Funnel", chart1.Titles[0].Text);
             Assert.Equal(System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Candlestick, chart1.Series[0].ChartType);
