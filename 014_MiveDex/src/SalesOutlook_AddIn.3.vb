@@ -28,8 +28,6 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Imports Exception = System.Exception
 Imports System.Runtime.InteropServices
 Imports System.Threading.ThreadState
-<Global.Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0),
- Global.System.Security.Permissions.PermissionSet(Global.System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>
 Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Global.Microsoft.Office.Tools.Outlook.OutlookAddInBase
 
@@ -126,7 +124,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
             ' AccountID and ContactID are joined, so the item goes on if either one is set and is
             ' skipped only when both are blank.
-            acctID = Trim(item.UserProperties("AccountID").Value & item.UserProperties("ContactID").Value)
+            acctID = Strings.Trim(item.UserProperties("AccountID").Value & item.UserProperties("ContactID").Value)
             If acctID <> "" Then
 
 ' The retry at AllowBlankGC jumps back here.

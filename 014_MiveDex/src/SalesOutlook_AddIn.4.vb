@@ -10,8 +10,6 @@ Imports MetroFramework
 Imports Microsoft.Office.Tools
 Imports Microsoft.Win32
 
-<Microsoft.VisualStudio.Tools.Applications.Runtime.StartupObjectAttribute(0)>
-<System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")>
 Partial Public NotInheritable Class SalesOutlook_AddIn
     Inherits Microsoft.Office.Tools.Outlook.OutlookAddInBase
 
@@ -33,7 +31,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
     End Function
 
-    Private Sub goAccountContacts_ItemAdd(ByVal Item As Object)
+    Private Sub goAccountContacts_ItemAdd(ByVal Item As Object) Handles goAccountContacts.ItemAdd
         On Error Resume Next
 
         If Item.messageclass = "IPM.Contact" Then
@@ -102,7 +100,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
             If Not oContactItem Is Nothing Then
                 'This is an existing contact - update the fields only
-                ContactUpdated = CheckContactFields(Item, oContactItem, "Account Contacts")
+                ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
             Else
                 'Contact does not exist - try to find it by first and last name
                 If Item.FirstName <> "" Or Item.LastName <> "" Then
@@ -140,7 +138,7 @@ LabelContactNotFound:
                 ' messageid holds the source entry ID only while CopyItem runs and is cleared
                 ' afterwards.
                 messageid = Item.EntryID
-                target = CopyItem(goAccountContacts, DestFolder, Item)
+                target = CopyItem(goAccountContacts.Parent, DestFolder, Item)
                 messageid = ""
             End If
         Else
@@ -157,14 +155,14 @@ LabelContactNotFound:
                 oContactItem = oItems.GetFirst
                 If Not oContactItem Is Nothing Then
                     'This is an existing contact - update the fields 
-                    ContactUpdated = CheckContactFields(Item, oContactItem, "Account Contacts")
+                    ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
                     If ContactUpdated Then
                         PersonalContactUpdated = True
 
                     End If
                 Else
                     messageid = Item.EntryID
-                    target = CopyItem(goAccountContacts, DestFolder, Item)
+                    target = CopyItem(goAccountContacts.Parent, DestFolder, Item)
                     messageid = ""
                 End If
 
@@ -179,7 +177,7 @@ LABELMyMethodExitPoint:
 
     End Sub
 
-    Private Sub goPersonalContacts_ItemChange(ByVal Item As Outlook.ContactItem)
+    Private Sub goPersonalContacts_ItemChange(ByVal Item As Outlook.ContactItem) Handles goPersonalContacts.ItemChange
         On Error Resume Next
         ' A personal-to-account write sets this flag, and the next personal change event is then
         ' skipped and clears it, so one sync pass is not answered by another.
@@ -246,7 +244,7 @@ LABELMyMethodExitPoint:
             oContactItem = oItems.GetFirst
             If Not oContactItem Is Nothing Then
                 'This is an existing contact - update the fields
-                ContactUpdated = CheckContactFields(Item, oContactItem, "Personal Contacts")
+                ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
                 If ContactUpdated Then
                     AccountCOntactUpdated = True
 

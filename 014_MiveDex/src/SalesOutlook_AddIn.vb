@@ -33,6 +33,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
     Public WithEvents CurrentExplorer As Microsoft.Office.Interop.Outlook.Explorer
     Private WithEvents explorers As Microsoft.Office.Interop.Outlook.Explorers
 
+    Public Hostfolder As Microsoft.Office.Interop.Outlook.Folder
+    Public CurrentEmailID As String = ""
+    Public ProgramFilesFolder As String
+    Public SalesOutlookFolder As String
+    Public MyRibbonReset As Ribbon2
+    Private SplashScreen As SplashScreen1
+
 #End Region
 
     Protected Overrides Function CreateRibbonExtensibilityObject() As Microsoft.Office.Core.IRibbonExtensibility
@@ -44,7 +51,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 
 #Region "Startup"
-    Private Sub ThisAddIn_Startup()
+    Private Sub ThisAddIn_Startup() Handles Me.Startup
 
         On Error Resume Next
 
@@ -57,7 +64,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         LocalAppFolderPath = System.Environment.GetEnvironmentVariable("LOCALAPPDATA") & "\Microsoft\FORMS\"
 
         If NewDetected = False Then
-            DeleteDirectory(LocalAppFolderPath)
+            MyRibbon.DeleteDirectory(LocalAppFolderPath)
 
             'wait for the folder delete to work
             For i = 1 To 30
@@ -65,13 +72,27 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
                 If System.IO.File.Exists(LocalAppFolderPath & "frmdata64.dat") Or System.IO.File.Exists(LocalAppFolderPath & "frmcache.dat") Then
                     'custom sub sleep
-                    Sleep(1000)
+                    Ribbon2.Sleep(1000)
                 Else
                     Exit For
                 End If
 
             Next i
         End If
+
+        'Hook the folders and windows the handlers listen to
+        Dim ns As Outlook.NameSpace = Me.Application.Session
+        goInbox = ns.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Items
+        goCalendar = ns.GetDefaultFolder(OlDefaultFolders.olFolderCalendar).Items
+        goTasks = ns.GetDefaultFolder(OlDefaultFolders.olFolderTasks).Items
+        goPersonalContacts = ns.GetDefaultFolder(OlDefaultFolders.olFolderContacts).Items
+        inspectors = Me.Application.Inspectors
+        explorers = Me.Application.Explorers
+        CurrentExplorer = Me.Application.ActiveExplorer
+        Dim optionsKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        Hostfolder = ns.GetFolderFromID(Convert.ToString(optionsKey.GetValue("AccountProfileFolderID")), Convert.ToString(optionsKey.GetValue("SalesOutlookStoreID")))
+        goAccountContacts = Hostfolder.Folders.Item("Account Contacts").Items
+        SplashScreen = New SplashScreen1
 
         Dim sokey As Microsoft.Win32.RegistryKey
         sokey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
@@ -145,8 +166,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
             End If
 
             If NewSalesOutlookFound = True Then
-                Dim frmNewVersion As SalesOutlookUpdate
-                frmNewVersion = New SalesOutlookUpdate
+                Dim frmNewVersion As JalviLinUpdate
+                frmNewVersion = New JalviLinUpdate
                 frmNewVersion.Show()
 
             End If
@@ -179,14 +200,14 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 #Region "Shutdown"
 
-    Private Sub ThisAddIn_Shutdown()
+    Private Sub ThisAddIn_Shutdown() Handles Me.Shutdown
         On Error Resume Next
 
         Dim currProc As Process
 
 
         For Each currProc In System.Diagnostics.Process.GetProcesses
-            If currProc.ProcessName = "SalesOutlookCRM" Or currProc.ProcessName = "SalesOutlook" Or currProc.ProcessName = "SalesOutlookUtility" Or currProc.ProcessName = "sarchive" Then
+            If currProc.ProcessName = "JalviLinCRM" Or currProc.ProcessName = "JalviLin" Or currProc.ProcessName = "JalviLinUtility" Or currProc.ProcessName = "sarchive" Then
                 currProc.Kill()
             End If
         Next
@@ -254,13 +275,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     If UseImportance <> "1" Then
                         MsgBox("Call createnote")
                         If item.Sensitivity = 0 Then
-                            AutomaticCreateNote(item)
+                            MyRibbon.AutomaticCreateNote(item)
                         End If
 
                     Else
 
                         If item.Sensitivity = 0 And item.Importance = Outlook.OlImportance.olImportanceNormal Then
-                            AutomaticCreateNote(item)
+                            MyRibbon.AutomaticCreateNote(item)
                         End If
                     End If
                 End If
@@ -358,7 +379,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     End If
 
                     Dim objEmail As Outlook.MailItem
-                    objEmail = New Outlook.MailItem
+                    objEmail = Globals.SalesOutlook_AddIn.Application.CreateItem(Outlook.OlItemType.olMailItem)
                     objEmail.To = "license@vendor.example"
                     objEmail.Subject = "License key updated for " & PA1
                     objEmail.Body = PA1 & vbCrLf & NU1 & vbCrLf & PA2 & vbCrLf & PA3 & vbCrLf & pmTemp.userproperties("Team").Value ' String for the message body

@@ -264,6 +264,10 @@ Namespace Microsoft.Office.Interop.Outlook
             Return f
         End Function
 
+        Public Function GetSelectNamesDialog() As SelectNamesDialog
+            Return New SelectNamesDialog()
+        End Function
+
         Public Function GetItemFromID(EntryIDItem As String, Optional EntryIDStore As Object = Nothing) As <Dynamic> Object
             Dim it = MailStore.FindItem(EntryIDItem)
             If it Is Nothing Then Throw New COMException("The operation failed. An object could not be found.")
@@ -277,6 +281,9 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return New Folders(Nothing, MailStore.Stores.Select(Function(s) s.Root).ToList())
             End Get
         End Property
+
+        ' the master category list (kept for the session)
+        Public ReadOnly Property Categories As New Categories()
 
         Public ReadOnly Property Stores As Stores
             Get
