@@ -231,7 +231,7 @@ Err:
         ' An empty value has Len 0 and skips the check; only one trailing Chr(0) is removed, e.g.
         ' "abc" & Chr(0) becomes "abc".
         If lDataLen Then
-            If Right$(vValue, 1) = Chr$(0) Then
+            If Right$(vValue, 1) = Chr(0) Then
                 vValue = Left$(vValue, Len(vValue) - 1)
             End If
         End If

@@ -545,6 +545,7 @@ Public Class SearchAny
         ' EntryID that the double-click uses to reopen the item. Cancel is checked after the row
         ' is filled, so the row that is showing when Escape lands is kept.
         For Each objD In outlookItemRestrict
+            System.Windows.Forms.Application.DoEvents()
             lstItem.Rows.Add()
             lstItem.Rows(currentRow).Cells(0).Value = objD.PropertyAccessor.GetProperty(mCol1Type & mCol1Field)
             lstItem.Rows(currentRow).Cells(1).Value = objD.PropertyAccessor.GetProperty(mCol2Type & mCol2Field)

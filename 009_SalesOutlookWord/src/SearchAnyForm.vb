@@ -327,6 +327,7 @@ Public Class SearchAnyForm
         Dim i As Integer = 0
         SearchButton.Text = "Searching..."
         SearchButton.Refresh()
+        CancelLoop = False
         lstItem.Rows.Clear()
 
 

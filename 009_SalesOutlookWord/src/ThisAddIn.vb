@@ -101,7 +101,7 @@ Public NotInheritable Class ThisAddIn
 
                             ' This needs an Outlook item open in an inspector. With none,
                             ' ActiveInspector is Nothing and Resume Next skips the attach.
-                            olInspector = oApp.ActiveInspector
+                            olInspector = New Outlook.Application().ActiveInspector
                             olItem = olInspector.CurrentItem
                             ' Count + 1 places the new attachment after the existing ones.
                             xx = olItem.Attachments.Count + 1
@@ -147,7 +147,7 @@ Public NotInheritable Class ThisAddIn
 
                 CObj(oApp).NormalTemplate.Saved = True
 
-                oDoc.SaveAs(oDoc.Path & "\" & gFileName & ".doc")
+                If gFileName <> "" Then oDoc.SaveAs(oDoc.Path & "\" & gFileName & ".doc") Else oDoc.Save()
 
                 ' Post returns 0 when it completes. Any other value is an error number, with its
                 ' text in gErrMsg.
@@ -534,10 +534,6 @@ Public NotInheritable Class ThisAddIn
 
             Doc.SaveAs2(NewFileName)
 
-        Else
-
-            om.Attachments.Add(Doc.FullName, Outlook.OlAttachmentType.olByValue, 0, om.Subject)
-
         End If
 
         ' After SaveAs2, FullName is the new path, so in the OneDrivePath mode the attachment is
@@ -581,7 +577,6 @@ CleanUp:
         m_msg = Nothing
         olFolder = Nothing
         PostDoc = Nothing
-        Kill(Doc.FullName)
         Exit Function
 
 NoErrorHandler:

@@ -15,6 +15,8 @@ Public Class Recordset
     End Class
 
     Public ReadOnly Property Fields As Fields
+    ' kept as set: every recordset here can move both ways
+    Public Property CursorType As CursorTypeEnum
     Friend Rows As New List(Of Row)
     Private pos As Integer
     Private afterDelete As Boolean

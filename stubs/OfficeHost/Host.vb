@@ -21,6 +21,9 @@ Public Class Host
     Private ReadOnly _actions As New Dictionary(Of String, Action)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _regionFactories As New List(Of RegionFactory)
     Private _excel As Microsoft.Office.Interop.Excel.Application
+    Private _word As Microsoft.Office.Interop.Word.Application
+    ' Word's window: the active document's text, shown again after each ribbon click
+    Private ReadOnly _document As New TextBox With {.Dock = DockStyle.Fill, .Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both}
     ' the application the host plays: Outlook, or Excel/Word for their add-ins
     Private _kind As String = "Outlook"
     Private _shutDown As Boolean
@@ -48,7 +51,7 @@ Public Class Host
 
     ' GetHostItem: the host's Application object of the type the add-in asks for
     Public Function GetService(serviceType As Type) As Object Implements IServiceProvider.GetService
-        For Each app In {CObj(Application), _excel}
+        For Each app In {CObj(Application), _excel, _word}
             If app IsNot Nothing AndAlso serviceType.IsInstanceOfType(app) Then Return app
         Next
         Return Nothing
@@ -65,8 +68,8 @@ Public Class Host
             If _excel Is Nothing Then _excel = New Microsoft.Office.Interop.Excel.Application()
             _kind = "Excel"
         ElseIf kind Is GetType(Microsoft.Office.Tools.Word.ApplicationFactory) Then
-            ' the place for Word: reference stubs/Word here and make its Application like Excel's
-            Throw New NotSupportedException("No Word stand-in yet for " & addInType.FullName)
+            If _word Is Nothing Then _word = New Microsoft.Office.Interop.Word.Application()
+            _kind = "Word"
         End If
         Dim factory As New HostFactory With {.TaskPaneHost = _content}
         Dim addIn = CType(ctor.Invoke({factory, Me}), AddInBase)
@@ -146,6 +149,7 @@ Public Class Host
         Catch ex As Exception
             Console.Error.WriteLine("Add-in error in " & id & ": " & If(ex.InnerException, ex).ToString())
         End Try
+        ShowDocument()
     End Sub
 
     ' a ribbon callback by name, its extra parameters filled: pressed state for Boolean, else defaults
@@ -197,6 +201,10 @@ Public Class Host
     Public Sub Start()
         CType(Application, OutlookInterop.ApplicationClass).OnStartup()
         Window.Text = _kind
+        If _kind = "Word" Then
+            _content.Controls.Add(_document)
+            ShowDocument()
+        End If
         If _kind <> "Outlook" Then Return
         Dim explorer = Application.ActiveExplorer()
         Dim folders As New TreeView With {.Dock = DockStyle.Left, .Width = 250}
@@ -227,6 +235,21 @@ Public Class Host
         AddHandler items.DoubleClick, Sub() If items.SelectedItem IsNot Nothing Then CType(items.SelectedItem, ItemEntry).Item.Display()
     End Sub
 
+    ' Opens a document (Word) or workbook (Excel) in the host application, as a file given to it.
+    Public Sub Open(path As String)
+        If _kind = "Word" Then
+            _word.Documents.Open(path)
+        ElseIf _kind = "Excel" Then
+            _excel.Workbooks.Open(IO.Path.GetFullPath(path))
+        End If
+    End Sub
+
+    Private Sub ShowDocument()
+        If _word Is Nothing Then Return
+        Dim doc = _word.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().LastOrDefault()
+        _document.Text = If(doc Is Nothing, "", _word.ActiveDocument.FullName & vbCrLf & vbCrLf & _word.ActiveDocument.Content.Text.Replace(ChrW(11), vbCrLf).Replace(vbCr, vbCrLf))
+    End Sub
+
     Private Class ItemEntry
         Public Item As Object
 
@@ -235,10 +258,11 @@ Public Class Host
         End Function
     End Class
 
-    ' Closing the window: Shutdown of every add-in, then Outlook's Quit.
+    ' Closing the window: Word closes its documents, then Shutdown of every add-in, then Outlook's Quit.
     Public Sub Shutdown()
         If _shutDown Then Return
         _shutDown = True
+        _word?.Quit()
         For Each addIn In AddIns
             addIn.HostStop()
         Next

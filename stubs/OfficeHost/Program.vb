@@ -1,5 +1,6 @@
-' Stand-in for Outlook, Word or Excel as a program: mono Outlook.exe <add-in.dll>… [--click <id>]…
-' loads the add-ins, shows the host window and presses the given ribbon controls after start-up.
+' Stand-in for Outlook, Word or Excel as a program: mono Outlook.exe <add-in.dll>… [--open <file>]…
+' [--click <id>]… loads the add-ins, opens the given documents or workbooks in Word or Excel, shows
+' the host window and presses the given ribbon controls after start-up.
 Imports System.Windows.Forms
 
 Public Module Program
@@ -8,16 +9,23 @@ Public Module Program
         Application.EnableVisualStyles()
         Dim host As New Host()
         Dim clicks As New List(Of String)
+        Dim files As New List(Of String)
         Dim i = 0
         While i < args.Length
             If args(i) = "--click" AndAlso i + 1 < args.Length Then
                 clicks.Add(args(i + 1))
+                i += 1
+            ElseIf args(i) = "--open" AndAlso i + 1 < args.Length Then
+                files.Add(args(i + 1))
                 i += 1
             Else
                 host.Load(args(i))
             End If
             i += 1
         End While
+        For Each f In files
+            host.Open(f)
+        Next
         host.Start()
         AddHandler host.Window.Shown, Sub()
                                           For Each id In clicks

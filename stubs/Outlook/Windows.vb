@@ -419,25 +419,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Interface ExplorerEvents
     End Interface
 
-    ' a form region in an inspector: OfficeHost makes one per region it shows
-    Public Class FormRegion
-        Friend Sub New(inspector As Inspector)
-            Me.Inspector = inspector
-        End Sub
-
-        Public ReadOnly Property Inspector As Inspector
-
-        Public ReadOnly Property Item As Object
-            Get
-                Return Inspector.CurrentItem
-            End Get
-        End Property
-
-        ' lays the region out again: the plain window does that itself
-        Public Sub Reflow()
-        End Sub
-    End Class
-
     ' NameSpace.PickFolder: a plain tree of the session's folders
     Friend Class FolderPicker
         Friend Shared Function Pick(roots As Folders) As MAPIFolder

@@ -30,6 +30,8 @@ Namespace Microsoft.Office.Tools
 
         Public Event Startup As EventHandler
         Public Event Shutdown As EventHandler
+        ' the add-in has no data-bound controls: never raised
+        Public Event BindingContextChanged As EventHandler
 
         ' no document-level data cache in an application add-in
         Protected ReadOnly Property DataHost As Microsoft.VisualStudio.Tools.Applications.Runtime.ICachedDataProvider
