@@ -739,7 +739,6 @@ Public Class SearchAny
                 doc.Activate()
                 Me.Hide()
                 Me.Close()
-                MyBase.Dispose()
                 MsgBox("Information Inserted into Document", vbInformation, "SalesOutlook Word")
             Else
 
@@ -748,7 +747,6 @@ Public Class SearchAny
                 AddCustomProperties(doc.CustomDocumentProperties, msg)
                 Me.Hide()
                 Me.Close()
-                MyBase.Dispose()
                 MsgBox("Information Associated to Document", vbInformation, "SalesOutlook Word")
             End If
         End If

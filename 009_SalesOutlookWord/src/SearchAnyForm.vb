@@ -691,14 +691,12 @@ Public Class SearchAnyForm
                 wrdDoc.Activate()
                 Me.Hide()
                 Me.Close()
-                Me.Dispose()
                 MsgBox("Information Inserted into Document", MsgBoxStyle.Information, "SalesOutlook Word")
 
             Else
                 AddCustomProperties(wrdDoc.CustomDocumentProperties, myItem)
                 Me.Hide()
                 Me.Close()
-                Me.Dispose()
                 MsgBox("Information Associated to Document", MsgBoxStyle.Information, "SalesOutlook Word")
 
             End If

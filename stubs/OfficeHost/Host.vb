@@ -27,6 +27,7 @@ Public Class Host
     ' the application the host plays: Outlook, or Excel/Word for their add-ins
     Private _kind As String = "Outlook"
     Private _shutDown As Boolean
+    Private ReadOnly _addInFolders As New List(Of String)
 
     Private Class RegionFactory
         Public Factory As OutlookTools.IFormRegionFactory
@@ -43,7 +44,18 @@ Public Class Host
         AddHandler Window.FormClosed, Sub() Shutdown()
         ' an item's window (inspector) gets the regions of the loaded add-ins
         OutlookInterop.InspectorClass.FormRegions = AddressOf CreateRegions
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf Resolve
     End Sub
+
+    ' VSTO binds an add-in's references by the add-in's own config (its binding redirects): an
+    ' assembly asked for in a version not found is the one beside the add-in.
+    Private Function Resolve(sender As Object, e As ResolveEventArgs) As Assembly
+        Dim file = New AssemblyName(e.Name).Name & ".dll"
+        For Each folder In _addInFolders
+            If IO.File.Exists(IO.Path.Combine(folder, file)) Then Return Assembly.LoadFrom(IO.Path.Combine(folder, file))
+        Next
+        Return Nothing
+    End Function
 
     ' the Outlook stand-in's Application (Outlook is always there, as for a Word or Excel add-in
     ' that starts Outlook)
@@ -61,6 +73,7 @@ Public Class Host
     ' ribbon, FinishInitialization (Startup), then its form-region factories.
     Public Function Load(path As String) As AddInBase
         Dim asm = Assembly.LoadFrom(IO.Path.GetFullPath(path))
+        _addInFolders.Add(IO.Path.GetDirectoryName(asm.Location))
         Dim addInType = asm.GetTypes().First(Function(t) GetType(AddInBase).IsAssignableFrom(t) AndAlso Not t.IsAbstract)
         Dim ctor = addInType.GetConstructors().First(Function(c) c.GetParameters().Length = 2)
         Dim kind = ctor.GetParameters()(0).ParameterType

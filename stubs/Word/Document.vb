@@ -190,9 +190,10 @@ Namespace Microsoft.Office.Interop.Word
                 {"docProps/custom.xml", New XElement(CustomNs + "Properties", New XAttribute(XNamespace.Xmlns + "vt", VT),
                     _custom.Cast(Of DocumentProperty)().Select(Function(p, i) New XElement(CustomNs + "property", New XAttribute("fmtid", "{D5CDD505-2E9C-101B-9397-08002B2CF9AE}"), New XAttribute("pid", i + 2), New XAttribute("name", p.Name),
                         New XElement(VT + Kinds(p.Type), Format(p.Value)))))}}
+            ' the other parts of a file (styles, pictures …) stay as they are
             Using zip = ZipFile.Open(FullName, If(File.Exists(FullName), ZipArchiveMode.Update, ZipArchiveMode.Create))
                 For Each f In files
-                    zip.GetEntry(f.Key)?.Delete()
+                    If zip.Mode = ZipArchiveMode.Update Then zip.GetEntry(f.Key)?.Delete()
                     Using w As New StreamWriter(zip.CreateEntry(f.Key).Open())
                         f.Value.Save(w, SaveOptions.DisableFormatting)
                     End Using

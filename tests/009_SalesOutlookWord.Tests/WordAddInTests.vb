@@ -1,0 +1,124 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Microsoft.Win32
+Imports Xunit
+Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports Word = Microsoft.Office.Interop.Word
+
+' The Word add-in as Word (OfficeHost) loads it, with a document made here and a small CRM mailbox
+' (one account, one contact) searched through a small sosystemfolder.ini. The dialogs the jobs
+' open are answered in turn by Answer.
+Public Class WordAddInTests
+    Implements IDisposable
+
+    Private Const Key As String = "SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook"
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "t009-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _host As OfficeHost.Host
+    Private ReadOnly _word As Word.Application
+    Private ReadOnly _account As Object
+
+    Public Sub New()
+        Directory.CreateDirectory(Path.Combine(_dir, "SalesOutlook"))
+        Environment.SetEnvironmentVariable("APPDATA", _dir)
+        File.Copy("crm-store.xml", Path.Combine(_dir, "store.xml"))
+        Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(_dir, "store.xml"))
+        File.WriteAllText(Path.Combine(_dir, "SalesOutlook", "sosystemfolder.ini"),
+            "[Account Profiles]" & vbLf & "Display in=FIND" & vbLf & "FindDefinition=Find Accounts" & vbLf &
+            "[Contacts]" & vbLf & "Display in=FIND" & vbLf & "FindDefinition=Find Contacts" & vbLf &
+            "[Find Accounts]" & vbLf & "ColumnName1=Account" & vbLf & "FieldName1=&H0037001E" & vbLf &
+            "ColumnName2=City" & vbLf & "FieldName2={00020329-0000-0000-C000-000000000046},AccountCity" & vbLf &
+            "Folderpath=Account Profiles" & vbLf & "RestrictionClause=[Subject] >= '<<mString>>' And [Subject] < '<<UpperLimit>>'" & vbLf &
+            "[Find Contacts]" & vbLf & "ColumnName1=Name" & vbLf & "FieldName1=urn:schemas:contacts:cn" & vbLf &
+            "Folderpath=Account Profiles\Account Contacts" & vbLf & "RestrictionClause=[FullName] >= '<<mString>>' And [FullName] < '<<UpperLimit>>'" & vbLf)
+        Dim k = Registry.CurrentUser.CreateSubKey(Key)
+        k.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
+        k.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
+        k.SetValue("SystemFolderID", "FSYSTEMFOLDER000000000000000000000000000")
+        k.SetValue("OneDrivePath", "")
+        k.SetValue("UserName", "Bob Seller")
+        _host = New OfficeHost.Host()
+        _host.Load("SalesOutlookWord.dll")
+        _word = CType(_host.GetService(GetType(Word.Application)), Word.Application)
+
+        Dim session = _host.Application.Session
+        _account = session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000").Items.Add("IPM.Post.Account")
+        _account.Subject = "Acme Corp"
+        For Each p In {"QAccount=1001", "AccountAddress1=1 Main St", "AccountCity=Springfield", "AccountState=IL", "Accountzip=62701", "AccountCountry=USA", "AccountPhone=555-0100"}
+            _account.UserProperties.Add(p.Split("="c)(0), Outlook.OlUserPropertyType.olText).Value = p.Split("="c)(1)
+        Next
+        _account.UserProperties.Add("Balance", Outlook.OlUserPropertyType.olCurrency).Value = 12.5
+        _account.Save()
+        Dim contact = session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact")
+        contact.FullName = "Ann Lee"
+        contact.CompanyName = "Acme Corp"
+        contact.BusinessAddressStreet = "1 Main St"
+        contact.BusinessAddressCity = "Springfield"
+        contact.BusinessAddressState = "IL"
+        contact.BusinessAddressPostalCode = "62701"
+        contact.BusinessAddressCountry = "USA"
+        contact.BusinessTelephoneNumber = "555-0101"
+        contact.Save()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p In _presses
+            If Not p.HasExited Then p.Kill()
+        Next
+        _word.Quit(Word.WdSaveOptions.wdDoNotSaveChanges)
+        _host.Shutdown()
+        Directory.Delete(_dir, True)
+    End Sub
+
+    ' a letter saved as a file and open in Word
+    Private Function Letter() As Word.Document
+        Dim doc = _word.Documents.Add()
+        _word.Selection.InsertAfter("Dear customer," & vbCr)
+        doc.SaveAs(Path.Combine(_dir, "Letter.docx"))
+        Return doc
+    End Function
+
+    ' Answers the add-in's own modal dialogs, in order: each step gets the next dialog shown.
+    Private Shared Sub Answer(ParamArray steps As Action(Of Form)())
+        Dim queue As New Queue(Of Action(Of Form))(steps)
+        Dim seen As New HashSet(Of Form)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not seen.Contains(x))
+                                   If f Is Nothing Then Return
+                                   seen.Add(f)
+                                   Dim [step] = queue.Dequeue()
+                                   If queue.Count = 0 Then timer.Stop()
+                                   f.BeginInvoke(Sub() [step](f))
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ' Presses a message box's button when it shows (under Mono each button is a window named by its
+    ' text); the runs of xdotool end with the test.
+    Private ReadOnly _presses As New List(Of Process)
+    Private Sub Press(button As String)
+        _presses.Add(Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^" & button & "$' | head -1) 5 5 click 1"""))
+    End Sub
+
+    ' the search dialog: search for the text and double-click the first row
+    Private Shared Function Pick(text As String, Optional list As String = Nothing) As Action(Of Form)
+        Return Sub(f)
+                   If list IsNot Nothing Then CType(f.Controls.Find("SearchDropDown", True)(0), ComboBox).Text = list
+                   f.Controls.Find("SearchString", True)(0).Text = text
+                   CType(f.Controls.Find("SearchButton", True)(0), Button).PerformClick()
+                   Dim grid = CType(f.Controls.Find("lstItem", True)(0), DataGridView)
+                   If grid.Rows.Count = 0 OrElse grid.Rows(0).Cells(6).Value Is Nothing Then f.Close() : Return
+                   GetType(DataGridView).GetMethod("OnCellContentDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub InsertAccountPutsTheAddressBlockAfterTheSelection()
+        Dim doc = Letter()
+        Answer(Pick("Acm"))
+        Press("OK")
+        _host.Click("Button1")
+        Assert.Equal("Dear customer," & vbCr & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0100" & Chr(11) & "Account Number: 1001", doc.Content.Text)
+    End Sub
+End Class
