@@ -78,13 +78,14 @@ Public Class WordAddInTests
         Return doc
     End Function
 
-    ' Answers the add-in's own modal dialogs, in order: each step gets the next dialog shown.
+    ' Answers the add-in's own modal dialogs (not message boxes), in order: each step gets the next
+    ' dialog shown.
     Private Shared Sub Answer(ParamArray steps As Action(Of Form)())
         Dim queue As New Queue(Of Action(Of Form))(steps)
         Dim seen As New HashSet(Of Form)
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
-                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not seen.Contains(x))
+                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not seen.Contains(x) AndAlso x.GetType().Assembly IsNot GetType(Form).Assembly)
                                    If f Is Nothing Then Return
                                    seen.Add(f)
                                    Dim [step] = queue.Dequeue()
@@ -98,7 +99,7 @@ Public Class WordAddInTests
     ' text); the runs of xdotool end with the test.
     Private ReadOnly _presses As New List(Of Process)
     Private Sub Press(button As String)
-        _presses.Add(Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^" & button & "$' | head -1) 5 5 click 1"""))
+        _presses.Add(Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^&?" & button & "$' | head -1) 5 5 click 1"""))
     End Sub
 
     ' the search dialog: search for the text and double-click the first row
@@ -120,5 +121,57 @@ Public Class WordAddInTests
         Press("OK")
         _host.Click("Button1")
         Assert.Equal("Dear customer," & vbCr & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0100" & Chr(11) & "Account Number: 1001", doc.Content.Text)
+    End Sub
+
+    <Fact>
+    Public Sub InsertContactPutsTheContactBlockAfterTheSelection()
+        Dim doc = Letter()
+        Answer(Pick("Ann"))
+        Press("OK")
+        _host.Click("Button2")
+        Assert.Equal("Dear customer," & vbCr & "Ann Lee" & Chr(11) & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0101" & Chr(11) & "Account Number: None", doc.Content.Text)
+    End Sub
+
+    ' Link: the document's custom properties become the picked account's user properties (by
+    ' type), Posted = False and DocumentType = Word; what was there before goes.
+    <Fact>
+    Public Sub LinkCopiesTheRecordIntoTheDocumentProperties()
+        Dim doc = Letter()
+        doc.CustomDocumentProperties.Add("Old", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "x")
+        Answer(Pick("Acm", "Account Profiles"))
+        Press("OK")
+        _host.Click("QuickInfo")
+        Dim props = CType(doc.CustomDocumentProperties, Microsoft.Office.Core.DocumentProperties).Cast(Of Microsoft.Office.Core.DocumentProperty)().ToDictionary(Function(p) p.Name, Function(p) p.Value)
+        Assert.False(props.ContainsKey("Old"))
+        Assert.Equal("Springfield", props("AccountCity"))
+        Assert.Equal(12.5, props("Balance"))
+        Assert.Equal(False, props("Posted"))
+        Assert.Equal("Word", props("DocumentType"))
+    End Sub
+
+    ' Closing a linked document not yet posted: Word saves it, the add-in asks, takes a name and
+    ' files it as a Word document item in Account Profiles\Documents with the file attached once
+    ' and the document's properties as fields; the file stays, marked Posted.
+    <Fact>
+    Public Sub ClosingPostsTheDocumentToTheDocumentsFolder()
+        Dim doc = Letter()
+        doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
+        doc.CustomDocumentProperties.Add("Account Name", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "Acme Corp")
+        doc.Save()
+        Press("Yes")
+        Answer(Sub(f)
+                   f.Controls.Find("Text1", True)(0).Text = "Acme Letter"
+                   CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+               End Sub)
+        doc.Close(Word.WdSaveOptions.wdSaveChanges)
+        Dim items = _host.Application.Session.GetFolderFromID("FACCDOCUMENTS000000000000000000000000000").Items.Cast(Of Object)().ToList()
+        Assert.Single(items)
+        Assert.Equal("Acme Letter", items(0).Subject)
+        Assert.Equal("IPM.Document.WordDocument.8", items(0).MessageClass)
+        Assert.Equal(1, items(0).Attachments.Count)
+        Assert.Equal("Acme Corp", items(0).UserProperties("Account Name").Value)
+        Assert.Equal("Bob Seller", items(0).UserProperties("Author").Value)
+        Dim posted = _word.Documents.Open(Path.Combine(_dir, "Letter.docx"))
+        Assert.Equal(True, posted.CustomDocumentProperties("Posted").Value)
     End Sub
 End Class
