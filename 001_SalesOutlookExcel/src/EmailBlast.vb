@@ -90,7 +90,7 @@ Public Class EmailBlast
         AppF = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         Me.Hide()
         Dim objOutlook
-        objOutlook = GetObject(, "Outlook.application")
+        objOutlook = CreateObject("Outlook.application")
         ' The date comes from MyDate and the time of day from MyTIme. For example, a picked date
         ' of the 5th and a time of 09:30:00 gives the 5th at 09:30:00.
         Dim MyStartDateTime As New DateTime(MyDate.Value.Year, MyDate.Value.Month, MyDate.Value.Day, MyTIme.Value.Hour, MyTIme.Value.Minute, MyTIme.Value.Second)

@@ -616,11 +616,11 @@ Public Class SearchAnyForm
     End Sub
 
     ''' <summary>
-    ''' GetObject attaches only to an Outlook instance that is already running.
+    ''' Outlook runs as a single instance, so CreateObject reaches the running one.
     ''' </summary>
     Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
         Dim myoutlook As Outlook.Application
-        myoutlook = GetObject(, "Outlook.Application")
+        myoutlook = CreateObject("Outlook.Application")
         If e.RowIndex < 0 Then
             Exit Sub
         End If

@@ -36,6 +36,18 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Public ReadOnly Property Workbooks As Workbooks
+
+        Public ReadOnly Property ActiveSheet As Object
+            Get
+                Return ActiveWorkbook?.ActiveSheet
+            End Get
+        End Property
+
+        Public ReadOnly Property ActiveCell As Range
+            Get
+                Return If(ActiveWorkbook Is Nothing, Nothing, CType(ActiveWorkbook.ActiveSheet, Worksheet).ActiveCell)
+            End Get
+        End Property
         Public Property WindowState As XlWindowState = XlWindowState.xlNormal
 
         Public ReadOnly Property ActiveWorkbook As Workbook

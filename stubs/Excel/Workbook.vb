@@ -47,6 +47,7 @@ Namespace Microsoft.Office.Interop.Excel
             FullName = path
             Connections = New Connections()
             Using zip = ZipFile.OpenRead(path)
+                ActiveSheet = New Worksheet(zip)
                 Dim entry = zip.GetEntry("xl/connections.xml")
                 If entry Is Nothing Then Exit Sub
                 Using s = entry.Open()
@@ -60,6 +61,8 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public ReadOnly Property FullName As String
         Public ReadOnly Property Connections As Connections
+        Public ReadOnly Property ActiveSheet As Object
+        Public ReadOnly Property CustomDocumentProperties As Object = New Microsoft.Office.Core.DocumentProperties()
         Public Property ConnectionsEnabled As Boolean
 
         Public Sub EnableConnections()
