@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Xunit
@@ -78,46 +77,15 @@ Public Class WordAddInTests
         Return doc
     End Function
 
-    ' Answers the add-in's own modal dialogs (not message boxes), in order: each step gets the next
-    ' dialog shown.
-    Private Shared Sub Answer(ParamArray steps As Action(Of Form)())
-        Dim queue As New Queue(Of Action(Of Form))(steps)
-        Dim seen As New HashSet(Of Form)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim f = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Visible AndAlso x.Modal AndAlso Not seen.Contains(x) AndAlso x.GetType().Assembly IsNot GetType(Form).Assembly)
-                                   If f Is Nothing Then Return
-                                   seen.Add(f)
-                                   Dim [step] = queue.Dequeue()
-                                   If queue.Count = 0 Then timer.Stop()
-                                   f.BeginInvoke(Sub() [step](f))
-                               End Sub
-        timer.Start()
-    End Sub
-
-    ' Presses a message box's button when it shows (under Mono each button is a window named by its
-    ' text); the runs of xdotool end with the test.
     Private ReadOnly _presses As New List(Of Process)
     Private Sub Press(button As String)
-        _presses.Add(Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^&?" & button & "$' | head -1) 5 5 click 1"""))
+        _presses.Add(Dialogs.Press(button))
     End Sub
-
-    ' the search dialog: search for the text and double-click the first row
-    Private Shared Function Pick(text As String, Optional list As String = Nothing) As Action(Of Form)
-        Return Sub(f)
-                   If list IsNot Nothing Then CType(f.Controls.Find("SearchDropDown", True)(0), ComboBox).Text = list
-                   f.Controls.Find("SearchString", True)(0).Text = text
-                   CType(f.Controls.Find("SearchButton", True)(0), Button).PerformClick()
-                   Dim grid = CType(f.Controls.Find("lstItem", True)(0), DataGridView)
-                   If grid.Rows.Count = 0 OrElse grid.Rows(0).Cells(6).Value Is Nothing Then f.Close() : Return
-                   GetType(DataGridView).GetMethod("OnCellContentDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
-               End Sub
-    End Function
 
     <Fact>
     Public Sub InsertAccountPutsTheAddressBlockAfterTheSelection()
         Dim doc = Letter()
-        Answer(Pick("Acm"))
+        Dialogs.Answer(Dialogs.Pick("Acm"))
         Press("OK")
         _host.Click("Button1")
         Assert.Equal("Dear customer," & vbCr & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0100" & Chr(11) & "Account Number: 1001", doc.Content.Text)
@@ -126,7 +94,7 @@ Public Class WordAddInTests
     <Fact>
     Public Sub InsertContactPutsTheContactBlockAfterTheSelection()
         Dim doc = Letter()
-        Answer(Pick("Ann"))
+        Dialogs.Answer(Dialogs.Pick("Ann"))
         Press("OK")
         _host.Click("Button2")
         Assert.Equal("Dear customer," & vbCr & "Ann Lee" & Chr(11) & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0101" & Chr(11) & "Account Number: None", doc.Content.Text)
@@ -138,7 +106,7 @@ Public Class WordAddInTests
     Public Sub LinkCopiesTheRecordIntoTheDocumentProperties()
         Dim doc = Letter()
         doc.CustomDocumentProperties.Add("Old", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "x")
-        Answer(Pick("Acm", "Account Profiles"))
+        Dialogs.Answer(Dialogs.Pick("Acm", "Account Profiles"))
         Press("OK")
         _host.Click("QuickInfo")
         Dim props = CType(doc.CustomDocumentProperties, Microsoft.Office.Core.DocumentProperties).Cast(Of Microsoft.Office.Core.DocumentProperty)().ToDictionary(Function(p) p.Name, Function(p) p.Value)
@@ -159,7 +127,7 @@ Public Class WordAddInTests
         doc.CustomDocumentProperties.Add("Account Name", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "Acme Corp")
         doc.Save()
         Press("Yes")
-        Answer(Sub(f)
+        Dialogs.Answer(Sub(f)
                    f.Controls.Find("Text1", True)(0).Text = "Acme Letter"
                    CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                End Sub)
