@@ -16,6 +16,8 @@ Public Class ExcelAddInTests
     Private ReadOnly _host As OfficeHost.Host
     Private ReadOnly _excel As Excel.Application
     Private ReadOnly _account As Object
+    ' the account's name, new in each test: the mailbox of the process keeps earlier tests' items
+    Private ReadOnly _name As String = "Acme " & Guid.NewGuid().ToString("N").Substring(0, 6)
     Private ReadOnly _presses As New List(Of Process)
 
     Public Sub New()
@@ -56,7 +58,7 @@ Public Class ExcelAddInTests
 
         Dim session = _host.Application.Session
         _account = session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000").Items.Add("IPM.Post.Account")
-        _account.Subject = "Acme Corp"
+        _account.Subject = _name
         For Each p In {"AccountID=A-1", "Account Name=Acme Corp", "Account Manager=Bob Seller", "Team=East"}
             _account.UserProperties.Add(p.Split("="c)(0), Outlook.OlUserPropertyType.olText).Value = p.Split("="c)(1)
         Next
@@ -92,17 +94,17 @@ Public Class ExcelAddInTests
     ' form's debug message and the question)
     <Fact>
     Public Sub LinkPutsAHyperlinkToTheItemInTheActiveCell()
-        Dialogs.Answer(Dialogs.Pick("Acm", gridEvent:="OnCellContentClick"))
+        Dialogs.Answer(Dialogs.Pick(_name, gridEvent:="OnCellContentClick"))
         Press("OK", "Yes")
         _host.Click("LinkItem")
-        Assert.Equal("Acme Corp", Sheet.Cells(1, 1).Value)
+        Assert.Equal(_name, Sheet.Cells(1, 1).Value)
         Assert.Equal("outlook:" & _account.EntryID, Sheet.Hyperlinks(1).Address)
     End Sub
 
     ' Add Workbook: a click on the found account tags the workbook with the record
     <Fact>
     Public Sub TagCopiesTheRecordIntoTheWorkbookProperties()
-        Dialogs.Answer(Dialogs.Pick("Acm", gridEvent:="OnCellContentClick"))
+        Dialogs.Answer(Dialogs.Pick(_name, gridEvent:="OnCellContentClick"))
         Press("OK")
         _host.Click("TagWorkbook")
         Dim props = CType(_excel.ActiveWorkbook.CustomDocumentProperties, Microsoft.Office.Core.DocumentProperties)
@@ -117,7 +119,7 @@ Public Class ExcelAddInTests
     <Fact>
     Public Sub DoubleClickOpensTheItem()
         Dialogs.Answer(Sub(f)
-                           Dialogs.Pick("Acm")(f)
+                           Dialogs.Pick(_name)(f)
                            f.Close()
                        End Sub)
         _host.Click("TagWorkbook")
