@@ -95,7 +95,7 @@ Public Class Class1
             oProgress.Show()
             oFile.WriteLine("Starting Process: " & Now)
         Else
-            oFile.WriteLine("Auto Archive Process not turned off.")
+            oFile.WriteLine("Auto Archive Process turned off.")
             GoTo SkipArchive    'skip to close process
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -256,6 +256,7 @@ StartUp:
                                 olMail.Move(archfolder)
                                 oFile.WriteLine(i & " Archive Folder     " & archfolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)
                             Else
+                                Err.Clear()     'clear errors
                                 olMail.Move(objMMFolder)
                                 oFile.WriteLine(i & " Archive Folder     " & objMMFolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)
                             End If
@@ -443,7 +444,7 @@ StartUp:
             oProgress.Show()
             oFile.WriteLine("Starting Process: " & Now)
         Else
-            oFile.WriteLine("Auto Archive Process not turned off.")
+            oFile.WriteLine("Auto Archive Process turned off.")
             GoTo SkipArchive    'skip to close process
         End If
         System.Windows.Forms.Application.DoEvents()

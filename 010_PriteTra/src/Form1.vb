@@ -32,7 +32,7 @@ Partial Public Class Form1
     Public args() As String = New String(5) {}
     Public APFolderid As String
     Public storeid As String
-    Private OneDrivePath As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivepath", "")
+    Private OneDrivePath As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\Outlook\\Options\\SalesOutlook", "OneDrivePath", "")
 
 
     Private Const StickyColor As String = "{0E20060000000000C000000000000046}0x8B00"
@@ -55,9 +55,8 @@ Partial Public Class Form1
 
         InitializeComponent()
 
-        ' GetObject with no path attaches to an Outlook instance that is already running; it does
-        ' not start one.
-        olapp = Microsoft.VisualBasic.GetObject(, "Outlook.Application")
+        ' Outlook runs as a single instance, so this attaches to the one already running.
+        olapp = Microsoft.VisualBasic.CreateObject("Outlook.Application")
 
         Me.Visible = False
         ' Command() is the text after the program name, so a count of 0 characters means no
@@ -72,7 +71,7 @@ Partial Public Class Form1
         End If
         ' Fields are positional; "Alerts;x;ContactID;C42" gives myParam(2) = "ContactID" and
         ' myParam(3) = "C42". Reading past the last field raises an error that Resume Next skips.
-        myParam = Split(Microsoft.VisualBasic.Command(), ";")
+        myParam = Split(Replace(Microsoft.VisualBasic.Command(), """", ""), ";")
 
         Dim i As Integer = 0
 

@@ -11,7 +11,7 @@ Imports Microsoft.Office.Tools.Ribbon
 Imports OutlookTools = Microsoft.Office.Tools.Outlook
 Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 
-Public Class Host
+Partial Public Class Host
     Implements IServiceProvider
 
     Public ReadOnly Window As New Form With {.Text = "Outlook", .Width = 1000, .Height = 700}
@@ -27,7 +27,6 @@ Public Class Host
     ' the application the host plays: Outlook, or Excel/Word for their add-ins
     Private _kind As String = "Outlook"
     Private _shutDown As Boolean
-    Private ReadOnly _addInFolders As New List(Of String)
 
     Private Class RegionFactory
         Public Factory As OutlookTools.IFormRegionFactory
@@ -44,18 +43,7 @@ Public Class Host
         AddHandler Window.FormClosed, Sub() Shutdown()
         ' an item's window (inspector) gets the regions of the loaded add-ins
         OutlookInterop.InspectorClass.FormRegions = AddressOf CreateRegions
-        AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf Resolve
     End Sub
-
-    ' VSTO binds an add-in's references by the add-in's own config (its binding redirects): an
-    ' assembly asked for in a version not found is the one beside the add-in.
-    Private Function Resolve(sender As Object, e As ResolveEventArgs) As Assembly
-        Dim file = New AssemblyName(e.Name).Name & ".dll"
-        For Each folder In _addInFolders
-            If IO.File.Exists(IO.Path.Combine(folder, file)) Then Return Assembly.LoadFrom(IO.Path.Combine(folder, file))
-        Next
-        Return Nothing
-    End Function
 
     ' the Outlook stand-in's Application (Outlook is always there, as for a Word or Excel add-in
     ' that starts Outlook)
@@ -73,7 +61,12 @@ Public Class Host
     ' ribbon, FinishInitialization (Startup), then its form-region factories.
     Public Function Load(path As String) As AddInBase
         Dim asm = Assembly.LoadFrom(IO.Path.GetFullPath(path))
-        _addInFolders.Add(IO.Path.GetDirectoryName(asm.Location))
+        ' as VSTO runs an add-in from its own folder: the assemblies it names are found there
+        Dim folder = IO.Path.GetDirectoryName(asm.Location)
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(s, e)
+                                                                Dim file = IO.Path.Combine(folder, New AssemblyName(e.Name).Name & ".dll")
+                                                                Return If(IO.File.Exists(file), Assembly.LoadFrom(file), Nothing)
+                                                            End Function
         Dim addInType = asm.GetTypes().First(Function(t) GetType(AddInBase).IsAssignableFrom(t) AndAlso Not t.IsAbstract)
         Dim ctor = addInType.GetConstructors().First(Function(c) c.GetParameters().Length = 2)
         Dim kind = ctor.GetParameters()(0).ParameterType
@@ -121,6 +114,7 @@ Public Class Host
                                                                  Callback(ext, action, control, pressed)
                                                              End Sub)
             Next
+            AddXmlControls(ext, doc)
             Return
         End If
         For Each designed In addIn.HostRibbonObjects().OfType(Of RibbonBase)()
@@ -188,7 +182,7 @@ Public Class Host
         For Each f In _regionFactories
             If Not f.MessageClasses.Any(Function(mc) messageClass.Equals(mc, StringComparison.OrdinalIgnoreCase) OrElse messageClass.StartsWith(mc & ".", StringComparison.OrdinalIgnoreCase)) Then Continue For
             If Not f.Factory.IsDisplayedForItem(item, OutlookInterop.OlFormRegionMode.olFormRegionRead, OutlookInterop.OlFormRegionSize.olFormRegionTypeAdjoining) Then Continue For
-            Dim region = CType(f.Factory.CreateFormRegion(New HostFormRegion(item)), OutlookTools.FormRegionBase)
+            Dim region = CType(f.Factory.CreateFormRegion(New OutlookInterop.FormRegion(inspector)), OutlookTools.FormRegionBase)
             Dim addIn = f.AddIn
             region.Window = inspector
             addIn.OpenRegions.Add(region)
@@ -213,6 +207,7 @@ Public Class Host
     ' the add-ins' form regions).
     Public Sub Start()
         CType(Application, OutlookInterop.ApplicationClass).OnStartup()
+        HookVisibility()
         Window.Text = _kind
         If _kind = "Word" Then
             _content.Controls.Add(_document)
@@ -282,20 +277,6 @@ Public Class Host
         AddIns.Clear()
         Application.Quit()
     End Sub
-
-    ' the region object an add-in's factory gets; the inspector lays its window out itself
-    Private Class HostFormRegion
-        Implements OutlookInterop.FormRegion
-
-        Public Sub New(item As Object)
-            Me.Item = item
-        End Sub
-
-        Public ReadOnly Property Item As Object Implements OutlookInterop.FormRegion.Item
-
-        Public Sub Reflow() Implements OutlookInterop.FormRegion.Reflow
-        End Sub
-    End Class
 
     ' the control a ribbon callback gets: Context is the active inspector, else the active explorer
     Private Class HostRibbonControl

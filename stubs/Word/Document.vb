@@ -31,6 +31,11 @@ Namespace Microsoft.Office.Interop.Word
         Private ReadOnly _custom As New DocumentProperties()
         Private ReadOnly _builtIn As New DocumentProperties()
 
+        ' New Document: a new, unsaved document of a Word of its own
+        Public Sub New()
+            Me.New(New Application(), "Document1")
+        End Sub
+
         Friend Sub New(app As Application, fullName As String)
             _app = app
             Me.FullName = fullName
