@@ -147,7 +147,7 @@ Public NotInheritable Class ThisAddIn
 
                 CObj(oApp).NormalTemplate.Saved = True
 
-                If gFileName <> "" Then oDoc.SaveAs(oDoc.Path & "\" & gFileName & ".doc") Else oDoc.Save()
+                oDoc.Save()
 
                 ' Post returns 0 when it completes. Any other value is an error number, with its
                 ' text in gErrMsg.

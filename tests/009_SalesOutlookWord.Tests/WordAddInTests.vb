@@ -16,6 +16,9 @@ Public Class WordAddInTests
     Private ReadOnly _host As OfficeHost.Host
     Private ReadOnly _word As Word.Application
     Private ReadOnly _account As Object
+    ' the name a document is filed under, new in each test: the mailbox of the process keeps
+    ' earlier tests' items
+    Private ReadOnly _name As String = "Letter " & Guid.NewGuid().ToString("N").Substring(0, 6)
 
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(_dir, "SalesOutlook"))
@@ -126,20 +129,59 @@ Public Class WordAddInTests
         doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
         doc.CustomDocumentProperties.Add("Account Name", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "Acme Corp")
         doc.Save()
-        Press("Yes")
-        Dialogs.Answer(Sub(f)
-                   f.Controls.Find("Text1", True)(0).Text = "Acme Letter"
-                   CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
-               End Sub)
-        doc.Close(Word.WdSaveOptions.wdSaveChanges)
-        Dim items = _host.Application.Session.GetFolderFromID("FACCDOCUMENTS000000000000000000000000000").Items.Cast(Of Object)().ToList()
+        CloseLinked(doc, _name)
+        Dim items = _host.Application.Session.GetFolderFromID("FACCDOCUMENTS000000000000000000000000000").Items.Cast(Of Object)().Where(Function(i) i.Subject = _name).ToList()
         Assert.Single(items)
-        Assert.Equal("Acme Letter", items(0).Subject)
         Assert.Equal("IPM.Document.WordDocument.8", items(0).MessageClass)
         Assert.Equal(1, items(0).Attachments.Count)
         Assert.Equal("Acme Corp", items(0).UserProperties("Account Name").Value)
         Assert.Equal("Bob Seller", items(0).UserProperties("Author").Value)
         Dim posted = _word.Documents.Open(Path.Combine(_dir, "Letter.docx"))
         Assert.Equal(True, posted.CustomDocumentProperties("Posted").Value)
+    End Sub
+
+    ' a linked letter not yet posted, closed: the add-in's question answered Yes, its name dialog
+    ' given the name
+    Private Sub CloseLinked(doc As Word.Document, name As String)
+        Press("Yes")
+        Dialogs.Answer(Sub(f)
+                           f.Controls.Find("Text1", True)(0).Text = name
+                           CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                       End Sub)
+        doc.Close(Word.WdSaveOptions.wdSaveChanges)
+    End Sub
+
+    ' TargetFolder ATTACH: the document, saved under the name given, is attached to the item open
+    ' in Outlook's window
+    <Fact>
+    Public Sub ClosingAttachesTheDocumentToTheOpenItem()
+        Dim note = _host.Application.Session.GetFolderFromID("FACCNOTES0000000000000000000000000000000").Items.Add("IPM.Post")
+        note.Subject = "Call with Acme"
+        note.Save()
+        note.Display()
+        Dim doc = Letter()
+        doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
+        doc.CustomDocumentProperties.Add("TargetFolder", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "ATTACH")
+        doc.Save()
+        CloseLinked(doc, _name)
+        Assert.Equal(1, note.Attachments.Count)
+        Assert.True(File.Exists(Path.Combine(_dir, _name & ".doc")))
+        CType(note.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+    End Sub
+
+    ' with OneDrivePath set: the document is saved again under <OneDrivePath>\<account>\Documents
+    ' and filed as a post document whose OneDrivePath field is that path below the root
+    <Fact>
+    Public Sub ClosingFilesTheDocumentInTheAccountsOneDriveFolder()
+        Registry.CurrentUser.CreateSubKey(Key).SetValue("OneDrivePath", Path.Combine(_dir, "OneDrive"))
+        Dim doc = Letter()
+        doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
+        doc.CustomDocumentProperties.Add("Account Name", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "Acme Corp")
+        doc.Save()
+        CloseLinked(doc, _name)
+        Assert.True(File.Exists(Path.Combine(_dir, "OneDrive", "Acme Corp", "Documents", _name & ".docx")))
+        Dim item = _host.Application.Session.GetFolderFromID("FACCDOCUMENTS000000000000000000000000000").Items.Cast(Of Object)().Single(Function(i) i.Subject = _name)
+        Assert.Equal("IPM.Post.Document", item.MessageClass)
+        Assert.Equal("\Acme Corp\Documents\" & _name & ".docx", item.UserProperties("OneDrivePath").Value)
     End Sub
 End Class
