@@ -184,4 +184,24 @@ Public Class WordAddInTests
         Assert.Equal("IPM.Post.Document", item.MessageClass)
         Assert.Equal("\Acme Corp\Documents\" & _name & ".docx", item.UserProperties("OneDrivePath").Value)
     End Sub
+
+    ' Search: Esc stops a search, and the next search runs to the end again
+    <Fact>
+    Public Sub SearchAfterEscapeListsEveryMatch()
+        Dim other = _host.Application.Session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000").Items.Add("IPM.Post.Account")
+        other.Subject = "Acme Two"
+        other.Save()
+        Letter()
+        Dim rows = 0
+        Press("OK")
+        Dialogs.Answer(Sub(f)
+                           GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {New KeyPressEventArgs(Chr(27))})
+                           f.Controls.Find("SearchString", True)(0).Text = "Acm"
+                           CType(f.Controls.Find("SearchButton", True)(0), Button).PerformClick()
+                           rows = CType(f.Controls.Find("lstItem", True)(0), DataGridView).Rows.Count
+                           f.Close()
+                       End Sub)
+        _host.Click("QuickInfo")
+        Assert.True(rows >= 2, rows & " rows")
+    End Sub
 End Class
