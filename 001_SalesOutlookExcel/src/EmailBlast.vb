@@ -239,7 +239,7 @@ Public Class EmailBlast
                     iLasst = Replace(MultiEmail.HTMLBody, "%MYCLOSING%", CStr(myRegKey.GetValue("UserClosing")))
                     MultiEmail.HTMLBody = iLasst
                 End If
-                If InStr(MultiEmail.HTMLBody, "%MYNAME%") > 0 Then
+                If InStr(MultiEmail.HTMLBody, "%MYCOMPANY%") > 0 Then
                     Dim iLasst As String
                     iLasst = Replace(MultiEmail.HTMLBody, "%MYCOMPANY%", CStr(myRegKey.GetValue("UserCompanyName")))
                     MultiEmail.HTMLBody = iLasst

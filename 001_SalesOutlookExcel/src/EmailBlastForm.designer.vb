@@ -80,7 +80,7 @@ Partial Class EmailBlast
         'CBEMAIL
         '
         Me.CBEMAIL.FormattingEnabled = True
-        Me.CBEMAIL.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "Z", "Y", "Z"})
+        Me.CBEMAIL.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"})
         Me.CBEMAIL.Location = New System.Drawing.Point(455, 81)
         Me.CBEMAIL.Name = "CBEMAIL"
         Me.CBEMAIL.Size = New System.Drawing.Size(34, 21)
@@ -108,7 +108,7 @@ Partial Class EmailBlast
         'cbFN
         '
         Me.cbFN.FormattingEnabled = True
-        Me.cbFN.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "Z", "Y", "Z"})
+        Me.cbFN.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"})
         Me.cbFN.Location = New System.Drawing.Point(274, 81)
         Me.cbFN.Name = "cbFN"
         Me.cbFN.Size = New System.Drawing.Size(34, 21)
@@ -127,7 +127,7 @@ Partial Class EmailBlast
         'CBLN
         '
         Me.CBLN.FormattingEnabled = True
-        Me.CBLN.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "Z", "Y", "Z"})
+        Me.CBLN.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"})
         Me.CBLN.Location = New System.Drawing.Point(274, 108)
         Me.CBLN.Name = "CBLN"
         Me.CBLN.Size = New System.Drawing.Size(34, 21)
@@ -146,7 +146,7 @@ Partial Class EmailBlast
         'CBCOMPANY
         '
         Me.CBCOMPANY.FormattingEnabled = True
-        Me.CBCOMPANY.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "Z", "Y", "Z"})
+        Me.CBCOMPANY.Items.AddRange(New Object() {"A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"})
         Me.CBCOMPANY.Location = New System.Drawing.Point(455, 111)
         Me.CBCOMPANY.Name = "CBCOMPANY"
         Me.CBCOMPANY.Size = New System.Drawing.Size(34, 21)
