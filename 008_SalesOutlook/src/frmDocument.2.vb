@@ -259,7 +259,7 @@ Partial Public Class frmDocument
                     Dim oRoot As RegistryKey
                     ' CreateSubKey opens the key or creates it if missing. The reads below return
                     ' Nothing for absent values, and Convert.ToString turns that into "".
-                    oRoot = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+                    oRoot = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
 
 
                     Dim prpDoc
@@ -446,7 +446,7 @@ Partial Public Class frmDocument
                     Next
 
                     Dim objRoot As RegistryKey
-                    objRoot = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+                    objRoot = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
 
 
                     Dim prpDoc

@@ -176,7 +176,7 @@ Partial Public Class frmDocument
         Dim sKeyTemp As RegistryKey
         ' CreateSubKey opens the key or creates it, so the key always exists. A missing value
         ' reads as Nothing and Convert.ToString turns it into an empty string.
-        sKeyTemp = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\" & "\Outlook\\Options\\SalesOutlook")
+        sKeyTemp = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & "\Outlook\Options\SalesOutlook")
 
         ' gAttachItemDocument must be set before the form loads; if it is not, Text2 keeps its
         ' designer text.

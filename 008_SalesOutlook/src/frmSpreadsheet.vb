@@ -453,8 +453,8 @@ Public Class frmSpreadsheet
                     ' CreateSubKey opens the key or creates it when absent. Missing values read as
                     ' Nothing, and Convert.ToString turns Nothing into "". The same key path is
                     ' used in the Excel branch and in Load.
-                    RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\" & _
-                                                     "\Outlook\\Options\\SalesOutlook")
+                    RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & _
+                                                     "\Outlook\Options\SalesOutlook")
 
                     Dim objNewField2 = oDoc.CustomDocumentProperties
 
@@ -729,8 +729,8 @@ Public Class frmSpreadsheet
 
                     'RegKey Document Properties
                     Dim RegKey As Microsoft.Win32.RegistryKey
-                    RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\" & _
-                                                    "\Outlook\\Options\\SalesOutlook")
+                    RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & _
+                                                    "\Outlook\Options\SalesOutlook")
 
                     Dim objNewField = objApp.ActiveWorkbook.CustomDocumentProperties
                     objNewField.Add(Name:="UserName", LinkToContent:=False, _
@@ -1178,8 +1178,8 @@ Public Class frmSpreadsheet
         On Error Resume Next
 
         Dim RegKey As Microsoft.Win32.RegistryKey
-        RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\" & _
-                "\Outlook\\Options\\SalesOutlook")
+        RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & _
+                "\Outlook\Options\SalesOutlook")
 
         Dim myMessageItem
         Dim myAcctFolder

@@ -39,6 +39,11 @@ Namespace CrystalDecisions.Shared
     Public Class PdfRtfWordFormatOptions
     End Class
 
+    ' the parameter fields a report is given before it is run
+    Public Class ParameterFields
+        Inherits System.Collections.ArrayList
+    End Class
+
     Public Class ExportOptions
         Public Property ExportDestinationType As ExportDestinationType
         Public Property ExportFormatType As ExportFormatType
@@ -59,6 +64,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property FileName As String = ""
         Public ReadOnly Property ExportOptions As New CrystalDecisions.Shared.ExportOptions()
         Public ReadOnly Property SummaryInfo As New SummaryInfo()
+        Public ReadOnly Property ParameterFields As New CrystalDecisions.Shared.ParameterFields()
 
         Public ReadOnly Property Name As String
             Get

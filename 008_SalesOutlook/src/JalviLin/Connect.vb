@@ -235,8 +235,8 @@ Public Class Connect
         Dim dasl As String
         Dim currentFilter As String
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         Dim MyListID As String
         MyListID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim MyStoreID As String
@@ -315,8 +315,8 @@ Public Class Connect
     Public Function GetFolderId(ByVal FolderOption As String) As String
         On Error Resume Next
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         Dim MyListID As String
         MyListID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Select Case FolderOption
@@ -331,8 +331,8 @@ Public Class Connect
     End Function
     Public Function GetUserName() As String
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         GetUserName = Convert.ToString(regKey.GetValue("UserName"))
     End Function
     Public Function GenerateID() As String
@@ -341,14 +341,14 @@ Public Class Connect
     End Function
     Public Function GetStoreID() As String
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         GetStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
     End Function
     Public Function GetAlignment() As String
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         GetAlignment = Convert.ToString(regKey.GetValue("Alignment"))
     End Function
     Public Function GetDLLPath() As String
@@ -359,8 +359,8 @@ Public Class Connect
         Dim myKey As Microsoft.Win32.RegistryKey
         Dim myVal As Boolean
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         myVal = Convert.ToString(regKey.GetValue("Security"))
         regKey.Close()
         GetSecurityOverride = myVal
@@ -411,6 +411,8 @@ Public Class Connect
         objDestItem = Nothing
         Return myItem.entryid
     End Function
+    ' ShowItems, the form this opens, is missing from the repository and nothing calls this (README)
+#If ShowItemsForm Then
     Public Sub ShowItemsMenu(Optional ByVal pMessage As Object = Nothing)
         ''opens the showitems view
         Dim myForm As New ShowItems()
@@ -427,6 +429,7 @@ Public Class Connect
         myForm.Show()
 
     End Sub
+#End If
     Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
     Public Function ShowImportMessage(ByVal mytext As String, ByVal SleepTime As Long)
         On Error Resume Next
@@ -585,8 +588,8 @@ Public Class Connect
         Dim lngLoop As Long
 
         Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         Dim MyListID As String
         MyListID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim MyStoreID As String
@@ -670,8 +673,8 @@ Public Class Connect
         Dim regKey As Microsoft.Win32.RegistryKey
         Dim SpecialFolder As String
         SpecialFolder = System.Environment.GetEnvironmentVariable("APPDATA") + "\JalviLin"
-        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\" & _
-        "Outlook\\Options\\JalviLin")
+        regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
+        "Outlook\Options\JalviLin")
         Dim MyListID As String
         MyListID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim MyStoreID As String
