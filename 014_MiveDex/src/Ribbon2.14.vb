@@ -65,10 +65,9 @@ Partial Public Class Ribbon2
         RDO.Logon(, , , , , True)
 
         Dim str As String = ""
-        ' Registry value names are case-insensitive, so this reads AutoFileEmails. A missing value
-        ' converts to 0, giving str = "0" and the exit below; a stored "1" becomes 1.0 and then
-        ' "1".
-        str = Convert.ToDouble(masterKey.GetValue("AutoFIleEmails"))
+        ' A missing value converts to 0, giving str = "0" and the exit below; a stored "1"
+        ' becomes 1.0 and then "1".
+        str = Convert.ToDouble(masterKey.GetValue("AutoFileEmails"))
         NoAutoFile = Convert.ToDouble(masterKey.GetValue("SaveAllEmails"))
 
         Dim varSaveEmailOpportunity As String = "0"

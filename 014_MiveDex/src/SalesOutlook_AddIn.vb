@@ -273,7 +273,6 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 If TempItemsA.Count = 0 Then
 
                     If UseImportance <> "1" Then
-                        MsgBox("Call createnote")
                         If item.Sensitivity = 0 Then
                             MyRibbon.AutomaticCreateNote(item)
                         End If
