@@ -35,16 +35,33 @@ Namespace Microsoft.Office.Interop.Outlook
             EntryID = id
         End Sub
 
+        ' Outlook raises item events from its message loop: an event of a kind this folder's
+        ' handlers are still running for (a handler saving or copying an item into its own folder)
+        ' waits until they return
+        Private ReadOnly _pending As New Dictionary(Of String, Queue(Of ItemBase))
+
         Friend Sub Raise(kind As String, item As ItemBase)
+            If _pending.ContainsKey(kind) Then
+                _pending(kind).Enqueue(item)
+                Return
+            End If
+            _pending(kind) = New Queue(Of ItemBase)({item})
             Try
-                Select Case kind
-                    Case "add" : OnItemAdd?.Invoke(item)
-                    Case "change" : OnItemChange?.Invoke(item)
-                    Case Else : OnItemRemove?.Invoke()
-                End Select
-            Catch ex As Exception
-                ' Outlook does not pass an add-in's handler errors back to the code that saved
-                Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
+                While _pending(kind).Count > 0
+                    item = _pending(kind).Dequeue()
+                    Try
+                        Select Case kind
+                            Case "add" : OnItemAdd?.Invoke(item)
+                            Case "change" : OnItemChange?.Invoke(item)
+                            Case Else : OnItemRemove?.Invoke()
+                        End Select
+                    Catch ex As Exception
+                        ' Outlook does not pass an add-in's handler errors back to the code that saved
+                        Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
+                    End Try
+                End While
+            Finally
+                _pending.Remove(kind)
             End Try
         End Sub
 

@@ -16,6 +16,16 @@ Partial Public Class AddInTests
         End Get
     End Property
 
+    ' the add-in's runaway counter for task changes (Mapping module, Friend)
+    Private Property RunAwayTasks As Integer
+        Get
+            Return CInt(F.AddIn.GetType().Assembly.GetType("MiveDex.Mapping").GetField("RunAwayTasks").GetValue(Nothing))
+        End Get
+        Set(value As Integer)
+            F.AddIn.GetType().Assembly.GetType("MiveDex.Mapping").GetField("RunAwayTasks").SetValue(Nothing, value)
+        End Set
+    End Property
+
     Private Function CrmFolder(id As String) As Outlook.Folder
         Return Session.GetFolderFromID(id)
     End Function
@@ -89,5 +99,186 @@ Partial Public Class AddInTests
         stranger.UnRead = False
         stranger.Save()
         Assert.Empty(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", stranger.EntryID))
+    End Sub
+
+    ' Job 5: a licence mail updates the demo setup post with the customer, key parts and seats it
+    ' carries, and a confirmation goes to the vendor. (Only what the mail says is copied; no key is
+    ' made or checked here.)
+    <Fact>
+    Public Sub LicenceMailUpdatesTheSetupPostAndConfirms()
+        CrmDatabaseChosen()
+        Options("AutoFileEmails", "0")
+        Dim root = CrmFolder("FACCOUNTPROFILES000000000000000000000000").Parent
+        Dim setup As Outlook.PostItem = root.Items.Add("IPM.Post.SalesOutlookSetup")
+        For Each name In {"Account Name", "License Key 1", "License Key 2", "Number of users", "License Key Web1", "License Key Web2", "Team"}
+            setup.UserProperties.Add(name, Outlook.OlUserPropertyType.olText)
+        Next
+        setup.UserProperties("Account Name").Value = "SalesOutlook Demo"
+        setup.UserProperties("Team").Value = "East"
+        setup.Save()
+        Dim mail = InboxMail("LICENSE: SalesOutlook - Acme", "orders@vendor.example",
+            "Customer Name: Acme Corp" & vbCr & vbLf & "License Key: PART1-PART2" & vbCr & vbLf & "Number of users: 5" & vbCr & vbLf &
+            "64 License Key: WEBPART" & vbCr & vbLf & "Expiration Date: 12/31/2030" & vbCr & vbLf)
+        mail.UnRead = False
+        mail.Save()
+        Assert.Equal("Acme Corp", setup.UserProperties("Account Name").Value)
+        Assert.Equal("PART1", setup.UserProperties("License Key 1").Value)
+        Assert.Equal("PART2", setup.UserProperties("License Key 2").Value)
+        Assert.Equal("5", setup.UserProperties("Number of users").Value)
+        Assert.Equal("WEBPART", setup.UserProperties("License Key Web1").Value)
+        Assert.Equal("12/31/2030", setup.UserProperties("License Key Web2").Value)
+        Dim sent = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Cast(Of Outlook.MailItem)().
+            Single(Function(m) m.Subject = "License key updated for Acme Corp")
+        Assert.Equal("license@vendor.example", sent.To)
+        Assert.Contains("East", sent.Body)
+    End Sub
+
+    Private Function CrmTask(subject As String, contactId As String) As Outlook.TaskItem
+        Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add("IPM.Task")
+        task.Subject = subject
+        task.UserProperties("ContactID").Value = contactId
+        task.UserProperties("Contact Name").Value = "Tom Task"
+        task.Save()
+        Return task
+    End Function
+
+    Private Function InFolder(id As String, field As String, value As String) As Object()
+        Return CrmFolder(id).Items.Cast(Of Object)().Where(Function(i) Convert.ToString(i.UserProperties(field)?.Value) = value).ToArray()
+    End Function
+
+    ' Job 6: a new task for a contact is filed as a "Task" note and copied once to Global Tasks,
+    ' both carrying its EntryID (TaskID / NoteID); the task is marked filed.
+    <Fact>
+    Public Sub NewTaskIsFiledAndCopiedToGlobalTasks()
+        CrmDatabaseChosen()
+        Dim task = CrmTask("Call back", "C-TOM")
+        Dim note = InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", task.EntryID).Cast(Of Outlook.PostItem)().Single()
+        Assert.Equal("Task", note.UserProperties("Type").Value)
+        Assert.Equal("C-TOM", note.UserProperties("ContactID").Value)
+        Assert.Equal("SO Auto Filed", task.BillingInformation)
+        Dim copy = InFolder("FGLOBALTASKS0000000000000000000000000000", "TaskID", task.EntryID).Cast(Of Outlook.TaskItem)().Single()
+        Assert.Equal("Call back", copy.Subject)
+    End Sub
+
+    ' Job 7: a changed task updates its note and replaces its Global Tasks copy (one copy stays);
+    ' past the runaway limit a change is left alone until the five-minute pass resets the counter.
+    <Fact>
+    Public Sub ChangedTaskIsSyncedUntilTheRunawayGuardStops()
+        CrmDatabaseChosen()
+        Dim task = CrmTask("Quote", "C-TOM")
+        task.Subject = "Quote sent"
+        task.Save()
+        Assert.Equal("Quote sent", InFolder("FGLOBALTASKS0000000000000000000000000000", "TaskID", task.EntryID).Cast(Of Outlook.TaskItem)().Single().Subject)
+        Assert.Equal("Quote sent", InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", task.EntryID).Cast(Of Outlook.PostItem)().Single().Subject)
+        RunAwayTasks = 31
+        Try
+            task.Subject = "Quote accepted"
+            task.Save()
+            Assert.Equal("Quote sent", InFolder("FGLOBALTASKS0000000000000000000000000000", "TaskID", task.EntryID).Cast(Of Outlook.TaskItem)().Single().Subject)
+        Finally
+            RunAwayTasks = 0
+        End Try
+    End Sub
+
+    ' Job 8: a changed appointment for a contact gets an "Appointment" note and one copy in Global
+    ' Calendar that follows its changes.
+    <Fact>
+    Public Sub ChangedAppointmentIsSyncedToGlobalCalendar()
+        CrmDatabaseChosen()
+        Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment")
+        appt.Subject = "Demo"
+        appt.Start = #2030-03-01 10:00#
+        appt.End = #2030-03-01 11:00#
+        appt.UserProperties("ContactID").Value = "C-ANN"
+        appt.Save()
+        appt.UserProperties.Add("ApptID", Outlook.OlUserPropertyType.olText).Value = appt.EntryID
+        appt.Save()
+        Assert.Equal("Appointment", InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", appt.EntryID).Cast(Of Outlook.PostItem)().Single().UserProperties("Type").Value)
+        appt.Location = "Room 2"
+        appt.Save()
+        Dim copy = InFolder("FGLOBALCALENDAR0000000000000000000000000", "ApptID", appt.EntryID).Cast(Of Outlook.AppointmentItem)().Single()
+        Assert.Equal("Room 2", copy.Location)
+    End Sub
+
+    ' Job 9: with PDSContactSync on, a new account contact gets a copy in the personal Contacts.
+    <Fact>
+    Public Sub NewAccountContactIsCopiedToPersonalContacts()
+        CrmDatabaseChosen()
+        Options("PDSContactSync", "1", "SyncAllContacts", "1")
+        Try
+            AccountContact("Paul Personal", "paul@acme.example", "C-PAUL")
+            Dim copy = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Cast(Of Outlook.ContactItem)().Single(Function(c) c.FullName = "Paul Personal")
+            Assert.Equal("paul@acme.example", copy.Email1Address)
+            Assert.Single(CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Cast(Of Outlook.ContactItem)().Where(Function(c) c.FullName = "Paul Personal"))
+        Finally
+            Options("PDSContactSync", "0", "SyncAllContacts", "0")
+        End Try
+    End Sub
+
+    ' Job 10: with PDAContactSync on, a personal contact linked by CustomerID = ContactID passes
+    ' its newer fields to the account contact.
+    <Fact>
+    Public Sub ChangedPersonalContactUpdatesItsAccountContact()
+        CrmDatabaseChosen()
+        Dim account = AccountContact("Dora Dup", "dora@old.example", "C-DORA")
+        Options("PDAContactSync", "1")
+        Try
+            Dim personal As Outlook.ContactItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Add("IPM.Contact")
+            personal.FullName = "Dora Dup"
+            personal.CustomerID = "C-DORA"
+            personal.Email1Address = "dora@new.example"
+            personal.Save()
+            Assert.Equal("dora@new.example", CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Find("[ContactID] = 'C-DORA'").Email1Address)
+        Finally
+            Options("PDAContactSync", "0")
+        End Try
+    End Sub
+
+    ' Job 11: a new task opened in an inspector gets the CRM fields to fill in.
+    <Fact>
+    Public Sub NewTaskInspectorGetsTheCrmFields()
+        Dim task As Outlook.TaskItem = F.Host.Application.CreateItem(Outlook.OlItemType.olTaskItem)
+        task.Display()
+        Try
+            For Each name In {"ContactID", "AccountID", "Account Name", "TaskID", "Inquiry ID"}
+                Assert.NotNull(task.UserProperties.Find(name))
+            Next
+        Finally
+            CType(task.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+        End Try
+    End Sub
+
+    ' Job 12: switching the explorer to a contact folder shows the contact-folder group; back to
+    ' another folder hides it.
+    <Fact>
+    Public Sub FolderSwitchRefreshesTheContactFolderGroup()
+        Dim visible = Function() F.Host.Window.Controls.Find("ContactFolderGroup", True).Single().Visible
+        Dim explorer = F.Host.Application.ActiveExplorer()
+        explorer.CurrentFolder = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000")
+        Assert.True(visible())
+        explorer.CurrentFolder = CrmFolder("FACCNOTES0000000000000000000000000000000")
+        Assert.False(visible())
+    End Sub
+
+    ' Job 14: the five-minute pass resets the runaway counters and turns the user's open workflow
+    ' task in Global Tasks into a task in Tasks for its contact, then marks it complete.
+    <Fact>
+    Public Sub WorkflowPassCreatesTheTaskAWorkflowAsksFor()
+        CrmDatabaseChosen()
+        Options("UserName", "Sam Sales")
+        AccountContact("Wendy Work", "wendy@acme.example", "C-WENDY")
+        Dim workflow As Outlook.TaskItem = CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task")
+        workflow.Subject = "Follow up"
+        workflow.BillingInformation = "Task"
+        workflow.UserProperties.Add("Account Manager", Outlook.OlUserPropertyType.olText).Value = "Sam Sales"
+        workflow.UserProperties.Add("ContactID", Outlook.OlUserPropertyType.olText).Value = "C-WENDY"
+        workflow.Save()
+        RunAwayTasks = 31
+        Dim splash = F.Field("SplashScreen")
+        splash.GetType().GetMethod("CheckforEmailsToSendTimer_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(splash, {Nothing, EventArgs.Empty})
+        Assert.Equal(0, RunAwayTasks)
+        Assert.True(workflow.Complete)
+        Assert.Single(Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Outlook.TaskItem)().
+            Where(Function(t) t.Subject.StartsWith("Follow up Wendy Work - Acme")))
     End Sub
 End Class
