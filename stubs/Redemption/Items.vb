@@ -350,7 +350,14 @@ Namespace Redemption
         ' recipients and attachments over that one's
         Public Function CopyTo(DestObj As Object) As Object
             Dim dest = Unwrap(DestObj)
-            If TypeOf dest Is MAPIFolder Then Return Wrap(It.Copy().Move(CType(dest, MAPIFolder)))
+            If TypeOf dest Is MAPIFolder Then
+                ' MAPI copies straight into the folder: nothing is added to the source folder
+                Dim c = ItemBase.FromXml(It.ToXml(), CType(dest, MAPIFolder))
+                c.Props("EntryID") = MailStore.NewID()
+                c.Props("CreationTime") = Date.Now
+                c.Save()
+                Return Wrap(c)
+            End If
             Dim d = CType(dest, ItemBase)
             For Each kv In It.Props
                 If kv.Key <> "EntryID" Then d.SetProp(kv.Key, kv.Value)

@@ -133,12 +133,15 @@ Partial Public Class AddInTests
         Assert.Contains("East", sent.Body)
     End Sub
 
+    ' a task the user makes in its window (which the add-in gives the CRM fields) for a contact
     Private Function CrmTask(subject As String, contactId As String) As Outlook.TaskItem
-        Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add("IPM.Task")
+        Dim task As Outlook.TaskItem = F.Host.Application.CreateItem(Outlook.OlItemType.olTaskItem)
+        task.Display()
         task.Subject = subject
         task.UserProperties("ContactID").Value = contactId
         task.UserProperties("Contact Name").Value = "Tom Task"
         task.Save()
+        CType(task.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olSave)
         Return task
     End Function
 
