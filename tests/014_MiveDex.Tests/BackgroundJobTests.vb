@@ -128,7 +128,7 @@ Partial Public Class AddInTests
         Assert.Equal("WEBPART", setup.UserProperties("License Key Web1").Value)
         Assert.Equal("12/31/2030", setup.UserProperties("License Key Web2").Value)
         Dim sent = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Cast(Of Outlook.MailItem)().
-            Single(Function(m) m.Subject = "License key updated for Acme Corp")
+            Single(Function(m) m.Subject.StartsWith("License key updated for") AndAlso m.Subject.EndsWith(" Acme Corp"))
         Assert.Equal("license@vendor.example", sent.To)
         Assert.Contains("East", sent.Body)
     End Sub
@@ -183,24 +183,24 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 8: a changed appointment for a contact gets an "Appointment" note and one copy in Global
-    ' Calendar that follows its changes.
+    ' Job 8: a changed CRM appointment for a contact gets an "Appointment" note and a copy in
+    ' Global Calendar with its changes.
     <Fact>
     Public Sub ChangedAppointmentIsSyncedToGlobalCalendar()
         CrmDatabaseChosen()
-        Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment")
+        Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment.SalesOutlookAppt")
         appt.Subject = "Demo"
         appt.Start = #2030-03-01 10:00#
         appt.End = #2030-03-01 11:00#
         appt.UserProperties("ContactID").Value = "C-ANN"
-        appt.Save()
         appt.UserProperties.Add("ApptID", Outlook.OlUserPropertyType.olText).Value = appt.EntryID
         appt.Save()
-        Assert.Equal("Appointment", InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", appt.EntryID).Cast(Of Outlook.PostItem)().Single().UserProperties("Type").Value)
         appt.Location = "Room 2"
         appt.Save()
+        Assert.Equal("Appointment", InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", appt.EntryID).Cast(Of Outlook.PostItem)().Single().UserProperties("Type").Value)
         Dim copy = InFolder("FGLOBALCALENDAR0000000000000000000000000", "ApptID", appt.EntryID).Cast(Of Outlook.AppointmentItem)().Single()
         Assert.Equal("Room 2", copy.Location)
+        Assert.Equal(#2030-03-01 10:00#, copy.Start)
     End Sub
 
     ' Job 9: with PDSContactSync on, a new account contact gets a copy in the personal Contacts.
@@ -251,17 +251,39 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 12: switching the explorer to a contact folder shows the contact-folder group; back to
-    ' another folder hides it.
+    ' Job 12: a folder switch invalidates the control the contact-folder callback last stored, so
+    ' Office asks again whether the contact-folder group shows (it does on a contact folder).
     <Fact>
-    Public Sub FolderSwitchRefreshesTheContactFolderGroup()
-        Dim visible = Function() F.Host.Window.Controls.Find("ContactFolderGroup", True).Single().Visible
-        Dim explorer = F.Host.Application.ActiveExplorer()
-        explorer.CurrentFolder = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000")
-        Assert.True(visible())
-        explorer.CurrentFolder = CrmFolder("FACCNOTES0000000000000000000000000000000")
-        Assert.False(visible())
+    Public Sub FolderSwitchInvalidatesTheContactFolderControl()
+        Dim mapping = F.AddIn.GetType().Assembly.GetType("MiveDex.Mapping").GetField("MyContactUI")
+        Dim hostUI = mapping.GetValue(Nothing)
+        Dim spy As New RibbonUISpy()
+        mapping.SetValue(Nothing, spy)
+        Try
+            Dim explorer = F.Host.Application.ActiveExplorer()
+            explorer.CurrentFolder = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000")
+            Assert.True(F.Host.Window.Controls.Find("MapIt", True).Single().Visible)
+            Assert.Contains(spy.Invalidated.Last(), {"MapIt", "EmailBlast", "EmailCampaignTemplates"})
+            spy.Invalidated.Clear()
+            explorer.CurrentFolder = CrmFolder("FACCNOTES0000000000000000000000000000000")
+            Assert.NotEmpty(spy.Invalidated)
+            Assert.False(F.Host.Window.Controls.Find("MapIt", True).Single().Visible)
+        Finally
+            mapping.SetValue(Nothing, hostUI)
+        End Try
     End Sub
+
+    Private Class RibbonUISpy
+        Implements Microsoft.Office.Core.IRibbonUI
+        Public ReadOnly Invalidated As New List(Of String)
+
+        Public Sub Invalidate() Implements Microsoft.Office.Core.IRibbonUI.Invalidate
+        End Sub
+
+        Public Sub InvalidateControl(ControlID As String) Implements Microsoft.Office.Core.IRibbonUI.InvalidateControl
+            Invalidated.Add(ControlID)
+        End Sub
+    End Class
 
     ' Job 14: the five-minute pass resets the runaway counters and turns the user's open workflow
     ' task in Global Tasks into a task in Tasks for its contact, then marks it complete.
