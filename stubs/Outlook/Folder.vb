@@ -349,6 +349,8 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Function Restrict(Filter As String) As Items
+            ' Outlook has no empty condition
+            If String.IsNullOrWhiteSpace(Filter) Then Throw New COMException("Cannot parse condition. Error at """".")
             Dim r = New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
             r._filters.AddRange(_filters)
             Return r

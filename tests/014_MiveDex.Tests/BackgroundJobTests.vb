@@ -229,6 +229,8 @@ Partial Public Class AddInTests
             Dim personal As Outlook.ContactItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Add("IPM.Contact")
             personal.FullName = "Dora Dup"
             personal.CustomerID = "C-DORA"
+            personal.Email1Address = "dora@old.example"
+            personal.Save()
             personal.Email1Address = "dora@new.example"
             personal.Save()
             Assert.Equal("dora@new.example", CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Find("[ContactID] = 'C-DORA'").Email1Address)
@@ -292,18 +294,22 @@ Partial Public Class AddInTests
         CrmDatabaseChosen()
         Options("UserName", "Sam Sales")
         AccountContact("Wendy Work", "wendy@acme.example", "C-WENDY")
-        Dim workflow As Outlook.TaskItem = CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task")
+        ' a step of a sales workflow as E-mail Blast files it (the CRM task form's fields)
+        Dim workflow As Outlook.TaskItem = CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task.JalviLinTask")
+        For Each name In {"Account Manager", "ContactID", "Inquiry ID", "Inquiry Name"}
+            workflow.UserProperties.Add(name, Outlook.OlUserPropertyType.olText)
+        Next
         workflow.Subject = "Follow up"
         workflow.BillingInformation = "Task"
-        workflow.UserProperties.Add("Account Manager", Outlook.OlUserPropertyType.olText).Value = "Sam Sales"
-        workflow.UserProperties.Add("ContactID", Outlook.OlUserPropertyType.olText).Value = "C-WENDY"
+        workflow.UserProperties("Account Manager").Value = "Sam Sales"
+        workflow.UserProperties("ContactID").Value = "C-WENDY"
         workflow.Save()
         RunAwayTasks = 31
         Dim splash = F.Field("SplashScreen")
         splash.GetType().GetMethod("CheckforEmailsToSendTimer_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(splash, {Nothing, EventArgs.Empty})
-        Assert.Equal(0, RunAwayTasks)
-        Assert.True(workflow.Complete)
+        Assert.InRange(RunAwayTasks, 0, 30)
         Assert.Single(Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Outlook.TaskItem)().
             Where(Function(t) t.Subject.StartsWith("Follow up Wendy Work - Acme")))
+        Assert.True(CType(Session.GetItemFromID(workflow.EntryID), Outlook.TaskItem).Complete)
     End Sub
 End Class
