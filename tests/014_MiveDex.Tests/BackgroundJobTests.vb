@@ -312,4 +312,54 @@ Partial Public Class AddInTests
             Where(Function(t) t.Subject.StartsWith("Follow up Wendy Work - Acme")))
         Assert.True(CType(Session.GetItemFromID(workflow.EntryID), Outlook.TaskItem).Complete)
     End Sub
+
+    ' Filing rules: mail already filed (a note with its EntryID in Email), private mail and mail
+    ' from a contact marked "Do Not Autofile" get no note when read.
+    <Fact>
+    Public Sub ReadMailIsNotFiledWhenFiledBeforePrivateOrFromADoNotAutofileContact()
+        CrmDatabaseChosen()
+        Options("AutoFileEmails", "1")
+        AccountContact("Fred Filed", "fred@acme.example", "C-FRED")
+        Dim family = AccountContact("Kim Kin", "kim@home.example", "C-KIM")
+        family.UserProperties.Add("Do Not Autofile", Outlook.OlUserPropertyType.olYesNo).Value = True
+        family.Save()
+        Dim filed = InboxMail("Invoice", "fred@acme.example", "Attached.")
+        Dim earlier As Outlook.PostItem = CrmFolder("FACCEMAIL0000000000000000000000000000000").Items.Add("IPM.Post.Note")
+        earlier.UserProperties("NoteID").Value = filed.EntryID
+        earlier.Save()
+        Dim personal = InboxMail("Dinner", "fred@acme.example", "Friday?")
+        personal.Sensitivity = Outlook.OlSensitivity.olPersonal
+        personal.Save()
+        Dim kin = InboxMail("Hi", "kim@home.example", "Hello.")
+        For Each mail In {filed, personal, kin}
+            mail.UnRead = False
+            mail.Save()
+        Next
+        Assert.Single(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", filed.EntryID))
+        Assert.Empty(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", personal.EntryID))
+        Assert.Empty(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", kin.EntryID))
+    End Sub
+
+    ' Contact sync rule: an account contact whose personal twin already exists (same first and
+    ' last name) is linked to it, not copied again.
+    <Fact>
+    Public Sub NewAccountContactWithAPersonalTwinIsNotCopiedAgain()
+        CrmDatabaseChosen()
+        Dim contacts = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+        Dim twin As Outlook.ContactItem = contacts.Items.Add("IPM.Contact")
+        twin.FirstName = "Nina"
+        twin.LastName = "Name"
+        twin.Save()
+        Options("PDSContactSync", "1", "SyncAllContacts", "1")
+        Try
+            Dim c As Outlook.ContactItem = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
+            c.FirstName = "Nina"
+            c.LastName = "Name"
+            c.UserProperties("ContactID").Value = "C-NINA"
+            c.Save()
+            Assert.Single(contacts.Items.Cast(Of Outlook.ContactItem)().Where(Function(x) x.FirstName = "Nina" AndAlso x.LastName = "Name"))
+        Finally
+            Options("PDSContactSync", "0", "SyncAllContacts", "0")
+        End Try
+    End Sub
 End Class
