@@ -47,7 +47,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 ' Only saved tasks with fewer than two user properties reach this point. The
                 ' shared copy is found by its TaskID matching this task's EntryID, so the shared
                 ' entry must store the EntryID of the local task.
-                Dim taskitem As Object = Hostfolder.Folders("Global Tasks").Items.Find("[TaskID] = '" & Inspector.CurrentItem.entryid & "'")
+                Dim taskitem As Object = Hostfolder.Parent.Folders("Global Tasks").Items.Find("[TaskID] = '" & Inspector.CurrentItem.entryid & "'")
                 ' Find returns Nothing when no shared entry matches, and the task is then left
                 ' unchanged.
                 If TypeName(taskitem) <> "Nothing" Then

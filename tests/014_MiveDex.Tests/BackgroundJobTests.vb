@@ -239,15 +239,31 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 11: a new task opened in an inspector gets the CRM fields to fill in.
+    ' Job 11: a saved task without the CRM fields (made elsewhere, e.g. on a phone) opened in its
+    ' window gets them, with their values, from its Global Tasks entry (TaskID = its EntryID).
     <Fact>
-    Public Sub NewTaskInspectorGetsTheCrmFields()
-        Dim task As Outlook.TaskItem = F.Host.Application.CreateItem(Outlook.OlItemType.olTaskItem)
+    Public Sub OpenedTaskGetsItsCrmFieldsFromGlobalTasks()
+        Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add("IPM.Task")
+        task.Subject = "Synced from phone"
+        task.Save()
+        ' as it came in: none of the CRM task form's fields stored
+        While task.UserProperties.Count > 0
+            task.UserProperties.Remove(1)
+        End While
+        task.Save()
+        Dim entry As Outlook.TaskItem = CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task")
+        For Each name In {"TaskID", "ContactID", "Account Name"}
+            entry.UserProperties.Add(name, Outlook.OlUserPropertyType.olText)
+        Next
+        entry.UserProperties("TaskID").Value = task.EntryID
+        entry.UserProperties("ContactID").Value = "C-SYNC"
+        entry.UserProperties("Account Name").Value = "Acme"
+        entry.Save()
         task.Display()
         Try
-            For Each name In {"ContactID", "AccountID", "Account Name", "TaskID", "Inquiry ID"}
-                Assert.NotNull(task.UserProperties.Find(name))
-            Next
+            Assert.Equal("C-SYNC", task.UserProperties("ContactID").Value)
+            Assert.Equal("Acme", task.UserProperties("Account Name").Value)
+            Assert.Equal(task.EntryID, task.UserProperties("TaskID").Value)
         Finally
             CType(task.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
         End Try
