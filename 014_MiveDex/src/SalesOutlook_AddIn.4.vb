@@ -61,8 +61,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         Dim CompanionAddInKey As Microsoft.Win32.RegistryKey
         ' CreateSubKey opens the key, or creates it when it is absent, so GetValue always has a
         ' key to read.
-        CompanionAddInKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Dim strContactSync As String = Convert.ToString(CompanionAddInKey.GetValue("PDSContactSync"))
+        CompanionAddInKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+        Dim strContactSync As String = Convert.ToString(CompanionAddInKey.GetValue("PDAContactSync"))
         ' A missing value converts to an empty string, so sync runs only when the value is exactly
         ' "1".
         If Not strContactSync = "1" Then
@@ -203,9 +203,9 @@ LABELMyMethodExitPoint:
 
 
             Dim CompanionAddInKey As Microsoft.Win32.RegistryKey
-            CompanionAddInKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-            ' This direction is switched on by the PDAContactSync value, not the PDSContactSync
-            ' value used for new account contacts.
+            CompanionAddInKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+            ' The settings window's contact sync box (PDAContactSync) switches this direction on
+            ' as well as the one for new account contacts.
             Dim strContactSync As String = Convert.ToString(CompanionAddInKey.GetValue("PDAContactSync"))
             If Not strContactSync = "1" Then
                 Exit Sub
@@ -229,7 +229,7 @@ LABELMyMethodExitPoint:
             End If
 
             Dim strAccountProfileFolderID As String = Convert.ToString(CompanionAddInKey.GetValue("AccountProfileFolderID"))
-            Dim strSalesOutlookStoreID As String = Convert.ToString(CompanionAddInKey.GetValue("SalesOutlookStoreID"))
+            Dim strSalesOutlookStoreID As String = Convert.ToString(CompanionAddInKey.GetValue("JalviLinStoreID"))
 
 
             ' Account contacts live in the "Account Contacts" subfolder of the account profile

@@ -38,6 +38,14 @@ Partial Public Class AddInTests
         Next
     End Sub
 
+    ' the contact sync boxes of the settings window write under the JalviLin key only
+    Private Shared Sub ContactSync(ParamArray pairs As String())
+        For i = 0 To pairs.Length - 1 Step 2
+            AddInFixture.Key(OptionsSO).SetValue(pairs(i), "0")
+            AddInFixture.Key(OptionsJL).SetValue(pairs(i), pairs(i + 1))
+        Next
+    End Sub
+
     Private Shared Sub CrmDatabaseChosen()
         Options("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         AddInFixture.Key(OptionsJL).SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
@@ -203,28 +211,28 @@ Partial Public Class AddInTests
         Assert.Equal(#2030-03-01 10:00#, copy.Start)
     End Sub
 
-    ' Job 9: with PDSContactSync on, a new account contact gets a copy in the personal Contacts.
+    ' Job 9: with contact sync (PDAContactSync) on, a new account contact gets a copy in the personal Contacts.
     <Fact>
     Public Sub NewAccountContactIsCopiedToPersonalContacts()
         CrmDatabaseChosen()
-        Options("PDSContactSync", "1", "SyncAllContacts", "1")
+        ContactSync("PDAContactSync", "1", "SyncAllContacts", "1")
         Try
             AccountContact("Paul Personal", "paul@acme.example", "C-PAUL")
             Dim copy = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Cast(Of Outlook.ContactItem)().Single(Function(c) c.FullName = "Paul Personal")
             Assert.Equal("paul@acme.example", copy.Email1Address)
             Assert.Single(CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Cast(Of Outlook.ContactItem)().Where(Function(c) c.FullName = "Paul Personal"))
         Finally
-            Options("PDSContactSync", "0", "SyncAllContacts", "0")
+            ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
         End Try
     End Sub
 
-    ' Job 10: with PDAContactSync on, a personal contact linked by CustomerID = ContactID passes
+    ' Job 10: with contact sync on, a personal contact linked by CustomerID = ContactID passes
     ' its newer fields to the account contact.
     <Fact>
     Public Sub ChangedPersonalContactUpdatesItsAccountContact()
         CrmDatabaseChosen()
         Dim account = AccountContact("Dora Dup", "dora@old.example", "C-DORA")
-        Options("PDAContactSync", "1")
+        ContactSync("PDAContactSync", "1")
         Try
             Dim personal As Outlook.ContactItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Add("IPM.Contact")
             personal.FullName = "Dora Dup"
@@ -235,7 +243,7 @@ Partial Public Class AddInTests
             personal.Save()
             Assert.Equal("dora@new.example", CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Find("[ContactID] = 'C-DORA'").Email1Address)
         Finally
-            Options("PDAContactSync", "0")
+            ContactSync("PDAContactSync", "0")
         End Try
     End Sub
 
@@ -366,7 +374,7 @@ Partial Public Class AddInTests
         twin.FirstName = "Nina"
         twin.LastName = "Name"
         twin.Save()
-        Options("PDSContactSync", "1", "SyncAllContacts", "1")
+        ContactSync("PDAContactSync", "1", "SyncAllContacts", "1")
         Try
             Dim c As Outlook.ContactItem = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
             c.FirstName = "Nina"
@@ -375,7 +383,7 @@ Partial Public Class AddInTests
             c.Save()
             Assert.Single(contacts.Items.Cast(Of Outlook.ContactItem)().Where(Function(x) x.FirstName = "Nina" AndAlso x.LastName = "Name"))
         Finally
-            Options("PDSContactSync", "0", "SyncAllContacts", "0")
+            ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
         End Try
     End Sub
 End Class
