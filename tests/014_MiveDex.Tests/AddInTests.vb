@@ -45,8 +45,14 @@ Public Class AddInFixture
     End Function
 End Class
 
+' Globals holds one add-in per process: every test class of this part shares the one fixture.
+<CollectionDefinition("AddIn")>
+Public Class AddInCollection
+    Implements ICollectionFixture(Of AddInFixture)
+End Class
+
+<Collection("AddIn")>
 Public Class AddInTests
-    Implements IClassFixture(Of AddInFixture)
     Private ReadOnly F As AddInFixture
 
     Public Sub New(fixture As AddInFixture)
