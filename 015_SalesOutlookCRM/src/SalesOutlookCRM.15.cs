@@ -46,8 +46,8 @@ namespace SalesOutlookCRM
                             Outlook.PostItem xItemnew = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItemnew.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItemnew.UserProperties.Find("Team", Type.Missing).Value;
                             newActivity.UserProperties.Find("Alignment", Type.Missing).Value = xItemnew.UserProperties.Find("Alignment", Type.Missing).Value;
@@ -92,8 +92,8 @@ namespace SalesOutlookCRM
                             srid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                             Outlook.PostItem xItem = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItem.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItem.UserProperties.Find("Team", Type.Missing).Value;
@@ -175,8 +175,8 @@ namespace SalesOutlookCRM
                             Outlook.PostItem xItemnew = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItemnew.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItemnew.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItemnew.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItemnew.UserProperties.Find("Team", Type.Missing).Value;
                             newActivity.UserProperties.Find("Alignment", Type.Missing).Value = xItemnew.UserProperties.Find("Alignment", Type.Missing).Value;
@@ -215,8 +215,8 @@ namespace SalesOutlookCRM
                             srid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                             Outlook.PostItem xItem = olapp.Session.GetItemFromID(srid, storeID) as Outlook.PostItem;
                             newActivity.UserProperties.Find("Account Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Account Name", Type.Missing).Value;
-                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
+                            newActivity.UserProperties.Find("Contact Name", Type.Missing).Value = xItem.UserProperties.Find("Contact Name", Type.Missing).Value;
+                            newActivity.UserProperties.Find("ContactID", Type.Missing).Value = xItem.UserProperties.Find("ContactID", Type.Missing).Value;
                             newActivity.UserProperties.Find("AccountID", Type.Missing).Value = xItem.UserProperties.Find("AccountID", Type.Missing).Value;
                             newActivity.UserProperties.Find("Account Manager", Type.Missing).Value = xItem.UserProperties.Find("Account Manager", Type.Missing).Value;
                             newActivity.UserProperties.Find("Team", Type.Missing).Value = xItem.UserProperties.Find("Team", Type.Missing).Value;
@@ -295,8 +295,7 @@ namespace SalesOutlookCRM
                         Outlook.AppointmentItem Appt = olapp.Session.GetItemFromID(srid, Type.Missing) as Outlook.AppointmentItem;
                         // The wrapper is resolved at run time from its ProgID and called through
                         // dynamic, so there is no compile-time reference to it.
-                        Type typeSaleOutDotCom = Type.GetTypeFromProgID("SalesOutlookOMG.SafeAppointmentItem");
-                        dynamic safAppointmentItem = Activator.CreateInstance(typeSaleOutDotCom);
+                        dynamic safAppointmentItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
                         safAppointmentItem.Item = Appt;
                         safAppointmentItem.Display();
                         // Dropping the references lets the COM objects be released once they are

@@ -45,8 +45,7 @@ namespace SalesOutlookCRM
                         // The wrapper is bound late through its ProgID and used as dynamic, so
                         // only the registered COM class has to exist at run time, not a
                         // compile-time reference.
-                        Type oExcelApp = Type.GetTypeFromProgID("SalesOutlookOMG.SafeTaskItem");
-                        dynamic ExcelObject = Activator.CreateInstance(oExcelApp);
+                        dynamic ExcelObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
                         ExcelObject.Item = calitem;
                         ExcelObject.Display();
 
@@ -510,7 +509,7 @@ namespace SalesOutlookCRM
             Microsoft.Win32.RegistryKey keys = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
             // Defaults to "30" when the value is missing. An unknown value matches no case and
             // leaves RecentItems.Text unchanged.
-            string DashboardDefault = System.Convert.ToString(keys.GetValue("DashboardDefault", "30"));
+            string DashboardDefault = System.Convert.ToString(keys.GetValue("DashBoardDefault", "30"));
 
             try
             {

@@ -71,7 +71,7 @@ namespace SalesOutlookCRM
                     rs.MoveFirst();
                     DataTable dt = new DataTable("Documents");
                     OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                    dbAdapter.Fill(dt, rs);
+                    RecordsetFill(dt, rs);
 
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
                     // Any stored value other than "Light" gives the dark colours. A missing value
@@ -232,7 +232,7 @@ namespace SalesOutlookCRM
                         rs.MoveFirst();
                         DataTable dt = new DataTable("Contacts");
                         OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                        dbAdapter.Fill(dt, rs);
+                        RecordsetFill(dt, rs);
 
                         masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
                         string vTheme = masterKey.GetValue("Theme", "Light").ToString();
@@ -337,7 +337,7 @@ namespace SalesOutlookCRM
                     myItems.Sort("[Modified]", false);
                     // The SELECT order fixes the indexes below: Type, Status, Subject, AssignedTo,
                     // Company, Contact, EntryID.
-                    string vSql = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Inquiry%20Type\" As Type, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/InquiryStatus\" As Status,Subject,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AssignedTo\" As AssignedTo,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact, EntryID, from Folder order by LastModificationTime desc";
+                    string vSql = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Inquiry%20Type\" As Type, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/InquiryStatus\" As Status,Subject,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AssignedTo\" As AssignedTo,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact, EntryID from Folder order by LastModificationTime desc";
 
                     ADODB.Recordset rs = new ADODB.Recordset();
                     rs = MyTable.GetRecords(myItems, vSql);
@@ -367,7 +367,7 @@ namespace SalesOutlookCRM
                         CustomerServiceGrid.RowHeadersVisible = false;
                         DataTable dt = new DataTable("CustomerService");
                         OleDbDataAdapter dbAdapter = new OleDbDataAdapter();
-                        dbAdapter.Fill(dt, rs);
+                        RecordsetFill(dt, rs);
                         CustomerServiceGrid.DataSource = dt;
                         this.CustomerServiceGrid.Columns[0].HeaderText = "Type";
                         this.CustomerServiceGrid.Columns[0].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;

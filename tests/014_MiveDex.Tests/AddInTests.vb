@@ -45,13 +45,13 @@ Public Class AddInFixture
     End Function
 End Class
 
-' one add-in per process (its Globals are set once): every test class of the add-in shares it
-<CollectionDefinition("MiveDex add-in")>
+' Globals holds one add-in per process: every test class of this part shares the one fixture.
+<CollectionDefinition("AddIn")>
 Public Class AddInCollection
     Implements ICollectionFixture(Of AddInFixture)
 End Class
 
-<Collection("MiveDex add-in")>
+<Collection("AddIn")>
 Public Class AddInTests
     Private ReadOnly F As AddInFixture
 

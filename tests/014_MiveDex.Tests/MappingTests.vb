@@ -7,7 +7,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 ' The reports database and the INI caches (Mapping.map with the cache, from the settings window's
 ' Save) on the starter mailbox with an opportunity, a drop-down record, a System
 ' Folder record, the setup post and the database attachment.
-<Collection("MiveDex add-in")>
+<Collection("AddIn")>
 Public Class MappingTests
     Private ReadOnly F As AddInFixture
 

@@ -5,7 +5,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ' The settings window (SalesOutlookFolderSettings, with the code it had under its older name) as
 ' the ribbon's AccountProfilesSelect opens it, on the starter mailbox.
-<Collection("MiveDex add-in")>
+<Collection("AddIn")>
 Public Class SettingsWindowTests
     Private ReadOnly F As AddInFixture
     Private Const OptionsSO = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook"
