@@ -6,7 +6,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ' The reports database and the INI caches (Mapping.map with the cache, from the settings window's
 ' Save) on the starter mailbox with an opportunity, a drop-down record, a System
-' Folder record, the setup post and the database attachment.
+' Folder record and the database attachment (and the setup post while the cache is made).
 <Collection("AddIn")>
 Public Class MappingTests
     Private ReadOnly F As AddInFixture
@@ -78,10 +78,6 @@ Public Class MappingTests
         system.UserProperties.Add("RecordType", Outlook.OlUserPropertyType.olText).Value = "Folder Default"
         system.UserProperties.Add("Folder Name", Outlook.OlUserPropertyType.olText).Value = "Account Profiles"
         system.Save()
-        Dim setup = root.Items.Add("IPM.Post.SalesOutlookSetup")
-        setup.Subject = "Setup"
-        setup.UserProperties.Add("Account Name", Outlook.OlUserPropertyType.olText).Value = "Acme Inc"
-        setup.Save()
         Dim options = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         options.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         options.SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
@@ -99,9 +95,15 @@ Public Class MappingTests
     <Fact>
     Public Sub MapBuildsTheReportsDatabaseAndTheCaches()
         Mailbox(F)
+        Dim root As Outlook.MAPIFolder = F.Host.Application.Session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000").Parent
+        Dim setupPost As Outlook.PostItem = root.Items.Add("IPM.Post.SalesOutlookSetup")
+        setupPost.Subject = "Setup"
+        setupPost.UserProperties.Add("Account Name", Outlook.OlUserPropertyType.olText).Value = "Acme Inc"
+        setupPost.Save()
         Dim window = Settings()
         Dim boxes = Answering(Sub() Click(window, "MapButton"), "OK")
         window.Close()
+        setupPost.Delete()
         Assert.Contains("JalviLin", boxes)
         Assert.Equal(5000.0, CDbl(Query("SELECT TotalPurchase FROM Opportunities WHERE [Opportunity Name] = 'Acme renewal'")))
         Assert.StartsWith("Outlook 9.0;MAPILEVEL=", CStr(Query("SELECT Connect FROM MSysLinks WHERE Name = 'Opportunities'")))

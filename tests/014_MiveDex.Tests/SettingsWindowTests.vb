@@ -19,6 +19,13 @@ Public Class SettingsWindowTests
         Return CType(window.Controls.Find(name, True).Single(), T)
     End Function
 
+    ' A value set under both spellings of its key's path (in Mono's registry a key opened through
+    ' My.Computer.Registry's spelling keeps its own copy of the values within a process).
+    Private Shared Sub SetBoth(key As String, name As String, value As String)
+        AddInFixture.Key(key).SetValue(name, value)
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\" & key, name, value)
+    End Sub
+
     Private Shared Function Value(key As String, name As String) As String
         Return Convert.ToString(AddInFixture.Key(key).GetValue(name, ""))
     End Function
@@ -109,7 +116,7 @@ Public Class SettingsWindowTests
     ' CustomerID; contact sync is switched on.
     <Fact>
     Public Sub CopyContactsCopiesAccountContactsToPersonalContacts()
-        AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("DefaultContactsEntryID", "")
+        SetBoth("SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", "")
         AddInFixture.Key(OptionsJL).SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         AddInFixture.Key(OptionsJL).SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
         Dim contact As Outlook.ContactItem = F.Host.Application.Session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
@@ -172,7 +179,8 @@ Public Class SettingsWindowTests
             Assert.Equal("FSYSTEMFOLDER000000000000000000000000000", Value(OptionsSO, "SystemFolderID"))
             Assert.EndsWith("System Folder", Ctl(Of TextBox)(window, "SystemFolder").Text)
         Finally
-            AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("DefaultContactsEntryID", "")
+            SetBoth("SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", "")
+            SetBoth("SOFTWARE\\SalesOutlook", "DefaultContactsStoreID", "")
             window.Close()
         End Try
     End Sub
