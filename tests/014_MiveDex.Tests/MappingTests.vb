@@ -113,6 +113,7 @@ Public Class MappingTests
         Dim cache = Path.Combine(F.Dir, "appdata/SalesOutlook")
         Assert.Contains("Phone Call=Phone Call", File.ReadAllText(Path.Combine(cache, "SOFolderDropDowns.ini")))
         Assert.Contains("[Accounts]", File.ReadAllText(Path.Combine(cache, "SOSystemFolder.ini")))
+        Assert.Contains("[Opportunities]", File.ReadAllText(Path.Combine(cache, "SalesOutlookViews.ini")))
         Dim setup = File.ReadAllText(Path.Combine(cache, "SOSetup.ini"))
         Assert.Contains("[SalesOutlookSetup Form]", setup)
         Assert.Contains("Account Name=Acme Inc", setup)
