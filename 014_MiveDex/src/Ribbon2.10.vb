@@ -61,7 +61,7 @@ Partial Public Class Ribbon2
         o = myFolder.folders("Drop Downs").Items.Restrict("[RecordType] = 'Web2Lead'")
         myFolder.sort("Subject")
 
-        If TypeName(o) = "Nothing" Then
+        If TypeName(o) = "Nothing" OrElse o.Count = 0 Then
             recordExists = False
         Else
             recordExists = True

@@ -18,7 +18,18 @@ Public Class AddInFixture
         Return Registry.CurrentUser.CreateSubKey(path)
     End Function
 
+    ' the add-in loads once per process (its Globals refuse a second one): every test class
+    ' that asks for this fixture gets the first one's host
+    Private Shared First As AddInFixture
+
     Public Sub New()
+        If First IsNot Nothing Then
+            Dir = First.Dir
+            Host = First.Host
+            AddIn = First.AddIn
+            Return
+        End If
+        First = Me
         For Each d In {"appdata/SalesOutlook", "appdata/JalviLin", "local/Microsoft/FORMS/sub"}
             Directory.CreateDirectory(Path.Combine(Dir, d))
         Next
