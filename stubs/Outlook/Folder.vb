@@ -80,7 +80,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -291,7 +291,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return Folder
             End Get
@@ -306,7 +306,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property IncludeRecurrences As Boolean
 
         <Dynamic>
-        Default Public ReadOnly Property Item(Index As Object) As Object
+        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)
@@ -339,7 +339,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
             _sortKey = ItemFilter.JetName([Property].Trim().Trim("["c, "]"c))
-            _sortDesc = CBool(Descending)
+            _sortDesc = Not TypeOf Descending Is System.Reflection.Missing AndAlso CBool(Descending)
             _viewVersion = -1
         End Sub
 
