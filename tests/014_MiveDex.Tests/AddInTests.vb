@@ -18,18 +18,7 @@ Public Class AddInFixture
         Return Registry.CurrentUser.CreateSubKey(path)
     End Function
 
-    ' the add-in loads once per process (its Globals refuse a second one): every test class
-    ' that asks for this fixture gets the first one's host
-    Private Shared First As AddInFixture
-
     Public Sub New()
-        If First IsNot Nothing Then
-            Dir = First.Dir
-            Host = First.Host
-            AddIn = First.AddIn
-            Return
-        End If
-        First = Me
         For Each d In {"appdata/SalesOutlook", "appdata/JalviLin", "local/Microsoft/FORMS/sub"}
             Directory.CreateDirectory(Path.Combine(Dir, d))
         Next
@@ -56,8 +45,14 @@ Public Class AddInFixture
     End Function
 End Class
 
+' Globals holds one add-in per process: every test class of this part shares the one fixture.
+<CollectionDefinition("AddIn")>
+Public Class AddInCollection
+    Implements ICollectionFixture(Of AddInFixture)
+End Class
+
+<Collection("AddIn")>
 Public Class AddInTests
-    Implements IClassFixture(Of AddInFixture)
     Private ReadOnly F As AddInFixture
 
     Public Sub New(fixture As AddInFixture)

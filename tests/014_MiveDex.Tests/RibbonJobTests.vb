@@ -128,12 +128,16 @@ Partial Public Class AddInTests
     End Sub
 
     ' Job 33: Refresh Cache writes the INI caches of the CRM setup, drop-downs and system folders
-    ' (on the settings tests' mailbox: setup post, drop-down, System Folder record).
+    ' (on the settings tests' mailbox, drop-down and System Folder record, and a setup post).
     <Fact>
     Public Sub CacheWritesTheIniCaches()
         Dim r As New Ribbon14(F)
         MappingTests.Mailbox(F)
+        Dim setup = CType(r.Profiles.Parent, Outlook.MAPIFolder).Items.Add("IPM.Post.SalesOutlookSetup")
+        setup.Subject = "Setup"
+        setup.Save()
         r.Click("Cache")
+        setup.Delete()
         For Each ini In {"SOSetup.ini", "SOFolderDropDowns.ini", "SOSystemFolder.ini"}
             Assert.True(File.Exists(Path.Combine(F.Dir, "appdata/SalesOutlook", ini)), ini)
         Next
