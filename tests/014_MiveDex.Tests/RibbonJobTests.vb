@@ -79,10 +79,6 @@ Partial Public Class AddInTests
             Return CType(form.Controls.Find("List1", True).Single(), ListBox).Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
         End Function
 
-        Friend Shared Sub Press(form As Form, button As String)
-            CType(form.Controls.Find(button, True).Single(), Button).PerformClick()
-        End Sub
-
         Friend Function Ribbon() As MiveDex.Ribbon2
             Return F.AddIn.GetType().GetField("MyRibbon").GetValue(F.AddIn)
         End Function
@@ -323,7 +319,7 @@ Partial Public Class AddInTests
             r.Click("ExcelDashBoard")
             Dim window = Application.OpenForms.OfType(Of MiveDex.frmSpreadsheet)().Last()
             Assert.Equal({"Sales Totals.xlsx"}, r.Reports(window))
-            r.Press(window, "LoadDocument")
+            MappingTests.Click(window, "LoadDocument")
             For i = 1 To 50
                 If File.Exists(log) Then Exit For
                 Threading.Thread.Sleep(100)
@@ -342,7 +338,7 @@ Partial Public Class AddInTests
         r.Click("PowerBI")
         Dim window = Application.OpenForms.OfType(Of MiveDex.frmPowerBI)().Last()
         Assert.Equal({"Pipeline.rdl"}, r.Reports(window))
-        r.Press(window, "LoadDocument")
+        MappingTests.Click(window, "LoadDocument")
         Assert.Equal("Pipeline.rdl", File.ReadAllText(Path.Combine(F.Dir, "appdata/SalesOutlook/Pipeline.rdl")))
     End Sub
 
@@ -357,7 +353,7 @@ Partial Public Class AddInTests
         Dim grid = CType(window.Controls.Find("lstItem", True).Single(), DataGridView)
         Assert.Equal("Accounts.RPT", grid.Rows(0).Cells(0).Value)
         grid.Rows(0).Selected = True
-        r.Press(window, "RUNREPORT")
+        MappingTests.Click(window, "RUNREPORT")
         window.Close()
         Dim viewer = Application.OpenForms.OfType(Of MiveDex.frmDispRpt11)().Last()
         viewer.Close()
