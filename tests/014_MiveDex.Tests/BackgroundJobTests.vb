@@ -175,6 +175,7 @@ Partial Public Class AddInTests
     ' past the runaway limit a change is left alone until the five-minute pass resets the counter.
     <Fact>
     Public Sub ChangedTaskIsSyncedUntilTheRunawayGuardStops()
+        RunAwayTasks = 0 ' the count the five-minute pass starts from: other tests' task changes add to it
         CrmDatabaseChosen()
         Dim task = CrmTask("Quote", "C-TOM")
         task.Subject = "Quote sent"
