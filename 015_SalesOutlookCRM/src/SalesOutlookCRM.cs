@@ -50,7 +50,7 @@ namespace SalesOutlookCRM
                       + " >= '" + _expiryDate + "' AND "
                       + "\""
                       + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Team"
-                    + "\"" + " Like '%" + WhoAmI + "%'";
+                    + "\"" + " Like '%" + WhoAmI.Replace("'", "''") + "%'";
 
             massterkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
             // The default range code is 30. A missing registry value reads as "30" and an empty
