@@ -100,7 +100,7 @@ Partial Public Class SalesOutlookFolderSettings
         GetFolderParentold = strTemp
     End Function
 
-#If False Then ' Access reports (dead: no control calls them; they need Access members the stand-in lacks), out of the build
+#If False Then ' Access reports (dead: no control calls them; they need Access members real Access lacks), out of the build
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim oApp As Microsoft.Office.Interop.Access.Application
         oApp = New Microsoft.Office.Interop.Access.Application

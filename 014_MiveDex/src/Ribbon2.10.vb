@@ -17,8 +17,6 @@ Partial Public Class Ribbon2
         Dim oldId As Object, myFolder As Object, o As Object, evtItem As Object
         Dim recordExists As Boolean, done As Boolean
         Dim evtBody As String, lstring As String
-        ' In VB.NET the As clause applies to every name in the list, so these positions are held
-        ' as String and converted back to numbers under Option Strict Off.
         Dim leadSourceHolder, leadSourceEnd As Integer
         Dim fieldHolder1, fieldHolder2, fieldHolder3, fieldHolder4, fieldHolder5, fieldHolder6, fieldHolder7, fieldHolder8, fieldHolder9, fieldHolder10, fieldHolder11, fieldHolder12, fieldHolder13, fieldHolder14, fieldHolder15 As Integer
         Dim endHolder1, endHolder2, endHolder3, endHolder4, endHolder5, endHolder6, endHolder7, endHolder8, endHolder9, endHolder10, endHolder11, endHolder12, endHolder13, endHolder14, endHolder15 As Integer

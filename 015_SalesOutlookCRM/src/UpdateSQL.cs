@@ -289,8 +289,8 @@ namespace SalesOutlookCRM
                         break;
                     
                 }
-                // Only the startup flag lives under the Outlook options key. It is opened writable
-                // here, after the dashboard default has been written.
+                // Only the startup flag lives under the JalviLin options key, where 014's launcher
+                // reads it. It is opened writable here, after the dashboard default has been written.
                 rk = RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.CurrentUser, Microsoft.Win32.RegistryView.Registry32).CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\JalviLin");
                 // The flag is saved as "1" or "0", the two strings the constructor tests for.
                 if (LoadCheckbox.Checked == true)

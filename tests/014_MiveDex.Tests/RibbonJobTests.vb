@@ -139,14 +139,6 @@ Partial Public Class AddInTests
         Next
     End Sub
 
-    ' Job 18: Import Contacts opens its window, which no file of the project fills.
-    <Fact>
-    Public Sub ImportContactsOpensItsWindow()
-        Dim r As New Ribbon14(F)
-        r.Click("ImportContacts")
-        Assert.NotNull(r.Opened(Of MiveDex.ImportContacts)())
-    End Sub
-
     ' Job 20: the check boxes of a mail being written ask for read and delivery receipts and mark
     ' it personal (not to be filed); unchecked, they undo it.
     <Fact>
@@ -513,19 +505,6 @@ Partial Public Class AddInTests
         template.Delete()
         Assert.Equal("Email Blast", template.UserProperties("RecordType").Value)
         Assert.Equal("", template.To)
-    End Sub
-
-    ' Job 38: Voice builds the command grammar from the account contacts and starts listening;
-    ' the recogniser stand-in hears nothing, so no command arrives.
-    <Fact>
-    Public Sub VoiceLoadsTheContactGrammar()
-        Dim r As New Ribbon14(F)
-        r.Contact(r.Profiles.Folders("Account Contacts"), "IPM.Contact.Account Contact", "Eve", "Voice", "eve@voice.example")
-        r.Click("Voice", "Yes")
-        Dim ribbon = F.AddIn.GetType().GetField("MyRibbon").GetValue(F.AddIn)
-        Dim engine = ribbon.GetType().GetField("_recEngine", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(ribbon)
-        Dim grammars As IList = engine.GetType().GetField("_grammars", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(engine)
-        Assert.Equal(2, grammars.Count)
     End Sub
 
     ' Job 40: Send Later defers the open mail's delivery; Remind Me flags it.

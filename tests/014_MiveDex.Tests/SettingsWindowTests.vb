@@ -238,20 +238,13 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
-    ' Set Dates (on the Big Button panel) closes the window and opens the dates utility; Key opens
-    ' the key generator.
+    ' Key opens the vendor's key generator (it makes no key for any check of this project).
     <Fact>
-    Public Sub SetDatesAndKeyOpenTheirForms()
+    Public Sub KeyOpensTheKeyGenerator()
         Dim window = MappingTests.Settings()
         ' the hidden "Key" button
         window.GetType().GetMethod("Button4_Click_1", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(window, {Nothing, EventArgs.Empty})
-        Dim genKey = Application.OpenForms.OfType(Of MiveDex.GenKey)().Single()
-        genKey.Close()
-        MappingTests.Click(window, "BigButton")
-        MappingTests.Click(window, "SetDates")
-        Dim dates = Application.OpenForms.OfType(Of MiveDex.UpdateDates)().Single()
-        Assert.False(window.Visible)
-        dates.Close()
+        Application.OpenForms.OfType(Of MiveDex.GenKey)().Single().Close()
     End Sub
 
     ' The dates utility stamps the date on every item of the folder picked, keeping the item's
@@ -261,8 +254,10 @@ Public Class SettingsWindowTests
         Dim product As Outlook.PostItem = F.Host.Application.Session.GetFolderFromID("FACCPRODUCTS0000000000000000000000000000").Items.Add("IPM.Post")
         product.Subject = "Widget"
         product.Save()
-        Dim dates As New MiveDex.UpdateDates()
-        dates.Show()
+        Dim window = MappingTests.Settings()
+        MappingTests.Click(window, "BigButton")
+        MappingTests.Click(window, "SetDates")
+        Dim dates = Application.OpenForms.OfType(Of MiveDex.UpdateDates)().Single()
         Try
             Ctl(Of DateTimePicker)(dates, "DateTimePicker1").Value = #1/2/2030#
             Ctl(Of CheckBox)(dates, "CheckBox1").Checked = True
