@@ -21,13 +21,14 @@ Public Class Connection
         If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
         Dim file = DatabaseFile(Me.ConnectionString)
         If Not IO.File.Exists(file) Then Throw New COMException("Cannot open database """ & file & """.", &H80004005)
+        Jet.Register()
         Db = New SqliteConnection("Data Source=" & file)
         Db.Open()
     End Sub
 
     Public Function Execute(CommandText As String, <Out> Optional ByRef RecordsAffected As Object = Nothing, Optional Options As Integer = -1) As Recordset
         Dim rs As New Recordset
-        Using cmd As New SqliteCommand(CommandText, Db), reader = cmd.ExecuteReader()
+        Using cmd As New SqliteCommand(Jet.Sql(CommandText), Db), reader = cmd.ExecuteReader()
             If reader.FieldCount > 0 Then rs.Load(reader, Me, Nothing)
             RecordsAffected = reader.RecordsAffected
         End Using

@@ -43,7 +43,7 @@ Public Class Recordset
             tbl = sql.Trim("["c, "]"c)
             sql = "SELECT rowid, * FROM [" & tbl & "]"
         End If
-        Using cmd As New SqliteCommand(sql, c.Db), reader = cmd.ExecuteReader()
+        Using cmd As New SqliteCommand(Jet.Sql(sql), c.Db), reader = cmd.ExecuteReader()
             Load(reader, c, tbl)
         End Using
     End Sub

@@ -271,8 +271,10 @@ namespace SalesOutlookCRM.Tests
             Assert.True(File.Exists(saved));
         }
 
-        // the charts: each the rows of its settings' SQL in the reports database, with the
-        // settings' title and type
+        // the charts: the settings dialog's built-in SQL (Jet) over the reports database's
+        // Opportunities table as 014's mapping makes it (dates as text), with the settings' title
+        // and type: the user's sums by probability closing in 30 days, by quarter and status from
+        // 90 days back
         [Fact]
         public void ChartsShowTheirSettingsQuery()
         {
@@ -281,34 +283,40 @@ namespace SalesOutlookCRM.Tests
             File.WriteAllBytes(reports, new byte[0]);
             var db = new ADODB.Connection();
             db.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" + reports);
-            db.Execute("CREATE TABLE Opportunities (Probability INTEGER, TotalPurchase REAL, [Opportunity Status] TEXT)", out _);
-            db.Execute("INSERT INTO Opportunities VALUES (50, 1000, 'Open'), (50, 500, 'Open'), (90, 2000, 'Won')", out _);
+            db.Execute("CREATE TABLE Opportunities (EntryID TEXT, Subject TEXT, [Account Manager] TEXT, [Opportunity Status] TEXT, Probability REAL, TotalPurchase REAL, [Expected Close Date] TEXT)", out _);
+            var rows = new[] { ("Bob Smith", "Open", 50, 1000, 10), ("Bob Smith", "Open", 50, 500, 20), ("Bob Smith", "Won", 90, 2000, 5), ("Bob Smith", "Open", 90, 700, 45), ("Ann Lee", "Open", 50, 4000, 10), ("Bob Smith", "Lost", 10, 300, -100) };
+            foreach (var (manager, status, probability, total, days) in rows)
+            {
+                db.Execute($"INSERT INTO Opportunities VALUES ('', '', '{manager}', '{status}', {probability}, {total}, '{DateTime.Today.AddDays(days):yyyy-MM-dd HH:mm:ss}')", out _);
+            }
             db.Close();
             var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
             var names = new[] { "Chart1SQL", "Chart2SQL", "Chart3SQL", "Chart1Title", "Chart1Type" };
             var before = names.Select(n => settings.GetValue(n)).ToArray();
-            settings.SetValue("Chart1SQL", "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities GROUP BY Probability");
-            settings.SetValue("Chart2SQL", "SELECT [Opportunity Status] AS ShowMonth, SUM(TotalPurchase) AS ShowTotal FROM Opportunities GROUP BY [Opportunity Status]");
-            settings.SetValue("Chart3SQL", "SELECT Probability, COUNT(*) AS Expr1001 FROM Opportunities GROUP BY Probability");
+            foreach (var n in names.Take(3).Where(n => settings.GetValue(n) != null)) settings.DeleteValue(n);
             settings.SetValue("Chart1Title", "Funnel");
             settings.SetValue("Chart1Type", "Candelstick");
             try
             {
+                var dialog = new UpdateSQL();
+                typeof(UpdateSQL).GetMethod("button1_Click", Any).Invoke(dialog, new object[] { dialog, EventArgs.Empty });
                 Call("LoadOppGraph");
             }
             finally
             {
                 for (int i = 0; i < names.Length; i++)
                 {
-                    if (before[i] == null) settings.DeleteValue(names[i]); else settings.SetValue(names[i], before[i]);
+                    if (before[i] == null) settings.DeleteValue(names[i], false); else settings.SetValue(names[i], before[i]);
                 }
             }
+            string[] Points(string chart) => Field<System.Windows.Forms.DataVisualization.Charting.Chart>(chart).Series[0].Points.Select(p => p.XValue + ":" + p.YValues[0]).OrderBy(p => p).ToArray();
             var chart1 = Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart1");
             Assert.Equal("Funnel", chart1.Titles[0].Text);
             Assert.Equal(System.Windows.Forms.DataVisualization.Charting.SeriesChartType.Candlestick, chart1.Series[0].ChartType);
-            Assert.Equal(new[] { 1500.0, 2000.0 }, chart1.Series[0].Points.Select(p => p.YValues[0]));
-            Assert.Equal(new[] { 1500.0, 2000.0 }, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart2").Series[0].Points.Select(p => p.YValues[0]));
-            Assert.Equal(new[] { 2.0, 1.0 }, Field<System.Windows.Forms.DataVisualization.Charting.Chart>("chart3").Series[0].Points.Select(p => p.YValues[0]));
+            Assert.Equal(new[] { "50:1500", "90:2000" }, Points("chart1"));
+            Assert.Equal(new[] { "50:1500", "90:2000" }, Points("chart3"));
+            var quarters = rows.Where(r => r.Item1 == "Bob Smith" && r.Item5 > -90).GroupBy(r => { var d = DateTime.Today.AddDays(r.Item5); return "Q" + (d.Month + 2) / 3 + "," + d.Year + " " + r.Item2; });
+            Assert.Equal(quarters.Select(g => g.Key + ":" + g.Sum(r => r.Item4)).OrderBy(p => p), Points("chart2"));
         }
 
         // a chart type chosen on the dashboard
