@@ -35,6 +35,7 @@ namespace SalesOutlookCRM
                 {
                     // Fill must run before DataBind so the chart binds to the rows just read.
                     // Binding first would show the previous contents of the table.
+                    LoadCharts();
                     dataTable1TableAdapter.Fill(this.dataSet11.DataTable1);
                     chart1.DataBind();
                 }
@@ -442,6 +443,12 @@ namespace SalesOutlookCRM
                     case "Range":
                         chart2.Series[0].ChartType = SeriesChartType.Range;
                         break;
+                    case "SplineRange":
+                        chart2.Series[0].ChartType = SeriesChartType.SplineRange;
+                        break;
+                    case "RangeBar":
+                        chart2.Series[0].ChartType = SeriesChartType.RangeBar;
+                        break;
                     case "RangeColumn":
                         chart2.Series[0].ChartType = SeriesChartType.RangeColumn;
                         break;
@@ -548,6 +555,12 @@ namespace SalesOutlookCRM
                         break;
                     case "Range":
                         chart3.Series[0].ChartType = SeriesChartType.Range;
+                        break;
+                    case "SplineRange":
+                        chart3.Series[0].ChartType = SeriesChartType.SplineRange;
+                        break;
+                    case "RangeBar":
+                        chart3.Series[0].ChartType = SeriesChartType.RangeBar;
                         break;
                     case "RangeColumn":
                         chart3.Series[0].ChartType = SeriesChartType.RangeColumn;

@@ -5,5 +5,6 @@ Namespace MetroFramework.Forms
 
         Public Property Style As MetroColorStyle
         Public Property Theme As MetroThemeStyle
+        Public Property StyleManager As Components.MetroStyleManager
     End Class
 End Namespace

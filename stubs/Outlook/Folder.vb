@@ -35,16 +35,33 @@ Namespace Microsoft.Office.Interop.Outlook
             EntryID = id
         End Sub
 
+        ' Outlook raises item events from its message loop: an event of a kind this folder's
+        ' handlers are still running for (a handler saving or copying an item into its own folder)
+        ' waits until they return
+        Private ReadOnly _pending As New Dictionary(Of String, Queue(Of ItemBase))
+
         Friend Sub Raise(kind As String, item As ItemBase)
+            If _pending.ContainsKey(kind) Then
+                _pending(kind).Enqueue(item)
+                Return
+            End If
+            _pending(kind) = New Queue(Of ItemBase)({item})
             Try
-                Select Case kind
-                    Case "add" : OnItemAdd?.Invoke(item)
-                    Case "change" : OnItemChange?.Invoke(item)
-                    Case Else : OnItemRemove?.Invoke()
-                End Select
-            Catch ex As Exception
-                ' Outlook does not pass an add-in's handler errors back to the code that saved
-                Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
+                While _pending(kind).Count > 0
+                    item = _pending(kind).Dequeue()
+                    Try
+                        Select Case kind
+                            Case "add" : OnItemAdd?.Invoke(item)
+                            Case "change" : OnItemChange?.Invoke(item)
+                            Case Else : OnItemRemove?.Invoke()
+                        End Select
+                    Catch ex As Exception
+                        ' Outlook does not pass an add-in's handler errors back to the code that saved
+                        Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
+                    End Try
+                End While
+            Finally
+                _pending.Remove(kind)
             End Try
         End Sub
 
@@ -80,7 +97,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 If ParentFolder Is Nothing Then Return Session
                 Return ParentFolder
@@ -291,7 +308,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return Folder
             End Get
@@ -306,7 +323,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property IncludeRecurrences As Boolean
 
         <Dynamic>
-        Default Public ReadOnly Property Item(Index As Object) As Object
+        Default Public ReadOnly Property Item(Index As Object) As <Dynamic> Object
             Get
                 If TypeOf Index Is String Then Return View.Find(Function(i) String.Equals(i.Subject, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 Return View(CInt(Index) - 1)
@@ -332,6 +349,8 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
 
         Public Function Restrict(Filter As String) As Items
+            ' Outlook has no empty condition
+            If String.IsNullOrWhiteSpace(Filter) Then Throw New COMException("Cannot parse condition. Error at """".")
             Dim r = New Items(Folder, New ItemFilter(Filter)) With {._sortKey = _sortKey, ._sortDesc = _sortDesc}
             r._filters.AddRange(_filters)
             Return r
@@ -339,7 +358,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Sub Sort([Property] As String, Optional Descending As Object = False)
             _sortKey = ItemFilter.JetName([Property].Trim().Trim("["c, "]"c))
-            _sortDesc = CBool(Descending)
+            _sortDesc = Not TypeOf Descending Is System.Reflection.Missing AndAlso CBool(Descending)
             _viewVersion = -1
         End Sub
 
