@@ -100,6 +100,7 @@ Namespace Microsoft.Office.Interop.Outlook
             For Each f In AllFolders()
                 For Each it In f.ItemList : mem(it.EntryID) = it : Next
             Next
+            MergeItems(doc.Root, Root, mem)
             MergeFolders(doc.Root, Root, mem)
             _stamp = st
             Version += 1
@@ -123,29 +124,34 @@ Namespace Microsoft.Office.Interop.Outlook
                 For Each ux In fx.Elements("field")
                     f.UserFields.Add(New UserDefinedProperty(f, CStr(ux.Attribute("n")), CType(CInt(ux.Attribute("t")), OlUserPropertyType)))
                 Next
-                Dim list As New List(Of ItemBase)
-                For Each ix In fx.Elements("item")
-                    Dim it As ItemBase = Nothing
-                    If mem.TryGetValue(If(ItemBase.IdOf(ix), ""), it) Then
-                        If it.Dirty Then
-                            If it.Folder Is f Then list.Add(it)
-                            Continue For
-                        End If
-                        it.ReadXml(ix)
-                        it.Folder = f
-                    Else
-                        it = ItemBase.FromXml(ix, f)
-                    End If
-                    list.Add(it)
-                Next
-                For Each it In f.ItemList
-                    If it.Dirty AndAlso Not list.Contains(it) AndAlso it.Folder Is f Then list.Add(it)
-                Next
-                f.ItemList.Clear()
-                f.ItemList.AddRange(list)
+                MergeItems(fx, f, mem)
                 MergeFolders(fx, f, mem)
             Next
             parent.SubFolders.RemoveAll(Function(s) Not seen.Contains(s.EntryID) AndAlso s.DefaultKind = 0)
+        End Sub
+
+        ' the folder's items as the file has them, keeping the ones with unsaved changes
+        Private Sub MergeItems(fx As XElement, f As Folder, mem As Dictionary(Of String, ItemBase))
+            Dim list As New List(Of ItemBase)
+            For Each ix In fx.Elements("item")
+                Dim it As ItemBase = Nothing
+                If mem.TryGetValue(If(ItemBase.IdOf(ix), ""), it) Then
+                    If it.Dirty Then
+                        If it.Folder Is f Then list.Add(it)
+                        Continue For
+                    End If
+                    it.ReadXml(ix)
+                    it.Folder = f
+                Else
+                    it = ItemBase.FromXml(ix, f)
+                End If
+                list.Add(it)
+            Next
+            For Each it In f.ItemList
+                If it.Dirty AndAlso Not list.Contains(it) AndAlso it.Folder Is f Then list.Add(it)
+            Next
+            f.ItemList.Clear()
+            f.ItemList.AddRange(list)
         End Sub
 
         ' takes in other processes' changes, makes one change here and writes the file
@@ -172,6 +178,7 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Private Sub WriteFolders(x As XElement, parent As Folder)
+            If parent Is Root Then WriteItems(x, Root)
             For Each f In parent.SubFolders
                 Dim fx = New XElement("folder", New XAttribute("id", f.EntryID), New XAttribute("name", f.Name), New XAttribute("class", f.DefaultMessageClassName))
                 If f.DefaultKind <> 0 Then fx.Add(New XAttribute("default", f.DefaultKind))
@@ -179,11 +186,15 @@ Namespace Microsoft.Office.Interop.Outlook
                 For Each u In f.UserFields
                     fx.Add(New XElement("field", New XAttribute("n", u.Name), New XAttribute("t", CInt(u.Type))))
                 Next
-                For Each it In f.ItemList
-                    If it.SavedXml IsNot Nothing Then fx.Add(New XElement(it.SavedXml))
-                Next
+                WriteItems(fx, f)
                 WriteFolders(fx, f)
                 x.Add(fx)
+            Next
+        End Sub
+
+        Private Shared Sub WriteItems(x As XElement, f As Folder)
+            For Each it In f.ItemList
+                If it.SavedXml IsNot Nothing Then x.Add(New XElement(it.SavedXml))
             Next
         End Sub
 
