@@ -181,12 +181,19 @@ Namespace Microsoft.Office.Interop.Outlook
     ' item's fields; named properties in the public strings set are its user properties
     Public Class PropertyAccessor
         Private ReadOnly _item As ItemBase
+        Private ReadOnly _entry As AddressEntry
 
         Friend Sub New(item As ItemBase)
             _item = item
         End Sub
 
+        ' a recipient's: its address entry's properties
+        Friend Sub New(entry As AddressEntry)
+            _entry = entry
+        End Sub
+
         Public Function GetProperty(SchemaName As String) As Object
+            If _entry IsNot Nothing Then Return _entry.GetProperty(SchemaName)
             Dim name = ItemFilter.DaslName(SchemaName)
             Dim v = _item.FieldValue(name, ItemFilter.IsNamed(SchemaName))
             If v Is Nothing Then Throw New COMException("The property """ & SchemaName & """ is unknown or cannot be found.")
@@ -383,9 +390,9 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property PropertyAccessor As AddressEntry
+        Public ReadOnly Property PropertyAccessor As PropertyAccessor
             Get
-                Return AddressEntry
+                Return New PropertyAccessor(AddressEntry)
             End Get
         End Property
 

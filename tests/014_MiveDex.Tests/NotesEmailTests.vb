@@ -1,0 +1,80 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Xunit
+Imports Outlook = Microsoft.Office.Interop.Outlook
+
+' Notes and e-mail (issue 23): Create Note, e-mail blast, sales workflow, workflow and flag
+' reminders, templates, view filters; each as the ribbon opens it, on the add-in in OfficeHost with
+' a small mailbox made here.
+Public Class NotesEmailTests
+    Implements IClassFixture(Of AddInFixture)
+    Private ReadOnly F As AddInFixture
+    Private ReadOnly Session As Outlook.NameSpace
+
+    Public Sub New(fixture As AddInFixture)
+        F = fixture
+        Session = F.Host.Application.Session
+    End Sub
+
+    Private Function Folder(id As String) As Outlook.MAPIFolder
+        Return Session.GetFolderFromID(id)
+    End Function
+
+    ' an Account Contact of account Acme
+    Private Function Contact(name As String, email As String) As Outlook.ContactItem
+        Dim c As Outlook.ContactItem = Folder("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
+        c.FullName = name
+        c.FirstName = name.Split(" "c)(0)
+        c.CompanyName = "Acme"
+        c.Email1Address = email
+        c.UserProperties("AccountID").Value = "A-1"
+        c.UserProperties("ContactID").Value = "C-" & name
+        c.UserProperties("Account Manager").Value = "Jo"
+        c.Save()
+        Return c
+    End Function
+
+    Private Shared Function Find(Of T As Control)(f As Form, name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    ' Job 13: Create Note for a sent mail selected in the explorer: the note lands in the Email
+    ' folder with the contact's ids and the mail attached; the mail is flagged as filed.
+    <Fact>
+    Public Sub CreateNoteFilesTheMailForItsContact()
+        Contact("Ann Lee", "ann@acme.example")
+        Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
+        mail.To = "ann@acme.example"
+        mail.Subject = "Quote 7"
+        mail.Body = "Price list attached."
+        mail.Send()
+        Dim sent = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
+        mail = sent.Items.Find("[Subject] = 'Quote 7'")
+        F.Host.Application.ActiveExplorer.CurrentFolder = sent
+        F.Host.Application.ActiveExplorer.ClearSelection()
+        F.Host.Application.ActiveExplorer.AddToSelection(mail)
+
+        Dim dialog As New MiveDex.dlgSend(True)
+        dialog.Show()
+        Dim grid = Find(Of DataGridView)(dialog, "lstItem")
+        Dim addresses = grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) r.Cells(0).Value IsNot Nothing).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
+        Assert.Contains("ann@acme.example", addresses)
+        Assert.Equal("E-mail (Sent)", Find(Of ComboBox)(dialog, "cbEmailType").Text)
+        grid.ClearSelection()
+        grid.Rows(addresses.IndexOf("ann@acme.example")).Selected = True
+        Find(Of Button)(dialog, "SelectButton").PerformClick()
+
+        Dim note As Outlook.PostItem = Folder("FACCEMAIL0000000000000000000000000000000").Items.Find("[Subject] = 'Quote 7'")
+        Assert.NotNull(note)
+        Assert.Equal("IPM.Post.Note", note.MessageClass)
+        Assert.Equal("C-Ann Lee", note.UserProperties("ContactID").Value)
+        Assert.Equal("A-1", note.UserProperties("AccountID").Value)
+        Assert.Equal("Ann Lee", note.UserProperties("Contact Name").Value)
+        Assert.Equal(mail.EntryID, note.UserProperties("NoteID").Value)
+        Assert.Equal("E-mail (Sent)", note.UserProperties("Type").Value)
+        Assert.Equal(1, note.Attachments.Count)
+        mail = Session.GetItemFromID(mail.EntryID)
+        Assert.Equal("SO Auto Filed", mail.BillingInformation)
+        Assert.Equal(Outlook.OlFlagStatus.olFlagComplete, mail.FlagStatus)
+    End Sub
+End Class
