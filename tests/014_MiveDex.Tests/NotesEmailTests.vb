@@ -14,7 +14,47 @@ Public Class NotesEmailTests
     Public Sub New(fixture As AddInFixture)
         F = fixture
         Session = F.Host.Application.Session
+        ' the CRM folder under the older product name, as the settings window's folder pick writes it
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
     End Sub
+
+    ' a Drop Downs record (a template or workflow step)
+    Private Function DropDown(recordType As String, subject As String, body As String, Optional group As String = "", Optional other As String = "") As Outlook.PostItem
+        Dim p As Outlook.PostItem = Folder("FACCDROPDOWNS000000000000000000000000000").Items.Add("IPM.Post")
+        p.Subject = subject
+        p.HTMLBody = body
+        p.UserProperties.Add("RecordType", Outlook.OlUserPropertyType.olText).Value = recordType
+        p.UserProperties.Add("Product Group", Outlook.OlUserPropertyType.olKeywords).Value = group
+        p.UserProperties.Add("Other", Outlook.OlUserPropertyType.olText).Value = other
+        p.Save()
+        Return p
+    End Function
+
+    ' runs act on a window of type T once it shows (from a timer of the modal loop it runs in)
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   Dim w = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                   If w Is Nothing Then Return
+                                   timer.Stop()
+                                   act(w)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Sub SelectInExplorer(folderId As String, ParamArray items As Object())
+        Dim explorer = F.Host.Application.ActiveExplorer
+        explorer.CurrentFolder = Folder(folderId)
+        explorer.ClearSelection()
+        For Each i In items
+            explorer.AddToSelection(i)
+        Next
+    End Sub
+
+    Private Function SentMail(subject As String) As Outlook.MailItem
+        Return Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Find("[Subject] = '" & subject & "'")
+    End Function
 
     Private Function Folder(id As String) As Outlook.MAPIFolder
         Return Session.GetFolderFromID(id)
@@ -76,5 +116,27 @@ Public Class NotesEmailTests
         mail = Session.GetItemFromID(mail.EntryID)
         Assert.Equal("SO Auto Filed", mail.BillingInformation)
         Assert.Equal(Outlook.OlFlagStatus.olFlagComplete, mail.FlagStatus)
+    End Sub
+
+    ' Job 14: E-mail Blast from the ribbon to two selected contacts: the template's placeholders
+    ' are filled per contact, each mail is sent and a history line heads the contact's notes.
+    <Fact>
+    Public Sub EmailBlastSendsTheTemplateToEachSelectedContact()
+        DropDown("Email Blast", "Spring Offer", "<p>Hello %FIRSTNAME% of %ACCOUNTNAME%</p>")
+        Dim bob = Contact("Bob Ray", "bob@acme.example")
+        Dim cy = Contact("Cy Dunn", "cy@acme.example")
+        bob.UserProperties("Account Name").Value = "Acme"
+        bob.Save()
+        SelectInExplorer("FACCACCOUNTCONTACTS000000000000000000000", bob, cy)
+        WhenShown(Of MiveDex.EmailBlast)(Sub(w)
+                                              Find(Of ComboBox)(w, "ComboBox1").SelectedItem = "Spring Offer"
+                                              Find(Of Button)(w, "CreateEmailBlast").PerformClick()
+                                          End Sub)
+        Dim boxes = MappingTests.Answering(Sub() F.Host.Click("EmailBlast"), "Yes", "OK")
+        Assert.Equal(2, boxes.Count)
+        Dim sent = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Cast(Of Object)().OfType(Of Outlook.MailItem)().Where(Function(m) m.Subject = "Spring Offer").ToList()
+        Assert.Equal({"bob@acme.example", "cy@acme.example"}, sent.Select(Function(m) m.To).OrderBy(Function(x) x).ToArray())
+        Assert.Contains("Hello Bob of Acme", sent.Single(Function(m) m.To = "bob@acme.example").HTMLBody)
+        Assert.Contains("Email Spring Offer Sent.", CType(Session.GetItemFromID(cy.EntryID), Outlook.ContactItem).Body)
     End Sub
 End Class
