@@ -1629,7 +1629,7 @@ Oops:
                 ' The receipt choices are not mail settings here. They are recorded on the task as
                 ' the text "True" in these two properties.
                 If ReadReceipt.Checked = True Then
-                    newTask.UserProperties("InquiryID").Value = "True"
+                    newTask.UserProperties("Inquiry ID").Value = "True"
                 End If
 
                 If DeliveryReceipt.Checked = True Then

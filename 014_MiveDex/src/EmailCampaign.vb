@@ -481,7 +481,7 @@ Error_Handler:
 
             objTaskContact = Nothing
         End If
-        If InStr(CObj(objThisContact).messsageclass, "IPM.Contact") > 0 Then
+        If InStr(CObj(objThisContact).MessageClass, "IPM.Contact") > 0 Then
             ' The new entry is put in front of the existing body, so the latest campaign is listed
             ' first.
             objThisContact.Body = Now & " Email Campaign '" & ComboBox1.SelectedItem & "' was scheduled. " & Now & newtemplatename & Chr(13) & objThisContact.Body
@@ -518,11 +518,11 @@ Error_Handler:
             op.Mileage = ComboBox1.Text
             ' Cells(3) is the Type column, holding the template's RecordType.
             op.BillingInformation = TemplatesView.Rows(i).Cells(3).Value
-            ' The checkbox choices are carried on the task in these fields. InquiryID marks a read
+            ' The checkbox choices are carried on the task in these fields. Inquiry ID marks a read
             ' receipt, Inquiry Name marks a delivery receipt, ReminderPlaySound marks opening for
             ' manual approval, and Mileage holds the campaign name.
             If ReadReceipt.Checked = True Then
-                op.UserProperties("InquiryID").Value = "True"
+                op.UserProperties("Inquiry ID").Value = "True"
 
             End If
 

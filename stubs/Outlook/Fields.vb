@@ -84,9 +84,12 @@ Namespace Microsoft.Office.Interop.Outlook
         <Dynamic>
         Public Property Value As Object
             Get
+                ' a keywords field reads as the array of its entries
+                If Type = OlUserPropertyType.olKeywords AndAlso CStr(Raw) <> "" Then Return CStr(Raw).Split({", "}, StringSplitOptions.None)
                 Return Raw
             End Get
             Set(v As Object)
+                If TypeOf v Is Array Then v = String.Join(", ", CType(v, Array).Cast(Of Object)())
                 Raw = Coerce(Type, v)
                 _item.Dirty = True
             End Set

@@ -111,7 +111,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Function FieldValue(name As String, Optional userFirst As Boolean = False) As Object
             If userFirst Then
                 Dim u = FindUser(name)
-                If u IsNot Nothing Then Return u.Value
+                If u IsNot Nothing Then Return u.Raw
             End If
             If name.Equals("Read", StringComparison.OrdinalIgnoreCase) Then Return Not UnRead
             If name.Equals("HasAttachment", StringComparison.OrdinalIgnoreCase) Then Return AttachmentList.Count > 0
@@ -130,7 +130,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return v
             End If
             Dim up = FindUser(name)
-            If up IsNot Nothing Then Return up.Value
+            If up IsNot Nothing Then Return up.Raw
             Return GetProp(name)
         End Function
 

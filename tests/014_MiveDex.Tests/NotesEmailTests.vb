@@ -139,4 +139,54 @@ Public Class NotesEmailTests
         Assert.Contains("Hello Bob of Acme", sent.Single(Function(m) m.To = "bob@acme.example").HTMLBody)
         Assert.Contains("Email Spring Offer Sent.", CType(Session.GetItemFromID(cy.EntryID), Outlook.ContactItem).Body)
     End Sub
+
+    ' the steps of a campaign in Global Tasks for a contact
+    Private Function Steps(contactId As String) As List(Of Outlook.TaskItem)
+        Return Folder("FGLOBALTASKS0000000000000000000000000000").Items.Cast(Of Object)().OfType(Of Outlook.TaskItem)().
+            Where(Function(t) CStr(t.UserProperties("ContactID").Value) = contactId).OrderBy(Function(t) t.DueDate).ToList()
+    End Function
+
+    ' Job 15, for selected contacts (E-mail Blast, Sales Workflow tab): one Global Tasks step per
+    ' campaign record, weekly apart, with its type and the read-receipt flag the readers look for.
+    <Fact>
+    Public Sub WorkflowForSelectedContactsSchedulesEachStep()
+        DropDown("Email Blast", "Welcome mail", "<p>Hi</p>", "Welcome", "1")
+        DropDown("Task", "Welcome call", "", "Welcome", "2")
+        Dim dee = Contact("Dee Fox", "dee@acme.example")
+        SelectInExplorer("FACCACCOUNTCONTACTS000000000000000000000", dee)
+        WhenShown(Of MiveDex.EmailBlast)(Sub(w)
+                                              Find(Of TabControl)(w, "TabControl1").SelectedIndex = 1
+                                              Find(Of ComboBox)(w, "ComboBox2").SelectedItem = "Welcome"
+                                              Find(Of CheckBox)(w, "ReadReceipt").Checked = True
+                                              Find(Of Button)(w, "Button3").PerformClick()
+                                          End Sub)
+        MappingTests.Answering(Sub() F.Host.Click("EmailBlast"), "OK")
+        Dim tasks = Steps("C-Dee Fox")
+        Assert.Equal({"Welcome mail", "Welcome call"}, tasks.Select(Function(t) t.Subject).ToArray())
+        Assert.Equal({"Email Blast", "Task"}, tasks.Select(Function(t) t.BillingInformation).ToArray())
+        Assert.Equal({Today.AddDays(7), Today.AddDays(14)}, tasks.Select(Function(t) t.DueDate.Date).ToArray())
+        Assert.All(tasks, Sub(t) Assert.Equal("True", t.UserProperties("Inquiry ID").Value))
+        Assert.All(tasks, Sub(t) Assert.Equal("Welcome", t.Mileage))
+        Assert.Equal("IPM.Task.JalviLinTask", tasks(0).MessageClass)
+    End Sub
+
+    ' Job 15, for the open contact (Sales Workflow): the steps, a history line on the contact and
+    ' the message that it is scheduled.
+    <Fact>
+    Public Sub WorkflowForTheOpenContactSchedulesAndNotesIt()
+        DropDown("Email Blast", "Autumn mail", "<p>Hi</p>", "Autumn", "1")
+        Dim eve = Contact("Eve Hart", "eve@acme.example")
+        eve.Display()
+        Try
+            Dim campaign As New MiveDex.EmailCampaign
+            campaign.Show()
+            Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"
+            Dim boxes = MappingTests.Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
+            Assert.Equal({"Autumn mail"}, Steps("C-Eve Hart").Select(Function(t) t.Subject).ToArray())
+            Assert.Contains("Email Campaign 'Autumn' was scheduled.", CType(Session.GetItemFromID(eve.EntryID), Outlook.ContactItem).Body)
+            Assert.Single(boxes)
+        Finally
+            CType(eve.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+        End Try
+    End Sub
 End Class
