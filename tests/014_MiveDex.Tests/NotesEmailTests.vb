@@ -189,4 +189,56 @@ Public Class NotesEmailTests
             CType(eve.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
         End Try
     End Sub
+
+    ' a module procedure of the add-in, as the ribbon's Reminders button runs it
+    Private Shared Sub RunMapping(name As String)
+        GetType(MiveDex.EmailBlast).Assembly.GetType("MiveDex.Mapping").GetMethod(name).Invoke(Nothing, Nothing)
+    End Sub
+
+    ' a workflow step of the user's in Global Tasks, due yesterday
+    Private Function DueStep(subject As String, type As String, contactId As String) As Outlook.TaskItem
+        Dim t As Outlook.TaskItem = Folder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task.JalviLinTask")
+        t.Subject = subject
+        t.BillingInformation = type
+        t.DueDate = Today.AddDays(-1)
+        t.UserProperties("ContactID").Value = contactId
+        t.UserProperties("Account Manager").Value = "Jo"
+        t.Save()
+        Return t
+    End Function
+
+    ' Jobs 16 and 17: due workflow steps: a Task step becomes the user's task (step done), an
+    ' e-mail step waits in the workflow window, whose Send Selected mails the template to the
+    ' contact and completes the step.
+    <Fact>
+    Public Sub DueWorkflowStepsMakeTasksAndSendFromTheWindow()
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("UserName", "Jo")
+        ' the Global Tasks copy of each saved task (the add-in's Tasks events) is another job
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("EnableGlobalTasks", "0")
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("EnableGlobalTasks", "0")
+        Try
+            DropDown("Email Blast", "Gus mail", "<p>Dear %FIRSTNAME%</p>")
+            Contact("Gus Lin", "gus@acme.example")
+            Dim mailStep = DueStep("Gus mail", "Email Blast", "C-Gus Lin")
+            Dim callStep = DueStep("Call Gus", "Task", "C-Gus Lin")
+            Dim boxes = MappingTests.Answering(Sub() RunMapping("CheckforSalesWorkflow"), "OK")
+            Assert.Equal("", String.Join("|", boxes))
+
+            Dim tasks = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Object)().OfType(Of Outlook.TaskItem)()
+            Assert.Contains(tasks, Function(t) t.Subject.StartsWith("Call Gus Gus Lin - Acme") AndAlso CStr(t.UserProperties("ContactID").Value) = "C-Gus Lin")
+            Assert.True(CType(Session.GetItemFromID(callStep.EntryID), Outlook.TaskItem).Complete)
+            Dim window = Application.OpenForms.OfType(Of MiveDex.WorkFlowReminder)().Single(Function(w) w.Visible)
+            Dim grid = Find(Of DataGridView)(window, "ContactReminders")
+            Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "Gus mail")
+            grid.ClearSelection()
+            row.Selected = True
+            Find(Of Button)(window, "Run").PerformClick()
+            Assert.Contains("Dear Gus", SentMail("Gus mail").HTMLBody)
+            Assert.True(CType(Session.GetItemFromID(mailStep.EntryID), Outlook.TaskItem).Complete)
+            window.Close()
+        Finally
+            AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").DeleteValue("EnableGlobalTasks", False)
+            AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").DeleteValue("EnableGlobalTasks", False)
+        End Try
+    End Sub
 End Class
