@@ -190,6 +190,18 @@ Public Class NotesEmailTests
         End Try
     End Sub
 
+    ' runs a job with the Global Tasks copy of saved tasks (the add-in's Tasks events, another job)
+    ' switched off
+    Private Shared Sub WithoutGlobalTasks(job As Action)
+        Dim keys = {"SalesOutlook", "JalviLin"}.Select(Function(n) AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\" & n)).ToList()
+        keys.ForEach(Sub(k) k.SetValue("EnableGlobalTasks", "0"))
+        Try
+            job()
+        Finally
+            keys.ForEach(Sub(k) k.DeleteValue("EnableGlobalTasks", False))
+        End Try
+    End Sub
+
     ' a module procedure of the add-in, as the ribbon's Reminders button runs it
     Private Shared Sub RunMapping(name As String)
         GetType(MiveDex.EmailBlast).Assembly.GetType("MiveDex.Mapping").GetMethod(name).Invoke(Nothing, Nothing)
@@ -213,10 +225,7 @@ Public Class NotesEmailTests
     <Fact>
     Public Sub DueWorkflowStepsMakeTasksAndSendFromTheWindow()
         AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("UserName", "Jo")
-        ' the Global Tasks copy of each saved task (the add-in's Tasks events) is another job
-        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("EnableGlobalTasks", "0")
-        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("EnableGlobalTasks", "0")
-        Try
+        WithoutGlobalTasks(Sub()
             DropDown("Email Blast", "Gus mail", "<p>Dear %FIRSTNAME%</p>")
             Contact("Gus Lin", "gus@acme.example")
             Dim mailStep = DueStep("Gus mail", "Email Blast", "C-Gus Lin")
@@ -236,9 +245,36 @@ Public Class NotesEmailTests
             Assert.Contains("Dear Gus", SentMail("Gus mail").HTMLBody)
             Assert.True(CType(Session.GetItemFromID(mailStep.EntryID), Outlook.TaskItem).Complete)
             window.Close()
-        Finally
-            AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").DeleteValue("EnableGlobalTasks", False)
-            AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").DeleteValue("EnableGlobalTasks", False)
-        End Try
+        End Sub)
+    End Sub
+
+    ' Job 18: Reminders lists the flagged contacts that are due; Snooze moves a reminder on,
+    ' Dismiss puts it out of reach.
+    <Fact>
+    Public Sub FlagRemindersSnoozeAndDismiss()
+        Dim due = Today.AddDays(-1).AddHours(9)
+        Dim flagged = {Contact("Hal Ives", "hal@acme.example"), Contact("Ida Ng", "ida@acme.example")}
+        For Each c In flagged
+            c.PropertyAccessor.SetProperty("urn:schemas:httpmail:messageflag", "Call back")
+            c.ReminderSet = True
+            c.ReminderTime = due
+            c.Save()
+        Next
+        RunMapping("CheckReminders")
+        Dim window = Application.OpenForms.OfType(Of MiveDex.ContactReminder)().Single(Function(w) w.Visible)
+        Dim grid = Find(Of DataGridView)(window, "ContactReminders")
+        Dim pick = Sub(name As String)
+                       grid.ClearSelection()
+                       grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = name).Selected = True
+                   End Sub
+        Assert.Equal("Call back", CStr(grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "Hal Ives").Cells(4).Value))
+        pick("Hal Ives")
+        Find(Of ComboBox)(window, "SnoozeTime").Text = "1 week"
+        Find(Of Button)(window, "SnoozeButton").PerformClick()
+        pick("Ida Ng")
+        Find(Of Button)(window, "DismIssButton").PerformClick()
+        Assert.Equal(due.AddDays(7), CType(Session.GetItemFromID(flagged(0).EntryID), Outlook.ContactItem).ReminderTime)
+        Assert.Equal(#1/1/4501#, CType(Session.GetItemFromID(flagged(1).EntryID), Outlook.ContactItem).ReminderTime)
+        window.Close()
     End Sub
 End Class
