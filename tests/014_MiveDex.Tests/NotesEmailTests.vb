@@ -277,4 +277,28 @@ Public Class NotesEmailTests
         Assert.Equal(#1/1/4501#, CType(Session.GetItemFromID(flagged(1).EntryID), Outlook.ContactItem).ReminderTime)
         window.Close()
     End Sub
+
+    ' Job 23: Templates on an open contact: the template becomes a mail to the contact with its
+    ' placeholders filled, shown for sending; a history line heads the contact's notes.
+    <Fact>
+    Public Sub TemplateForTheOpenContactMakesTheMail()
+        DropDown("Email Blast", "Price update", "<p>Hi %FIRSTNAME%</p>")
+        Dim max = Contact("Max Roe", "max@acme.example")
+        max.Display()
+        Try
+            Dim templates As New MiveDex.EmailTemplates(False)
+            Find(Of Label)(templates, "toUser").Text = ""
+            templates.Show()
+            Find(Of ComboBox)(templates, "ComboBox1").SelectedItem = "Price update"
+            Find(Of Button)(templates, "Button1").PerformClick()
+            Dim mail As Outlook.MailItem = F.Host.Application.Inspectors(F.Host.Application.Inspectors.Count).CurrentItem
+            Assert.Equal("Price update", mail.Subject)
+            Assert.Equal("max@acme.example", mail.To)
+            Assert.Contains("Hi Max", mail.HTMLBody)
+            CType(mail.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+            Assert.Contains("Email Template 'Price update' was sent.", CType(Session.GetItemFromID(max.EntryID), Outlook.ContactItem).Body)
+        Finally
+            CType(max.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+        End Try
+    End Sub
 End Class
