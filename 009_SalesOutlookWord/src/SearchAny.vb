@@ -545,6 +545,7 @@ Public Class SearchAny
         ' EntryID that the double-click uses to reopen the item. Cancel is checked after the row
         ' is filled, so the row that is showing when Escape lands is kept.
         For Each objD In outlookItemRestrict
+            System.Windows.Forms.Application.DoEvents()
             lstItem.Rows.Add()
             lstItem.Rows(currentRow).Cells(0).Value = objD.PropertyAccessor.GetProperty(mCol1Type & mCol1Field)
             lstItem.Rows(currentRow).Cells(1).Value = objD.PropertyAccessor.GetProperty(mCol2Type & mCol2Field)
@@ -738,7 +739,6 @@ Public Class SearchAny
                 doc.Activate()
                 Me.Hide()
                 Me.Close()
-                MyBase.Dispose()
                 MsgBox("Information Inserted into Document", vbInformation, "SalesOutlook Word")
             Else
 
@@ -747,7 +747,6 @@ Public Class SearchAny
                 AddCustomProperties(doc.CustomDocumentProperties, msg)
                 Me.Hide()
                 Me.Close()
-                MyBase.Dispose()
                 MsgBox("Information Associated to Document", vbInformation, "SalesOutlook Word")
             End If
         End If

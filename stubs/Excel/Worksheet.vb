@@ -1,7 +1,10 @@
 ' Stand-in for Excel's new workbooks, worksheets and ranges (Microsoft.Office.Interop.Excel): a
 ' workbook made by Workbooks.Add has one sheet, "Sheet1"; cells keep their values and formats in
-' memory.
+' memory. A workbook opened from a file has its first sheet's cells (xl/worksheets/sheet1.xml with
+' xl/sharedStrings.xml); hyperlinks added to cells are kept by the sheet.
+Imports System.IO.Compression
 Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
 
 Namespace Microsoft.Office.Interop.Excel
 
@@ -70,6 +73,40 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Property Name As String
         Friend Property Active As Boolean
+        Public ReadOnly Property Hyperlinks As New Hyperlinks()
+
+        Friend ReadOnly Property ActiveCell As Range
+            Get
+                Return Cell(1, 1)
+            End Get
+        End Property
+
+        ' the cells of the file's first sheet
+        Friend Sub Read(zip As ZipArchive)
+            Dim S As XNamespace = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
+            Dim sheet = zip.GetEntry("xl/worksheets/sheet1.xml")
+            If sheet Is Nothing Then Exit Sub
+            Dim strings As New List(Of String)
+            Dim sharedPart = zip.GetEntry("xl/sharedStrings.xml")
+            If sharedPart IsNot Nothing Then
+                Using st = sharedPart.Open()
+                    strings.AddRange(XDocument.Load(st).Root.Elements(S + "si").Select(Function(si) String.Concat(si.Descendants(S + "t").Select(Function(t) t.Value))))
+                End Using
+            End If
+            Using st = sheet.Open()
+                For Each c In XDocument.Load(st).Descendants(S + "c")
+                    Dim r = Range(CStr(c.Attribute("r")))
+                    Dim v = CStr(c.Element(S + "v"))
+                    Select Case CStr(c.Attribute("t"))
+                        Case "s" : r.Value = strings(CInt(v))
+                        Case "inlineStr" : r.Value = String.Concat(c.Descendants(S + "t").Select(Function(t) t.Value))
+                        Case "str" : r.Value = v
+                        Case "b" : r.Value = v = "1"
+                        Case Else : If v IsNot Nothing Then r.Value = Double.Parse(v, Globalization.CultureInfo.InvariantCulture)
+                    End Select
+                Next
+            End Using
+        End Sub
 
         Public Sub Activate()
             Active = True
@@ -125,6 +162,24 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         Public Property Value As Object
+        Public ReadOnly Property Row As Integer
+            Get
+                Return _row
+            End Get
+        End Property
+
+        Public ReadOnly Property Column As Integer
+            Get
+                Return _col
+            End Get
+        End Property
+
+        Public ReadOnly Property Hyperlinks As Hyperlinks
+            Get
+                Return _sheet.Hyperlinks
+            End Get
+        End Property
+
         Public Property ColumnWidth As Object = 8.43
         Public Property HorizontalAlignment As Object = 1
         Public ReadOnly Property Font As New Font()
@@ -145,5 +200,43 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Font
         Public Property Bold As Object = False
+    End Class
+
+    Public Class Hyperlinks
+        Implements IEnumerable
+        Private ReadOnly _list As New List(Of Hyperlink)
+
+        Friend Sub New()
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _list.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(Index As Object) As Hyperlink
+            Get
+                Return _list(CInt(Index) - 1)
+            End Get
+        End Property
+
+        ' the anchor cell shows the text (else the address) and links to the address
+        Public Function Add(Anchor As Object, Address As String, Optional SubAddress As Object = Nothing, Optional ScreenTip As Object = Nothing, Optional TextToDisplay As Object = Nothing) As Object
+            Dim link As New Hyperlink With {.Range = CType(Anchor, Range), .Address = Address, .TextToDisplay = CStr(If(TextToDisplay, Address))}
+            link.Range.Value = link.TextToDisplay
+            _list.Add(link)
+            Return link
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _list.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Hyperlink
+        Public Property Range As Range
+        Public Property Address As String
+        Public Property TextToDisplay As String
     End Class
 End Namespace

@@ -82,7 +82,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Type As OlUserPropertyType
 
         <Dynamic>
-        Public Property Value As Object
+        Public Property Value As <Dynamic> Object
             Get
                 ' a keywords field reads as the array of its entries
                 If Type = OlUserPropertyType.olKeywords AndAlso CStr(Raw) <> "" Then Return CStr(Raw).Split({", "}, StringSplitOptions.None)
@@ -170,7 +170,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Name As String
 
         <Dynamic>
-        Public Property Value As Object
+        Public Property Value As <Dynamic> Object
             Get
                 Return _item.FieldValue(Name)
             End Get
@@ -274,7 +274,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Type As OlAttachmentType
 
         <Dynamic>
-        Public ReadOnly Property Parent As Object
+        Public ReadOnly Property Parent As <Dynamic> Object
             Get
                 Return _item
             End Get
