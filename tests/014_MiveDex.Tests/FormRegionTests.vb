@@ -5,20 +5,32 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ' The form regions (issue 24) as Outlook (OfficeHost) makes them when an item of their class is
 ' displayed, with the record picker (ContactList.List) over a small mailbox.
+<Collection("AddIn")>
 Public Class FormRegionTests
-    Implements IClassFixture(Of AddInFixture)
+    Implements IDisposable
     Private ReadOnly F As AddInFixture
     Private ReadOnly Session As Outlook.NameSpace
     Private Const Named = "{00020329-0000-0000-C000-000000000046},"
+    ' the picker's lists (while a test runs) and the records it made
+    Private ReadOnly Ini As String
+    Private ReadOnly Made As New List(Of Object)
 
     Public Sub New(fixture As AddInFixture)
         F = fixture
         Session = F.Host.Application.Session
-        File.WriteAllText(Path.Combine(F.Dir, "appdata", "SalesOutlook", "sosystemfolder.ini"),
+        Ini = Path.Combine(F.Dir, "appdata", "SalesOutlook", "SOSystemFolder.ini")
+        File.WriteAllText(Ini,
             "[Account List]" & vbCrLf & "ColumnName1=Account Name" & vbCrLf & "FieldName1=" & Named & "Account Name" & vbCrLf &
             "Folderpath=Account Profiles" & vbCrLf & "RestrictionClause=[Account Name] >= '<<mString>>' AND [Account Name] < '<<UpperLimit>>'" & vbCrLf &
             "[Contact List]" & vbCrLf & "ColumnName1=Name" & vbCrLf & "FieldName1=" & Named & "Contact Name" & vbCrLf &
             "Folderpath=Account Profiles\Account Contacts" & vbCrLf & "RestrictionClause=[Contact Name] >= '<<mString>>' AND [Contact Name] < '<<UpperLimit>>'" & vbCrLf)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(Ini)
+        For Each item In Made
+            item.Delete()
+        Next
     End Sub
 
     ' displays the item; the region the host made for it (or Nothing)
@@ -64,6 +76,7 @@ Public Class FormRegionTests
         account.UserProperties("Account Name").Value = "Acme"
         account.UserProperties("AccountID").Value = "A-9"
         account.Save()
+        Made.Add(account)
         Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add()
         task.Subject = "Send brochure"
         Dim region = Show(Of MiveDex.SalesOutlookTask)(task)
@@ -90,6 +103,7 @@ Public Class FormRegionTests
         contact.UserProperties.Add("Contact Name", Outlook.OlUserPropertyType.olText).Value = "Kim Orr"
         contact.UserProperties("ContactID").Value = "C-K"
         contact.Save()
+        Made.Add(contact)
         Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add()
         appt.Subject = "Visit"
         Dim region = Show(Of MiveDex.SalesOutlookAppt)(appt)
@@ -112,6 +126,7 @@ Public Class FormRegionTests
         Dim contact As Outlook.ContactItem = Session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
         contact.FullName = "Lou Park"
         contact.Save()
+        Made.Add(contact)
         Try
             Assert.Null(Show(Of MiveDex.JalviLinContact)(contact))
         Finally

@@ -6,10 +6,12 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 ' Notes and e-mail (issue 23): Create Note, e-mail blast, sales workflow, workflow and flag
 ' reminders, templates, view filters; each as the ribbon opens it, on the add-in in OfficeHost with
 ' a small mailbox made here.
+<Collection("AddIn")>
 Public Class NotesEmailTests
-    Implements IClassFixture(Of AddInFixture)
+    Implements IDisposable
     Private ReadOnly F As AddInFixture
     Private ReadOnly Session As Outlook.NameSpace
+    Private ReadOnly Made As New List(Of Object)
 
     Public Sub New(fixture As AddInFixture)
         F = fixture
@@ -17,17 +19,29 @@ Public Class NotesEmailTests
         ' the CRM folder under the older product name, as the settings window's folder pick writes it
         AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("JalviLinStoreID", "CRMSTORE0000000000000000000000000001")
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("OneDrivePath", "")
+    End Sub
+
+    ' the records a test made leave the mailbox the other tests share
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each item In Made
+            Try
+                item.Delete()
+            Catch ex As Exception
+            End Try
+        Next
     End Sub
 
     ' a Drop Downs record (a template or workflow step)
     Private Function DropDown(recordType As String, subject As String, body As String, Optional group As String = "", Optional other As String = "") As Outlook.PostItem
-        Dim p As Outlook.PostItem = Folder("FACCDROPDOWNS000000000000000000000000000").Items.Add("IPM.Post")
+        Dim p As Outlook.PostItem = Folder("FACCDROPDOWNS000000000000000000000000000").Items.Add("IPM.Post.Drop Down")
         p.Subject = subject
         p.HTMLBody = body
         p.UserProperties.Add("RecordType", Outlook.OlUserPropertyType.olText).Value = recordType
         p.UserProperties.Add("Product Group", Outlook.OlUserPropertyType.olKeywords).Value = group
         p.UserProperties.Add("Other", Outlook.OlUserPropertyType.olText).Value = other
         p.Save()
+        Made.Add(p)
         Return p
     End Function
 
@@ -46,6 +60,7 @@ Public Class NotesEmailTests
     Private Sub SelectInExplorer(folderId As String, ParamArray items As Object())
         Dim explorer = F.Host.Application.ActiveExplorer
         explorer.CurrentFolder = Folder(folderId)
+        Application.DoEvents()
         explorer.ClearSelection()
         For Each i In items
             explorer.AddToSelection(i)
@@ -71,6 +86,7 @@ Public Class NotesEmailTests
         c.UserProperties("ContactID").Value = "C-" & name
         c.UserProperties("Account Manager").Value = "Jo"
         c.Save()
+        Made.Add(c)
         Return c
     End Function
 
@@ -132,7 +148,7 @@ Public Class NotesEmailTests
                                               Find(Of ComboBox)(w, "ComboBox1").SelectedItem = "Spring Offer"
                                               Find(Of Button)(w, "CreateEmailBlast").PerformClick()
                                           End Sub)
-        Dim boxes = MappingTests.Answering(Sub() F.Host.Click("EmailBlast"), "Yes", "OK")
+        Dim boxes = Answering(Sub() F.Host.Click("EmailBlast"), "Yes", "OK")
         Assert.Equal(2, boxes.Count)
         Dim sent = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Cast(Of Object)().OfType(Of Outlook.MailItem)().Where(Function(m) m.Subject = "Spring Offer").ToList()
         Assert.Equal({"bob@acme.example", "cy@acme.example"}, sent.Select(Function(m) m.To).OrderBy(Function(x) x).ToArray())
@@ -160,7 +176,7 @@ Public Class NotesEmailTests
                                               Find(Of CheckBox)(w, "ReadReceipt").Checked = True
                                               Find(Of Button)(w, "Button3").PerformClick()
                                           End Sub)
-        MappingTests.Answering(Sub() F.Host.Click("EmailBlast"), "OK")
+        Answering(Sub() F.Host.Click("EmailBlast"), "OK")
         Dim tasks = Steps("C-Dee Fox")
         Assert.Equal({"Welcome mail", "Welcome call"}, tasks.Select(Function(t) t.Subject).ToArray())
         Assert.Equal({"Email Blast", "Task"}, tasks.Select(Function(t) t.BillingInformation).ToArray())
@@ -181,7 +197,7 @@ Public Class NotesEmailTests
             Dim campaign As New MiveDex.EmailCampaign
             campaign.Show()
             Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"
-            Dim boxes = MappingTests.Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
+            Dim boxes = Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
             Assert.Equal({"Autumn mail"}, Steps("C-Eve Hart").Select(Function(t) t.Subject).ToArray())
             Assert.Contains("Email Campaign 'Autumn' was scheduled.", CType(Session.GetItemFromID(eve.EntryID), Outlook.ContactItem).Body)
             Assert.Single(boxes)
@@ -189,6 +205,28 @@ Public Class NotesEmailTests
             CType(eve.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
         End Try
     End Sub
+
+    ' runs a job that asks or tells in message boxes, pressing in each the first of the buttons
+    ' named (a timer of their modal loops does it, once the box has its buttons); their titles
+    Private Shared Function Answering(job As Action, ParamArray buttons As String()) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
+                                   Dim press = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) buttons.Contains(b.Text.Replace("&", "")))
+                                   If press Is Nothing Then Continue For
+                                   seen.Add(box.Text)
+                                   press.PerformClick()
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            job()
+        Finally
+            t.Stop()
+        End Try
+        Return seen
+    End Function
 
     ' runs a job with the Global Tasks copy of saved tasks (the add-in's Tasks events, another job)
     ' switched off
@@ -216,6 +254,7 @@ Public Class NotesEmailTests
         t.UserProperties("ContactID").Value = contactId
         t.UserProperties("Account Manager").Value = "Jo"
         t.Save()
+        Made.Add(t)
         Return t
     End Function
 
@@ -230,7 +269,7 @@ Public Class NotesEmailTests
             Contact("Gus Lin", "gus@acme.example")
             Dim mailStep = DueStep("Gus mail", "Email Blast", "C-Gus Lin")
             Dim callStep = DueStep("Call Gus", "Task", "C-Gus Lin")
-            Dim boxes = MappingTests.Answering(Sub() RunMapping("CheckforSalesWorkflow"), "OK")
+            Dim boxes = Answering(Sub() RunMapping("CheckforSalesWorkflow"), "OK")
             Assert.Equal("", String.Join("|", boxes))
 
             Dim tasks = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Object)().OfType(Of Outlook.TaskItem)()
