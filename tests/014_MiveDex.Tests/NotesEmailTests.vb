@@ -110,8 +110,8 @@ Public Class NotesEmailTests
         F.Host.Application.ActiveExplorer.ClearSelection()
         F.Host.Application.ActiveExplorer.AddToSelection(mail)
 
-        Dim dialog As New MiveDex.dlgSend(True)
-        dialog.Show()
+        F.Host.Click("CreateNoteItemEx")
+        Dim dialog = Shown(Of MiveDex.dlgSend)()
         Dim grid = Find(Of DataGridView)(dialog, "lstItem")
         Dim addresses = grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) r.Cells(0).Value IsNot Nothing).Select(Function(r) CStr(r.Cells(0).Value)).ToList()
         Assert.Contains("ann@acme.example", addresses)
@@ -194,8 +194,8 @@ Public Class NotesEmailTests
         Dim eve = Contact("Eve Hart", "eve@acme.example")
         eve.Display()
         Try
-            Dim campaign As New MiveDex.EmailCampaign
-            campaign.Show()
+            F.Host.Click("EmailCampaignTemplates")
+            Dim campaign = Shown(Of MiveDex.EmailCampaign)()
             Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"
             Dim boxes = Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
             Assert.Equal({"Autumn mail"}, Steps("C-Eve Hart").Select(Function(t) t.Subject).ToArray())
@@ -240,10 +240,10 @@ Public Class NotesEmailTests
         End Try
     End Sub
 
-    ' a module procedure of the add-in, as the ribbon's Reminders button runs it
-    Private Shared Sub RunMapping(name As String)
-        GetType(MiveDex.EmailBlast).Assembly.GetType("MiveDex.Mapping").GetMethod(name).Invoke(Nothing, Nothing)
-    End Sub
+    ' the window of type T a ribbon button opened
+    Private Shared Function Shown(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().Last(Function(x) x.Visible)
+    End Function
 
     ' a workflow step of the user's in Global Tasks, due yesterday
     Private Function DueStep(subject As String, type As String, contactId As String) As Outlook.TaskItem
@@ -269,13 +269,13 @@ Public Class NotesEmailTests
             Contact("Gus Lin", "gus@acme.example")
             Dim mailStep = DueStep("Gus mail", "Email Blast", "C-Gus Lin")
             Dim callStep = DueStep("Call Gus", "Task", "C-Gus Lin")
-            Dim boxes = Answering(Sub() RunMapping("CheckforSalesWorkflow"), "OK")
+            Dim boxes = Answering(Sub() F.Host.Click("CRMReminder"), "OK")
             Assert.Equal("", String.Join("|", boxes))
 
             Dim tasks = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Object)().OfType(Of Outlook.TaskItem)()
             Assert.Contains(tasks, Function(t) t.Subject.StartsWith("Call Gus Gus Lin - Acme") AndAlso CStr(t.UserProperties("ContactID").Value) = "C-Gus Lin")
             Assert.True(CType(Session.GetItemFromID(callStep.EntryID), Outlook.TaskItem).Complete)
-            Dim window = Application.OpenForms.OfType(Of MiveDex.WorkFlowReminder)().Single(Function(w) w.Visible)
+            Dim window = Shown(Of MiveDex.WorkFlowReminder)()
             Dim grid = Find(Of DataGridView)(window, "ContactReminders")
             Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "Gus mail")
             grid.ClearSelection()
@@ -299,8 +299,8 @@ Public Class NotesEmailTests
             c.ReminderTime = due
             c.Save()
         Next
-        RunMapping("CheckReminders")
-        Dim window = Application.OpenForms.OfType(Of MiveDex.ContactReminder)().Single(Function(w) w.Visible)
+        F.Host.Click("CRMReminder")
+        Dim window = Shown(Of MiveDex.ContactReminder)()
         Dim grid = Find(Of DataGridView)(window, "ContactReminders")
         Dim pick = Sub(name As String)
                        grid.ClearSelection()
@@ -325,9 +325,8 @@ Public Class NotesEmailTests
         Dim max = Contact("Max Roe", "max@acme.example")
         max.Display()
         Try
-            Dim templates As New MiveDex.EmailTemplates(False)
-            Find(Of Label)(templates, "toUser").Text = ""
-            templates.Show()
+            F.Host.Click("EmailContactTemplates")
+            Dim templates = Shown(Of MiveDex.EmailTemplates)()
             Find(Of ComboBox)(templates, "ComboBox1").SelectedItem = "Price update"
             Find(Of Button)(templates, "Button1").PerformClick()
             Dim mail As Outlook.MailItem = F.Host.Application.Inspectors(F.Host.Application.Inspectors.Count).CurrentItem
