@@ -133,4 +133,94 @@ Public Class FormRegionTests
             Close(contact)
         End Try
     End Sub
+    ' a saved record of a CRM folder with one user property
+    Private Function Record(folderId As String, cls As String, prop As String, value As String) As Object
+        Dim item As Object = Session.GetFolderFromID(folderId).Items.Add(cls)
+        item.UserProperties.Add(prop, Outlook.OlUserPropertyType.olText).Value = value
+        item.Save()
+        Made.Add(item)
+        Return item
+    End Function
+
+    ' the item shown in the last inspector opened, closed again
+    Private Function LastOpened() As Object
+        Dim inspectors = F.Host.Application.Inspectors
+        Dim item = inspectors(inspectors.Count).CurrentItem
+        Close(item)
+        Return item
+    End Function
+
+    Private Shared Sub ClickLink(link As LinkLabel)
+        link.GetType().GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+    End Sub
+
+    ' Job 20: the task region's links open the linked account, contact, opportunity and inquiry;
+    ' Follow Up opens a copy of the task with the same links and its own TaskID.
+    <Fact>
+    Public Sub TaskRegionLinksOpenTheLinkedItemsAndFollowUp()
+        Dim linked = {Record("FACCOUNTPROFILES000000000000000000000000", "IPM.Post", "AccountID", "A-L"),
+                      Record("FACCACCOUNTCONTACTS000000000000000000000", "IPM.Contact.Account Contact", "ContactID", "C-L"),
+                      Record("FACCOPPORTUNITIES00000000000000000000000", "IPM.Post", "OppID", "O-L"),
+                      Record("FACCCUSTOMERSERVICE000000000000000000000", "IPM.Post", "Inquiry ID", "I-L")}
+        Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add()
+        task.Subject = "Linked"
+        For Each kv In {"TaskID=T-L", "AccountID=A-L", "ContactID=C-L", "OppID=O-L", "Inquiry ID=I-L"}
+            task.UserProperties.Add(kv.Split("="c)(0), Outlook.OlUserPropertyType.olText).Value = kv.Split("="c)(1)
+        Next
+        task.Save()
+        Made.Add(task)
+        Dim region = Show(Of MiveDex.SalesOutlookTask)(task)
+        Try
+            Dim links = {"LinkLabel1", "Contact", "Opportunity", "Inquiry"}
+            For i = 0 To 3
+                ClickLink(Find(Of LinkLabel)(region, links(i)))
+                Assert.Equal(CStr(linked(i).EntryID), CStr(LastOpened().EntryID))
+            Next
+            Find(Of Button)(region, "FollowUpTask").PerformClick()
+            Dim followUp As Outlook.TaskItem = LastOpened()
+            Made.Add(followUp)
+            Assert.NotEqual(task.EntryID, followUp.EntryID)
+            Assert.Equal("Linked", followUp.Subject)
+            Assert.Equal("C-L", followUp.UserProperties("ContactID").Value)
+            Assert.Equal(followUp.EntryID, followUp.UserProperties("TaskID").Value)
+        Finally
+            Close(task)
+        End Try
+    End Sub
+
+    ' Job 21: on an unlinked appointment Create Contact opens a new contact and, once it is
+    ' saved, its timer fills the appointment from it; Invite Contact then makes it a meeting with
+    ' that contact.
+    <Fact>
+    Public Sub AppointmentRegionCreatesAndInvitesTheContact()
+        Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add()
+        appt.Subject = "Demo"
+        Dim region = Show(Of MiveDex.SalesOutlookAppt)(appt)
+        Try
+            Find(Of Button)(region, "ContactCreate").PerformClick()
+            Dim created As Outlook.ContactItem = LastOpened()
+            Assert.Equal(created.UserProperties("ContactID").Value, appt.UserProperties("ContactID").Value)
+            created.FirstName = "Ned"
+            created.LastName = "Obi"
+            created.CompanyName = "Initech"
+            created.Email1Address = "ned@initech.example"
+            created.Save()
+            Made.Add(created)
+            Dim until = Now.AddSeconds(5)
+            While CStr(appt.UserProperties("Contact Name").Value) <> "Ned Obi" AndAlso Now < until
+                Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            End While
+            Assert.Equal("Ned Obi", appt.UserProperties("Contact Name").Value)
+            Assert.Equal("Initech", appt.UserProperties("Account Name").Value)
+            Assert.StartsWith("Ned Obi Initech", appt.Subject)
+            Assert.Equal("Ned Obi", Find(Of Control)(region, "ContactName").Text)
+
+            Find(Of Button)(region, "InviteContact").PerformClick()
+            Assert.Equal(Outlook.OlMeetingStatus.olMeeting, appt.MeetingStatus)
+            Assert.Equal("ned@initech.example", appt.Recipients(1).Address)
+        Finally
+            Close(appt)
+        End Try
+    End Sub
 End Class
