@@ -573,7 +573,7 @@ Public Class EmailBlast
 
                     'Copy the email to the user folder
                     rdoInbox2.Items.Add("IPM.Note")
-                    CObj(rdoSendMail).Item = blastEmail
+                    rdoSession2.GetRDOObjectFromOutlookObject(blastEmail).CopyTo(rdoSendMail)
 
                     rdoSendMail.Send()
 

@@ -46,10 +46,10 @@ Public Class NotesEmailTests
     End Function
 
     ' runs act on a window of type T once it shows (from a timer of the modal loop it runs in)
-    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T), Optional title As String = Nothing)
         Dim timer As New Timer With {.Interval = 200}
         AddHandler timer.Tick, Sub()
-                                   Dim w = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                   Dim w = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso (title Is Nothing OrElse x.Text = title))
                                    If w Is Nothing Then Return
                                    timer.Stop()
                                    act(w)
@@ -337,6 +337,43 @@ Public Class NotesEmailTests
             Assert.Contains("Email Template 'Price update' was sent.", CType(Session.GetItemFromID(max.EntryID), Outlook.ContactItem).Body)
         Finally
             CType(max.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+        End Try
+    End Sub
+    ' Job 14, sending as another: Send As picks a user from the address book, Choose Email a
+    ' second mailbox (Select Store); the blast goes out from that mailbox on the user's behalf.
+    <Fact>
+    Public Sub EmailBlastSendsOnBehalfFromAnotherMailbox()
+        DropDown("Email Blast", "Board memo", "<p>Hi %FIRSTNAME%</p>")
+        Dim una = Contact("Una Vo", "una@acme.example")
+        Contact("Zed Boss", "zed@acme.example")
+        Session.AddStore(Path.Combine(F.Dir, "Shared.xml"))
+        Dim other = Session.Stores("Shared")
+        SelectInExplorer("FACCACCOUNTCONTACTS000000000000000000000", una)
+        Try
+            WhenShown(Of MiveDex.EmailBlast)(Sub(w)
+                                                  WhenShown(Of Form)(Sub(book)
+                                                                         Dim list = book.Controls.OfType(Of ListBox)().Single()
+                                                                         list.SelectedIndex = list.Items.IndexOf("Zed Boss <zed@acme.example>")
+                                                                         book.AcceptButton.PerformClick()
+                                                                     End Sub, "Choose JalviLin User")
+                                                  Find(Of Button)(w, "Button4").PerformClick()
+                                                  WhenShown(Of MiveDex.SelectStore)(Sub(s)
+                                                                                        s.Controls.OfType(Of ListBox)().Single().SelectedItem = "Shared"
+                                                                                        s.Controls.OfType(Of Button)().Single().PerformClick()
+                                                                                    End Sub)
+                                                  ' the designer hides Choose Email: its click as the code handles it
+                                                  Dim choose = Find(Of Button)(w, "Button5")
+                                                  choose.GetType().GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(choose, {EventArgs.Empty})
+                                                  Find(Of ComboBox)(w, "ComboBox1").SelectedItem = "Board memo"
+                                                  Find(Of Button)(w, "CreateEmailBlast").PerformClick()
+                                              End Sub)
+            Answering(Sub() F.Host.Click("EmailBlast"), "Yes", "OK")
+            Dim mail As Outlook.MailItem = other.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Find("[Subject] = 'Board memo'")
+            Assert.Equal("una@acme.example", mail.To)
+            Assert.Equal("zed@acme.example", mail.SentOnBehalfOfName)
+            Assert.Contains("Hi Una", mail.HTMLBody)
+        Finally
+            Session.RemoveStore(other.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox))
         End Try
     End Sub
 End Class
