@@ -115,6 +115,10 @@ Namespace Microsoft.Office.Interop.Outlook
                         Return CDate(v)
                     Case OlUserPropertyType.olYesNo
                         Return If(empty, False, CBool(v))
+                    Case OlUserPropertyType.olKeywords
+                        ' a list of words (a string of them separated by commas)
+                        If TypeOf v Is Array Then Return CType(v, IEnumerable).Cast(Of Object)().Select(Function(w) Convert.ToString(w)).ToArray()
+                        Return If(empty, "", Convert.ToString(v).Split(","c).Select(Function(w) w.Trim()).ToArray())
                     Case Else
                         Return If(empty, "", Convert.ToString(v, CultureInfo.CurrentCulture))
                 End Select

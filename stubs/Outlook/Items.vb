@@ -381,6 +381,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Friend Shared Function AsText(v As Object) As String
             If TypeOf v Is Date Then Return CDate(v).ToString("o")
+            If TypeOf v Is String() Then Return String.Join(",", CType(v, String()))
             Return Convert.ToString(v, CultureInfo.InvariantCulture)
         End Function
 

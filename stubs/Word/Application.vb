@@ -19,7 +19,7 @@ Namespace Microsoft.Office.Interop.Word
     Public Delegate Sub ApplicationEvents4_WindowDeactivateEventHandler(Doc As Document, Wn As Window)
 
     <ComVisible(True), ProgId("Word.Application")>
-    Public Class Application
+    Partial Public Class Application
         Public Event DocumentBeforeClose As ApplicationEvents4_DocumentBeforeCloseEventHandler
         Public Event DocumentBeforeSave As ApplicationEvents4_DocumentBeforeSaveEventHandler
         Public Event DocumentOpen As ApplicationEvents4_DocumentOpenEventHandler
@@ -159,7 +159,7 @@ Namespace Microsoft.Office.Interop.Word
     End Class
 
     ' a span of a document's text
-    Public Class Range
+    Partial Public Class Range
         Private ReadOnly _doc As Document
 
         Friend Sub New(doc As Document)

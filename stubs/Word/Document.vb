@@ -9,7 +9,7 @@ Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Word
 
-    Public Class Document
+    Partial Public Class Document
         Private Shared ReadOnly W As XNamespace = "http://schemas.openxmlformats.org/wordprocessingml/2006/main"
         Private Shared ReadOnly CustomNs As XNamespace = "http://schemas.openxmlformats.org/officeDocument/2006/custom-properties"
         Private Shared ReadOnly VT As XNamespace = "http://schemas.openxmlformats.org/officeDocument/2006/docPropsVTypes"
@@ -141,6 +141,7 @@ Namespace Microsoft.Office.Interop.Word
                 If body IsNot Nothing Then
                     Text = String.Join(vbCr, body.Descendants(W + "p").Select(
                         Function(p) String.Concat(p.Descendants().Select(Function(e) If(e.Name = W + "t", e.Value, If(e.Name = W + "br", ChrW(11), If(e.Name = W + "tab", vbTab, "")))))))
+                    ReadBookmarks(body)
                 End If
                 Dim coreXml = Part(zip, "docProps/core.xml")
                 If coreXml IsNot Nothing Then

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.IO.Compression
 Imports System.Reflection
 Imports Microsoft.Win32
 Imports Xunit
@@ -31,6 +32,64 @@ Public Class ConnectTests
     Private Shared Function Label(form As Form, name As String) As String
         Return form.Controls(name).Text
     End Function
+
+    ' a template in the CRM's root folder (Word: a .docx whose paragraphs are the given XML), and
+    ' the Drop Downs mapping of each bookmark or cell to a field ("Name=Other=where[,key]")
+    Private Sub Template(subject As String, part As String, xml As String, ParamArray maps As String())
+        Dim file = Path.Combine(Dir, subject)
+        Using zip = ZipFile.Open(file, ZipArchiveMode.Create)
+            Using w As New StreamWriter(zip.CreateEntry(part).Open())
+                w.Write(xml)
+            End Using
+        End Using
+        Dim doc As Object = Folder().Parent.Items.Add("IPM.Document")
+        doc.Subject = subject
+        doc.Attachments.Add(file)
+        doc.Save()
+        IO.File.Delete(file)
+        For Each m In maps
+            Dim f = m.Split("="c)
+            Dim map = Item(Folder("Drop Downs").Items, "IPM.Post", "RecordType=Document Management Fields", ".Subject=" & f(0), "Other=" & f(1))
+            map.UserProperties.Add("Product Group", Outlook.OlUserPropertyType.olKeywords).Value = f(2).Split(","c)
+            map.Save()
+        Next
+    End Sub
+
+    ' a Word text form field (and the bookmark of its name) showing "name"
+    Private Shared Function FormField(name As String) As String
+        Return "<w:bookmarkStart w:id=""" & name & """ w:name=""" & name & """/><w:r><w:fldChar w:fldCharType=""begin""><w:ffData><w:name w:val=""" & name & """/><w:textInput/></w:ffData></w:fldChar></w:r>" &
+               "<w:r><w:instrText> FORMTEXT </w:instrText></w:r><w:r><w:fldChar w:fldCharType=""separate""/></w:r><w:r><w:t>name</w:t></w:r><w:r><w:fldChar w:fldCharType=""end""/></w:r><w:bookmarkEnd w:id=""" & name & """/>"
+    End Function
+
+    ' Connect.ShowList as an Outlook form calls it for its item, Load pressed on the list
+    Private Sub FillFromList(listType As String, record As Object)
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                   Dim load = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Name = "LoadDocument")
+                                   If load IsNot Nothing Then load.PerformClick() Else f.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Connect.ShowList(listType, "Account Profiles\Documents", record)
+        t.Stop()
+    End Sub
+
+    ' Job 22: a Word template from the document list, its bookmarks filled from the note and from
+    ' the note's account; Word is left open showing it
+    <Fact>
+    Public Sub FillsAWordTemplateFromTheRecord()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "AccountCity=Springfield")
+        Dim note = Item(Folder("Notes").Items, "IPM.Post.Note", "AccountID=A1", "Contact Name=Jane Doe")
+        Template("Letter.doc", "word/document.xml",
+                 "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" &
+                 "<w:p><w:r><w:t xml:space=""preserve"">Dear </w:t></w:r>" & FormField("Contact") & "</w:p>" &
+                 "<w:p><w:r><w:t xml:space=""preserve"">of </w:t></w:r>" & FormField("City") & "</w:p><w:p>" & FormField("UserName") & "</w:p></w:body></w:document>",
+                 "Contact=Contact Name=Notes", "City=AccountCity=Account Profiles,AccountID")
+        FillFromList("DOCUMENT", note)
+        Dim word = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Letter.doc - Word")
+        Assert.Equal("Dear Jane Doe" & vbCrLf & "of Springfield" & vbCrLf & "Bob", word.Controls(0).Text)
+    End Sub
 
     ' Job 24: the report is loaded with the record's ids as parameters and shown; the .rpt copy goes
     <Fact>
