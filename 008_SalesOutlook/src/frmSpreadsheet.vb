@@ -889,7 +889,6 @@ Public Class frmSpreadsheet
 
         With objApp
             .DisplayAlerts = False
-            .Quit()
         End With
 
         System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)

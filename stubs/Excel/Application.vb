@@ -1,6 +1,6 @@
 ' Stand-in for Excel (Microsoft.Office.Interop.Excel), the host application: plain. Workbooks are
 ' the real .xlsx files, read for their workbook connections; nothing is rendered beyond a plain
-' window listing the open workbooks and their connections.
+' window listing the open workbooks, their first sheet's cells and their connections.
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
@@ -66,7 +66,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        ' The plain window: one line per open workbook and per connection's command text.
+        ' The plain window: one line per open workbook, per filled cell and per connection's command text.
         Friend Sub ShowWindow()
             If Not _visible Then Exit Sub
             If _window Is Nothing OrElse _window.IsDisposed Then
@@ -77,6 +77,9 @@ Namespace Microsoft.Office.Interop.Excel
             list.Items.Clear()
             For Each wb As Workbook In Workbooks
                 list.Items.Add(wb.FullName)
+                For Each c In CType(wb.ActiveSheet, Worksheet).CellList.OrderBy(Function(kv) kv.Key).Select(Function(kv) kv.Value).Where(Function(r) Convert.ToString(r.Value) <> "")
+                    list.Items.Add("  " & c.A1 & ": " & Convert.ToString(c.Value))
+                Next
                 For Each c As WorkbookConnection In wb.Connections
                     If c.ODBCConnection IsNot Nothing Then list.Items.Add("  " & c.Name & ": " & c.ODBCConnection.CommandText)
                 Next

@@ -1,7 +1,7 @@
 ' Stand-in for Excel's new workbooks, worksheets and ranges (Microsoft.Office.Interop.Excel): a
 ' workbook made by Workbooks.Add has one sheet, "Sheet1"; cells keep their values and formats in
 ' memory. A workbook opened from a file has its first sheet's cells (xl/worksheets/sheet1.xml with
-' xl/sharedStrings.xml); hyperlinks added to cells are kept by the sheet.
+' xl/sharedStrings.xml) and the workbook's defined names (xl/workbook.xml); hyperlinks added to cells are kept by the sheet.
 Imports System.IO.Compression
 Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
@@ -66,6 +66,8 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Worksheet
         Friend ReadOnly CellList As New Dictionary(Of Long, Range)
+        ' the workbook's defined names of cells: name → A1 reference
+        Friend ReadOnly Names As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Friend Sub New(name As String)
             Me.Name = name
@@ -84,6 +86,14 @@ Namespace Microsoft.Office.Interop.Excel
         ' the cells of the file's first sheet
         Friend Sub Read(zip As ZipArchive)
             Dim S As XNamespace = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
+            Dim book = zip.GetEntry("xl/workbook.xml")
+            If book IsNot Nothing Then
+                Using st = book.Open()
+                    For Each n In XDocument.Load(st).Descendants(S + "definedName")
+                        Names(CStr(n.Attribute("name"))) = n.Value.Substring(n.Value.IndexOf("!"c) + 1)
+                    Next
+                End Using
+            End If
             Dim sheet = zip.GetEntry("xl/worksheets/sheet1.xml")
             If sheet Is Nothing Then Exit Sub
             Dim strings As New List(Of String)
@@ -119,9 +129,10 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ' one cell in A1 notation
+        ' one cell in A1 notation or by its defined name
         Public ReadOnly Property Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
             Get
+                If Names.ContainsKey(CStr(Cell1)) Then Cell1 = Names(CStr(Cell1))
                 Dim m = Regex.Match(CStr(Cell1).ToUpperInvariant().Replace("$", ""), "^([A-Z]+)(\d+)$")
                 If Not m.Success Then Throw New ArgumentException("Not a cell reference: " & CStr(Cell1))
                 Dim col = 0
@@ -171,6 +182,18 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property Column As Integer
             Get
                 Return _col
+            End Get
+        End Property
+
+        ' the cell in A1 notation
+        Friend ReadOnly Property A1 As String
+            Get
+                Dim letters = "", c = _col
+                While c > 0
+                    letters = ChrW(AscW("A"c) + (c - 1) Mod 26) & letters
+                    c = (c - 1) \ 26
+                End While
+                Return letters & _row
             End Get
         End Property
 

@@ -33,14 +33,16 @@ Public Class ConnectTests
         Return form.Controls(name).Text
     End Function
 
-    ' a template in the CRM's root folder (Word: a .docx whose paragraphs are the given XML), and
-    ' the Drop Downs mapping of each bookmark or cell to a field ("Name=Other=where[,key]")
-    Private Sub Template(subject As String, part As String, xml As String, ParamArray maps As String())
+    ' a template in the CRM's root folder (its file's parts: name, XML, name, XML …), and the Drop
+    ' Downs mapping of each form field or cell to a field ("Name=Other=where[,key]")
+    Private Sub Template(subject As String, parts As String(), ParamArray maps As String())
         Dim file = Path.Combine(Dir, subject)
         Using zip = ZipFile.Open(file, ZipArchiveMode.Create)
-            Using w As New StreamWriter(zip.CreateEntry(part).Open())
-                w.Write(xml)
-            End Using
+            For i = 0 To parts.Length - 1 Step 2
+                Using w As New StreamWriter(zip.CreateEntry(parts(i)).Open())
+                    w.Write(parts(i + 1))
+                End Using
+            Next
         End Using
         Dim doc As Object = Folder().Parent.Items.Add("IPM.Document")
         doc.Subject = subject
@@ -61,13 +63,15 @@ Public Class ConnectTests
                "<w:r><w:instrText> FORMTEXT </w:instrText></w:r><w:r><w:fldChar w:fldCharType=""separate""/></w:r><w:r><w:t>name</w:t></w:r><w:r><w:fldChar w:fldCharType=""end""/></w:r><w:bookmarkEnd w:id=""" & name & """/>"
     End Function
 
-    ' Connect.ShowList as an Outlook form calls it for its item, Load pressed on the list
-    Private Sub FillFromList(listType As String, record As Object)
+    ' Connect.ShowList as an Outlook form calls it for its item, the template chosen in the list
+    ' and Load pressed
+    Private Sub FillFromList(listType As String, record As Object, template As String)
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                               For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible).ToList()
                                    Dim load = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Name = "LoadDocument")
-                                   If load IsNot Nothing Then load.PerformClick() Else f.Close()
+                                   If load IsNot Nothing Then CType(f.Controls("List1"), ListBox).SelectedItem = template
+                                   If load IsNot Nothing Then f.BeginInvoke(Sub() load.PerformClick()) Else f.Close()
                                Next
                            End Sub
         t.Start()
@@ -81,14 +85,31 @@ Public Class ConnectTests
     Public Sub FillsAWordTemplateFromTheRecord()
         Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "AccountCity=Springfield")
         Dim note = Item(Folder("Notes").Items, "IPM.Post.Note", "AccountID=A1", "Contact Name=Jane Doe")
-        Template("Letter.doc", "word/document.xml",
+        Template("Letter.doc", {"word/document.xml",
                  "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" &
                  "<w:p><w:r><w:t xml:space=""preserve"">Dear </w:t></w:r>" & FormField("Contact") & "</w:p>" &
-                 "<w:p><w:r><w:t xml:space=""preserve"">of </w:t></w:r>" & FormField("City") & "</w:p><w:p>" & FormField("UserName") & "</w:p></w:body></w:document>",
+                 "<w:p><w:r><w:t xml:space=""preserve"">of </w:t></w:r>" & FormField("City") & "</w:p><w:p>" & FormField("UserName") & "</w:p></w:body></w:document>"},
                  "Contact=Contact Name=Notes", "City=AccountCity=Account Profiles,AccountID")
-        FillFromList("DOCUMENT", note)
+        FillFromList("DOCUMENT", note, "Letter.doc")
         Dim word = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Letter.doc - Word")
         Assert.Equal("Dear Jane Doe" & vbCrLf & "of Springfield" & vbCrLf & "Bob", word.Controls(0).Text)
+    End Sub
+
+    ' Job 23: an Excel template from the spreadsheet-only list, its named cells filled from the
+    ' note's account and the user's settings; Excel is left showing it
+    <Fact>
+    Public Sub FillsASpreadsheetTemplateFromTheRecord()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme")
+        Dim note = Item(Folder("Notes").Items, "IPM.Post.Note", "AccountID=A1")
+        Const S = "xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"""
+        Template("Prices.xlsx", {"xl/workbook.xml", "<workbook " & S & "><definedNames><definedName name=""Company"">Sheet1!$B$1</definedName>" &
+                 "<definedName name=""UserName"">Sheet1!$B$2</definedName></definedNames></workbook>",
+                 "xl/worksheets/sheet1.xml", "<worksheet " & S & "><sheetData><row r=""1""><c r=""A1"" t=""inlineStr""><is><t>Quote for</t></is></c></row></sheetData></worksheet>"},
+                 "Company=Account Name=Account Profiles,AccountID")
+        FillFromList("SPREADSHEETONLY", note, "Prices.xlsx")
+        Dim excel = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Excel")
+        Assert.True(excel.Visible)
+        Assert.Equal({"A1: Quote for", "B1: Acme", "B2: Bob"}, CType(excel.Controls(0), ListBox).Items.Cast(Of String)().Skip(1).Select(Function(l) l.Trim()))
     End Sub
 
     ' Job 24: the report is loaded with the record's ids as parameters and shown; the .rpt copy goes
