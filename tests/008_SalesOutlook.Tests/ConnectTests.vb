@@ -75,6 +75,7 @@ Public Class ConnectTests
                                Next
                            End Sub
         t.Start()
+        Application.DoEvents() ' what earlier tests left in the queue
         Connect.ShowList(listType, "Account Profiles\Documents", record)
         t.Stop()
     End Sub
