@@ -77,7 +77,7 @@ Partial Public Class Ribbon2
                     ' folder is skipped without logging.
                     If objTarget.messageclass = "IPM.Post.Drop Down" Then
 
-                        strItemType = objTarget.UserProperties("RecordType").Value
+                        strItemType = oPost("RecordType")
 
                         Dim strType As String = ""
                         Dim strKeyName As String = ""
