@@ -84,9 +84,12 @@ Namespace Microsoft.Office.Interop.Outlook
         <Dynamic>
         Public Property Value As <Dynamic> Object
             Get
+                ' a keywords field reads as the array of its entries
+                If Type = OlUserPropertyType.olKeywords AndAlso CStr(Raw) <> "" Then Return CStr(Raw).Split({", "}, StringSplitOptions.None)
                 Return Raw
             End Get
             Set(v As Object)
+                If TypeOf v Is Array Then v = String.Join(", ", CType(v, Array).Cast(Of Object)())
                 Raw = Coerce(Type, v)
                 _item.Dirty = True
             End Set
@@ -115,10 +118,6 @@ Namespace Microsoft.Office.Interop.Outlook
                         Return CDate(v)
                     Case OlUserPropertyType.olYesNo
                         Return If(empty, False, CBool(v))
-                    Case OlUserPropertyType.olKeywords
-                        ' a list of words (a string of them separated by commas)
-                        If TypeOf v Is Array Then Return CType(v, IEnumerable).Cast(Of Object)().Select(Function(w) Convert.ToString(w)).ToArray()
-                        Return If(empty, "", Convert.ToString(v).Split(","c).Select(Function(w) w.Trim()).ToArray())
                     Case Else
                         Return If(empty, "", Convert.ToString(v, CultureInfo.CurrentCulture))
                 End Select
@@ -185,12 +184,19 @@ Namespace Microsoft.Office.Interop.Outlook
     ' item's fields; named properties in the public strings set are its user properties
     Public Class PropertyAccessor
         Private ReadOnly _item As ItemBase
+        Private ReadOnly _entry As AddressEntry
 
         Friend Sub New(item As ItemBase)
             _item = item
         End Sub
 
+        ' a recipient's: its address entry's properties
+        Friend Sub New(entry As AddressEntry)
+            _entry = entry
+        End Sub
+
         Public Function GetProperty(SchemaName As String) As Object
+            If _entry IsNot Nothing Then Return _entry.GetProperty(SchemaName)
             Dim name = ItemFilter.DaslName(SchemaName)
             Dim v = _item.FieldValue(name, ItemFilter.IsNamed(SchemaName))
             If v Is Nothing Then Throw New COMException("The property """ & SchemaName & """ is unknown or cannot be found.")
@@ -387,9 +393,9 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public ReadOnly Property PropertyAccessor As AddressEntry
+        Public ReadOnly Property PropertyAccessor As PropertyAccessor
             Get
-                Return AddressEntry
+                Return New PropertyAccessor(AddressEntry)
             End Get
         End Property
 
