@@ -26,7 +26,7 @@ Partial Public Class SalesOutlookFolderSettings
         OriginalValue = "0"
         ' The early exits below return before the final SetValue, so PDAContactSync stays at "0"
         ' after them.
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "PDAContactSync", "0")
+        regkey.SetValue("PDAContactSync", "0")
 
         Dim mysubfolders As Outlook.MAPIFolder
         Dim AccountProfileFolderID As String
@@ -171,7 +171,7 @@ Partial Public Class SalesOutlookFolderSettings
         frm.Dispose()
         myitemsarray = Nothing
         ' Sync is re-enabled only after the bulk copy has run.
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "PDAContactSync", "1")
+        regkey.SetValue("PDAContactSync", "1")
         MsgBox("Copy Contacts complete!  Synchronization has been enabled.", vbInformation, "JalviLin")
     End Sub
     ''' <summary>
@@ -391,6 +391,7 @@ Foundone:
             regkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
             regkey.SetValue("SalesOutlookStoreID", fFolder.StoreID)
             regkey.SetValue("AccountProfileFolderID", fFolder.EntryID)
+            regkey.SetValue("UserName", whoami)
 
             Dim frm = New SalesOutlookFolderSettings()
             Mapping.map(True)

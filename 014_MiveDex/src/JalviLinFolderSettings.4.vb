@@ -21,6 +21,7 @@ Partial Public Class SalesOutlookFolderSettings
         ' including partial names.
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         regKey.SetValue("UserName", UserName.Text)
+        Registry.CurrentUser.CreateSubKey(OptionsSO).SetValue("UserName", UserName.Text)
 
     End Sub
 
@@ -107,15 +108,7 @@ Partial Public Class SalesOutlookFolderSettings
     End Sub
 
     Private Sub CheckBox6_CheckedChanged(sender As Object, e As EventArgs) Handles CheckBox6.CheckedChanged
-        Dim regKey As Microsoft.Win32.RegistryKey
-        regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
-        If CheckBox6.Checked = True Then
-            ' The flag is saved as the string "1" or "0", not a number, so readers must compare
-            ' strings.
-            regKey.SetValue("CheckForUpdates", "1")
-        Else
-            regKey.SetValue("CheckForUpdates", "0")
-        End If
+        SaveOption("SOFTWARE\\SalesOutlook", "SOFTWARE\\JalviLin", "CheckForUpdates", CheckBox6.Checked)
     End Sub
 
     Private Sub SetDates_Click(sender As Object, e As EventArgs) Handles SetDates.Click
@@ -170,7 +163,7 @@ Partial Public Class SalesOutlookFolderSettings
     Private Sub Button6_Click_4(sender As Object, e As EventArgs) Handles Button6.Click
         Using openFolder As New FolderBrowserDialog()
             If openFolder.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-                My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", openFolder.SelectedPath)
+                Registry.CurrentUser.CreateSubKey(OptionsSO).SetValue("OneDrivePath", openFolder.SelectedPath)
 
                 OneDrivePath.Text = openFolder.SelectedPath
                 ' The add-in's in-memory path is updated too, so the new folder applies without
@@ -187,7 +180,7 @@ Partial Public Class SalesOutlookFolderSettings
     Private Sub OneDrivePath_TextChanged(sender As Object, e As EventArgs) Handles OneDrivePath.TextChanged
         ' Every keystroke writes the path, so partial paths are saved and pushed to the add-in
         ' while typing.
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", OneDrivePath.Text)
+        Registry.CurrentUser.CreateSubKey(OptionsSO).SetValue("OneDrivePath", OneDrivePath.Text)
         Globals.JalviLin_AddIn.OneDrivePath = OneDrivePath.Text
     End Sub
 End Class

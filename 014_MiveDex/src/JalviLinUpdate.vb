@@ -66,16 +66,16 @@ Public Class JalviLinUpdate
     Private Sub JalviLinUpdate_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         On Error Resume Next
         Dim keys As RegistryKey
-        keys = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
-        Dim nzo1 As String = Convert.ToString(keys.GetValue("JalviLin Version"))
+        keys = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
+        Dim nzo1 As String = Convert.ToString(keys.GetValue("SalesOutlook Version"))
 
         CurrentVersion.Text = nzo1
 
-        Dim uFolderPath = Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin\"
+        Dim uFolderPath = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
 
         Dim VersionVariable As String
-        If System.IO.File.Exists(uFolderPath & "JalviLinVersion.txt") Then
-            Dim objReader As New System.IO.StreamReader(uFolderPath & "JalviLinVersion.txt")
+        If System.IO.File.Exists(uFolderPath & "SalesOutlookVersion.txt") Then
+            Dim objReader As New System.IO.StreamReader(uFolderPath & "SalesOutlookVersion.txt")
             VersionVariable = objReader.ReadLine()
             NewVersion.Text = VersionVariable
             objReader.Close()
@@ -95,6 +95,7 @@ Public Class JalviLinUpdate
             keys.SetValue("CheckForUpdates", "1")
 
         End If
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook").SetValue("CheckForUpdates", If(DoNotSHowUpdate.Checked, "0", "1"))
     End Sub
 
     Private Sub NotifyIcon1_MouseDoubleClick(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick

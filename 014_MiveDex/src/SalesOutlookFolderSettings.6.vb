@@ -171,12 +171,7 @@ Partial Public Class SalesOutlookFolderSettings
 
 
     Private Sub CheckBox4_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CheckBox4.CheckedChanged
-        Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        If CheckBox4.Checked Then
-            SOKey.SetValue("AutoFileAtStartup", "1")
-        Else
-            SOKey.SetValue("AutoFileAtStartup", "0")
-        End If
+        SaveOption(OptionsSO, OptionsJL, "AutoFileAtStartup", CheckBox4.Checked)
     End Sub
     Private Sub TextBox1_TextChanged_1(sender As System.Object, e As System.EventArgs) Handles TextBox1.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")

@@ -92,6 +92,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         Dim optionsKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Hostfolder = ns.GetFolderFromID(Convert.ToString(optionsKey.GetValue("AccountProfileFolderID")), Convert.ToString(optionsKey.GetValue("SalesOutlookStoreID")))
         goAccountContacts = Hostfolder.Folders.Item("Account Contacts").Items
+        Dim inboxKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
+        goAlternateInbox = ns.GetFolderFromID(Convert.ToString(inboxKey.GetValue("DefaultInboxEntryID")), Convert.ToString(inboxKey.GetValue("DefaultInboxStoreID"))).Items
         SplashScreen = New SplashScreen1
 
         Dim sokey As Microsoft.Win32.RegistryKey

@@ -6,8 +6,8 @@ Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
 ' The add-in as Outlook (OfficeHost) loads it, once per test process (its Globals hold one add-in),
-' on the starter CRM mailbox with the CRM folder IDs in the registry; Outlook's forms cache and a
-' pending update check are there before it starts.
+' on the starter CRM mailbox with the CRM folder IDs and an alternate inbox in the registry; Outlook's
+' forms cache and a pending update check are there before it starts.
 Public Class AddInFixture
     Public ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "t014-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Host As OfficeHost.Host
@@ -31,6 +31,10 @@ Public Class AddInFixture
         Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
         Key("SOFTWARE\\SalesOutlook").SetValue("CheckForUpdates", "1")
         Host = New OfficeHost.Host()
+        ' the alternate inbox picked in the settings window
+        Dim alternate = Host.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Folders.Add("Sales Inbox")
+        Key("SOFTWARE\\JalviLin").SetValue("DefaultInboxEntryID", alternate.EntryID)
+        Key("SOFTWARE\\JalviLin").SetValue("DefaultInboxStoreID", alternate.StoreID)
         AddIn = CType(Host.Load("MiveDex.dll"), Microsoft.Office.Tools.Outlook.OutlookAddInBase)
         Host.Start()
         Host.Window.Show()
@@ -66,6 +70,26 @@ Public Class AddInTests
         Assert.False(Directory.Exists(Path.Combine(F.Dir, "local/Microsoft/FORMS")))
         Assert.False(File.Exists(Path.Combine(F.Dir, "appdata/SalesOutlook/SalesOutlookVersion.txt")))
         Assert.Empty(Application.OpenForms.OfType(Of MiveDex.JalviLinUpdate)())
+    End Sub
+
+    ' Job 43: the update window shows the installed version and the one start-up fetched; "Do Not
+    ' Show Again" switches start-up's check off.
+    <Fact>
+    Public Sub UpdateWindowShowsTheVersionsAndDoNotShowAgainStopsTheCheck()
+        Dim fetched = Path.Combine(F.Dir, "appdata/SalesOutlook/SalesOutlookVersion.txt")
+        AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("SalesOutlook Version", "8.1")
+        File.WriteAllText(fetched, "8.2")
+        Dim window As New MiveDex.JalviLinUpdate()
+        window.Show()
+        Try
+            Assert.Equal("8.1", window.Controls.Find("CurrentVersion", True).Single().Text)
+            Assert.Equal("8.2", window.Controls.Find("NewVersion", True).Single().Text)
+            CType(window.Controls.Find("DoNotSHowUpdate", True).Single(), CheckBox).Checked = True
+            Assert.Equal("0", AddInFixture.Key("SOFTWARE\\SalesOutlook").GetValue("CheckForUpdates"))
+        Finally
+            window.Close()
+            File.Delete(fetched)
+        End Try
     End Sub
 
     ' Start-up hooked Account Contacts (from the registry IDs): a contact saved there reaches

@@ -109,6 +109,19 @@ Partial Public Class AddInTests
         Assert.Empty(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", stranger.EntryID))
     End Sub
 
+    ' Job 3 in the alternate inbox (hooked at start-up from the folder the settings window keeps): a
+    ' read mail from an account contact is filed.
+    <Fact>
+    Public Sub ReadMailInTheAlternateInboxIsFiled()
+        CrmDatabaseChosen()
+        Options("AutoFileEmails", "1")
+        AccountContact("Alma Alt", "alma@acme.example", "C-ALMA")
+        Dim mail As Outlook.MailItem = InboxMail("Order 43", "alma@acme.example", "Ship it.").Move(Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Folders("Sales Inbox"))
+        mail.UnRead = False
+        mail.Save()
+        Assert.Equal("C-ALMA", NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", mail.EntryID).Single().UserProperties("ContactID").Value)
+    End Sub
+
     ' Job 5: a licence mail updates the demo setup post with the customer, key parts and seats it
     ' carries, and a confirmation goes to the vendor. (Only what the mail says is copied; no key is
     ' made or checked here.)
@@ -289,12 +302,12 @@ Partial Public Class AddInTests
         Try
             Dim explorer = F.Host.Application.ActiveExplorer()
             explorer.CurrentFolder = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000")
-            Assert.True(F.Host.Window.Controls.Find("MapIt", True).Single().Visible)
-            Assert.Contains(spy.Invalidated.Last(), {"MapIt", "EmailBlast", "EmailCampaignTemplates"})
+            Assert.True(F.Host.Window.Controls.Find("EmailBlast", True).Single().Visible)
+            Assert.Equal("EmailBlast", spy.Invalidated.Last())
             spy.Invalidated.Clear()
             explorer.CurrentFolder = CrmFolder("FACCNOTES0000000000000000000000000000000")
             Assert.NotEmpty(spy.Invalidated)
-            Assert.False(F.Host.Window.Controls.Find("MapIt", True).Single().Visible)
+            Assert.False(F.Host.Window.Controls.Find("EmailBlast", True).Single().Visible)
         Finally
             mapping.SetValue(Nothing, hostUI)
         End Try

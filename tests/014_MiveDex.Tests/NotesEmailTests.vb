@@ -186,14 +186,16 @@ Public Class NotesEmailTests
         Assert.Equal("IPM.Task.JalviLinTask", tasks(0).MessageClass)
     End Sub
 
-    ' Job 15, for the open contact (Sales Workflow): the steps, a history line on the contact and
-    ' the message that it is scheduled.
+    ' Job 15, for the open contact (Sales Workflow, shown on it): the steps, a history line on the
+    ' contact and the message that it is scheduled.
     <Fact>
     Public Sub WorkflowForTheOpenContactSchedulesAndNotesIt()
         DropDown("Email Blast", "Autumn mail", "<p>Hi</p>", "Autumn", "1")
         Dim eve = Contact("Eve Hart", "eve@acme.example")
         eve.Display()
         Try
+            F.Host.RefreshVisibility()
+            Assert.True(F.Host.Window.Controls.Find("EmailCampaignTemplates", True).Single().Visible)
             F.Host.Click("EmailCampaignTemplates")
             Dim campaign = Shown(Of MiveDex.EmailCampaign)()
             Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"

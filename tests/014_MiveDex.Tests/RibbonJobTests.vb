@@ -195,8 +195,8 @@ Partial Public Class AddInTests
         Assert.Equal("JalviLin Setup", r.Shown().Subject)
     End Sub
 
-    ' Job 23: Map It sends the browser (here Internet Explorer) a directions URL with one stop per
-    ' selected account.
+    ' Job 23: Map It (shown over Account Profiles) sends the browser (here Internet Explorer) a
+    ' directions URL with one stop per selected account.
     <Fact>
     Public Sub MapItRoutesThroughTheSelectedAccounts()
         Dim r As New Ribbon14(F)
@@ -212,6 +212,7 @@ Partial Public Class AddInTests
             stops.Add(account)
         Next
         r.SelectIn(r.Profiles, stops.ToArray())
+        Assert.True(F.Host.Window.Controls.Find("MapIt", True).Single().Visible)
         r.Click("MapIt")
         Dim browser = Application.OpenForms.Cast(Of Form)().Last()
         browser.Close()
@@ -270,7 +271,40 @@ Partial Public Class AddInTests
         r.Click("EmailTemplatesEx")
         Assert.NotNull(r.Opened(Of MiveDex.EmailTemplates)())
         r.Click("Search")
-        Assert.NotNull(r.Opened(Of SalesOutlookWord.SearchAnyForm)())
+        Assert.NotNull(r.Opened(Of SalesOutlookExcel.SearchAnyForm)())
+    End Sub
+
+    ' Job 39: Search finds records by the search cache's definitions (sosystemfolder.ini); a
+    ' double-click on a found row opens its record.
+    <Fact>
+    Public Sub SearchOpensTheFoundRecord()
+        Dim r As New Ribbon14(F)
+        Dim ini = Path.Combine(F.Dir, "appdata/SalesOutlook/SOSystemFolder.ini")
+        File.WriteAllText(ini, "[Account Profiles]" & vbLf & "Display in=FIND" & vbLf & "FindDefinition=Find Accounts" & vbLf &
+            "[Find Accounts]" & vbLf & "ColumnName1=Account" & vbLf & "FieldName1=&H0037001E" & vbLf & "Folderpath=Account Profiles" & vbLf &
+            "RestrictionClause=[Subject] >= '<<mString>>' And [Subject] < '<<UpperLimit>>'" & vbLf)
+        ' the form spells the options key with a third backslash (a key of its own in Mono's process)
+        Dim key = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        key.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
+        key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
+        Dim account = r.Profiles.Items.Add("IPM.Post.Account Profile")
+        account.Subject = "Quill Search Co"
+        account.Save()
+        r.Click("Search")
+        Dim form = Application.OpenForms.OfType(Of SalesOutlookExcel.SearchAnyForm)().Last()
+        Try
+            form.Controls.Find("SearchString", True).Single().Text = "Quill"
+            CType(form.Controls.Find("SearchButton", True).Single(), Button).PerformClick()
+            Dim grid As DataGridView = form.Controls.Find("lstItem", True).Single()
+            ' a double-click on a cell's text raises both events
+            For Each raise In {"OnCellDoubleClick", "OnCellContentDoubleClick"}
+                GetType(DataGridView).GetMethod(raise, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
+            Next
+            Assert.Equal(CStr(account.EntryID), CStr(r.Shown().EntryID))
+        Finally
+            form.Close()
+            File.Delete(ini)
+        End Try
     End Sub
 
     ' Job 26: Users opens Outlook's Select Names dialog (closed here, which cancels it).

@@ -57,6 +57,7 @@ Public Class SettingsWindowTests
         AddInFixture.Key(OptionsJL).SetValue("UserName", "Ann Lee")
         AddInFixture.Key("SOFTWARE\\SalesOutlook").SetValue("BigButtonName1", "Deals")
         AddInFixture.Key(OptionsJL).SetValue("AutoFileEmails", "0")
+        AddInFixture.Key("SOFTWARE\\JalviLin").SetValue("CheckForUpdates", "1")
         Dim window = MappingTests.Settings()
         Try
             Assert.Equal("Ann Lee", Ctl(Of TextBox)(window, "UserName").Text)
@@ -75,6 +76,9 @@ Public Class SettingsWindowTests
             Ctl(Of TextBox)(window, "TextBox1").Text = "Ann"
             Ctl(Of TextBox)(window, "Alignment").Text = "East"
             Ctl(Of TextBox)(window, "BigButtonFolder1").Text = "Account Profiles"
+            Ctl(Of CheckBox)(window, "CheckBox4").Checked = True
+            Ctl(Of CheckBox)(window, "CheckBox6").Checked = False
+            Ctl(Of TextBox)(window, "UserName").Text = "Ann Smith"
             Assert.Equal("1", Value(OptionsJL, "AutoFileEmails"))
             Assert.Equal("1", Value(OptionsSO, "AutoFileEmails"))
             Assert.Equal("1", Value(OptionsSO, "EnableDesktopSearch"))
@@ -83,6 +87,10 @@ Public Class SettingsWindowTests
             Assert.Equal("Ann", Value(OptionsSO, "UserFirstName"))
             Assert.Equal("East", Value(OptionsJL, "Alignment"))
             Assert.Equal("Account Profiles", Value("SOFTWARE\\SalesOutlook", "BigButtonFolder1"))
+            Assert.Equal("1", Value(OptionsJL, "AutoFileAtStartup"))
+            Assert.Equal("0", Value("SOFTWARE\\SalesOutlook", "CheckForUpdates"))
+            Assert.Equal("Ann Smith", Value(OptionsSO, "UserName"))
+            Ctl(Of CheckBox)(window, "CheckBox4").Checked = False
             MappingTests.Click(window, "Button5")
             Assert.False(window.Visible)
         Finally
@@ -133,9 +141,7 @@ Public Class SettingsWindowTests
             Dim copy As Outlook.ContactItem = personal.Items.Find("[CustomerID] = 'C-COPY'")
             Assert.NotNull(copy)
             Assert.Equal("Copy", copy.FirstName)
-            ' (written through My.Computer.Registry: in Mono's registry a key opened under another
-            ' spelling of its path keeps its own copy of the values, so it is read the same way)
-            Assert.Equal("1", Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "PDAContactSync", ""))
+            Assert.Equal("1", Value(OptionsJL, "PDAContactSync"))
         Finally
             window.Close()
         End Try
@@ -185,8 +191,7 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
-    ' Attachment Path "Select": the folder chosen in the folder dialog is the attachment path (read
-    ' as written, through My.Computer.Registry's spelling of the key).
+    ' Attachment Path "Select": the folder chosen in the folder dialog is the attachment path.
     <Fact>
     Public Sub AttachmentPathIsChosenInTheFolderDialog()
         Dim window = MappingTests.Settings()
@@ -206,18 +211,18 @@ Public Class SettingsWindowTests
             t.Stop()
             Dim chosen = Ctl(Of TextBox)(window, "OneDrivePath").Text
             Assert.NotEqual("", chosen)
-            Assert.Equal(chosen, Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook", "OneDrivePath", ""))
+            Assert.Equal(chosen, Value(OptionsSO, "OneDrivePath"))
         Finally
             window.Close()
         End Try
     End Sub
 
     ' Process Notes to One Drive: a note's attached mail is saved as .eml in the account's folder
-    ' under the attachment path; the note keeps that path and drops the attachment.
+    ' under the attachment path typed in the window; the note keeps that path and drops the attachment.
     <Fact>
     Public Sub ProcessNotesMovesAttachedMailToTheAttachmentPath()
         Dim drive = Path.Combine(F.Dir, "onedrive")
-        AddInFixture.Key(OptionsSO).SetValue("OneDrivePath", drive)
+        AddInFixture.Key(OptionsSO).SetValue("OneDrivePath", "")
         Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
         mail.Subject = "Quote request"
         Dim note As Outlook.PostItem = F.Host.Application.Session.GetFolderFromID("FACCNOTES0000000000000000000000000000000").Items.Add("IPM.Post.Note")
@@ -227,6 +232,7 @@ Public Class SettingsWindowTests
         note.Save()
         Dim window = MappingTests.Settings()
         Try
+            Ctl(Of TextBox)(window, "OneDrivePath").Text = drive
             MappingTests.Click(window, "UserInfo")
             Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "ProcessNotes"), "Yes", "No", "OK")
             Assert.Equal(3, boxes.Count)
