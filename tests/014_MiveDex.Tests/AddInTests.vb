@@ -143,9 +143,7 @@ Public Class AddInTests
         Dim JalviLin = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         Dim NetSuite = AddInFixture.Key("SOFTWARE\\JalviLin\\NetSuite")
         Try
-            For Each name In {"AutoNotesArchive", "AutoFileAtStartup", "LoadCRMAtStartup"}
-                JalviLin.SetValue(name, "1")
-            Next
+            Options("AutoNotesArchive", "1", "AutoFileAtStartup", "1", "LoadCRMAtStartup", "1")
             JalviLin.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
             NetSuite.SetValue("NetSuiteCompanyID", "TSTDRV1")
             Dim splash = F.Field("SplashScreen")
@@ -158,9 +156,7 @@ Public Class AddInTests
             Next
             Assert.Equal({"JalviLin.exe ", "JalviLinCRM.exe NoSplash", "JalviLinUtility.exe FileInbox", "Sarchive.exe "}, lines.OrderBy(Function(l) l).ToArray())
         Finally
-            For Each name In {"AutoNotesArchive", "AutoFileAtStartup", "LoadCRMAtStartup"}
-                JalviLin.SetValue(name, "0")
-            Next
+            Options("AutoNotesArchive", "0", "AutoFileAtStartup", "0", "LoadCRMAtStartup", "0")
             NetSuite.SetValue("NetSuiteCompanyID", "")
         End Try
     End Sub
