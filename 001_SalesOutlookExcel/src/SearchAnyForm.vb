@@ -444,6 +444,8 @@ Public Class SearchAnyForm
     ''' item's user properties into the workbook's custom document properties.
     ''' </summary>
     Private Sub lstItem_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentClick
+        ' In Outlook (014's Search) no workbook is open to link or tag; a double-click opens the item.
+        If Globals.ExcelAddin Is Nothing Then Exit Sub
         On Error Resume Next
         Dim myoutlook As New Outlook.Application
         Dim WhichOne As Integer

@@ -296,10 +296,12 @@ Partial Public Class AddInTests
             form.Controls.Find("SearchString", True).Single().Text = "Quill"
             CType(form.Controls.Find("SearchButton", True).Single(), Button).PerformClick()
             Dim grid As DataGridView = form.Controls.Find("lstItem", True).Single()
-            ' a double-click on a cell's text raises both events
-            For Each raise In {"OnCellDoubleClick", "OnCellContentDoubleClick"}
-                GetType(DataGridView).GetMethod(raise, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
-            Next
+            ' a double-click on a cell's text: a content click, then both double-click events
+            MappingTests.Answering(Sub()
+                                       For Each raise In {"OnCellContentClick", "OnCellDoubleClick", "OnCellContentDoubleClick"}
+                                           GetType(DataGridView).GetMethod(raise, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
+                                       Next
+                                   End Sub, "OK")
             Assert.Equal(CStr(account.EntryID), CStr(r.Shown().EntryID))
         Finally
             form.Close()
