@@ -248,10 +248,10 @@ StartUp:
                             ' plus the four-digit year of its ReceivedTime.
                             Dim strOutFolder As String = "Notes " & Year(olMail.ReceivedTime)
                             archfolder = objMMFolder.Parent.Folders(strOutFolder)     'set folder
-                            ' Checks the name because a failed Folders lookup raises no error
-                            ' under On Error Resume Next. Notes whose year folder is not returned
-                            ' go to the Notes History folder.
-                            If archfolder.Name = strOutFolder Then
+                            ' A failed Folders lookup is skipped under On Error Resume Next and
+                            ' leaves archfolder Nothing or the previous note's folder. Notes whose
+                            ' year folder is not returned go to the Notes History folder.
+                            If Not archfolder Is Nothing AndAlso archfolder.Name = strOutFolder Then
                                 Err.Clear()     'clear errors
                                 olMail.Move(archfolder)
                                 oFile.WriteLine(i & " Archive Folder     " & archfolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)

@@ -69,6 +69,17 @@ Public Class SarchiveTests
         Assert.Contains("loop finished", text)
     End Sub
 
+    ' Move 2: the first note handled (2023-06) has no year folder; both go to Notes History.
+    <Fact>
+    Public Sub FirstNoteWithoutYearFolderGoesToNotesHistory()
+        Prepare("1", 1, 2)
+        Dim start As New ProcessStartInfo("mono", """" & GetType(SOAutoArchive.Class1).Assembly.Location & """") With {.UseShellExecute = False}
+        Using program = Process.Start(start)
+            Assert.True(program.WaitForExit(400000))
+        End Using
+        Assert.Equal({"Note 2023-03", "Note 2023-06"}, Subjects("Notes History"))
+    End Sub
+
     <Fact>
     Public Sub TurnedOffLogsItAndMovesNothing()
         Dim log = Prepare("0", 1, 3)
