@@ -137,6 +137,7 @@ Partial Module Module1
                 ' it stays unfiled.
                 If oFiltered.Item(lngNum).Sensitivity <> 0 Then GoTo NextMail
                 Err.Clear()
+                oMail = oFiltered.Item(lngNum)
                 ' A failed wrap is logged only. Reads on olAux after that fail silently for this
                 ' message.
                 olAux = Rdo.GetRDOObjectFromOutlookObject(oFiltered.Item(lngNum))
@@ -378,7 +379,7 @@ Partial Module Module1
                                             vAttach = olPost.Attachments
                                             ' The Outlook item itself is attached, not the object
                                             ' from the session.
-                                            vAttach.Add(oFiltered.Item(lngNum), System.Reflection.Missing.Value, 1)
+                                            vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
                                         End If
 
                                         Err.Clear()
@@ -548,7 +549,7 @@ Partial Module Module1
                                             olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
                                         Else
                                             vAttach = olPost.Attachments
-                                            vAttach.Add(oFiltered.Item(lngNum), System.Reflection.Missing.Value, 1)
+                                            vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
                                         End If
 
                                         Err.Clear()
@@ -711,7 +712,7 @@ Partial Module Module1
                                         olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
                                     Else
                                         vAttach = olPost.Attachments
-                                        vAttach.Add(oFiltered.Item(lngNum), System.Reflection.Missing.Value, 1)
+                                        vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
                                     End If
 
                                     Err.Clear()

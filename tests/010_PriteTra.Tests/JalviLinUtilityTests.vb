@@ -342,4 +342,22 @@ Public Class JalviLinUtilityTests
         Assert.Equal(Date.Today, CDate(GetReg("salesoutlook", "FileSentRunDate")).Date)
         Assert.Contains("Contact NOT Found: nobody@else.com", File.ReadAllText(Path.Combine(Dir, "appdata", "SalesOutlook", "FileInboxItems.log")))
     End Sub
+
+    ' a sent mail to two known contacts: each one's note has that mail attached
+    <Fact>
+    Public Sub FileInboxAttachesTheSentMailToEachRecipientsNote()
+        SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "FileSentRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "SaveExchangeEmail", "1")
+        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3")
+        Dim sent = Item("MailItem", "SENT1", "IPM.Note", "Subject=Quote", "SenderEmailAddress=bob@jalvilin.com", "SenderEmailType=SMTP", "SenderName=Bob",
+                        "d:ReceivedTime=" & Date.Now.ToString("o"), "d:SentOn=" & Date.Now.ToString("o"), "HTMLBody=<p>Quote</p>")
+        sent.Add(New XElement("r", New XAttribute("n", "Tom Smith"), New XAttribute("a", "tom@acme.com"), New XAttribute("t", 1)),
+                 New XElement("r", New XAttribute("n", "Ann Lee"), New XAttribute("a", "ann@acme.com"), New XAttribute("t", 1)))
+        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann), ("Sent Items", sent))
+        Assert.Equal(0, Run("FileInbox"))
+        Dim notes = Folder(Store(), "Email").Elements("item").OrderBy(Function(n) Field(n, "ContactID")).ToList()
+        Assert.Equal({"C1", "C3"}, notes.Select(Function(n) Field(n, "ContactID")))
+        Assert.All(notes, Sub(n) Assert.Equal("Quote.msg", CStr(n.Element("a")?.Attribute("n"))))
+    End Sub
 End Class
