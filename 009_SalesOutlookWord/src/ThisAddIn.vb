@@ -200,7 +200,6 @@ Public NotInheritable Class ThisAddIn
 
         On Error Resume Next
         Doc.Application.NormalTemplate.Saved = True
-        TargetFolder = Nothing
 
     End Sub
     ''' <summary>

@@ -169,6 +169,17 @@ Public Class WordAddInTests
         CType(note.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
     End Sub
 
+    ' TargetFolder a folder path: the document is filed there, not in Documents
+    <Fact>
+    Public Sub ClosingFilesTheDocumentInItsTargetFolder()
+        Dim doc = Letter()
+        doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
+        doc.CustomDocumentProperties.Add("TargetFolder", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "Account Profiles\Opportunities")
+        doc.Save()
+        CloseLinked(doc, _name)
+        Assert.Single(_host.Application.Session.GetFolderFromID("FACCOPPORTUNITIES00000000000000000000000").Items.Cast(Of Object)().Where(Function(i) i.Subject = _name))
+    End Sub
+
     ' with OneDrivePath set: the document is saved again under <OneDrivePath>\<account>\Documents
     ' and filed as a post document whose OneDrivePath field is that path below the root
     <Fact>
