@@ -140,7 +140,7 @@ Partial Public Class Main
         On Error Resume Next
         CheckOutlook(Err.Description)
         'Check for new Notes
-        Dim FilterString As String = "@SQL=(Not (" & Chr(34) & "http: //schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSAccountID" & Chr(34) & " Is NULL) And " & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSNoteID" & Chr(34) & " IS NULL)"
+        Dim FilterString As String = "@SQL=(Not (" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSAccountID" & Chr(34) & " Is NULL) And " & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSNoteID" & Chr(34) & " IS NULL)"
 
 
         Dim objNewNotes As Outlook.Items = Hostfolder.Folders("Notes").Items.Restrict(FilterString)

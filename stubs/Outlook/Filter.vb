@@ -22,6 +22,8 @@ Namespace Microsoft.Office.Interop.Outlook
             _dasl = sql OrElse text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase)
             If text.StartsWith("@SQL=", StringComparison.OrdinalIgnoreCase) Then text = text.Substring(5)
             For Each m As Match In Regex.Matches(text, "%\w+\(\s*(""[^""]*""|\[[^\]]*\])\s*\)%|\[[^\]]*\]|""[^""]*""|'(?:[^']|'')*'|<>|<=|>=|[=<>()]|[^\s=<>()]+")
+                ' Outlook rejects a malformed DASL name such as "http: //…"
+                If _dasl AndAlso Regex.IsMatch(m.Value, "^""\w+:\s") Then Throw New System.Runtime.InteropServices.COMException("Cannot parse condition. Error at " & m.Value & ".")
                 _tokens.Add(m.Value)
             Next
         End Sub
