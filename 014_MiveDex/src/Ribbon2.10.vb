@@ -485,7 +485,6 @@ Partial Public Class Ribbon2
             fullName = Trim(Mid(evtBody, fieldHolder1 + 11, endHolder1 - fieldHolder1 - 11))
             firstName = Trim(Mid(evtBody, fieldHolder3 + 11, endHolder3 - fieldHolder3 - 11))
             lastName = Trim(Mid(evtBody, fieldHolder4 + 10, endHolder4 - fieldHolder4 - 10))
-            fullName = Trim(Mid(evtBody, leadSourceHolder + 10, leadSourceEnd - fieldHolder4 - 10))
             title = Trim(Mid(evtBody, fieldHolder5 + 10, endHolder5 - fieldHolder5 - 10))
             email = Trim(Mid(evtBody, fieldHolder6 + 14, endHolder6 - fieldHolder6 - 14))
             phone = Trim(Mid(evtBody, fieldHolder7 + 7, endHolder7 - fieldHolder7 - 7))

@@ -225,7 +225,7 @@ Partial Public Class AddInTests
         Dim r As New Ribbon14(F)
         Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
         mail.Subject = "Website enquiry"
-        mail.Body = "Full Name: Bea Lead" & vbCrLf & "Email Address: bea@lead.example" & vbCrLf & "Company name: Lead Co" & vbCrLf & "Phone: 555-0100" & vbCrLf
+        mail.Body = "Full Name: Bea Lead" & vbCrLf & "Email Address: bea@lead.example" & vbCrLf & "Company name: Lead Co" & vbCrLf & "Phone: 555-0100" & vbCrLf & "Lead Source: Trade show" & vbCrLf
         Dim toLead = Function() As Outlook.ContactItem
                          mail.Display()
                          r.Click("web2lead")
