@@ -225,7 +225,7 @@ namespace SalesOutlookCRM
 
             // if this is not put in the Drafts will not display metroGrid
             TopMost = false;
-            // The ProgID must be registered, or CreateInstance throws after the new item has
+            // The ProgID must be registered, or CreateObject throws after the new item has
             // already been added.
             Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             dynamic newContact = contactObject;

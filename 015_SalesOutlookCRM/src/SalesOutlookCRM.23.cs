@@ -50,8 +50,8 @@ namespace SalesOutlookCRM
                             // If the found item is not a PostItem, the conversion throws and the
                             // empty catch below absorbs it.
                             Outlook.PostItem FoundPostItem = olapp.Session.GetItemFromID(EntryID, StoreID);
-                            // The ProgID is resolved at run time. If it is not registered, t1 is
-                            // null, CreateInstance throws, and nothing opens.
+                            // The ProgID is resolved at run time. If it is not registered,
+                            // CreateObject throws, and nothing opens.
                             // Declared dynamic so that Item and Display are bound late through
                             // COM.
                             dynamic sPostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");

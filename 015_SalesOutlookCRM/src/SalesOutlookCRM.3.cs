@@ -67,7 +67,7 @@ namespace SalesOutlookCRM
                 // source.
                 if (!rs.EOF)
                 {
-                    // Rewinds to the first record so Fill copies every row.
+                    // Rewinds to the first record so RecordsetFill copies every row.
                     rs.MoveFirst();
                     DataTable dt = new DataTable("Documents");
                     OleDbDataAdapter dbAdapter = new OleDbDataAdapter();

@@ -100,7 +100,7 @@ namespace SalesOutlookCRM
                 myRecordset.MoveFirst();
                 DataTable dt = new DataTable("Activities");
                 OleDbDataAdapter da = new OleDbDataAdapter();
-                // This Fill overload copies an ADODB recordset into the DataTable.
+                // RecordsetFill copies the ADODB recordset into the DataTable.
                 RecordsetFill(dt, myRecordset);
 
                 // CreateSubKey opens the key, creating it if absent. A missing Theme value counts

@@ -160,7 +160,7 @@ namespace SalesOutlookCRM
             // held underneath it.
             this.TopMost = false;
             // The wrapper is created by ProgID and late bound. If that ProgID is not registered,
-            // the type is null and CreateInstance throws.
+            // CreateObject throws.
             dynamic oobj = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
             // The item is assigned before Display, so the wrapper shows the note built above,
             // prefilled or blank.
