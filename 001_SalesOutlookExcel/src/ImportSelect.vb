@@ -173,8 +173,9 @@ Public Class ImportSelect
         a33 = cb33.SelectedIndex + 1
         a34 = cb34.SelectedIndex + 1
 
-        ' Hides without closing, so the form instance and its selections remain.
-        Me.Hide()
+        ' A modal form is not disposed on Close, so the form instance and its selections remain
+        ' until the caller's Using ends (under Mono a Hide would leave Excel's window disabled).
+        Me.Close()
 
     End Sub
 

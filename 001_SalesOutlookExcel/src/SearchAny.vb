@@ -722,7 +722,7 @@ Public Class SearchAny
     ''' <summary>
     ''' Outlook runs as a single instance, so CreateObject reaches the running one.
     ''' </summary>
-    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         Dim PathApplication As Outlook.Application = CreateObject("Outlook.Application")
         If e.RowIndex >= 0 Then
             Dim myitem As Object = PathApplication.Session.GetItemFromID(lstItem.Rows(e.RowIndex).Cells(6).Value.ToString(), System.Reflection.Missing.Value)

@@ -618,7 +618,7 @@ Public Class SearchAnyForm
     ''' <summary>
     ''' Outlook runs as a single instance, so CreateObject reaches the running one.
     ''' </summary>
-    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         Dim myoutlook As Outlook.Application
         myoutlook = CreateObject("Outlook.Application")
         If e.RowIndex < 0 Then

@@ -28,8 +28,8 @@ Public Class List
         End Get
     End Property
 
-    ' shows the list modally; a pick hides the window and leaves DialogCancel False, closing it
-    ' sets DialogCancel True
+    ' shows the list modally; a pick ends it (DialogResult OK) and leaves DialogCancel False,
+    ' closing it sets DialogCancel True
     Public Sub searchany(SearchName As String, SearchList As String)
         Dim dialog As New SearchAny(FolderID, StoreID, restrictclause, SearchName, SearchList)
         dialog.ShowDialog()

@@ -82,8 +82,8 @@ Public Class SearchAny
     Private SearchDropDowns As New ArrayList
 
     Private Sub SearchAny_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        ' Closing the form counts as a cancel for the caller.
-        List.DialogCancel1 = True
+        ' Closing the form counts as a cancel for the caller; a pick (DialogResult OK) does not.
+        If Me.DialogResult <> DialogResult.OK Then List.DialogCancel1 = True
     End Sub
 
     ''' <summary>
@@ -759,7 +759,7 @@ Public Class SearchAny
     End Sub
 
 
-    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         getList()
 
     End Sub
@@ -801,9 +801,9 @@ Public Class SearchAny
             Case Else
                 List.slist1 = Items
         End Select
-        ' Hide, unlike Close, keeps the form alive and raises no FormClosed, so DialogCancel1
-        ' stays False for the caller.
-        Me.Hide()
+        ' OK ends the modal loop (under Mono a Hide leaves the caller's windows disabled) and
+        ' the FormClosed it raises leaves DialogCancel1 False for the caller.
+        Me.DialogResult = DialogResult.OK
 
     End Sub
     ''' <summary>

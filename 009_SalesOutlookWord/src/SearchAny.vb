@@ -695,7 +695,7 @@ Public Class SearchAny
         Next
     End Sub
 
-    Private Sub lstItem_CellContentDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         On Error Resume Next
         Dim prps As Microsoft.Office.Core.DocumentProperties
         Dim application As Outlook.Application = New Outlook.Application

@@ -641,7 +641,7 @@ Public Class SearchAnyForm
     End Sub
 
 
-    Private Sub lstItem_CellContentDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(sender As Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         On Error Resume Next
         Dim outApp As New Outlook.Application()
         Dim wrdApp As Word.Application = Globals.ThisAddIn.Application

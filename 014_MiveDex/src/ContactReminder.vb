@@ -21,7 +21,7 @@ Public Class ContactReminder
         Next Items
     End Sub
 
-    Private Sub ContactReminders_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles ContactReminders.CellContentDoubleClick
+    Private Sub ContactReminders_CellContentDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles ContactReminders.CellDoubleClick
         On Error Resume Next
         Dim Iitemscount As Integer = ContactReminders.SelectedRows.Count
         Dim Items As Object

@@ -14,7 +14,7 @@ Imports Redemption
 Partial Public Class dlgSend
     Inherits System.Windows.Forms.Form
 
-    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         Dim oCurItem, accountEntryID As Object
         Dim oDefaultAccount As Outlook.PostItem
         Dim oAttachments As Outlook.Attachments

@@ -301,10 +301,11 @@ Partial Public Class dlgSend
     End Function
     ''' <summary>
     ''' The "A" entry points take ANSI strings. lpReturnedString must already hold nSize characters,
-    ''' because the API writes into that buffer.
+    ''' because the API writes into that buffer. The key goes as LPStr, so a null key (every key
+    ''' name) also reaches the API under Mono.
     ''' </summary>
     Private Declare Function GetPrivateProfileString Lib "kernel32.dll" Alias "GetPrivateProfileStringA" _
-   (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String,
+   (ByVal lpApplicationName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, ByVal lpDefault As String,
    ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" _
    (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String,

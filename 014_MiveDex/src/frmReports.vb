@@ -64,7 +64,7 @@ Public Class frmReports
         End Try
     End Sub
 
-    Private Sub lstItem_CellContentDoubleClick(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellContentDoubleClick
+    Private Sub lstItem_CellContentDoubleClick(sender As System.Object, e As System.Windows.Forms.DataGridViewCellEventArgs) Handles lstItem.CellDoubleClick
         'If error, continue
         On Error Resume Next
         If e.RowIndex >= 0 Then

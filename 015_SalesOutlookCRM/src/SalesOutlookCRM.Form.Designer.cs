@@ -183,7 +183,7 @@ namespace SalesOutlookCRM
             ReportGrid.Columns.Add("ReportName", "Reports");
             ReportGrid.Columns.Add("ReportEntryID", "EntryID");
             ReportGrid.Columns[1].Visible = false;
-            ReportGrid.CellContentDoubleClick += ReportGrid_CellContentDoubleClick;
+            ReportGrid.CellDoubleClick += ReportGrid_CellContentDoubleClick;
             tableLayoutPanel1 = new TableLayoutPanel { Name = "tableLayoutPanel1", Dock = DockStyle.Fill, ColumnCount = 3 };
             for (int i = 0; i < 3; i++)
             {

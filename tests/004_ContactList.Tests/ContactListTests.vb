@@ -98,6 +98,28 @@ Public Class ContactListTests
         Assert.Equal(Ids("Acme West"), list.slist(0, 7))
     End Sub
 
+    ' A double-click on a row picks it (the event Mono raises) and gives the caller's window back.
+    <Fact>
+    Public Sub DoubleClickPicksAndLeavesTheCallerEnabled()
+        Using caller As New Form
+            caller.Show()
+            Dim list As Object = CreateObject("ContactList.List")
+            list.storeid = Store
+            list.folderid = Accounts
+            WhenShown(Sub(f)
+                          Find(Of TextBox)(f, "SearchString").Text = "Glo"
+                          Find(Of Button)(f, "SearchButton").PerformClick()
+                          Dim grid = Find(Of DataGridView)(f, "lstItem")
+                          grid.Rows(0).Selected = True
+                          GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(0, 0)})
+                      End Sub)
+            list.searchany("Search Accounts", "Account List")
+            Assert.False(list.DialogCancel)
+            Assert.Equal("Globex", list.slist(0, 0))
+            Assert.True(caller.Enabled)
+        End Using
+    End Sub
+
     ' (spelt as the C# callers of 015 spell the members)
     <Fact>
     Public Sub ClosingTheWindowCancels()

@@ -29,8 +29,8 @@ Public Module Dialogs
     End Function
 
     ' the search dialog: search for the text (in the list given) and click the first row's cell
-    ' (the grid event given: OnCellContentDoubleClick, OnCellContentClick)
-    Public Function Pick(text As String, Optional list As String = Nothing, Optional gridEvent As String = "OnCellContentDoubleClick") As Action(Of Form)
+    ' (the grid event given: OnCellDoubleClick, which a double-click raises, or OnCellContentClick)
+    Public Function Pick(text As String, Optional list As String = Nothing, Optional gridEvent As String = "OnCellDoubleClick") As Action(Of Form)
         Return Sub(f)
                    If list IsNot Nothing Then CType(f.Controls.Find("SearchDropDown", True)(0), ComboBox).Text = list
                    f.Controls.Find("SearchString", True)(0).Text = text

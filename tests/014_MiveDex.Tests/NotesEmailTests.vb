@@ -134,6 +134,19 @@ Public Class NotesEmailTests
         Assert.Equal(Outlook.OlFlagStatus.olFlagComplete, mail.FlagStatus)
     End Sub
 
+    ' Create Note's Type list holds the Note Types of Drop Downs, read from the cache Refresh
+    ' Cache writes (a null key asks the INI section for all its names)
+    <Fact>
+    Public Sub CreateNoteListsTheNoteTypesOfTheCache()
+        DropDown("Note Type", "Site Visit", "")
+        F.Host.Click("Cache")
+        F.Host.Click("CreateNoteItemEx")
+        Dim dialog = Shown(Of MiveDex.dlgSend)()
+        Dim types = Find(Of ComboBox)(dialog, "cbEmailType").Items.Cast(Of Object)().Select(Function(x) CStr(x)).ToList()
+        dialog.Close()
+        Assert.Contains("Site Visit", types)
+    End Sub
+
     ' Job 14: E-mail Blast from the ribbon to two selected contacts: the template's placeholders
     ' are filled per contact, each mail is sent and a history line heads the contact's notes.
     <Fact>
