@@ -30,6 +30,12 @@ namespace SalesOutlookCRM
             catch (FormatException)
             {
             }
+            // Under Mono a grid bound before it has a window regenerates its columns when its tab
+            // is first shown, losing the loaders' headers and hidden columns: each gets its window now.
+            foreach (var grid in new Control[] { OpportunityGrid, LeadGrid, ContactGrid, AccountGrid, ActivityGrid, CustomerServiceGrid, DocumentGrid })
+            {
+                var handle = grid.Handle;
+            }
         }
 
         private IContainer components;

@@ -133,6 +133,19 @@ namespace SalesOutlookCRM.Tests
             Assert.False(Grid("AccountGrid").Columns["EntryID"].Visible);
         }
 
+        // a grid loaded while another tab shows keeps its headers and hidden id columns on its
+        // first showing
+        [Fact]
+        public void FirstShowingKeepsTheGridSetUp()
+        {
+            Field<TabControl>("Tabs").SelectedIndex = 2;
+            Call("LoadGrids");
+            Field<TabControl>("Tabs").SelectedIndex = 1;
+            Application.DoEvents();
+            Assert.Equal("Opportunity Name", Grid("OpportunityGrid").Columns[0].HeaderText);
+            Assert.False(Grid("OpportunityGrid").Columns["EntryID"].Visible);
+        }
+
         // the period list: every manager's items, then the user's own again
         [Fact]
         public void PeriodChoosesWhoseItems()
@@ -255,7 +268,8 @@ namespace SalesOutlookCRM.Tests
         {
             Call("LoadGrids");
             Grid("ReportGrid").Rows[0].Selected = true;
-            Call("ReportGrid_CellContentDoubleClick", crm, new DataGridViewCellEventArgs(0, 0));
+            // the double-click as Mono raises it
+            typeof(DataGridView).GetMethod("OnCellDoubleClick", Any).Invoke(Grid("ReportGrid"), new object[] { new DataGridViewCellEventArgs(0, 0) });
             var saved = Path.Combine(OutlookHost.Dir, "SalesOutlook", "Opp Report.xlsx");
             for (int i = 0; i < 300 && !File.Exists(saved); i++) System.Threading.Thread.Sleep(100);
             foreach (var p in Process.GetProcessesByName("mono").Concat(Process.GetProcessesByName("ExcelDashBoard")))
