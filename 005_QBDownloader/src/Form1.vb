@@ -57,7 +57,7 @@ Partial Public Class Form1
         '
         Me.Button1.Location = New System.Drawing.Point(173, 176)
         Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(75, 23)
+        Me.Button1.Size = New System.Drawing.Size(75, 25)
         Me.Button1.TabIndex = 0
         Me.Button1.Text = "Process"
         Me.Button1.UseVisualStyleBackColor = True
@@ -66,7 +66,7 @@ Partial Public Class Form1
         '
         Me.Button2.Location = New System.Drawing.Point(254, 176)
         Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(75, 23)
+        Me.Button2.Size = New System.Drawing.Size(75, 25)
         Me.Button2.TabIndex = 1
         Me.Button2.Text = "Exit"
         Me.Button2.UseVisualStyleBackColor = True
@@ -239,7 +239,7 @@ Partial Public Class Form1
         '
         Me.Button4.Location = New System.Drawing.Point(204, 205)
         Me.Button4.Name = "Button4"
-        Me.Button4.Size = New System.Drawing.Size(94, 23)
+        Me.Button4.Size = New System.Drawing.Size(94, 25)
         Me.Button4.TabIndex = 24
         Me.Button4.Text = "Settings"
         Me.Button4.UseVisualStyleBackColor = True

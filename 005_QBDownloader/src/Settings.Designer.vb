@@ -81,7 +81,7 @@ Partial Class Settings
         '
         Me.Button4.Location = New System.Drawing.Point(77, 183)
         Me.Button4.Name = "Button4"
-        Me.Button4.Size = New System.Drawing.Size(94, 23)
+        Me.Button4.Size = New System.Drawing.Size(94, 25)
         Me.Button4.TabIndex = 28
         Me.Button4.Text = "Save"
         Me.Button4.UseVisualStyleBackColor = True
@@ -90,7 +90,7 @@ Partial Class Settings
         '
         Me.Button1.Location = New System.Drawing.Point(186, 183)
         Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(94, 23)
+        Me.Button1.Size = New System.Drawing.Size(94, 25)
         Me.Button1.TabIndex = 29
         Me.Button1.Text = "Close"
         Me.Button1.UseVisualStyleBackColor = True

@@ -73,7 +73,7 @@ Partial Public Class Form1
         '
         Me.Button1.Location = New System.Drawing.Point(173, 176)
         Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(75, 23)
+        Me.Button1.Size = New System.Drawing.Size(75, 25)
         Me.Button1.TabIndex = 0
         Me.Button1.Text = "Process"
         Me.Button1.UseVisualStyleBackColor = True
@@ -82,7 +82,7 @@ Partial Public Class Form1
         '
         Me.Button2.Location = New System.Drawing.Point(254, 176)
         Me.Button2.Name = "Button2"
-        Me.Button2.Size = New System.Drawing.Size(75, 23)
+        Me.Button2.Size = New System.Drawing.Size(75, 25)
         Me.Button2.TabIndex = 1
         Me.Button2.Text = "Exit"
         Me.Button2.UseVisualStyleBackColor = True
