@@ -141,9 +141,11 @@ Public Class ExcelAddInTests
                      sent.Select(Function(m) CStr(m.Recipients(1).Address) & ":" & CStr(m.HTMLBody)).OrderBy(Function(x) x).ToArray())
     End Sub
 
-    ' Import Contacts: the mapping of fields to sheet columns is kept for the import
+    ' Import Contacts: the mapping of fields to sheet columns is kept for the import, and Excel's
+    ' window takes input again
     <Fact>
     Public Sub ImportMapsFieldsToColumns()
+        _host.Window.Show()
         Dialogs.Answer(Sub(f)
                            CType(f.Controls.Find("cb1", True)(0), ComboBox).SelectedIndex = 0
                            CType(f.Controls.Find("cb2", True)(0), ComboBox).SelectedIndex = 1
@@ -152,5 +154,6 @@ Public Class ExcelAddInTests
                        End Sub)
         _host.Click("ImportContacts")
         Assert.Equal({1, 2, 0, 3, 5}, {CInt(Module1.a1), CInt(Module1.a2), CInt(Module1.a3), CInt(Module1.a9), CInt(Module1.columncount)})
+        Assert.True(_host.Window.Enabled)
     End Sub
 End Class
