@@ -30,6 +30,12 @@ namespace SalesOutlookCRM
             catch (FormatException)
             {
             }
+            // Under Mono a grid bound before it has a window regenerates its columns when its tab
+            // is first shown, losing the loaders' headers and hidden columns: each gets its window now.
+            foreach (var grid in new Control[] { OpportunityGrid, LeadGrid, ContactGrid, AccountGrid, ActivityGrid, CustomerServiceGrid, DocumentGrid })
+            {
+                var handle = grid.Handle;
+            }
         }
 
         private IContainer components;
@@ -183,7 +189,7 @@ namespace SalesOutlookCRM
             ReportGrid.Columns.Add("ReportName", "Reports");
             ReportGrid.Columns.Add("ReportEntryID", "EntryID");
             ReportGrid.Columns[1].Visible = false;
-            ReportGrid.CellContentDoubleClick += ReportGrid_CellContentDoubleClick;
+            ReportGrid.CellDoubleClick += ReportGrid_CellContentDoubleClick;
             tableLayoutPanel1 = new TableLayoutPanel { Name = "tableLayoutPanel1", Dock = DockStyle.Fill, ColumnCount = 3 };
             for (int i = 0; i < 3; i++)
             {
