@@ -214,6 +214,7 @@ Partial Public Class Host
             ShowDocument()
         End If
         If _kind <> "Outlook" Then Return
+        OutlookInterop.RunningOutlook.Serve()
         Dim explorer = Application.ActiveExplorer()
         Dim folders As New TreeView With {.Dock = DockStyle.Left, .Width = 250}
         Dim items As New ListBox With {.Dock = DockStyle.Fill}
@@ -250,6 +251,11 @@ Partial Public Class Host
         ElseIf _kind = "Excel" Then
             _excel.Workbooks.Open(IO.Path.GetFullPath(path))
         End If
+    End Sub
+
+    ' Opens a mailbox item (by EntryID) in its window, as the user has it open in Outlook.
+    Public Sub OpenItem(entryId As String)
+        Application.Inspectors.Add(Application.Session.GetItemFromID(entryId)).Display()
     End Sub
 
     Private Sub ShowDocument()

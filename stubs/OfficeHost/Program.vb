@@ -1,6 +1,7 @@
 ' Stand-in for Outlook, Word or Excel as a program: mono Outlook.exe <add-in.dll>… [--open <file>]…
-' [--click <id>]… loads the add-ins, opens the given documents or workbooks in Word or Excel, shows
-' the host window and presses the given ribbon controls after start-up.
+' [--item <EntryID>]… [--click <id>]… loads the add-ins, opens the given documents or workbooks in
+' Word or Excel and the given mailbox items in their windows, shows the host window and presses the
+' given ribbon controls after start-up.
 Imports System.Windows.Forms
 
 Public Module Program
@@ -10,6 +11,7 @@ Public Module Program
         Dim host As New Host()
         Dim clicks As New List(Of String)
         Dim files As New List(Of String)
+        Dim items As New List(Of String)
         Dim i = 0
         While i < args.Length
             If args(i) = "--click" AndAlso i + 1 < args.Length Then
@@ -17,6 +19,9 @@ Public Module Program
                 i += 1
             ElseIf args(i) = "--open" AndAlso i + 1 < args.Length Then
                 files.Add(args(i + 1))
+                i += 1
+            ElseIf args(i) = "--item" AndAlso i + 1 < args.Length Then
+                items.Add(args(i + 1))
                 i += 1
             Else
                 host.Load(args(i))
@@ -27,6 +32,9 @@ Public Module Program
             host.Open(f)
         Next
         host.Start()
+        For Each id In items
+            host.OpenItem(id)
+        Next
         AddHandler host.Window.Shown, Sub()
                                           For Each id In clicks
                                               host.Click(id)
@@ -34,5 +42,9 @@ Public Module Program
                                       End Sub
         Application.Run(host.Window)
         host.Shutdown()
+        ' Outlook's item windows stay open until the user closes them
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToList()
+            If Not f.IsDisposed Then Application.Run(f)
+        Next
     End Sub
 End Module

@@ -62,11 +62,15 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        ' the thread's message loop, where it has one: the Outlook host's Quit arrives through it
+        Private ReadOnly _context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+
         Public Sub New()
             SyncLock Instances
                 Instances.Add(Me)
             End SyncLock
             If [NameSpace].Shared Is Nothing Then [NameSpace].Shared = New [NameSpace](Me)
+            RunningOutlook.Watch()
         End Sub
 
         Public Event Quit As ApplicationEvents_11_QuitEventHandler Implements ApplicationEvents_11_Event.Quit
@@ -192,6 +196,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub DoQuit() Implements _Application.Quit
             If Quitting Then Return ' called again from a Quit handler: Outlook quits once
             Quitting = True
+            RunningOutlook.Leave()
             For Each a In Instances.ToList()
                 a.RaiseQuit()
             Next
@@ -204,6 +209,18 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Private Sub RaiseQuit()
             RaiseEvent Quit()
+        End Sub
+
+        ' the Outlook host (another process) has quit: this process's Applications raise Quit
+        Friend Shared Sub HostQuit()
+            Dim all As List(Of ApplicationClass)
+            SyncLock Instances
+                all = Instances.ToList()
+                Instances.Clear()
+            End SyncLock
+            For Each a In all
+                If a._context Is Nothing Then a.RaiseQuit() Else a._context.Post(Sub(s) a.RaiseQuit(), Nothing)
+            Next
         End Sub
     End Class
 

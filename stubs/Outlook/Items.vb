@@ -337,8 +337,11 @@ Namespace Microsoft.Office.Interop.Outlook
             Return c
         End Function
 
+        ' in another program while the Outlook host runs, a saved item shows in the host
         Public Sub Display(Optional Modal As Object = False)
-            InspectorClass.For(Me).Show(CBool(If(TypeOf Modal Is Boolean, Modal, False)))
+            Dim m = CBool(If(TypeOf Modal Is Boolean, Modal, False))
+            If Not m AndAlso Not Dirty AndAlso SavedXml IsNot Nothing AndAlso RunningOutlook.Show(EntryID) Then Return
+            InspectorClass.For(Me).Show(m)
         End Sub
 
         Public Sub Close(SaveMode As OlInspectorClose)

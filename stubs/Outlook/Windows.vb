@@ -1,5 +1,5 @@
 ' Stand-in for Outlook's windows: Explorers/Explorer/Selection and Inspectors/Inspector. An
-' explorer shows its folder's items in a plain window, an inspector one item's fields; where an
+' explorer shows its folder's items in a plain window, an inspector one item's fields (and Save); where an
 ' add-in registered a form region for the item's message class (FormRegions, set by the host),
 ' the inspector shows it below the fields. PickFolder's dialog is a plain folder tree.
 Imports System.Windows.Forms
@@ -385,21 +385,34 @@ Namespace Microsoft.Office.Interop.Outlook
             If _window Is Nothing Then
                 _window = New Form With {.Text = Caption, .Width = Width, .Height = Height}
                 Dim fields As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill}
-                Dim lines = _item.Props.Where(Function(kv) kv.Key <> "Body" AndAlso kv.Key <> "HTMLBody" AndAlso kv.Key <> "RTFBody").Select(Function(kv) kv.Key & ": " & ItemBase.AsText(kv.Value)).ToList()
-                lines.AddRange(_item.UserProps.Select(Function(u) u.Name & ": " & ItemBase.AsText(u.Value)))
-                lines.AddRange(_item.RecipientList.Select(Function(r) "Recipient: " & r.Name))
-                lines.AddRange(_item.AttachmentList.Select(Function(a) "Attachment: " & a.FileName))
-                lines.Add("")
-                lines.Add(_item.Body)
-                fields.Text = String.Join(vbCrLf, lines)
+                Dim fill = Sub()
+                               Dim lines = _item.Props.Where(Function(kv) kv.Key <> "Body" AndAlso kv.Key <> "HTMLBody" AndAlso kv.Key <> "RTFBody").Select(Function(kv) kv.Key & ": " & ItemBase.AsText(kv.Value)).ToList()
+                               lines.AddRange(_item.UserProps.Select(Function(u) u.Name & ": " & ItemBase.AsText(u.Value)))
+                               lines.AddRange(_item.RecipientList.Select(Function(r) "Recipient: " & r.Name))
+                               lines.AddRange(_item.AttachmentList.Select(Function(a) "Attachment: " & a.FileName))
+                               lines.Add("")
+                               lines.Add(_item.Body)
+                               fields.Text = String.Join(vbCrLf, lines)
+                           End Sub
+                fill()
                 _window.Controls.Add(fields)
+                ' Outlook's Save: the changes made meanwhile (by the user's programs) go into the store
+                Dim save As New Button With {.Name = "Save", .Text = "Save", .Dock = DockStyle.Top}
+                AddHandler save.Click, Sub()
+                                           _item.Save()
+                                           fill()
+                                       End Sub
+                _window.Controls.Add(save)
                 If FormRegions IsNot Nothing Then
                     For Each c In FormRegions(Me)
                         c.Dock = DockStyle.Bottom
                         _window.Controls.Add(c)
                     Next
                 End If
-                AddHandler _window.Activated, Sub() RaiseEvent Activate()
+                AddHandler _window.Activated, Sub()
+                                                  fill()
+                                                  RaiseEvent Activate()
+                                              End Sub
                 AddHandler _window.FormClosed, Sub()
                                                    _window = Nothing
                                                    DoClose(OlInspectorClose.olDiscard)
