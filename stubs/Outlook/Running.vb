@@ -8,7 +8,8 @@ Imports System.Threading
 Namespace Microsoft.Office.Interop.Outlook
 
     Friend Class RunningOutlook
-        Private Shared _serving As Boolean
+        ' where this process is the host: its timer that takes up the display requests
+        Private Shared _serving As Windows.Forms.Timer
         Private Shared _watch As Timer
 
         Private Shared Function Beside(ext As String) As String
@@ -17,7 +18,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         ' the process id of the Outlook host where one runs and it is not this process, else 0
         Private Shared Function Host() As Integer
-            If _serving Then Return 0
+            If _serving IsNot Nothing Then Return 0
             Try
                 Dim id = CInt(File.ReadAllText(Beside(".outlook")))
                 If id = Process.GetCurrentProcess().Id Then Return 0
@@ -30,25 +31,25 @@ Namespace Microsoft.Office.Interop.Outlook
 
         ' for the host: it is the running Outlook and shows the items other programs display
         Friend Shared Sub Serve()
-            If Host() <> 0 Then Return
+            If _serving IsNot Nothing OrElse Host() <> 0 Then Return
             File.WriteAllText(Beside(".outlook"), CStr(Process.GetCurrentProcess().Id))
-            _serving = True
-            Dim timer As New Windows.Forms.Timer With {.Interval = 500}
-            AddHandler timer.Tick, Sub()
-                                       If Not Directory.Exists(Beside(".display")) Then Return
-                                       For Each f In Directory.GetFiles(Beside(".display"), "*.id").OrderBy(Function(x) File.GetLastWriteTimeUtc(x))
-                                           Dim it = MailStore.FindItem(File.ReadAllText(f))
-                                           File.Delete(f)
-                                           it?.Display()
-                                       Next
-                                   End Sub
-            timer.Start()
+            _serving = New Windows.Forms.Timer With {.Interval = 500}
+            AddHandler _serving.Tick, Sub()
+                                          If Not Directory.Exists(Beside(".display")) Then Return
+                                          For Each f In Directory.GetFiles(Beside(".display"), "*.id").OrderBy(Function(x) File.GetLastWriteTimeUtc(x))
+                                              Dim it = MailStore.FindItem(File.ReadAllText(f))
+                                              File.Delete(f)
+                                              it?.Display()
+                                          Next
+                                      End Sub
+            _serving.Start()
         End Sub
 
         ' the host quits
         Friend Shared Sub Leave()
-            If Not _serving Then Return
-            _serving = False
+            If _serving Is Nothing Then Return
+            _serving.Dispose()
+            _serving = Nothing
             File.Delete(Beside(".outlook"))
         End Sub
 

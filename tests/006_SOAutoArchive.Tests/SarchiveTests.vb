@@ -78,13 +78,22 @@ Public Class SarchiveTests
         Assert.Equal(5, Subjects("Notes").Length)
     End Sub
 
+    ' Outlook (the host, here this test's process) quits while the archiver waits: it ends too
     <Fact>
     Public Sub EndsWhenOutlookQuits()
-        Prepare("0", 1, 3)
-        Dim start As New ProcessStartInfo("mono", """" & GetType(SarchiveTests).Assembly.Location & """") With {.UseShellExecute = False}
-        Using child = Process.Start(start)
-            Assert.True(child.WaitForExit(60000))
-            Assert.Equal(0, child.ExitCode)
+        Dim log = Prepare("1", 1, 3)
+        File.Delete(log)
+        Dim host As New OfficeHost.Host()
+        host.Start()
+        Using program = Process.Start(New ProcessStartInfo("mono", """" & GetType(SOAutoArchive.Class1).Assembly.Location & """") With {.UseShellExecute = False})
+            ' its log is made once its Outlook is
+            Dim until = Date.Now.AddSeconds(30)
+            While Not File.Exists(log) AndAlso Date.Now < until
+                Threading.Thread.Sleep(100)
+            End While
+            host.Shutdown()
+            Assert.True(program.WaitForExit(10000))
         End Using
+        Assert.Equal(5, Subjects("Notes").Length)
     End Sub
 End Class

@@ -152,13 +152,13 @@ Public Class WordAddInTests
     End Sub
 
     ' TargetFolder ATTACH: the document, saved under the name given, is attached to the item open
-    ' in Outlook's window
+    ' in Outlook's window (OfficeHost --item), which saves it
     <Fact>
     Public Sub ClosingAttachesTheDocumentToTheOpenItem()
         Dim note = _host.Application.Session.GetFolderFromID("FACCNOTES0000000000000000000000000000000").Items.Add("IPM.Post")
         note.Subject = "Call with Acme"
         note.Save()
-        note.Display()
+        _host.OpenItem(note.EntryID)
         Dim doc = Letter()
         doc.CustomDocumentProperties.Add("Posted", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, False)
         doc.CustomDocumentProperties.Add("TargetFolder", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "ATTACH")
@@ -166,6 +166,8 @@ Public Class WordAddInTests
         CloseLinked(doc, _name)
         Assert.Equal(1, note.Attachments.Count)
         Assert.True(File.Exists(Path.Combine(_dir, _name & ".doc")))
+        CType(Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Call with Acme - IPM.Post").Controls("Save"), Button).PerformClick()
+        Assert.True(note.Saved)
         CType(note.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
     End Sub
 

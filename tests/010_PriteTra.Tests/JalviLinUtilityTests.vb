@@ -103,20 +103,21 @@ Public Class JalviLinUtilityTests
     End Function
 
     ' runs the program with this command line; where a window of this title comes up, presses
-    ' these keys in it; gives the exit code (-1: still running after the wait, then killed)
-    Private Function Run(command As String, Optional window As String = Nothing, Optional keys As String = "Return", Optional program As String = Nothing, Optional output As Text.StringBuilder = Nothing) As Integer
-        Dim start As New ProcessStartInfo("mono", """" & If(program, Exe) & """ " & command) With {.UseShellExecute = False, .WorkingDirectory = Dir, .RedirectStandardOutput = output IsNot Nothing}
+    ' these keys in it, then does what is left to do meanwhile; gives the exit code (-1: still
+    ' running after the wait, then killed)
+    Private Function Run(command As String, Optional window As String = Nothing, Optional keys As String = "Return", Optional meanwhile As Action = Nothing) As Integer
+        Dim start As New ProcessStartInfo("mono", """" & Exe & """ " & command) With {.UseShellExecute = False, .WorkingDirectory = Dir}
         start.EnvironmentVariables("HOME") = Dir
         start.EnvironmentVariables("APPDATA") = Path.Combine(Dir, "appdata")
         start.EnvironmentVariables("OUTLOOK_STORE") = Path.Combine(Dir, "store.xml")
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(start)
             If window IsNot Nothing Then Assert.True(Press(window, keys), "no window " & window)
+            meanwhile?.Invoke()
             If Not p.WaitForExit(30000) Then
                 p.Kill()
                 Return -1
             End If
-            If output IsNot Nothing Then output.Append(p.StandardOutput.ReadToEnd())
             Return p.ExitCode
         End Using
     End Function
@@ -218,13 +219,24 @@ Public Class JalviLinUtilityTests
         Assert.Equal(0, Run("ExcelReport;SELECT * FROM Accounts", "^JalviLin$"))
     End Sub
 
+    ' with Outlook running (the host, here in this test's process) the notes show there and stay
     <Fact>
     Public Sub AlertsDisplaysTheContactsStickyNotes()
         Mailbox(("Sticky Notes", Item("NoteItem", "ALERT1", "IPM.StickyNote", "Subject=Call Tom back", "u:ContactID=C2", "u:AccountID=A2")),
                 ("Sticky Notes", Item("NoteItem", "ALERT2", "IPM.StickyNote", "Subject=Other contact", "u:ContactID=C9", "u:AccountID=A2")))
-        Dim windows As New Text.StringBuilder()
-        Assert.Equal(0, Run("Alerts;x;ContactID;C2", program:=GetType(Child).Assembly.Location, output:=windows))
-        Assert.Equal({"Call Tom back - IPM.StickyNote"}, windows.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
+        Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "store.xml"))
+        Dim host As New OfficeHost.Host()
+        host.Start()
+        Assert.Equal(0, Run("Alerts;x;ContactID;C2"))
+        Dim until = Date.Now.AddSeconds(10)
+        While host.Application.Inspectors.Count = 0 AndAlso Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Dim shown = host.Application.Inspectors.Cast(Of Microsoft.Office.Interop.Outlook._Inspector)().ToList()
+        Assert.Equal({"Call Tom back - IPM.StickyNote"}, shown.Select(Function(i) i.Caption))
+        shown.ForEach(Sub(i) i.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard))
+        host.Shutdown()
     End Sub
 
     <Fact>
@@ -242,13 +254,18 @@ Public Class JalviLinUtilityTests
         Assert.Equal("Ann Lee", Field(alert, "Contact Name"))
     End Sub
 
-    ' Form1 built in a process of its own (Child); Outlook quits while the report is shown
+    ' Outlook (the host, a process of its own) ends while the report is shown: the program ends too
     <Fact>
     Public Sub EndsWhenOutlookQuits()
         Mailbox()
         Dim rpt = Path.Combine(Dir, "Sales.rpt")
         File.WriteAllText(rpt, "report")
-        Assert.Equal(0, Run("Crystal;" & rpt & ";Sales;server;A1;A1;C1;O1;Q1;Notes;IPM.Post", program:=GetType(Child).Assembly.Location))
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, "Outlook.exe") & """") With {.UseShellExecute = False}
+        start.EnvironmentVariables("OUTLOOK_STORE") = Path.Combine(Dir, "store.xml")
+        Using host = Process.Start(start)
+            Assert.True(Press("^Outlook$", "shift"))
+            Assert.Equal(0, Run("Crystal;" & rpt & ";Sales;server;A1;A1;C1;O1;Q1;Notes;IPM.Post", "^Report: " & rpt & "$", "shift", AddressOf host.Kill))
+        End Using
     End Sub
     ' a read mail received at this time from this sender
     Private Shared Function Mail(id As String, from As String, received As Date, subject As String, ParamArray more() As String) As XElement
