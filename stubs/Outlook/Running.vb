@@ -18,7 +18,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         ' the process id of the Outlook host where one runs and it is not this process, else 0
         Private Shared Function Host() As Integer
-            If _serving IsNot Nothing Then Return 0
+            If _serving IsNot Nothing OrElse Not File.Exists(Beside(".outlook")) Then Return 0
             Try
                 Dim id = CInt(File.ReadAllText(Beside(".outlook")))
                 If id = Process.GetCurrentProcess().Id Then Return 0

@@ -263,7 +263,11 @@ Public Class JalviLinUtilityTests
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, "Outlook.exe") & """") With {.UseShellExecute = False}
         start.EnvironmentVariables("OUTLOOK_STORE") = Path.Combine(Dir, "store.xml")
         Using host = Process.Start(start)
-            Assert.True(Press("^Outlook$", "shift"))
+            ' once up, the host keeps its process id beside the store
+            Dim until = Date.Now.AddSeconds(30)
+            While Not File.Exists(Path.Combine(Dir, "store.xml.outlook")) AndAlso Date.Now < until
+                Threading.Thread.Sleep(100)
+            End While
             Assert.Equal(0, Run("Crystal;" & rpt & ";Sales;server;A1;A1;C1;O1;Q1;Notes;IPM.Post", "^Report: " & rpt & "$", "shift", AddressOf host.Kill))
         End Using
     End Sub

@@ -52,7 +52,11 @@ namespace SalesOutlookCRM.Tests
             // under the runtime linked in as "Outlook"
             var runtime = Path.Combine(Dir, "Outlook", "Outlook");
             Process.Start("bash", "-c 'ln -f \"$(readlink -f \"$(which mono)\")\" \"$0\" || cp \"$(readlink -f \"$(which mono)\")\" \"$0\"' \"" + runtime + "\"").WaitForExit();
-            Host = Process.Start(new ProcessStartInfo(runtime, "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false });
+            // on a mailbox of its own: the running Outlook shows the items other programs display,
+            // and the tests look for them in this process
+            var host = new ProcessStartInfo(runtime, "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false };
+            host.EnvironmentVariables["OUTLOOK_STORE"] = Path.Combine(Dir, "host", "store.xml");
+            Host = Process.Start(host);
         }
 
         public void Dispose()
