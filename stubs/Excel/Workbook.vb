@@ -81,6 +81,47 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         Public Property Refreshed As Integer
+
+        ' a copy of the workbook in a new temporary folder, its first sheet's cells and its
+        ' connections' connection strings and command texts as they are now; returns its path
+        Friend Function SaveCopy() As String
+            Dim S As XNamespace = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
+            Dim copy = Path.Combine(Path.GetTempPath(), "excel-" & Guid.NewGuid().ToString("N"), Path.GetFileNameWithoutExtension(FullName) & ".xlsx")
+            Directory.CreateDirectory(Path.GetDirectoryName(copy))
+            If File.Exists(FullName) Then File.Copy(FullName, copy)
+            Using zip = ZipFile.Open(copy, ZipArchiveMode.Update)
+                Dim cells = CType(ActiveSheet, Worksheet).CellList.Values.Where(Function(r) r.Value IsNot Nothing)
+                Dim sheet As New XElement(S + "worksheet", New XElement(S + "sheetData", cells.GroupBy(Function(r) r.Row).OrderBy(Function(g) g.Key).Select(
+                    Function(g) New XElement(S + "row", New XAttribute("r", g.Key), g.OrderBy(Function(r) r.Column).Select(
+                        Function(r) If(IsNumeric(r.Value) AndAlso Not TypeOf r.Value Is String AndAlso Not TypeOf r.Value Is Boolean,
+                                       New XElement(S + "c", New XAttribute("r", r.A1), New XElement(S + "v", Convert.ToString(r.Value, Globalization.CultureInfo.InvariantCulture))),
+                                       New XElement(S + "c", New XAttribute("r", r.A1), New XAttribute("t", "inlineStr"), New XElement(S + "is", New XElement(S + "t", Convert.ToString(r.Value))))))))))
+                Write(zip, "xl/worksheets/sheet1.xml", New XDocument(sheet))
+                Dim entry = zip.GetEntry("xl/connections.xml")
+                If entry IsNot Nothing Then
+                    Dim doc As XDocument
+                    Using st = entry.Open()
+                        doc = XDocument.Load(st)
+                    End Using
+                    For Each c In doc.Root.Elements()
+                        Dim dbPr = c.Elements().FirstOrDefault(Function(e) e.Name.LocalName = "dbPr")
+                        Dim odbc = Connections(CStr(c.Attribute("name")))?.ODBCConnection
+                        If dbPr Is Nothing OrElse odbc Is Nothing Then Continue For
+                        dbPr.SetAttributeValue("connection", odbc.Connection)
+                        dbPr.SetAttributeValue("command", odbc.CommandText)
+                    Next
+                    Write(zip, "xl/connections.xml", doc)
+                End If
+            End Using
+            Return copy
+        End Function
+
+        Private Shared Sub Write(zip As ZipArchive, name As String, doc As XDocument)
+            zip.GetEntry(name)?.Delete()
+            Using st = zip.CreateEntry(name).Open()
+                doc.Save(st)
+            End Using
+        End Sub
     End Class
 
     Public Class Connections

@@ -77,10 +77,15 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Property Active As Boolean
         Public ReadOnly Property Hyperlinks As New Hyperlinks()
 
-        Friend ReadOnly Property ActiveCell As Range
+        ' the cell chosen in Excel's window, else A1
+        Private _activeCell As Range
+        Friend Property ActiveCell As Range
             Get
-                Return Cell(1, 1)
+                Return If(_activeCell, Cell(1, 1))
             End Get
+            Set(value As Range)
+                _activeCell = value
+            End Set
         End Property
 
         ' the cells of the file's first sheet

@@ -213,6 +213,15 @@ Partial Public Class Host
             _content.Controls.Add(_document)
             ShowDocument()
         End If
+        If _kind = "Excel" Then
+            ' Excel's window (the active sheet's cells, the workbooks' links and properties) in the host's
+            Dim book = CType(Control.FromHandle(New IntPtr(_excel.Hwnd)), Form)
+            book.TopLevel = False
+            book.FormBorderStyle = FormBorderStyle.None
+            book.Dock = DockStyle.Fill
+            _content.Controls.Add(book)
+            _excel.Visible = True
+        End If
         If _kind <> "Outlook" Then Return
         Dim explorer = Application.ActiveExplorer()
         Dim folders As New TreeView With {.Dock = DockStyle.Left, .Width = 250}
@@ -253,6 +262,8 @@ Partial Public Class Host
     End Sub
 
     Private Sub ShowDocument()
+        ' shown again, Excel's window shows the workbooks as they are now
+        If _excel IsNot Nothing AndAlso _excel.Visible Then _excel.Visible = True
         If _word Is Nothing Then Return
         Dim doc = _word.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().LastOrDefault()
         _document.Text = If(doc Is Nothing, "", _word.ActiveDocument.FullName & vbCrLf & vbCrLf & _word.ActiveDocument.Content.Text.Replace(ChrW(11), vbCrLf).Replace(vbCr, vbCrLf))
@@ -266,11 +277,12 @@ Partial Public Class Host
         End Function
     End Class
 
-    ' Closing the window: Word closes its documents, then Shutdown of every add-in, then Outlook's Quit.
+    ' Closing the window: Word closes its documents, Excel ends, then Shutdown of every add-in, then Outlook's Quit.
     Public Sub Shutdown()
         If _shutDown Then Return
         _shutDown = True
         _word?.Quit()
+        _excel?.Quit()
         For Each addIn In AddIns
             addIn.HostStop()
         Next

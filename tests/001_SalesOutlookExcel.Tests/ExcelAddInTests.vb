@@ -90,15 +90,28 @@ Public Class ExcelAddInTests
         End Get
     End Property
 
-    ' Link: a click on the found account puts a hyperlink to it in the active cell (after the
-    ' form's debug message and the question)
+    ' Excel's window in the host's: its grid of the active sheet and the list below it
+    Private ReadOnly Property Book As Form
+        Get
+            Return CType(Control.FromHandle(New IntPtr(_excel.Hwnd)), Form)
+        End Get
+    End Property
+
+    ' Link: a click on the found account puts a hyperlink to it in the active cell, the one chosen
+    ' in Excel's window (after the form's debug message and the question); the window shows it
     <Fact>
     Public Sub LinkPutsAHyperlinkToTheItemInTheActiveCell()
+        _host.Start()
+        Dim grid = CType(Book.Controls(1), DataGridView)
+        grid.CurrentCell = grid(1, 4)
         Dialogs.Answer(Dialogs.Pick(_name, gridEvent:="OnCellContentClick"))
         Press("OK", "Yes")
         _host.Click("LinkItem")
-        Assert.Equal(_name, Sheet.Cells(1, 1).Value)
+        Assert.Equal(_name, Sheet.Range("B5").Value)
+        Assert.Equal("First", Sheet.Range("A1").Value)
         Assert.Equal("outlook:" & _account.EntryID, Sheet.Hyperlinks(1).Address)
+        Assert.Equal(_name, grid(1, 4).Value)
+        Assert.Contains("  link B5: outlook:" & CStr(_account.EntryID), CType(Book.Controls(0), ListBox).Items.Cast(Of String)())
     End Sub
 
     ' Add Workbook: a click on the found account tags the workbook with the record
@@ -106,7 +119,9 @@ Public Class ExcelAddInTests
     Public Sub TagCopiesTheRecordIntoTheWorkbookProperties()
         Dialogs.Answer(Dialogs.Pick(_name, gridEvent:="OnCellContentClick"))
         Press("OK")
+        _host.Start()
         _host.Click("TagWorkbook")
+        Assert.Contains("  property AccountID = A-1", CType(Book.Controls(0), ListBox).Items.Cast(Of String)())
         Dim props = CType(_excel.ActiveWorkbook.CustomDocumentProperties, Microsoft.Office.Core.DocumentProperties)
         Assert.Equal("Excel", props("DocumentType").Value)
         Assert.Equal("A-1", props("AccountID").Value)

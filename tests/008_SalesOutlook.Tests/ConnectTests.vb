@@ -111,6 +111,7 @@ Public Class ConnectTests
         Dim excel = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Excel")
         Assert.True(excel.Visible)
         Assert.Equal({"A1: Quote for", "B1: Acme", "B2: Bob"}, CType(excel.Controls(0), ListBox).Items.Cast(Of String)().Skip(1).Select(Function(l) l.Trim()))
+        excel.Close()
     End Sub
 
     ' Job 24: the report is loaded with the record's ids as parameters and shown; the .rpt copy goes

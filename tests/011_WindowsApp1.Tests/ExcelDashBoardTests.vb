@@ -55,6 +55,8 @@ Public Class ExcelDashBoardTests
         Assert.Equal("ODBC;DSN=SalesOutlookReports;DBQ=" & repdir & "\SalesOutlookReports.mdb;DriverId=25;FIL=MS Access;MaxBufferSize=2048;PageTimeout=5", c.Connection)
         Assert.Equal("SELECT * FROM `" & repdir & "\SalesOutlookReports`.Opps WHERE AccountID='A1' AND OppID='O2'", c.CommandText)
         Assert.Equal(1, excel.ActiveWorkbook.Refreshed)
+        ' ended here, Excel hands the report to no viewer when the test process ends
+        excel.Quit()
     End Sub
 
     ' A report that the Reports folder lacks: the program says so and ends, opening nothing.
