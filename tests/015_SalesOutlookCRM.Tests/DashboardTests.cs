@@ -108,6 +108,28 @@ namespace SalesOutlookCRM.Tests
 
         private dynamic Opened() => Field<Outlook.Application>("olapp").ActiveInspector().CurrentItem;
 
+        // the weather of the settings' place from the weather service (its data file, where the
+        // place is then saved); a place the service does not know shows none
+        [Fact]
+        public void WeatherOfTheSettingsPlace()
+        {
+            var file = Path.Combine(OutlookHost.Dir, "weather.xml");
+            File.WriteAllText(file, "<weather><location code=\"US1\" city=\"Springfield\" state=\"IL\" country=\"US\" name=\"Springfield, IL\" temperature=\"41\" " +
+                "wind=\"10 mph NW\" sky=\"Cloudy\"><day day=\"Monday\" date=\"12/14/2026\" low=\"35\" high=\"44\" sky=\"Rain\" /></location></weather>");
+            Environment.SetEnvironmentVariable("REDEMPTION_WEATHER", file);
+            var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            settings.SetValue("City", "Springfield");
+            settings.SetValue("State", "IL");
+            settings.SetValue("Country", "US");
+            Call("getweather");
+            Assert.Equal("Weather for Springfield, IL\r\nTemperature: 41\r\nWind: 10 mph NW\r\nCloudy\r\n\r\nMonday (12/14/2026). Low: 35, High: 44, Rain", Field<Control>("Weather").Text);
+            Assert.Contains("saved=\"true\"", File.ReadAllText(file));
+            settings.SetValue("City", "Atlantis");
+            Call("getweather");
+            settings.DeleteValue("City");
+            Assert.Equal("", Field<Control>("Weather").Text);
+        }
+
         // start: calendar (next 7 days) and overdue tasks, the period from the settings
         [Fact]
         public void StartListsCalendarTasksAndPeriod()
