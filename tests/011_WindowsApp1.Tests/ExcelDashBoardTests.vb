@@ -59,6 +59,20 @@ Public Class ExcelDashBoardTests
         excel.Quit()
     End Sub
 
+    ' The program ends; Excel, its own program, keeps the report on screen until the user closes it.
+    <Fact>
+    Public Sub ReportStaysOnScreenAfterTheProgramEnds()
+        Dim start As New ProcessStartInfo("mono", """" & GetType(WindowsApp1.Form1).Assembly.Location & """ Opp~Report.xlsx A1") With {.UseShellExecute = False}
+        start.EnvironmentVariables("TMPDIR") = Dir
+        Using program = Process.Start(start)
+            Assert.True(program.WaitForExit(30000))
+        End Using
+        Process.Start("bash", "-c ""timeout 20 xdotool search --sync --onlyvisible --name '^Excel$'""").WaitForExit()
+        Dim viewers = Process.GetProcesses().Select(Function(p) New With {p, .Command = If(File.Exists("/proc/" & p.Id & "/cmdline"), File.ReadAllText("/proc/" & p.Id & "/cmdline"), "")}).Where(Function(v) v.Command.Contains(Dir)).ToList()
+        viewers.ForEach(Sub(v) v.p.Kill())
+        Assert.Contains("Microsoft.Office.Interop.Excel.exe" & vbNullChar & Path.Combine(Dir, "excel-"), viewers.Single().Command)
+    End Sub
+
     ' A report that the Reports folder lacks: the program says so and ends, opening nothing.
     <Fact>
     Public Sub MissingReportShowsItsMessageAndEnds()
