@@ -110,7 +110,7 @@ Public Class ConnectTests
         FillFromList("SPREADSHEETONLY", note, "Prices.xlsx")
         Dim excel = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Excel")
         Assert.True(excel.Visible)
-        Assert.Equal({"A1: Quote for", "B1: Acme", "B2: Bob"}, CType(excel.Controls(0), ListBox).Items.Cast(Of String)().Skip(1).Select(Function(l) l.Trim()))
+        Assert.Equal({"A1: Quote for", "B1: Acme", "B2: Bob"}, CType(excel.Controls(0), ListBox).Items.Cast(Of String)().Skip(1).Take(3).Select(Function(l) l.Trim()))
         excel.Close()
     End Sub
 

@@ -23,6 +23,9 @@ namespace SalesOutlookCRM.Tests
             Directory.CreateDirectory(Path.Combine(Dir, "Outlook"));
             Environment.SetEnvironmentVariable("APPDATA", Dir);
             Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "Outlook", "store.xml"));
+            // the temporary files of the programs started, among them the workbooks that the
+            // report program hands to Excel's viewer as it ends
+            Environment.SetEnvironmentVariable("TMPDIR", Dir);
             File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"), true);
             // the report program where the dashboard starts it, %ProgramFiles(x86)%\SalesOutlook; Mono
             // takes a program's folder from its path up to the last '/', so the folder named is
@@ -55,10 +58,21 @@ namespace SalesOutlookCRM.Tests
             Host = Process.Start(new ProcessStartInfo(runtime, "\"" + Path.Combine(AppContext.BaseDirectory, "Outlook.exe") + "\"") { UseShellExecute = false });
         }
 
+        // the host, and the Excel viewers the report program left on screen
         public void Dispose()
         {
             Host.Kill();
             Host.WaitForExit();
+            foreach (var p in Process.GetProcesses())
+            {
+                try
+                {
+                    if (File.ReadAllText("/proc/" + p.Id + "/cmdline").Contains(Dir)) p.Kill();
+                }
+                catch (IOException)
+                {
+                }
+            }
         }
     }
 
