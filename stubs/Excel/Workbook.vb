@@ -1,5 +1,6 @@
 ' Stand-in for Excel's Workbooks, Workbook and workbook connections: a workbook is the real .xlsx
 ' file; its connections are read from xl/connections.xml (ODBC connection string, command text).
+' For Excel's viewer a copy holding its cells and connections as they are now can be written.
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Xml.Linq
