@@ -23,6 +23,9 @@ namespace SalesOutlookCRM.Tests
             Directory.CreateDirectory(Path.Combine(Dir, "Outlook"));
             Environment.SetEnvironmentVariable("APPDATA", Dir);
             Environment.SetEnvironmentVariable("OUTLOOK_STORE", Path.Combine(Dir, "Outlook", "store.xml"));
+            // the temporary files of the programs started, among them the workbooks that the
+            // report program hands to Excel's viewer as it ends
+            Environment.SetEnvironmentVariable("TMPDIR", Dir);
             File.Copy(Path.Combine(AppContext.BaseDirectory, "crm-demo.xml"), Path.Combine(Dir, "Outlook", "store.xml"), true);
             // the report program where the dashboard starts it, %ProgramFiles(x86)%\SalesOutlook; Mono
             // takes a program's folder from its path up to the last '/', so the folder named is
@@ -59,10 +62,21 @@ namespace SalesOutlookCRM.Tests
             Host = Process.Start(host);
         }
 
+        // the host, and the Excel viewers the report program left on screen
         public void Dispose()
         {
             Host.Kill();
             Host.WaitForExit();
+            foreach (var p in Process.GetProcesses())
+            {
+                try
+                {
+                    if (File.ReadAllText("/proc/" + p.Id + "/cmdline").Contains(Dir)) p.Kill();
+                }
+                catch (IOException)
+                {
+                }
+            }
         }
     }
 
@@ -111,6 +125,28 @@ namespace SalesOutlookCRM.Tests
         }
 
         private dynamic Opened() => Field<Outlook.Application>("olapp").ActiveInspector().CurrentItem;
+
+        // the weather of the settings' place from the weather service (its data file, where the
+        // place is then saved); a place the service does not know shows none
+        [Fact]
+        public void WeatherOfTheSettingsPlace()
+        {
+            var file = Path.Combine(OutlookHost.Dir, "weather.xml");
+            File.WriteAllText(file, "<weather><location code=\"US1\" city=\"Springfield\" state=\"IL\" country=\"US\" name=\"Springfield, IL\" temperature=\"41\" " +
+                "wind=\"10 mph NW\" sky=\"Cloudy\"><day day=\"Monday\" date=\"12/14/2026\" low=\"35\" high=\"44\" sky=\"Rain\" /></location></weather>");
+            Environment.SetEnvironmentVariable("REDEMPTION_WEATHER", file);
+            var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            settings.SetValue("City", "Springfield");
+            settings.SetValue("State", "IL");
+            settings.SetValue("Country", "US");
+            Call("getweather");
+            Assert.Equal("Weather for Springfield, IL\r\nTemperature: 41\r\nWind: 10 mph NW\r\nCloudy\r\n\r\nMonday (12/14/2026). Low: 35, High: 44, Rain", Field<Control>("Weather").Text);
+            Assert.Contains("saved=\"true\"", File.ReadAllText(file));
+            settings.SetValue("City", "Atlantis");
+            Call("getweather");
+            settings.DeleteValue("City");
+            Assert.Equal("", Field<Control>("Weather").Text);
+        }
 
         // start: calendar (next 7 days) and overdue tasks, the period from the settings
         [Fact]
