@@ -194,7 +194,7 @@ Namespace Redemption
             Dim dest = CType(MessageItem.Unwrap(DestFolder), MAPIFolder)
             For Each id In Ids(EntryIDs)
                 Dim it = MailStore.FindItem(id)
-                If it IsNot Nothing Then CType(it.Copy(), ItemBase).Move(dest)
+                If it IsNot Nothing Then CType(MessageItem.Wrap(it), MessageItem).CopyTo(dest)
             Next
         End Sub
 

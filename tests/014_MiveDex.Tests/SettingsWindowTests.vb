@@ -112,7 +112,7 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
-    ' Copy Contacts: the account contacts go to the personal Contacts folder, linked by
+    ' Copy Contacts: the account contacts go to the personal Contacts folder once each, linked by
     ' CustomerID; contact sync is switched on.
     <Fact>
     Public Sub CopyContactsCopiesAccountContactsToPersonalContacts()
@@ -124,14 +124,14 @@ Public Class SettingsWindowTests
         contact.LastName = "Me"
         contact.UserProperties("ContactID").Value = "C-COPY"
         contact.Save()
+        SetBoth(OptionsJL, "PDAContactSync", "1") ' on from before
         Dim window = MappingTests.Settings()
         Try
             Ctl(Of CheckBox)(window, "CheckBox2").Checked = True
             Dim boxes = MappingTests.Answering(Sub() MappingTests.Click(window, "CopyContacts"), "Yes", "OK")
             Assert.Equal({"Copy Contacts", "JalviLin"}, boxes)
             Dim personal = F.Host.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
-            Dim copy As Outlook.ContactItem = personal.Items.Find("[CustomerID] = 'C-COPY'")
-            Assert.NotNull(copy)
+            Dim copy = personal.Items.Cast(Of Outlook.ContactItem)().Single(Function(c) c.CustomerID = "C-COPY")
             Assert.Equal("Copy", copy.FirstName)
             ' (written through My.Computer.Registry: in Mono's registry a key opened under another
             ' spelling of its path keeps its own copy of the values, so it is read the same way)
