@@ -1,6 +1,6 @@
 ' Stands in for Microsoft Access as an automation host (Microsoft.Office.Interop.Access.Application):
-' plain. OpenCurrentDatabase opens the database file it is given (it must exist); made visible, it
-' shows a plain window naming that database.
+' plain. OpenCurrentDatabase opens the database file it is given (it must exist; the case of its
+' name does not matter, as on Windows); made visible, it shows a plain window naming that database.
 Imports System.Windows.Forms
 
 Namespace Microsoft.Office.Interop.Access
@@ -9,7 +9,9 @@ Namespace Microsoft.Office.Interop.Access
         Private _CurrentDatabasePath As String
 
         Public Sub OpenCurrentDatabase(filepath As String, Optional Exclusive As Boolean = False, Optional bstrPassword As String = "")
-            If Not System.IO.File.Exists(filepath) Then Throw New System.Runtime.InteropServices.COMException("Microsoft Access can't find the database file '" & filepath & "'.")
+            Dim path = filepath.Replace("\"c, "/"c), dir = System.IO.Path.GetDirectoryName(path)
+            ' Windows file names ignore case: an existing file whose name differs only in case is the one meant
+            If Not System.IO.File.Exists(path) AndAlso Not (System.IO.Directory.Exists(dir) AndAlso System.IO.Directory.GetFiles(dir).Any(Function(f) String.Equals(System.IO.Path.GetFileName(f), System.IO.Path.GetFileName(path), StringComparison.OrdinalIgnoreCase))) Then Throw New System.Runtime.InteropServices.COMException("Microsoft Access can't find the database file '" & filepath & "'.")
             _CurrentDatabasePath = filepath
         End Sub
 

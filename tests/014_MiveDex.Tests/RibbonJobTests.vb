@@ -352,11 +352,12 @@ Partial Public Class AddInTests
         Assert.EndsWith("SalesOutlook\Accounts.RPT", CStr(viewer.CrystalReportViewer1.ReportSource))
     End Sub
 
-    ' Job 30: Access Reports opens the reports database in Access, visibly.
+    ' Job 30: Access Reports opens the reports database (the mapping's JalviLinReports.mdb) in
+    ' Access, visibly.
     <Fact>
     Public Sub AccessReportsOpensTheDatabase()
         Dim r As New Ribbon14(F)
-        File.WriteAllBytes(Path.Combine(F.Dir, "appdata/JalviLin/jalvilinreports.mdb"), {})
+        File.WriteAllBytes(Path.Combine(F.Dir, "appdata/JalviLin/JalviLinReports.mdb"), {})
         r.Click("AccessReports")
         Dim access = Application.OpenForms.Cast(Of Form)().Last()
         access.Close()
