@@ -83,7 +83,9 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim doc As XDocument = Nothing
             For attempt = 1 To 20
                 Try
-                    doc = XDocument.Load(FilePath)
+                    Using r = Xml.XmlReader.Create(FilePath, New Xml.XmlReaderSettings With {.CheckCharacters = False})
+                        doc = XDocument.Load(r)
+                    End Using
                     Exit For
                 Catch ex As IOException
                     Threading.Thread.Sleep(50)
@@ -170,7 +172,10 @@ Namespace Microsoft.Office.Interop.Outlook
             WriteFolders(doc, Root)
             Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FilePath)))
             Dim tmp = FilePath & "." & Process.GetCurrentProcess().Id & ".tmp"
-            doc.Save(tmp)
+            ' any character a string holds (control characters, CR) is kept, as a character reference
+            Using w = Xml.XmlWriter.Create(tmp, New Xml.XmlWriterSettings With {.CheckCharacters = False, .Indent = True, .NewLineHandling = Xml.NewLineHandling.Entitize})
+                doc.Save(w)
+            End Using
             If IO.File.Exists(FilePath) Then IO.File.Delete(FilePath)
             IO.File.Move(tmp, FilePath)
             _stamp = StampOf(FilePath)

@@ -37,7 +37,7 @@ Public Class ExcelAddInTests
             k.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
             k.SetValue("EnableDesktopSearch", "0")
             k.SetValue("UserName", "Bob Seller")
-            k.SetValue("UserClosing", "")
+            k.SetValue("UserClosing", "Regards")
             For Each v In {"UserCompanyAddress", "UserCompanyAddress2", "UserCompanyAddress3", "UserPhoneOffice", "UserPhoneCell", "UserEmail1"}
                 k.SetValue(v, "")
             Next
@@ -65,7 +65,7 @@ Public Class ExcelAddInTests
         _account.Save()
         Dim template = session.GetFolderFromID("FACCDROPDOWNS000000000000000000000000000").Items.Add("IPM.Post")
         template.Subject = "Spring Offer"
-        template.HTMLBody = "Hi %FIRSTNAME% of %COMPANY%"
+        template.HTMLBody = "Hi %FIRSTNAME% of %COMPANY%. %ME%"
         template.UserProperties.Add("RecordType", Outlook.OlUserPropertyType.olText).Value = "Email Blast"
         template.Save()
     End Sub
@@ -127,7 +127,8 @@ Public Class ExcelAddInTests
         CType(_host.Application.ActiveInspector(), Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
     End Sub
 
-    ' Email Blast: one mail per sheet row from the template, placeholders filled from the row
+    ' Email Blast: one mail per sheet row from the template, placeholders filled from the row, the
+    ' signature from the user's closing (joined by Chr(11)) and name; the mails stay in the mailbox
     <Fact>
     Public Sub EmailBlastSendsOneMailPerRow()
         Dialogs.Answer(Sub(f)
@@ -136,8 +137,9 @@ Public Class ExcelAddInTests
                        End Sub)
         Press("Yes", "OK")
         _host.Click("EmailBlast")
+        File.SetLastWriteTimeUtc(Path.Combine(_dir, "store.xml"), Date.UtcNow) ' read back as another program would
         Dim sent = _host.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Cast(Of Object)().ToList()
-        Assert.Equal({"ann@example.com:Hi Ann of Acme Corp", "tom@example.com:Hi Tom of Kay Ltd"},
+        Assert.Equal({"ann@example.com:Hi Ann of Acme Corp. Regards" & Chr(11) & "Bob Seller<br>", "tom@example.com:Hi Tom of Kay Ltd. Regards" & Chr(11) & "Bob Seller<br>"},
                      sent.Select(Function(m) CStr(m.Recipients(1).Address) & ":" & CStr(m.HTMLBody)).OrderBy(Function(x) x).ToArray())
     End Sub
 
