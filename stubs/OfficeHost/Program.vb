@@ -7,6 +7,12 @@ Public Module Program
     <STAThread>
     Public Sub Main(args As String())
         Application.EnableVisualStyles()
+        ' Office reports an add-in's unhandled error (window, task pane, form region) and carries on
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+        AddHandler Application.ThreadException, Sub(sender, e)
+                                                    Console.Error.WriteLine("Add-in error: " & e.Exception.ToString())
+                                                    MessageBox.Show("Unhandled exception has occurred in a component in your application." & vbCrLf & vbCrLf & e.Exception.Message, "Microsoft .NET Framework")
+                                                End Sub
         Dim host As New Host()
         Dim clicks As New List(Of String)
         Dim files As New List(Of String)
