@@ -35,33 +35,35 @@ Namespace Microsoft.Office.Interop.Outlook
             EntryID = id
         End Sub
 
-        ' Outlook raises item events from its message loop: an event of a kind this folder's
-        ' handlers are still running for (a handler saving or copying an item into its own folder)
-        ' waits until they return
-        Private ReadOnly _pending As New Dictionary(Of String, Queue(Of ItemBase))
+        ' Outlook raises item events from its message loop: an event raised while an item event
+        ' handler of this process runs (a handler saving, copying or moving an item) waits until
+        ' that handler returns; waiting events are raised in the order they were raised, those of
+        ' an item that has left the folder meanwhile not at all
+        Private Shared ReadOnly _pending As New Queue(Of Action)
+        Private Shared _raising As Boolean
 
         Friend Sub Raise(kind As String, item As ItemBase)
-            If _pending.ContainsKey(kind) Then
-                _pending(kind).Enqueue(item)
-                Return
-            End If
-            _pending(kind) = New Queue(Of ItemBase)({item})
+            _pending.Enqueue(Sub()
+                                 If kind <> "remove" AndAlso Not ItemList.Contains(item) Then Return
+                                 Try
+                                     Select Case kind
+                                         Case "add" : OnItemAdd?.Invoke(item)
+                                         Case "change" : OnItemChange?.Invoke(item)
+                                         Case Else : OnItemRemove?.Invoke()
+                                     End Select
+                                 Catch ex As Exception
+                                     ' Outlook does not pass an add-in's handler errors back to the code that saved
+                                     Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
+                                 End Try
+                             End Sub)
+            If _raising Then Return
+            _raising = True
             Try
-                While _pending(kind).Count > 0
-                    item = _pending(kind).Dequeue()
-                    Try
-                        Select Case kind
-                            Case "add" : OnItemAdd?.Invoke(item)
-                            Case "change" : OnItemChange?.Invoke(item)
-                            Case Else : OnItemRemove?.Invoke()
-                        End Select
-                    Catch ex As Exception
-                        ' Outlook does not pass an add-in's handler errors back to the code that saved
-                        Console.Error.WriteLine("Outlook: " & kind & " handler failed: " & ex.Message)
-                    End Try
+                While _pending.Count > 0
+                    _pending.Dequeue()()
                 End While
             Finally
-                _pending.Remove(kind)
+                _raising = False
             End Try
         End Sub
 

@@ -141,14 +141,14 @@ Partial Public Class AddInTests
         Assert.Contains("East", sent.Body)
     End Sub
 
-    ' a task the user makes in its window (which the add-in gives the CRM fields) for a contact
+    ' a task the user makes in its window (which the add-in gives the CRM fields) for a contact,
+    ' then Save & Close
     Private Function CrmTask(subject As String, contactId As String) As Outlook.TaskItem
         Dim task As Outlook.TaskItem = F.Host.Application.CreateItem(Outlook.OlItemType.olTaskItem)
         task.Display()
         task.Subject = subject
         task.UserProperties("ContactID").Value = contactId
         task.UserProperties("Contact Name").Value = "Tom Task"
-        task.Save()
         CType(task.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olSave)
         Return task
     End Function
@@ -169,6 +169,24 @@ Partial Public Class AddInTests
         Assert.Equal("SO Auto Filed", task.BillingInformation)
         Dim copy = InFolder("FGLOBALTASKS0000000000000000000000000000", "TaskID", task.EntryID).Cast(Of Outlook.TaskItem)().Single()
         Assert.Equal("Call back", copy.Subject)
+    End Sub
+
+    ' Job 6: a task of the CRM task form is replaced by a standard task with its fields, which is
+    ' filed once as a note and copied once to Global Tasks (the replaced one neither).
+    <Fact>
+    Public Sub CrmFormTaskIsReplacedAndFiledOnce()
+        CrmDatabaseChosen()
+        Dim tasks = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
+        Dim task As Outlook.TaskItem = tasks.Items.Add("IPM.Task.SalesOutlookTask")
+        task.Subject = "Send brochure"
+        task.UserProperties.Add("ContactID", Outlook.OlUserPropertyType.olText).Value = "C-TOM"
+        task.Save()
+        Dim standard = tasks.Items.Cast(Of Outlook.TaskItem)().Single(Function(t) t.Subject = "Send brochure")
+        Assert.Equal("IPM.Task", standard.MessageClass)
+        Assert.Equal("C-TOM", standard.UserProperties("ContactID").Value)
+        For Each folder In {"FACCNOTES0000000000000000000000000000000", "FGLOBALTASKS0000000000000000000000000000"}
+            Assert.Single(CrmFolder(folder).Items.Cast(Of Object)().Where(Function(i) CStr(i.Subject) = "Send brochure"))
+        Next
     End Sub
 
     ' Job 7: a changed task updates its note and replaces its Global Tasks copy (one copy stays);
