@@ -172,7 +172,7 @@ Namespace Microsoft.Office.Interop.Outlook
             WriteFolders(doc, Root)
             Directory.CreateDirectory(IO.Path.GetDirectoryName(IO.Path.GetFullPath(FilePath)))
             Dim tmp = FilePath & "." & Process.GetCurrentProcess().Id & ".tmp"
-            ' any character a string holds (control characters, CR) is kept, as a character reference
+            ' control characters and CR of a text are kept, as character references
             Using w = Xml.XmlWriter.Create(tmp, New Xml.XmlWriterSettings With {.CheckCharacters = False, .Indent = True, .NewLineHandling = Xml.NewLineHandling.Entitize})
                 doc.Save(w)
             End Using
