@@ -250,7 +250,13 @@ Partial Public Class Host
                                                    explorer.ClearSelection()
                                                    If items.SelectedItem IsNot Nothing Then explorer.AddToSelection(CType(items.SelectedItem, ItemEntry).Item)
                                                End Sub
-        AddHandler items.DoubleClick, Sub() If items.SelectedItem IsNot Nothing Then CType(items.SelectedItem, ItemEntry).Item.Display()
+        AddHandler items.DoubleClick, Sub()
+                                          If items.SelectedItem Is Nothing Then Return
+                                          Dim it = CType(items.SelectedItem, ItemEntry).Item
+                                          ' Outlook marks a mail read as the user opens it (ItemChange follows)
+                                          If TypeOf it Is OutlookInterop.MailItem AndAlso it.UnRead Then it.UnRead = False : it.Save()
+                                          it.Display()
+                                      End Sub
     End Sub
 
     ' Opens a document (Word) or workbook (Excel) in the host application, as a file given to it.
