@@ -65,7 +65,7 @@ Public Class SearchAnyForm
         'In this procedure we will loop through the DropDowns arrary in the ini file and load the Search dropdowns with the active ones
 
         'New Code to make it easier to add more columns to a dropdown
-        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         ' CreateSubKey creates the key if it is absent, and a missing value reads as an empty
         ' string.
         Dim AccountProfilesFolderID As String = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
@@ -154,7 +154,7 @@ Public Class SearchAnyForm
     End Sub
     Private Sub SearchAnyForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim myoutlook As Outlook.Application = CreateObject("Outlook.application")
-        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim AccountProfilesFolderID As String = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mykey.GetValue("SalesOutlookStoreID"))
         ' KeyPreview sends key presses to the form first, which lets Esc cancel a search from any
@@ -293,7 +293,7 @@ Public Class SearchAnyForm
         'Get the Account Profile folder so we can search the folder.
         'Use the Profile Folder as the root for all the other searches.
 
-        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim AccountProfilesFolderID As String = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mykey.GetValue("SalesOutlookStoreID"))
         Dim DesktopSearch As String = Convert.ToString(mykey.GetValue("EnableDesktopSearch"))

@@ -283,8 +283,7 @@ Partial Public Class AddInTests
         File.WriteAllText(ini, "[Account Profiles]" & vbLf & "Display in=FIND" & vbLf & "FindDefinition=Find Accounts" & vbLf &
             "[Find Accounts]" & vbLf & "ColumnName1=Account" & vbLf & "FieldName1=&H0037001E" & vbLf & "Folderpath=Account Profiles" & vbLf &
             "RestrictionClause=[Subject] >= '<<mString>>' And [Subject] < '<<UpperLimit>>'" & vbLf)
-        ' the form spells the options key with a third backslash (a key of its own in Mono's process)
-        Dim key = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        Dim key = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         key.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
         Dim account = r.Profiles.Items.Add("IPM.Post.Account Profile")
