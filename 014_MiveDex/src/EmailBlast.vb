@@ -807,6 +807,8 @@ Oops:
             ' from Cells(0), the date from Cells(1) and the type from Cells(3).
             TemplatesView.Rows.Add(item.Subject, DeliveryDate, item.UserProperties("Other").Value, item.UserProperties("RecordType").Value)
         Next
+        ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
+        TemplatesView.RefreshEdit()
 
     End Sub
 
@@ -2024,6 +2026,8 @@ Oops:
 
 
         Next
+        ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
+        TemplatesView.RefreshEdit()
 
     End Sub
 

@@ -804,6 +804,8 @@ Error_Handler:
             ' handlers read the cells by these indexes.
             TemplatesView.Rows.Add(mitem.Subject, checkdate, mitem.UserProperties("Other").Value, mitem.UserProperties("RecordType").Value)
         Next
+        ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
+        TemplatesView.RefreshEdit()
 
     End Sub
 
@@ -1065,6 +1067,8 @@ Error_Handler:
             End If
 
         Next
+        ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
+        TemplatesView.RefreshEdit()
     End Sub
 
     Private Sub cbSpacing_StyleChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbSpacing.StyleChanged

@@ -152,7 +152,7 @@ Partial Public Class Ribbon2
                                             End If
                                         Case "Web2Lead3" 'Account Name
                                             t.CompanyName = Trim(propSub)
-                                            t.UserProperties("Accont Name").Value = Trim(propSub)
+                                            t.UserProperties("Account Name").Value = Trim(propSub)
                                         Case "Web2Lead4" 'Phone
                                             t.BusinessTelephoneNumber = Trim(propSub)
                                         Case "Web2Lead5" 'Business Street
@@ -175,7 +175,7 @@ Partial Public Class Ribbon2
                                             t.LastName = Trim(propSub)
                                         Case "Web2Lead14" 'Lead Source
 
-                                            t.UserProperties("LeadSource").Value = Trim(propSub)
+                                            t.UserProperties("Lead Source").Value = Trim(propSub)
 
                                     End Select
                                 End If
@@ -278,7 +278,7 @@ Partial Public Class Ribbon2
                                             End If
                                         Case "Web2Lead3" 'Account Name
                                             t.CompanyName = Trim(propSub)
-                                            t.UserProperties("Accont Name").Value = Trim(propSub)
+                                            t.UserProperties("Account Name").Value = Trim(propSub)
                                         Case "Web2Lead4" 'Phone
                                             t.BusinessTelephoneNumber = Trim(propSub)
                                         Case "Web2Lead5" 'Business Street
@@ -319,7 +319,7 @@ Partial Public Class Ribbon2
 
             ' The account manager comes from the registry UserName and is empty when that value is
             ' absent.
-            t.UserProperties("AccountManager").Value = UserName
+            t.UserProperties("Account Manager").Value = UserName
 
             ' The lead body is the marked-up text of the last record processed, with each label on
             ' its own line, not the original email body.
@@ -481,18 +481,19 @@ Partial Public Class Ribbon2
             ' Each offset is the label length, or one more to also skip the following space, so
             ' the text starts after the colon. Example: "First Name: Ann" followed by Chr(13),
             ' with the label at 1. The start is 12, the Chr(13) is at 16, and the length is
-            ' 16-1-11=4, which gives " Ann" and then "Ann" after Trim.
-            fullName = Trim(Mid(evtBody, fieldHolder1 + 11, endHolder1 - fieldHolder1 - 11))
+            ' 16-1-11=4, which gives " Ann" and then "Ann" after Trim. Where the two labels of a
+            ' field differ in length, the text starts after the colon of the label found.
+            fullName = Trim(Mid(evtBody, InStr(fieldHolder1, evtBody, ":") + 1, endHolder1 - InStr(fieldHolder1, evtBody, ":") - 1))
             firstName = Trim(Mid(evtBody, fieldHolder3 + 11, endHolder3 - fieldHolder3 - 11))
             lastName = Trim(Mid(evtBody, fieldHolder4 + 10, endHolder4 - fieldHolder4 - 10))
             title = Trim(Mid(evtBody, fieldHolder5 + 10, endHolder5 - fieldHolder5 - 10))
-            email = Trim(Mid(evtBody, fieldHolder6 + 14, endHolder6 - fieldHolder6 - 14))
+            email = Trim(Mid(evtBody, InStr(fieldHolder6, evtBody, ":") + 1, endHolder6 - InStr(fieldHolder6, evtBody, ":") - 1))
             phone = Trim(Mid(evtBody, fieldHolder7 + 7, endHolder7 - fieldHolder7 - 7))
             street = Trim(Mid(evtBody, fieldHolder9 + 8, endHolder9 - fieldHolder9 - 8))
             Company = Trim(Mid(evtBody, fieldHolder8 + 14, endHolder8 - fieldHolder8 - 14))
             city = Trim(Mid(evtBody, fieldHolder12 + 6, endHolder12 - fieldHolder12 - 6))
             State = Trim(Mid(evtBody, fieldHolder10 + 7, endHolder10 - fieldHolder10 - 7))
-            Zip = Trim(Mid(evtBody, fieldHolder11 + 5, endHolder11 - fieldHolder11 - 5))
+            Zip = Trim(Mid(evtBody, InStr(fieldHolder11, evtBody, ":") + 1, endHolder11 - InStr(fieldHolder11, evtBody, ":") - 1))
             country = Trim(Mid(evtBody, fieldHolder13 + 9, endHolder13 - fieldHolder13 - 9))
             website = Trim(Mid(evtBody, fieldHolder2 + 14, endHolder2 - fieldHolder2 - 14))
             lstring = Trim(Mid(evtBody, leadSourceHolder + 13, leadSourceEnd - leadSourceHolder - 13))
@@ -501,14 +502,14 @@ Partial Public Class Ribbon2
                 fullName = firstName & " " & lastName
             End If
             t.CompanyName = Trim(Company)
-            t.UserProperties("Account Nam").Value = Trim(Company)
+            t.UserProperties("Account Name").Value = Trim(Company)
             t.FirstName = Trim(firstName)
             t.LastName = Trim(lastName)
             t.Email1Address = Trim(email)
             t.FullName = Trim(fullName)
             t.BusinessTelephoneNumber = Trim(phone)
             t.UserProperties("Lead Source").Value = Trim(lstring)
-            t.UserProperties("AccountManager").Value = UserName
+            t.UserProperties("Account Manager").Value = UserName
             t.BusinessAddressCity = Trim(city)
             t.BusinessAddressState = Trim(State)
             t.BusinessAddressStreet = Trim(street)

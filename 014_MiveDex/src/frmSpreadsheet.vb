@@ -55,7 +55,7 @@ Public Class frmSpreadsheet
         ' Spaces become "~" so the report name reaches the viewer as one command-line argument
         ' instead of being split at each space.
         Dim sstr1 As String = Replace(List1.SelectedItem, " ", "~")
-        Shell(sstr & "ExcelDashboard.exe " & sstr1, AppWinStyle.NormalFocus)
+        Shell(sstr & "ExcelDashBoard.exe " & sstr1, AppWinStyle.NormalFocus)
         oAttachDocument = Nothing
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oAttachDocument)
         oAttachItem = Nothing

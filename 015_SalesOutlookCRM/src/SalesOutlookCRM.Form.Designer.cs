@@ -86,7 +86,7 @@ namespace SalesOutlookCRM
             backgroundWorker1.DoWork += backgroundWorker1_DoWork_2;
             SuspendLayout();
 
-            // tool bar: new, search, type-ahead filter, period, refresh, settings, date
+            // tool bar: new, search, type-ahead filter, period, refresh, settings, date; the weather below it
             MainToolbar = new FlowLayoutPanel { Name = "MainToolbar", Dock = DockStyle.Top, Height = 36, WrapContents = false };
             MainToolbar.MouseHover += MainToolbar_MouseHover;
             NewItem = Link("NewItem", "New", NewItem_Click);
@@ -102,8 +102,8 @@ namespace SalesOutlookCRM
             Settings = Link("Settings", "Settings", Settings_Click_1);
             Settings.MouseHover += Settings_MouseHover;
             TodaysDate = new MetroLabel { Name = "TodaysDate", AutoSize = true, Text = DateTime.Now.ToLongDateString(), Padding = new Padding(0, 6, 0, 0) };
-            Weather = new MetroLabel { Name = "Weather", AutoSize = true, Padding = new Padding(0, 6, 0, 0) };
-            MainToolbar.Controls.AddRange(new Control[] { NewItem, NewButton, SearchTab, SearchButton, txtSearch, RecentItems, Refresh, Settings, TodaysDate, Weather });
+            Weather = new MetroLabel { Name = "Weather", AutoSize = true, Dock = DockStyle.Top, Padding = new Padding(0, 6, 0, 0) };
+            MainToolbar.Controls.AddRange(new Control[] { NewItem, NewButton, SearchTab, SearchButton, txtSearch, RecentItems, Refresh, Settings, TodaysDate });
 
             // links: new items from the selected row, then the Outlook folders
             tableLayoutPanel4 = new TableLayoutPanel { Name = "tableLayoutPanel4", Dock = DockStyle.Left, Width = 150, ColumnCount = 1, AutoScroll = true };
@@ -226,6 +226,7 @@ namespace SalesOutlookCRM
             Controls.Add(Tabs);
             Controls.Add(ShowGraph);
             Controls.Add(tableLayoutPanel4);
+            Controls.Add(Weather);
             Controls.Add(MainToolbar);
             Name = "SalesOutlookCRM";
             Text = "SalesOutlook CRM";

@@ -1,6 +1,7 @@
 ' Stand-in for MetroFramework's MetroTextBox: a Windows Forms text box with its (hidden) custom
-' button; the prompt (watermark) shows in the box, in the watermark's colour and font, while the
-' box is empty and unfocused.
+' button; the prompt (watermark) is drawn in the box, in the watermark's colour and font, while the
+' box is empty and unfocused (after the box paints itself: no window of its own, which under Mono
+' would stay over the box when the form's windows are created anew).
 Namespace MetroFramework.Controls
     Public Class MetroTextBox
         Inherits System.Windows.Forms.TextBox
@@ -13,14 +14,8 @@ Namespace MetroFramework.Controls
             Public Property UseSelectable As Boolean
         End Class
 
-        Private ReadOnly _prompt As New System.Windows.Forms.Label With {.Dock = System.Windows.Forms.DockStyle.Fill, .Visible = False}
         Private _promptText As String
         Private _waterMark As String
-
-        Public Sub New()
-            Controls.Add(_prompt)
-            AddHandler _prompt.Click, Sub() Focus()
-        End Sub
 
         Public ReadOnly Property CustomButton As New MetroTextButton()
         Public Property PromptText As String
@@ -29,7 +24,7 @@ Namespace MetroFramework.Controls
             End Get
             Set(value As String)
                 _promptText = value
-                ShowPrompt()
+                Invalidate()
             End Set
         End Property
         Public Property WaterMark As String
@@ -38,39 +33,36 @@ Namespace MetroFramework.Controls
             End Get
             Set(value As String)
                 _waterMark = value
-                ShowPrompt()
+                Invalidate()
             End Set
         End Property
         Public Property WaterMarkColor As System.Drawing.Color
         Public Property WaterMarkFont As System.Drawing.Font
         Public Property UseSelectable As Boolean
 
-        Private Sub ShowPrompt()
-            _prompt.Text = If(_promptText, _waterMark)
-            _prompt.ForeColor = If(WaterMarkColor.IsEmpty, System.Drawing.Color.Gray, WaterMarkColor)
-            _prompt.Font = If(WaterMarkFont, Font)
-            _prompt.BackColor = BackColor
-            _prompt.Visible = Text = "" AndAlso Not Focused AndAlso Not String.IsNullOrEmpty(_prompt.Text)
-        End Sub
-
-        Protected Overrides Sub OnCreateControl()
-            MyBase.OnCreateControl()
-            ShowPrompt()
+        Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
+            MyBase.WndProc(m)
+            Dim prompt = If(_promptText, _waterMark)
+            If m.Msg = &HF AndAlso Text = "" AndAlso Not Focused AndAlso Not String.IsNullOrEmpty(prompt) Then ' WM_PAINT
+                Using g = CreateGraphics()
+                    System.Windows.Forms.TextRenderer.DrawText(g, prompt, If(WaterMarkFont, Font), ClientRectangle, If(WaterMarkColor.IsEmpty, System.Drawing.Color.Gray, WaterMarkColor), BackColor, System.Windows.Forms.TextFormatFlags.Default)
+                End Using
+            End If
         End Sub
 
         Protected Overrides Sub OnTextChanged(e As EventArgs)
             MyBase.OnTextChanged(e)
-            ShowPrompt()
+            Invalidate()
         End Sub
 
         Protected Overrides Sub OnGotFocus(e As EventArgs)
             MyBase.OnGotFocus(e)
-            ShowPrompt()
+            Invalidate()
         End Sub
 
         Protected Overrides Sub OnLostFocus(e As EventArgs)
             MyBase.OnLostFocus(e)
-            ShowPrompt()
+            Invalidate()
         End Sub
     End Class
 End Namespace

@@ -371,7 +371,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 x.Add(New XElement("p", New XAttribute("n", kv.Key), New XAttribute("t", kv.Value.GetType().Name), AsText(kv.Value)))
             Next
             For Each u In UserProps
-                x.Add(New XElement("u", New XAttribute("n", u.Name), New XAttribute("t", CInt(u.Type)), AsText(u.Value)))
+                x.Add(New XElement("u", New XAttribute("n", u.Name), New XAttribute("t", CInt(u.Type)), AsText(u.Raw)))
             Next
             For Each r In RecipientList
                 x.Add(New XElement("r", New XAttribute("n", r.Name), New XAttribute("a", r.Address), New XAttribute("t", r.Type)))

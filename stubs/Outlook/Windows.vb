@@ -387,7 +387,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 Dim fields As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill}
                 Dim fill = Sub()
                                Dim lines = _item.Props.Where(Function(kv) kv.Key <> "Body" AndAlso kv.Key <> "HTMLBody" AndAlso kv.Key <> "RTFBody").Select(Function(kv) kv.Key & ": " & ItemBase.AsText(kv.Value)).ToList()
-                               lines.AddRange(_item.UserProps.Select(Function(u) u.Name & ": " & ItemBase.AsText(u.Value)))
+                               lines.AddRange(_item.UserProps.Select(Function(u) u.Name & ": " & ItemBase.AsText(u.Raw)))
                                lines.AddRange(_item.RecipientList.Select(Function(r) "Recipient: " & r.Name))
                                lines.AddRange(_item.AttachmentList.Select(Function(a) "Attachment: " & a.FileName))
                                lines.Add("")

@@ -53,14 +53,31 @@ Public Class NetSuiteSyncTests
         Assert.Equal(FormWindowState.Normal, Form.WindowState)
     End Sub
 
+    ' a user's clicks (a control: at its middle) and typing (a text), with xdotool, while this
+    ' thread runs the form's messages
+    Private Sub UserInput(ParamArray steps As Object())
+        Dim script As New Text.StringBuilder()
+        For Each s In steps
+            Dim c = TryCast(s, Control)
+            Dim p = If(c Is Nothing, Nothing, c.PointToScreen(New Drawing.Point(c.Width \ 2, c.Height \ 2)))
+            script.Append(If(c Is Nothing, "xdotool type '" & CStr(s) & "'", "xdotool mousemove " & p.X & " " & p.Y & " click 1") & "; sleep 0.3; ")
+        Next
+        Using xdotool = Process.Start("bash", "-c """ & script.ToString() & """")
+            While Not xdotool.HasExited
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+        End Using
+    End Sub
+
+    ' typed into the boxes (under their prompts) and saved with the Save button
     <Fact>
     Public Sub SavesTheCredentialsAndTheUsersSubsidiary()
         Start()
-        Field(Of Control)("NSCompany").Text = "TSTDRV1"
-        Field(Of Control)("NSLogin").Text = "bob@acme.test"
-        Field(Of Control)("NSPassword").Text = "s3cret"
-        Run("MetroButton1_Click", Nothing, EventArgs.Empty)
+        UserInput(Field(Of Control)("NSCompany"), "TSTDRV1", Field(Of Control)("NSLogin"), "bob@acme.test", Field(Of Control)("NSPassword"), "s3cret", Field(Of Control)("MetroButton1"))
         Dim key = Registry.CurrentUser.OpenSubKey("SOFTWARE\SalesOutlook\NetSuite")
+        Assert.Equal("TSTDRV1", key.GetValue("NetSuiteCompanyID"))
+        Assert.Equal("bob@acme.test", key.GetValue("NetSuiteUserName"))
         Assert.NotEqual("s3cret", key.GetValue("NetSuitePassword"))
         Assert.Equal("3", key.GetValue("NetSuite SubsidiaryID"))
         Assert.Equal("West", key.GetValue("NetSuite Subsidiary"))

@@ -344,7 +344,8 @@ Partial Public Class AddInTests
     End Class
 
     ' Job 14: the five-minute pass resets the runaway counters and turns the user's open workflow
-    ' task in Global Tasks into a task in Tasks for its contact, then marks it complete.
+    ' task in Global Tasks into a task in Tasks for its contact, then marks it complete; the new
+    ' task is copied to Global Tasks once.
     <Fact>
     Public Sub WorkflowPassCreatesTheTaskAWorkflowAsksFor()
         CrmDatabaseChosen()
@@ -366,6 +367,8 @@ Partial Public Class AddInTests
         Assert.InRange(RunAwayTasks, 0, 30)
         Assert.Single(Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Outlook.TaskItem)().
             Where(Function(t) t.Subject.StartsWith("Follow up Wendy Work - Acme")))
+        Assert.Single(CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Cast(Of Object)().
+            Where(Function(t) CStr(t.Subject).StartsWith("Follow up Wendy Work - Acme")))
         Assert.True(CType(Session.GetItemFromID(workflow.EntryID), Outlook.TaskItem).Complete)
     End Sub
 

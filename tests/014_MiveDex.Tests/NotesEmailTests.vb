@@ -186,6 +186,7 @@ Public Class NotesEmailTests
         WhenShown(Of MiveDex.EmailBlast)(Sub(w)
                                               Find(Of TabControl)(w, "TabControl1").SelectedIndex = 1
                                               Find(Of ComboBox)(w, "ComboBox2").SelectedItem = "Welcome"
+                                              Find(Of DataGridView)(w, "TemplatesView").EndEdit() ' a click elsewhere
                                               Find(Of CheckBox)(w, "ReadReceipt").Checked = True
                                               Find(Of Button)(w, "Button3").PerformClick()
                                           End Sub)
@@ -200,10 +201,12 @@ Public Class NotesEmailTests
     End Sub
 
     ' Job 15, for the open contact (Sales Workflow, shown on it): the steps, a history line on the
-    ' contact and the message that it is scheduled.
+    ' contact and the message that it is scheduled. The campaigns are listed from the mailbox's
+    ' file (as after Outlook starts again); a click elsewhere after the choice keeps the steps.
     <Fact>
     Public Sub WorkflowForTheOpenContactSchedulesAndNotesIt()
         DropDown("Email Blast", "Autumn mail", "<p>Hi</p>", "Autumn", "1")
+        File.SetLastWriteTimeUtc(Path.Combine(F.Dir, "store.xml"), Date.UtcNow.AddMinutes(1))
         Dim eve = Contact("Eve Hart", "eve@acme.example")
         eve.Display()
         Try
@@ -212,6 +215,7 @@ Public Class NotesEmailTests
             F.Host.Click("EmailCampaignTemplates")
             Dim campaign = Shown(Of MiveDex.EmailCampaign)()
             Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"
+            Find(Of DataGridView)(campaign, "TemplatesView").EndEdit() ' a click elsewhere
             Dim boxes = Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
             Assert.Equal({"Autumn mail"}, Steps("C-Eve Hart").Select(Function(t) t.Subject).ToArray())
             Assert.Contains("Email Campaign 'Autumn' was scheduled.", CType(Session.GetItemFromID(eve.EntryID), Outlook.ContactItem).Body)

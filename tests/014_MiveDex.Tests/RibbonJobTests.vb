@@ -220,13 +220,15 @@ Partial Public Class AddInTests
     End Sub
 
     ' Job 24: Web to Lead reads the open web-form mail into a new lead in Leads, by the built-in
-    ' field labels, or by those of a Web2Lead drop-down.
+    ' field labels (either template's), or by those of a Web2Lead drop-down; the lead's account name
+    ' and manager (the user) are the fields every reader of a lead uses.
     <Fact>
     Public Sub WebToLeadParsesTheMailIntoALead()
         Dim r As New Ribbon14(F)
         Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
         mail.Subject = "Website enquiry"
-        mail.Body = "Full Name: Bea Lead" & vbCrLf & "Email Address: bea@lead.example" & vbCrLf & "Company name: Lead Co" & vbCrLf & "Phone: 555-0100" & vbCrLf & "Lead Source: Trade show" & vbCrLf
+        Dim form = "Full Name: Bea Lead" & vbCrLf & "Email Address: bea@lead.example" & vbCrLf & "Company name: Lead Co" & vbCrLf & "Phone: 555-0100" & vbCrLf & "Lead Source: Trade show" & vbCrLf
+        mail.Body = form
         Dim toLead = Function() As Outlook.ContactItem
                          mail.Display()
                          r.Click("web2lead")
@@ -235,6 +237,8 @@ Partial Public Class AddInTests
                          Assert.Equal("IPM.Contact.Lead", made.MessageClass)
                          Assert.Equal("Leads", made.Parent.Name)
                          Assert.Equal("bea@lead.example", made.Email1Address)
+                         Assert.Equal("Lead Co", made.UserProperties("Account Name").Value)
+                         Assert.Equal("Rep One", made.UserProperties("Account Manager").Value)
                          Return made
                      End Function
         ' no Web2Lead drop-down: the built-in labels
@@ -242,6 +246,13 @@ Partial Public Class AddInTests
         Assert.Equal("Bea Lead", lead.FullName)
         Assert.Equal("Lead Co", lead.CompanyName)
         Assert.Equal("555-0100", lead.BusinessTelephoneNumber)
+        Assert.Equal("Trade show", lead.UserProperties("Lead Source").Value)
+        ' the other template's labels, of other lengths
+        mail.Body = "Contact name: Bea Lead" & vbCrLf & "Email: bea@lead.example" & vbCrLf & "Company name: Lead Co" & vbCrLf & "Zip code: 45402" & vbCrLf
+        lead = toLead()
+        Assert.Equal("Bea Lead", lead.FullName)
+        Assert.Equal("45402", lead.BusinessAddressPostalCode)
+        mail.Body = form
         ' a Web2Lead drop-down's labels
         Dim labels = r.Profiles.Folders("Drop Downs").Items.Add("IPM.Post.Drop Down")
         labels.Subject = "Web form"
@@ -328,7 +339,7 @@ Partial Public Class AddInTests
 
 
     ' Job 27: the Excel dashboard lists the Excel reports and loads the chosen one in
-    ' %ProgramFiles(x86)%\SalesOutlook\ExcelDashboard.exe, spaces as "~".
+    ' %ProgramFiles(x86)%\SalesOutlook\ExcelDashBoard.exe, spaces as "~".
     <Fact>
     Public Sub ExcelDashboardLoadsTheChosenReport()
         Dim r As New Ribbon14(F)
@@ -336,7 +347,7 @@ Partial Public Class AddInTests
         r.Report(r.Profiles.Folders("Reports"), "Pipeline.rdl")
         Dim log = Path.Combine(F.Dir, "excel.txt")
         Dim pf = Path.Combine(F.Dir, "pfexcel")
-        Dim program = Path.Combine(pf, "SalesOutlook/ExcelDashboard.exe")
+        Dim program = Path.Combine(pf, "SalesOutlook/ExcelDashBoard.exe")
         Directory.CreateDirectory(Path.GetDirectoryName(program))
         File.WriteAllText(program, "#!/bin/sh" & vbLf & "echo ""$*"" > '" & log & "'" & vbLf)
         Process.Start("chmod", "+x '" & program & "'").WaitForExit()

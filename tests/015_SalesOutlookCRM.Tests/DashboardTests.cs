@@ -127,7 +127,7 @@ namespace SalesOutlookCRM.Tests
         private dynamic Opened() => Field<Outlook.Application>("olapp").ActiveInspector().CurrentItem;
 
         // the weather of the settings' place from the weather service (its data file, where the
-        // place is then saved); a place the service does not know shows none
+        // place is then saved), its whole text on screen; a place the service does not know shows none
         [Fact]
         public void WeatherOfTheSettingsPlace()
         {
@@ -141,6 +141,8 @@ namespace SalesOutlookCRM.Tests
             settings.SetValue("Country", "US");
             Call("getweather");
             Assert.Equal("Weather for Springfield, IL\r\nTemperature: 41\r\nWind: 10 mph NW\r\nCloudy\r\n\r\nMonday (12/14/2026). Low: 35, High: 44, Rain", Field<Control>("Weather").Text);
+            var weather = Field<Control>("Weather");
+            Assert.True(weather.Parent.ClientRectangle.Contains(weather.Bounds) && weather.Width >= weather.PreferredSize.Width, weather.Bounds + " in " + weather.Parent.Name);
             Assert.Contains("saved=\"true\"", File.ReadAllText(file));
             settings.SetValue("City", "Atlantis");
             Call("getweather");
