@@ -169,6 +169,10 @@ Namespace Microsoft.Office.Interop.Excel
     Public Module Viewer
         <STAThread>
         Public Sub Main(args As String())
+            ' a viewer handed on from a program that has ended writes to its pipes, which are
+            ' closed: what Mono's Windows Forms write there (an X input method note) goes nowhere
+            Console.SetOut(IO.TextWriter.Null)
+            Console.SetError(IO.TextWriter.Null)
             Dim app As New Application()
             For Each f In args
                 app.Workbooks.Open(f)

@@ -663,8 +663,10 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
+        ' completes the task in the mailbox, as Outlook's Mark Complete does
         Public Sub MarkComplete()
             Complete = True
+            Save()
         End Sub
 
         Public ReadOnly Property Recipients As Recipients

@@ -71,11 +71,13 @@ Public Class ExcelAddInTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Dim missed = _presses.Where(Function(p) p.HasExited AndAlso p.ExitCode = 1).Count()
         For Each p In _presses
             If Not p.HasExited Then p.Kill()
         Next
         _host.Shutdown()
         Directory.Delete(_dir, True)
+        Assert.Equal(0, missed) ' a press whose button did not come on screen
     End Sub
 
     Private Sub Press(ParamArray buttons As String())

@@ -16,7 +16,7 @@ Public Class QBDownloaderTests
     <Fact>
     Public Sub FullCopyReplacesTheTablesWithTheFilteredCustomerAndItsTransactions()
         Sql("INSERT INTO QBAccounts (ListID) VALUES ('old'); INSERT INTO QBInvoices (TxnID) VALUES ('old')")
-        RunProgram("", "click Process", "click OK", "kill $P")
+        RunProgram("", "click Process", "press OK", "kill $P")
         Assert.Equal({"80000001-1700000001|HV-100|Harborview Trading Co|12 Pier Road|Harborview Trading Company||dana@harborview.example"},
                      Sql("SELECT ListID, AccountNumber, FullName, BillAddressAddr2, [Account Name], [Account Manager], Email FROM QBAccounts"))
         Assert.Equal({"1001|Invoice|450|22.5|472.5", "1002|Invoice|80|4|84", "5001|Sales Receipt|63|3|66"},
@@ -30,7 +30,7 @@ Public Class QBDownloaderTests
     Public Sub FullCopyWithoutQuickBooksLeavesTheTables()
         Sql("INSERT INTO QBAccounts (ListID) VALUES ('kept')")
         File.Delete(Path.Combine(Dir, "company.xml"))
-        RunProgram("", "click Process", "click OK", "kill $P")
+        RunProgram("", "click Process", "press OK", "kill $P")
         Assert.Equal({"kept"}, Sql("SELECT ListID FROM QBAccounts"))
     End Sub
 
@@ -75,6 +75,6 @@ Public Class QBDownloaderTests
     ' Exit says so and ends the program.
     <Fact>
     Public Sub ExitEndsTheProgram()
-        Assert.True(RunProgram("", "click Exit", "click OK"))
+        Assert.True(RunProgram("", "click Exit", "press OK"))
     End Sub
 End Class

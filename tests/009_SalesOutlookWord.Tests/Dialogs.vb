@@ -22,10 +22,30 @@ Public Module Dialogs
         timer.Start()
     End Sub
 
-    ' Presses a message box's button when it shows (under Mono each button is a window named by
-    ' its text); the test ends the run of xdotool if it is still waiting.
+    ' Presses a message box's button when it is on screen (under Mono each button is a window named
+    ' by its text), again until it is gone. A button that is not on screen within 45 s ends the
+    ' xdotool run with exit code 1: then the message boxes open in this process are closed, so
+    ' that the job goes on and the test fails (the tests' Dispose checks each press).
     Public Function Press(button As String) As Process
-        Return Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^&?" & button & "$' | head -1) 5 5 click 1""")
+        Dim xdo = Process.Start("bash", "-c """ & PressScript(button) & """")
+        Dim watch As New Timer With {.Interval = 500}
+        AddHandler watch.Tick, Sub()
+                                   If Not xdo.HasExited Then Return
+                                   watch.Stop()
+                                   If xdo.ExitCode <> 1 Then Return
+                                   For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal AndAlso f.GetType().Assembly Is GetType(Form).Assembly).ToList()
+                                       box.Close()
+                                   Next
+                               End Sub
+        watch.Start()
+        Return xdo
+    End Function
+
+    ' the bash lines of a press (exit code 0: pressed, 1: not on screen or not taking the click)
+    Public Function PressScript(button As String) As String
+        Dim name = "'^&?" & button & "$'"
+        Return "w=$(timeout 45 xdotool search --sync --onlyvisible --name " & name & " | head -1); [ $w ] || exit 1; for i in $(seq 60); do " &
+               "xdotool search --onlyvisible --name " & name & " | grep -qx $w || exit 0; xdotool mousemove --window $w 5 5 click 1; sleep 0.5; done; exit 1"
     End Function
 
     ' the search dialog: search for the text (in the list given) and click the first row's cell

@@ -64,12 +64,14 @@ Public Class WordAddInTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Dim missed = _presses.Where(Function(p) p.HasExited AndAlso p.ExitCode = 1).Count()
         For Each p In _presses
             If Not p.HasExited Then p.Kill()
         Next
         _word.Quit(Word.WdSaveOptions.wdDoNotSaveChanges)
         _host.Shutdown()
         Directory.Delete(_dir, True)
+        Assert.Equal(0, missed) ' a press whose button did not come on screen
     End Sub
 
     ' a letter saved as a file and open in Word

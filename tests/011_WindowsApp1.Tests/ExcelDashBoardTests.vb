@@ -33,6 +33,7 @@ Public Class ExcelDashBoardTests
         Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
         key.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000")
         key.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001")
+        key.Flush() ' on disk for the program the test starts (Mono writes keys later)
     End Sub
 
     ' the form with the command line "Opp~Report.xlsx A1 O2" in place of the test host's
@@ -64,6 +65,7 @@ Public Class ExcelDashBoardTests
     Public Sub ReportStaysOnScreenAfterTheProgramEnds()
         Dim start As New ProcessStartInfo("mono", """" & GetType(WindowsApp1.Form1).Assembly.Location & """ Opp~Report.xlsx A1") With {.UseShellExecute = False}
         start.EnvironmentVariables("TMPDIR") = Dir
+        start.EnvironmentVariables("XMODIFIERS") = "@im=ibus" ' an input method that is not running: Mono writes a note to the console
         Using program = Process.Start(start)
             Assert.True(program.WaitForExit(30000))
         End Using
@@ -77,11 +79,13 @@ Public Class ExcelDashBoardTests
     <Fact>
     Public Sub MissingReportShowsItsMessageAndEnds()
         Dim start As New ProcessStartInfo("mono", """" & GetType(WindowsApp1.Form1).Assembly.Location & """ Missing.xlsx") With {.UseShellExecute = False}
-        Using program = Process.Start(start)
-            Using xdo = Process.Start("bash", "-c ""xdotool mousemove --window $(xdotool search --sync --name '^OK$' | head -1) 5 5 click 1""")
-                xdo.WaitForExit(30000)
-            End Using
-            Assert.True(program.WaitForExit(15000))
+        Using program = Process.Start(start), xdo = Dialogs.Press("OK")
+            Try
+                Assert.True(xdo.WaitForExit(60000) AndAlso xdo.ExitCode = 0, "OK not pressed")
+                Assert.True(program.WaitForExit(15000))
+            Finally
+                If Not program.HasExited Then program.Kill()
+            End Try
         End Using
         Assert.False(File.Exists(Path.Combine(Dir, "SalesOutlook", "Missing.xlsx")))
     End Sub

@@ -13,7 +13,7 @@ Public Class JalviLinQBDownloaderTests
     <Fact>
     Public Sub FullCopyReplacesTheTablesWithTheFilteredCustomerAndItsTransactions()
         Sql("INSERT INTO QBAccounts (ListID) VALUES ('old'); INSERT INTO QBInvoices (TxnID) VALUES ('old')")
-        RunProgram("", "click Process", "click OK", "click OK", "kill $P")
+        RunProgram("", "click Process", "press OK", "press OK", "kill $P")
         Assert.Equal({"80000002-1700000002|NW-7|Northwind Traders|400 Market St|Northwind Traders Ltd"},
                      Sql("SELECT ListID, AccountNumber, FullName, BillAddressAddr2, [Account Name] FROM QBAccounts"))
         Assert.Equal({"2001|Invoice|330", "6001|Sales Receipt|48"}, Sql("SELECT RefNumber, TxnType, [Invoice Total] FROM QBInvoices ORDER BY RefNumber"))
@@ -40,6 +40,6 @@ Public Class JalviLinQBDownloaderTests
     ' Exit says so and ends the program.
     <Fact>
     Public Sub ExitEndsTheProgram()
-        Assert.True(RunProgram("", "click Exit", "click OK"))
+        Assert.True(RunProgram("", "click Exit", "press OK"))
     End Sub
 End Class

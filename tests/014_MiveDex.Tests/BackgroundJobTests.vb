@@ -369,7 +369,10 @@ Partial Public Class AddInTests
             Where(Function(t) t.Subject.StartsWith("Follow up Wendy Work - Acme")))
         Assert.Single(CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Cast(Of Object)().
             Where(Function(t) CStr(t.Subject).StartsWith("Follow up Wendy Work - Acme")))
-        Assert.True(CType(Session.GetItemFromID(workflow.EntryID), Outlook.TaskItem).Complete)
+        ' the step is complete in the mailbox's file, so the next start of Outlook does not use it again
+        Dim saved = Xml.Linq.XDocument.Load(Path.Combine(F.Dir, "store.xml")).Descendants("item").
+            Single(Function(x) x.Elements("p").Any(Function(p) CStr(p.Attribute("n")) = "EntryID" AndAlso p.Value = workflow.EntryID))
+        Assert.Equal("100", saved.Elements("p").Single(Function(p) CStr(p.Attribute("n")) = "PercentComplete").Value)
     End Sub
 
     ' Filing rules: mail already filed (a note with its EntryID in Email), private mail and mail

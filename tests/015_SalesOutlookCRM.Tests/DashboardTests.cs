@@ -38,6 +38,7 @@ namespace SalesOutlookCRM.Tests
             options.SetValue("AccountProfileFolderID", "FACCOUNTPROFILES000000000000000000000000");
             options.SetValue("SalesOutlookStoreID", "CRMSTORE0000000000000000000000000001");
             options.SetValue("UserName", "Bob Smith");
+            options.Flush(); // on disk for the report program the dashboard starts
             var settings = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
             settings.SetValue("Theme", "Light");
             settings.SetValue("DashBoardDefault", "400");
