@@ -107,7 +107,7 @@ Public Class SearchAny
         Dim soRegistry As Microsoft.Win32.RegistryKey
         ' CreateSubKey opens the key and creates it when absent. Convert.ToString turns a missing
         ' value into an empty string.
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
@@ -137,7 +137,7 @@ Public Class SearchAny
         oApp = New Outlook.Application
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim top As String
         Dim SearchName1 As String
@@ -390,7 +390,7 @@ Public Class SearchAny
         Dim soOOMFolder As Outlook.MAPIFolder
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
@@ -831,7 +831,7 @@ Public Class SearchAny
         Dim oSystemFolder As Outlook.MAPIFolder
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
@@ -998,7 +998,7 @@ Public Class SearchAny
         Dim oSystemFolder As Outlook.MAPIFolder
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
@@ -1170,7 +1170,7 @@ Public Class SearchAny
         oApp = New Outlook.Application
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
@@ -1219,7 +1219,7 @@ Public Class SearchAny
         oApp = New Outlook.Application
 
         Dim soRegistry As Microsoft.Win32.RegistryKey
-        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
+        soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))

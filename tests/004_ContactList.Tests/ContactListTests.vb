@@ -44,7 +44,8 @@ Public Class ContactListTests
             contact.Save()
             Ids(c.Split("|"c)(0)) = contact.EntryID
         Next
-        Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
+        ' spelt as the settings window writes it (Mono keeps each spelling a key of its own in a process)
+        Dim key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         key.SetValue("AccountProfileFolderID", Accounts)
         key.SetValue("SalesOutlookStoreID", Store)
     End Sub
