@@ -34,7 +34,8 @@ Public MustInherit Class ProgramRun
     End Function
 
     ' runs the program with the arguments and the xdotool steps ("click Text" clicks the control
-    ' showing Text, "press Text" a message box's button); says whether it ended by itself within 10 seconds after them
+    ' showing Text, "press Text" a message box's button); says whether it ended by itself within
+    ' 10 seconds after them
     Protected Function RunProgram(args As String, ParamArray steps As String()) As Boolean
         Dim script As New Text.StringBuilder("mono '" & Path.Combine(Here, exe) & "' " & args & " &" & vbLf & "P=$!" & vbLf)
         For Each s In steps

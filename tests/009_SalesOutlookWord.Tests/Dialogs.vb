@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ' Answering the dialogs an add-in's job opens while the test waits in it (also linked into the
-' Excel add-in's tests).
+' Excel add-in's tests, and for its presses into the tests of programs 005, 011 and 012).
 Public Module Dialogs
 
     ' Answers the add-in's own modal dialogs (not message boxes), in order: each step gets the
