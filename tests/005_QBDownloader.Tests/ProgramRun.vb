@@ -39,7 +39,7 @@ Public MustInherit Class ProgramRun
     Protected Function RunProgram(args As String, ParamArray steps As String()) As Boolean
         Dim script As New Text.StringBuilder("mono '" & Path.Combine(Here, exe) & "' " & args & " &" & vbLf & "P=$!" & vbLf)
         For Each s In steps
-            script.AppendLine(If(s.StartsWith("click "), "xdotool mousemove --window $(timeout 30 xdotool search --sync --onlyvisible --name '^" & s.Substring(6) & "$' | head -1) 5 5 click 1; sleep 0.5",
+            script.AppendLine(If(s.StartsWith("click "), "xdotool mousemove --window " & Dialogs.FindScript("^" & s.Substring(6) & "$", 30) & " 5 5 click 1; sleep 0.5",
                                  If(s.StartsWith("press "), "(" & Dialogs.PressScript(s.Substring(6)) & ")", s)))
         Next
         script.AppendLine("for i in $(seq 50); do kill -0 $P 2>/dev/null || { echo ENDED; exit; }; sleep 0.2; done; kill $P")

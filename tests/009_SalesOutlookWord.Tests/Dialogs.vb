@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ' Answering the dialogs an add-in's job opens while the test waits in it (also linked into the
-' Excel add-in's tests, and for its presses into the tests of programs 005, 011 and 012).
+' Excel add-in's tests, and for its presses into the tests of programs 005, 010, 011 and 012).
 Public Module Dialogs
 
     ' Answers the add-in's own modal dialogs (not message boxes), in order: each step gets the
@@ -41,11 +41,19 @@ Public Module Dialogs
         Return xdo
     End Function
 
-    ' the bash lines of a press (exit code 0: pressed, 1: not on screen or not taking the click)
+    ' the bash lines of a press (exit code 0: pressed, 1: not on screen or not taking the click; a
+    ' search that a window closing meets ends with an X error, and is made again)
     Public Function PressScript(button As String) As String
-        Dim name = "'^&?" & button & "$'"
-        Return "w=$(timeout 45 xdotool search --sync --onlyvisible --name " & name & " | head -1); [ $w ] || exit 1; for i in $(seq 60); do " &
-               "xdotool search --onlyvisible --name " & name & " | grep -qx $w || exit 0; xdotool mousemove --window $w 5 5 click 1; sleep 0.5; done; exit 1"
+        Dim name = "^&?" & button & "$"
+        Return "w=" & FindScript(name, 45) & "; [ $w ] || exit 1; for i in $(seq 60); do l=$(xdotool search --onlyvisible --name '" & name & "' 2>&1); " &
+               "case $l in *Error*) ;; *) grep -qx $w <<< $l || exit 0; xdotool mousemove --window $w 5 5 click 1;; esac; sleep 0.5; done; exit 1"
+    End Function
+
+    ' the bash that waits up to the seconds given for a visible window of this name (a regular
+    ' expression) and gives its id; it searches again where xdotool's --sync would end with the
+    ' X error of a window that closed during the search
+    Public Function FindScript(name As String, seconds As Integer) As String
+        Return "$(for i in $(seq " & seconds * 2 & "); do xdotool search --onlyvisible --name '" & name & "' 2>/dev/null | head -1 | grep . && break; sleep 0.5; done)"
     End Function
 
     ' the search dialog: search for the text (in the list given) and click the first row's cell

@@ -124,7 +124,7 @@ Public Class JalviLinUtilityTests
 
     ' waits for a window of this title (a regular expression) and presses keys in it
     Private Shared Function Press(window As String, keys As String) As Boolean
-        Using xdo = Process.Start(New ProcessStartInfo("bash", "-c ""w=$(timeout 20 xdotool search --sync --onlyvisible --name '" & window & "' | head -1); [ -n \""$w\"" ] && sleep 0.5 && xdotool key --window $w " & keys & """") With {.UseShellExecute = False})
+        Using xdo = Process.Start(New ProcessStartInfo("bash", "-c ""w=" & Dialogs.FindScript(window, 20) & "; [ -n \""$w\"" ] && sleep 0.5 && xdotool key --window $w " & keys & """") With {.UseShellExecute = False})
             xdo.WaitForExit(30000)
             Return xdo.ExitCode = 0
         End Using

@@ -69,7 +69,7 @@ Public Class ExcelDashBoardTests
         Using program = Process.Start(start)
             Assert.True(program.WaitForExit(30000))
         End Using
-        Process.Start("bash", "-c ""timeout 60 xdotool search --sync --onlyvisible --name '^Excel$'""").WaitForExit()
+        Process.Start("bash", "-c ""w=" & Dialogs.FindScript("^Excel$", 60) & """").WaitForExit()
         Dim viewers = Process.GetProcesses().Select(Function(p) New With {p, .Command = If(File.Exists("/proc/" & p.Id & "/cmdline"), File.ReadAllText("/proc/" & p.Id & "/cmdline"), "")}).Where(Function(v) v.Command.Contains(Dir)).ToList()
         viewers.ForEach(Sub(v) v.p.Kill())
         Assert.Contains("Microsoft.Office.Interop.Excel.exe" & vbNullChar & Path.Combine(Dir, "excel-"), viewers.Single().Command)
