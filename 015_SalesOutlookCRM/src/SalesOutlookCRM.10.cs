@@ -56,10 +56,10 @@ namespace SalesOutlookCRM
 
                         e15.UserProperties.Find("Account Name").Value = uo.UserProperties.Find("Account Name").Value;
                         e15.UserProperties.Find("AccountID").Value = uo.UserProperties.Find("AccountID").Value;
-                        e15.UserProperties.Find("Contact Name").Value = uo.UserProperties.Find("Account Name").Value;
-                        e15.UserProperties.Find("ContactID").Value = uo.UserProperties.Find("AccountID").Value;
-                        e15.UserProperties.Find("Opportunity Name").Value = uo.UserProperties.Find("Account Name").Value;
-                        e15.UserProperties.Find("OppID").Value = uo.UserProperties.Find("AccountID").Value;
+                        e15.UserProperties.Find("Contact Name").Value = uo.UserProperties.Find("Contact Name").Value;
+                        e15.UserProperties.Find("ContactID").Value = uo.UserProperties.Find("ContactID").Value;
+                        e15.UserProperties.Find("Opportunity Name").Value = uo.UserProperties.Find("Opportunity Name").Value;
+                        e15.UserProperties.Find("OppID").Value = uo.UserProperties.Find("OppID").Value;
                         e15.UserProperties.Find("Account Manager").Value = uo.UserProperties.Find("Account Manager").Value;
                         e15.UserProperties.Find("Team").Value = uo.UserProperties.Find("Team").Value;
                         e15.UserProperties.Find("Alignment").Value = uo.UserProperties.Find("Alignment").Value;
@@ -110,8 +110,8 @@ namespace SalesOutlookCRM
                         Office.PostItem ro = olapp.Session.GetItemFromID(e13, StoreId);
 
                         e15.UserProperties.Find("Account Name").Value = ro.UserProperties.Find("Account Name").Value;
-                        e15.UserProperties.Find("Contact Name").Value = ro.UserProperties.Find("Account Name").Value;
-                        e15.UserProperties.Find("ContactID").Value = ro.UserProperties.Find("AccountID").Value;
+                        e15.UserProperties.Find("Contact Name").Value = ro.UserProperties.Find("Contact Name").Value;
+                        e15.UserProperties.Find("ContactID").Value = ro.UserProperties.Find("ContactID").Value;
                         e15.UserProperties.Find("AccountID").Value = ro.UserProperties.Find("AccountID").Value;
                         e15.UserProperties.Find("Account Manager").Value = ro.UserProperties.Find("Account Manager").Value;
                         e15.UserProperties.Find("Team").Value = ro.UserProperties.Find("Team").Value;
