@@ -53,8 +53,8 @@ namespace SalesOutlookCRM
                         // Missing.Value fills the optional second argument of Find through COM.
                         newItem.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Team", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Team", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Alignment", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Alignment", System.Reflection.Missing.Value).Value;
@@ -107,8 +107,8 @@ namespace SalesOutlookCRM
                         itemid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         PostItem item = olapp.Session.GetItemFromID(itemid, StoreID);
                         newItem.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Team", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Team", System.Reflection.Missing.Value).Value;
@@ -163,8 +163,8 @@ namespace SalesOutlookCRM
                         PostItem item = olapp.Session.GetItemFromID(itemid, StoreID);
                         newItem.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Team", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Team", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Alignment", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Alignment", System.Reflection.Missing.Value).Value;
@@ -212,8 +212,8 @@ namespace SalesOutlookCRM
                         itemid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         PostItem item = olapp.Session.GetItemFromID(itemid, StoreID);
                         newItem.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Name", System.Reflection.Missing.Value).Value;
-                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Contact Name", System.Reflection.Missing.Value).Value;
+                        newItem.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("ContactID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value = item.UserProperties.Find("AccountID", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Account Manager", System.Reflection.Missing.Value).Value;
                         newItem.UserProperties.Find("Team", System.Reflection.Missing.Value).Value = item.UserProperties.Find("Team", System.Reflection.Missing.Value).Value;
