@@ -23,8 +23,8 @@ namespace SalesOutlookCRM
                 string AccountProfileID = set_key.GetValue("AccountProfileFolderID").ToString();
                 string myStoreID = set_key.GetValue("SalesOutlookStoreID").ToString();
                 // This refreshes the shared HostFolder field on every click from the IDs stored
-                // under the SalesOutlook options key. A missing key or value fails here and closes
-                // the window.
+                // under the SalesOutlook options key. A missing key or value fails here and the new
+                // item is abandoned.
                 HostFolder = ((Outlookop._NameSpace)(olapp).Session).GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder;
                 Outlookop.Folder myFolder = olapp.Session.GetDefaultFolder(Outlookop.OlDefaultFolders.olFolderCalendar)  as Outlookop.Folder;
                 // The item is created with the custom message class before the tab is checked. If
@@ -139,12 +139,12 @@ namespace SalesOutlookCRM
                     appt.Display();
                 }
             }
-            catch
+            catch (System.Exception ex)
             {
                 // Any exception in this handler, such as a missing registry key or value, an
                 // unresolved folder or item ID, or a user property that the item's form does not
-                // define, closes this whole window rather than only abandoning the new item.
-                this.Close();
+                // define, is reported and only the new item is abandoned.
+                MessageBox.Show(ex.Message, "SalesOutlook");
             }
 
         }
@@ -188,8 +188,8 @@ namespace SalesOutlookCRM
                         if (LeadGrid.SelectedRows.Count == 1)
                         {
                             // A lead is resolved as a ContactItem, so the cast yields null for any
-                            // other item type, and the next line then throws and closes the
-                            // window.
+                            // other item type, and the next line then throws and the new task is
+                            // abandoned.
                             EntryID = LeadGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                             Outlookop.ContactItem contact = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
                             task.UserProperties.Find("Account Name").Value = contact.CompanyName;
@@ -268,11 +268,11 @@ namespace SalesOutlookCRM
                     task.Display();
                 }
             }
-            catch
+            catch (System.Exception ex)
             {
-                // Any failure here, including a property missing from the custom task form, closes
-                // this window.
-                this.Close();
+                // Any failure here, including a property missing from the custom task form, is
+                // reported and only the new task is abandoned.
+                MessageBox.Show(ex.Message, "SalesOutlook");
             }
         }
     }
