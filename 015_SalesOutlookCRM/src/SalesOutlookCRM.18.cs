@@ -358,6 +358,7 @@ namespace SalesOutlookCRM
                     }
                 }
                 catch (NullReferenceException) { }
+                catch (System.ComponentModel.Win32Exception) { }
             }
         }
         
