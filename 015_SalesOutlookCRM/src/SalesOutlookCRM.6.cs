@@ -227,8 +227,15 @@ namespace SalesOutlookCRM
                     }
                     break;
                 case 5:
-                    (ActivityGrid.DataSource as DataTable).DefaultView.RowFilter =
-                   string.Format("Contact like '%{0}%' OR Company like '%{0}%' OR Subject like '%{0}%' OR Type like '%{0}%'", EscapeFilterValue(txtSearch.Text.Trim()));
+                    try
+                    {
+                        (ActivityGrid.DataSource as DataTable).DefaultView.RowFilter =
+                       string.Format("Contact like '%{0}%' OR Company like '%{0}%' OR Subject like '%{0}%' OR Type like '%{0}%'", EscapeFilterValue(txtSearch.Text.Trim()));
+                    }
+                    catch
+                    {
+
+                    }
                     break;
                 case 6:
                     try
