@@ -103,10 +103,10 @@ namespace SalesOutlookCRM
                         // throws.
                         noteinst.UserProperties.Find("Account Name").Value = opp.UserProperties.Find("Account Name").Value;
                         noteinst.UserProperties.Find("AccountID").Value = opp.UserProperties.Find("AccountID").Value;
-                        noteinst.UserProperties.Find("Contact Name").Value = opp.UserProperties.Find("Account Name").Value;
-                        noteinst.UserProperties.Find("ContactID").Value = opp.UserProperties.Find("AccountID").Value;
-                        noteinst.UserProperties.Find("Opportunity Name").Value = opp.UserProperties.Find("Account Name").Value;
-                        noteinst.UserProperties.Find("OppID").Value = opp.UserProperties.Find("AccountID").Value;
+                        noteinst.UserProperties.Find("Contact Name").Value = opp.UserProperties.Find("Contact Name").Value;
+                        noteinst.UserProperties.Find("ContactID").Value = opp.UserProperties.Find("ContactID").Value;
+                        noteinst.UserProperties.Find("Opportunity Name").Value = opp.UserProperties.Find("Opportunity Name").Value;
+                        noteinst.UserProperties.Find("OppID").Value = opp.UserProperties.Find("OppID").Value;
                         noteinst.UserProperties.Find("Account Manager").Value = opp.UserProperties.Find("Account Manager").Value;
                         noteinst.UserProperties.Find("Team").Value = opp.UserProperties.Find("Team").Value;
                         noteinst.UserProperties.Find("Alignment").Value = opp.UserProperties.Find("Alignment").Value;
@@ -146,8 +146,8 @@ namespace SalesOutlookCRM
                         entryid = this.CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         PostItem cs = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
                         noteinst.UserProperties.Find("Account Name").Value = cs.UserProperties.Find("Account Name").Value;
-                        noteinst.UserProperties.Find("Contact Name").Value = cs.UserProperties.Find("Account Name").Value;
-                        noteinst.UserProperties.Find("ContactID").Value = cs.UserProperties.Find("AccountID").Value;
+                        noteinst.UserProperties.Find("Contact Name").Value = cs.UserProperties.Find("Contact Name").Value;
+                        noteinst.UserProperties.Find("ContactID").Value = cs.UserProperties.Find("ContactID").Value;
                         noteinst.UserProperties.Find("AccountID").Value = cs.UserProperties.Find("AccountID").Value;
                         noteinst.UserProperties.Find("Account Manager").Value = cs.UserProperties.Find("Account Manager").Value;
                         noteinst.UserProperties.Find("Team").Value = cs.UserProperties.Find("Team").Value;
