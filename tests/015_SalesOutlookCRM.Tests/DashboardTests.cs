@@ -266,6 +266,40 @@ namespace SalesOutlookCRM.Tests
             Assert.Equal("C1", (string)item.UserProperties.Find("ContactID").Value);
         }
 
+        // an opportunity deleted for good (from Deleted Items too) since the list loaded: the new
+        // appointment or task is given up with a message, and the dashboard stays open
+        [Theory]
+        [InlineData("metroLink4_Click_2")]
+        [InlineData("metroLink10_Click_1")]
+        public void LinkForADeletedRecordKeepsTheDashboard(string handler)
+        {
+            var session = Field<Outlook.Application>("olapp").Session;
+            Outlook.PostItem gone = session.GetFolderFromID("FACCOPPORTUNITIES00000000000000000000000").Items.Add("IPM.Post.Opportunity");
+            gone.Subject = "Initech pilot";
+            gone.UserProperties.Find("Account Manager").Value = "Bob Smith";
+            gone.Save();
+            Call("LoadGrids");
+            Field<TabControl>("Tabs").SelectedIndex = 1;
+            Select("OpportunityGrid", gone.EntryID);
+            gone.Delete();
+            gone.Delete();
+            string caption = null;
+            var timer = new Timer { Interval = 100 };
+            timer.Tick += (s, e) =>
+            {
+                var box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm");
+                if (box == null) return;
+                timer.Dispose();
+                caption = box.Text;
+                box.Close();
+            };
+            timer.Start();
+            Call(handler);
+            timer.Dispose();
+            Assert.False(crm.IsDisposed);
+            Assert.Equal("SalesOutlook", caption);
+        }
+
         [Fact]
         public void NewContactOpensAContactForm()
         {
@@ -326,6 +360,24 @@ namespace SalesOutlookCRM.Tests
                 }
             }
             Assert.True(File.Exists(saved));
+        }
+
+        // with the report program not installed the double-click does nothing
+        [Fact]
+        public void ReportRowWithoutTheReportProgram()
+        {
+            var programs = Environment.GetEnvironmentVariable("ProgramFiles(x86)");
+            Environment.SetEnvironmentVariable("ProgramFiles(x86)", OutlookHost.Dir);
+            try
+            {
+                Call("LoadGrids");
+                Grid("ReportGrid").Rows[0].Selected = true;
+                typeof(DataGridView).GetMethod("OnCellDoubleClick", Any).Invoke(Grid("ReportGrid"), new object[] { new DataGridViewCellEventArgs(0, 0) });
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ProgramFiles(x86)", programs);
+            }
         }
 
         // the charts: the settings dialog's built-in SQL (Jet) over the reports database's
