@@ -1,4 +1,4 @@
-' The progress window that Sync Now shows (Main.7.vb SynNow_Click): its caption names the step
+' The progress window that Sync Now shows (Main.SyncNowAndCredentials.vb SynNow_Click): its caption names the step
 ' that runs.
 Public Class PleaseWait
     Inherits Form
