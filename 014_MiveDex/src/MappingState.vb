@@ -1,7 +1,6 @@
 Imports Microsoft.Office.Core
 
-' Module members the add-in, the ribbon, the splash timers and the forms use and no file holds
-' (written from their callers).
+' Module members the add-in, the ribbon, the splash timers and the forms use.
 Partial Module Mapping
     'ribbon handle and the contact-folder control it refreshes on a folder switch
     Public MyContactUI As IRibbonUI

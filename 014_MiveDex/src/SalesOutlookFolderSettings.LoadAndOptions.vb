@@ -1,7 +1,7 @@
 Imports Microsoft.Win32
 
-' The settings window's Load and the handlers its designer's controls had none for (written from
-' the values their readers take: each option under the key, or both product keys, it is read from).
+' The settings window's Load and the handlers of its designer's controls: each option under the
+' key, or both product keys, it is read from.
 Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 

@@ -1,5 +1,4 @@
-' The "Set Dates Utility" the settings window opens (written from its caller and the module's
-' UpdateDateForAllItems): a date and whether every item gets it; Update asks for the folder
+' The "Set Dates Utility" the settings window opens: a date and whether every item gets it; Update asks for the folder
 ' (UpdateDateForAllItems picks it) and stamps its items.
 Public Class UpdateDates
     Inherits System.Windows.Forms.Form

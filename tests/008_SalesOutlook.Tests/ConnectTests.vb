@@ -80,7 +80,7 @@ Public Class ConnectTests
         t.Stop()
     End Sub
 
-    ' Job 22: a Word template from the document list, its bookmarks filled from the note and from
+    ' a Word template from the document list, its bookmarks filled from the note and from
     ' the note's account; Word is left open showing it
     <Fact>
     Public Sub FillsAWordTemplateFromTheRecord()
@@ -96,7 +96,7 @@ Public Class ConnectTests
         Assert.Equal("Dear Jane Doe" & vbCrLf & "of Springfield" & vbCrLf & "Bob", word.Controls(0).Text)
     End Sub
 
-    ' Job 23: an Excel template from the spreadsheet-only list, its named cells filled from the
+    ' an Excel template from the spreadsheet-only list, its named cells filled from the
     ' note's account and the user's settings; Excel is left showing it
     <Fact>
     Public Sub FillsASpreadsheetTemplateFromTheRecord()
@@ -114,7 +114,7 @@ Public Class ConnectTests
         excel.Close()
     End Sub
 
-    ' Job 24: the report is loaded with the record's ids as parameters and shown; the .rpt copy goes
+    ' the report is loaded with the record's ids as parameters and shown; the .rpt copy goes
     <Fact>
     Public Sub ShowsACrystalReportForARecord()
         Dim rpt = Path.Combine(Dir, "Sales.rpt")
@@ -127,7 +127,7 @@ Public Class ConnectTests
         Assert.False(File.Exists(rpt))
     End Sub
 
-    ' Job 25: "Yes" in the save dialog exports the viewed report and posts it with the record's ids
+    ' "Yes" in the save dialog exports the viewed report and posts it with the record's ids
     ' and the account's name in the target folder
     <Fact>
     Public Sub SavesTheViewedReportIntoOutlook()
@@ -155,7 +155,7 @@ Public Class ConnectTests
         Public Property View As String
     End Class
 
-    ' Job 26: behind the licence check (here a demo setup post in its first days) the view control
+    ' behind the licence check (here a demo setup post in its first days) the view control
     ' shows the folder filtered on the field
     <Fact>
     Public Sub FiltersTheViewControlOnceTheLicenceHolds()
@@ -167,7 +167,7 @@ Public Class ConnectTests
         Assert.Equal("By Company", list.View)
     End Sub
 
-    ' Job 27: SQL over a folder's items, and the drop-down cache of the INI file
+    ' SQL over a folder's items, and the drop-down cache of the INI file
     <Fact>
     Public Sub AnswersSqlOverAFolderAndTheDropDownCache()
         Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme")

@@ -122,7 +122,7 @@ Public Class NetSuiteSyncTests
         Assert.Equal(opp.Element("NSOppID").Value, Prop(Saved("Opportunities").Items.Find("[OppID] = 'O1'"), "NSOppID"))
     End Sub
 
-    ' Jobs 7-13 (the 100-second timer): what has no NetSuite id yet and belongs to a linked record is
+    ' the 100-second timer: what has no NetSuite id yet and belongs to a linked record is
     ' uploaded once and gets its id; the rest stays as it is.
     <Fact>
     Public Sub UploadsAccountsFlaggedForSync()
@@ -230,7 +230,7 @@ Public Class NetSuiteSyncTests
         Return CDate(Rows("customers").Single(Function(r) r.Element("NetSuiteID").Value = id).Element("Modified").Value) > Date.Now.AddMinutes(-5)
     End Function
 
-    ' Jobs 15-19 (the 1,100-second timer): a linked record edited in Outlook at least 15 minutes after
+    ' the 1,100-second timer: a linked record edited in Outlook at least 15 minutes after
     ' NetSuite's last change is pushed when a compared field differs, and only then.
     <Fact>
     Public Sub PushesChangedAccountsOnly()
@@ -276,7 +276,7 @@ Public Class NetSuiteSyncTests
         Assert.Equal("Demo at HQ", Rows("events").Single().Element("Title").Value)
     End Sub
 
-    ' Job 17: NetSuite transactions of the last days become posts under their account, opportunities
+    ' NetSuite transactions of the last days become posts under their account, opportunities
     ' opportunity posts; known ones take NetSuite's status and amount.
     <Fact>
     Public Sub PullsTransactionsFromNetSuite()
@@ -297,7 +297,7 @@ Public Class NetSuiteSyncTests
         Assert.Equal("5000", Prop(opp, "TotalPurchase"))
     End Sub
 
-    ' Job 20: Sync Now uploads the new and pushes the changed in one go
+    ' Sync Now uploads the new and pushes the changed in one go
     <Fact>
     Public Sub SyncNowUploadsAndPushes()
         Record("customers", "NetSuiteID=7", "Company=Acme", "Address=Acme<br>1 Elm St<br>Springfield IL 62701<br>US", "Modified=" & HourAgo)
@@ -310,7 +310,7 @@ Public Class NetSuiteSyncTests
         Assert.NotEqual("", Prop(Saved().Items.Find("[AccountID] = 'A2'"), "NSAccountID"))
     End Sub
 
-    ' Job 21: Import (All Items) copies NetSuite's records under their accounts, once
+    ' Import (All Items) copies NetSuite's records under their accounts, once
     <Fact>
     Public Sub ImportsNetSuiteRecords()
         Record("customers", "NetSuiteID=7", "Company=Acme", "Phone=555-1234", "Address=Acme<br>1 Elm St<br>Springfield IL 62701<br>US", "AccountManager=Bob")
@@ -334,7 +334,7 @@ Public Class NetSuiteSyncTests
         Assert.Equal(1, Saved().Items.Count)
     End Sub
 
-    ' Job 6: the timer's tick runs the uploads, but not while another sync runs
+    ' the timer's tick runs the uploads, but not while another sync runs
     <Fact>
     Public Sub TimerTickUploadsUnlessASyncRuns()
         Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "Sync to NetSuite=1")

@@ -63,7 +63,7 @@ Public Class AddInTests
         F = fixture
     End Sub
 
-    ' Job 1: start-up cleared Outlook's forms cache; the update check found no network and offered
+    ' start-up cleared Outlook's forms cache; the update check found no network and offered
     ' nothing.
     <Fact>
     Public Sub StartupClearsFormsCacheAndOffersNoUpdateWithoutNetwork()
@@ -72,7 +72,7 @@ Public Class AddInTests
         Assert.Empty(Application.OpenForms.OfType(Of MiveDex.JalviLinUpdate)())
     End Sub
 
-    ' Job 43: the update window shows the installed version and the one start-up fetched; "Do Not
+    ' the update window shows the installed version and the one start-up fetched; "Do Not
     ' Show Again" switches start-up's check off.
     <Fact>
     Public Sub UpdateWindowShowsTheVersionsAndDoNotShowAgainStopsTheCheck()
@@ -107,7 +107,7 @@ Public Class AddInTests
         Assert.NotNull(F.Field("CurrentExplorer"))
     End Sub
 
-    ' Job 15: the explorer shows the CRM tab; an open mail shows the mail tab instead.
+    ' the explorer shows the CRM tab; an open mail shows the mail tab instead.
     <Fact>
     Public Sub TabsFollowTheActiveWindow()
         Dim visible = Function(id As String) F.Host.Window.Controls.Find(id, True).Single().Visible
@@ -127,7 +127,7 @@ Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 13: the splash form's start-up timer starts the programs its switches ask for, from
+    ' the splash form's start-up timer starts the programs its switches ask for, from
     ' %ProgramFiles(x86)%\JalviLin.
     <Fact>
     Public Sub SplashStartsTheProgramsItsSwitchesAskFor()
@@ -161,7 +161,7 @@ Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 2: at shutdown the add-in ends the CRM helper programs still running.
+    ' at shutdown the add-in ends the CRM helper programs still running.
     <Fact>
     Public Sub ShutdownEndsTheHelperPrograms()
         Dim copy = Path.Combine(F.Dir, "JalviLinCRM")

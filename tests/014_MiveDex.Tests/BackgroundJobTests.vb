@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-' The background jobs (issue 19): each test adds or changes an item in the add-in's mailbox and
+' The background jobs: each test adds or changes an item in the add-in's mailbox and
 ' reads what the handler the add-in hooked at start-up made of it. Same add-in as AddInTests.
 Partial Public Class AddInTests
     Private Const OptionsSO As String = "SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook"
@@ -80,7 +80,7 @@ Partial Public Class AddInTests
         Return mail
     End Function
 
-    ' Jobs 3 and 4: a mail from an account contact, once read, is filed as an "Email (Received)"
+    ' a mail from an account contact, once read, is filed as an "Email (Received)"
     ' note in Email with the contact's fields and the mail's EntryID; read again, it is not filed
     ' twice; mail from an unknown sender is not filed.
     <Fact>
@@ -109,7 +109,7 @@ Partial Public Class AddInTests
         Assert.Empty(NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", stranger.EntryID))
     End Sub
 
-    ' Job 3 in the alternate inbox (hooked at start-up from the folder the settings window keeps): a
+    ' The same in the alternate inbox (hooked at start-up from the folder the settings window keeps): a
     ' read mail from an account contact is filed.
     <Fact>
     Public Sub ReadMailInTheAlternateInboxIsFiled()
@@ -122,7 +122,7 @@ Partial Public Class AddInTests
         Assert.Equal("C-ALMA", NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", mail.EntryID).Single().UserProperties("ContactID").Value)
     End Sub
 
-    ' Job 5: a licence mail updates the demo setup post with the customer, key parts and seats it
+    ' a licence mail updates the demo setup post with the customer, key parts and seats it
     ' carries, and a confirmation goes to the vendor. (Only what the mail says is copied; no key is
     ' made or checked here.)
     <Fact>
@@ -170,7 +170,7 @@ Partial Public Class AddInTests
         Return CrmFolder(id).Items.Cast(Of Object)().Where(Function(i) Convert.ToString(i.UserProperties(field)?.Value) = value).ToArray()
     End Function
 
-    ' Job 6: a new task for a contact is filed as a "Task" note and copied once to Global Tasks,
+    ' a new task for a contact is filed as a "Task" note and copied once to Global Tasks,
     ' both carrying its EntryID (TaskID / NoteID); the task is marked filed.
     <Fact>
     Public Sub NewTaskIsFiledAndCopiedToGlobalTasks()
@@ -184,7 +184,7 @@ Partial Public Class AddInTests
         Assert.Equal("Call back", copy.Subject)
     End Sub
 
-    ' Job 6: a task of the CRM task form is replaced by a standard task with its fields, which is
+    ' a task of the CRM task form is replaced by a standard task with its fields, which is
     ' filed once as a note and copied once to Global Tasks (the replaced one neither).
     <Fact>
     Public Sub CrmFormTaskIsReplacedAndFiledOnce()
@@ -202,7 +202,7 @@ Partial Public Class AddInTests
         Next
     End Sub
 
-    ' Job 7: a changed task updates its note and replaces its Global Tasks copy (one copy stays);
+    ' a changed task updates its note and replaces its Global Tasks copy (one copy stays);
     ' past the runaway limit a change is left alone until the five-minute pass resets the counter.
     <Fact>
     Public Sub ChangedTaskIsSyncedUntilTheRunawayGuardStops()
@@ -223,7 +223,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 8: a changed CRM appointment for a contact gets an "Appointment" note and a copy in
+    ' a changed CRM appointment for a contact gets an "Appointment" note and a copy in
     ' Global Calendar with its changes.
     <Fact>
     Public Sub ChangedAppointmentIsSyncedToGlobalCalendar()
@@ -243,7 +243,7 @@ Partial Public Class AddInTests
         Assert.Equal(#2030-03-01 10:00#, copy.Start)
     End Sub
 
-    ' Job 9: with contact sync (PDAContactSync) on, a new account contact gets a copy in the personal Contacts.
+    ' with contact sync (PDAContactSync) on, a new account contact gets a copy in the personal Contacts.
     <Fact>
     Public Sub NewAccountContactIsCopiedToPersonalContacts()
         CrmDatabaseChosen()
@@ -258,7 +258,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 10: with contact sync on, a personal contact linked by CustomerID = ContactID passes
+    ' with contact sync on, a personal contact linked by CustomerID = ContactID passes
     ' its newer fields to the account contact.
     <Fact>
     Public Sub ChangedPersonalContactUpdatesItsAccountContact()
@@ -279,7 +279,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 11: a saved task without the CRM fields (made elsewhere, e.g. on a phone) opened in its
+    ' a saved task without the CRM fields (made elsewhere, e.g. on a phone) opened in its
     ' window gets them, with their values, from its Global Tasks entry (TaskID = its EntryID).
     <Fact>
     Public Sub OpenedTaskGetsItsCrmFieldsFromGlobalTasks()
@@ -309,7 +309,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 12: a folder switch invalidates the control the contact-folder callback last stored, so
+    ' a folder switch invalidates the control the contact-folder callback last stored, so
     ' Office asks again whether the contact-folder group shows (it does on a contact folder).
     <Fact>
     Public Sub FolderSwitchInvalidatesTheContactFolderControl()
@@ -343,7 +343,7 @@ Partial Public Class AddInTests
         End Sub
     End Class
 
-    ' Job 14: the five-minute pass resets the runaway counters and turns the user's open workflow
+    ' the five-minute pass resets the runaway counters and turns the user's open workflow
     ' task in Global Tasks into a task in Tasks for its contact, then marks it complete; the new
     ' task is copied to Global Tasks once.
     <Fact>

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-' The form regions (issue 24) as Outlook (OfficeHost) makes them when an item of their class is
+' The form regions as Outlook (OfficeHost) makes them when an item of their class is
 ' displayed, with the record picker (ContactList.List) over a small mailbox.
 <Collection("AddIn")>
 Public Class FormRegionTests
@@ -68,7 +68,7 @@ Public Class FormRegionTests
         Find(Of Button)(f, "Button1").PerformClick()
     End Sub
 
-    ' Job 20: a task shown gets the CRM fields and a TaskID; Select Account picks an account
+    ' a task shown gets the CRM fields and a TaskID; Select Account picks an account
     ' through the record picker and copies its name and id onto the task.
     <Fact>
     Public Sub TaskRegionAddsCrmFieldsAndPicksTheAccount()
@@ -94,7 +94,7 @@ Public Class FormRegionTests
         End Try
     End Sub
 
-    ' Job 21: an appointment's region picks the contact and fills the appointment from it.
+    ' an appointment's region picks the contact and fills the appointment from it.
     <Fact>
     Public Sub AppointmentRegionPicksTheContact()
         Dim contact As Outlook.ContactItem = Session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
@@ -120,7 +120,7 @@ Public Class FormRegionTests
         End Try
     End Sub
 
-    ' Job 44: the contact notes panel's factory cancels it, so a contact shows without it.
+    ' the contact notes panel's factory cancels it, so a contact shows without it.
     <Fact>
     Public Sub ContactNotesPanelIsCancelledByItsFactory()
         Dim contact As Outlook.ContactItem = Session.GetFolderFromID("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
@@ -154,7 +154,7 @@ Public Class FormRegionTests
         link.GetType().GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
     End Sub
 
-    ' Job 20: the task region's links open the linked account, contact, opportunity and inquiry;
+    ' the task region's links open the linked account, contact, opportunity and inquiry;
     ' Follow Up opens a copy of the task with the same links and its own TaskID.
     <Fact>
     Public Sub TaskRegionLinksOpenTheLinkedItemsAndFollowUp()
@@ -188,7 +188,7 @@ Public Class FormRegionTests
         End Try
     End Sub
 
-    ' Job 21: on an unlinked appointment Create Contact opens a new contact and, once it is
+    ' on an unlinked appointment Create Contact opens a new contact and, once it is
     ' saved, its timer fills the appointment from it; Invite Contact then makes it a meeting with
     ' that contact.
     <Fact>

@@ -90,7 +90,7 @@ Public Class MappingTests
         End Using
     End Function
 
-    ' Job 3 (+ 4): the database attachment becomes the reports database, each CRM folder a table
+    ' the database attachment becomes the reports database, each CRM folder a table
     ' of its items; the ODBC source names it; the cache files are written.
     <Fact>
     Public Sub MapBuildsTheReportsDatabaseAndTheCaches()

@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-' Notes and e-mail (issue 23): Create Note, e-mail blast, sales workflow, workflow and flag
+' Notes and e-mail: Create Note, e-mail blast, sales workflow, workflow and flag
 ' reminders, templates, view filters; each as the ribbon opens it, on the add-in in OfficeHost with
 ' a small mailbox made here.
 <Collection("AddIn")>
@@ -94,7 +94,7 @@ Public Class NotesEmailTests
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
 
-    ' Job 13: Create Note for a sent mail selected in the explorer: the note lands in the Email
+    ' Create Note for a sent mail selected in the explorer: the note lands in the Email
     ' folder with the contact's ids and the mail attached; the mail is flagged as filed.
     <Fact>
     Public Sub CreateNoteFilesTheMailForItsContact()
@@ -147,7 +147,7 @@ Public Class NotesEmailTests
         Assert.Contains("Site Visit", types)
     End Sub
 
-    ' Job 14: E-mail Blast from the ribbon to two selected contacts: the template's placeholders
+    ' E-mail Blast from the ribbon to two selected contacts: the template's placeholders
     ' are filled per contact, each mail is sent and a history line heads the contact's notes.
     <Fact>
     Public Sub EmailBlastSendsTheTemplateToEachSelectedContact()
@@ -175,7 +175,7 @@ Public Class NotesEmailTests
             Where(Function(t) CStr(t.UserProperties("ContactID").Value) = contactId).OrderBy(Function(t) t.DueDate).ToList()
     End Function
 
-    ' Job 15, for selected contacts (E-mail Blast, Sales Workflow tab): one Global Tasks step per
+    ' for selected contacts (E-mail Blast, Sales Workflow tab): one Global Tasks step per
     ' campaign record, weekly apart, with its type and the read-receipt flag the readers look for.
     <Fact>
     Public Sub WorkflowForSelectedContactsSchedulesEachStep()
@@ -200,7 +200,7 @@ Public Class NotesEmailTests
         Assert.Equal("IPM.Task.JalviLinTask", tasks(0).MessageClass)
     End Sub
 
-    ' Job 15, for the open contact (Sales Workflow, shown on it): the steps, a history line on the
+    ' for the open contact (Sales Workflow, shown on it): the steps, a history line on the
     ' contact and the message that it is scheduled. The campaigns are listed from the mailbox's
     ' file (as after Outlook starts again); a click elsewhere after the choice keeps the steps.
     <Fact>
@@ -277,7 +277,7 @@ Public Class NotesEmailTests
         Return t
     End Function
 
-    ' Jobs 16 and 17: due workflow steps: a Task step becomes the user's task (step done), an
+    ' due workflow steps: a Task step becomes the user's task (step done), an
     ' e-mail step waits in the workflow window, whose Send Selected mails the template to the
     ' contact and completes the step.
     <Fact>
@@ -306,7 +306,7 @@ Public Class NotesEmailTests
         End Sub)
     End Sub
 
-    ' Job 18: Reminders lists the flagged contacts that are due; Snooze moves a reminder on,
+    ' Reminders lists the flagged contacts that are due; Snooze moves a reminder on,
     ' Dismiss puts it out of reach.
     <Fact>
     Public Sub FlagRemindersSnoozeAndDismiss()
@@ -336,7 +336,7 @@ Public Class NotesEmailTests
         window.Close()
     End Sub
 
-    ' Job 23: Templates on an open contact: the template becomes a mail to the contact with its
+    ' Templates on an open contact: the template becomes a mail to the contact with its
     ' placeholders filled, shown for sending; a history line heads the contact's notes.
     <Fact>
     Public Sub TemplateForTheOpenContactMakesTheMail()
@@ -358,7 +358,7 @@ Public Class NotesEmailTests
             CType(max.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
         End Try
     End Sub
-    ' Job 14, sending as another: Send As picks a user from the address book, Choose Email a
+    ' sending as another: Send As picks a user from the address book, Choose Email a
     ' second mailbox (Select Store); the blast goes out from that mailbox on the user's behalf.
     <Fact>
     Public Sub EmailBlastSendsOnBehalfFromAnotherMailbox()

@@ -84,7 +84,7 @@ Partial Public Class AddInTests
         End Function
     End Class
 
-    ' Job 17: a call from a selected account contact opens a "  Call" note linked to it; from the
+    ' a call from a selected account contact opens a "  Call" note linked to it; from the
     ' open contact a "Phone Call" note, and the contact is stamped as called.
     <Fact>
     Public Sub CallOpensACallNoteForTheContact()
@@ -108,7 +108,7 @@ Partial Public Class AddInTests
         r.Shown()
     End Sub
 
-    ' Job 16: Reminders lists the account contacts whose CRM reminder is due.
+    ' Reminders lists the account contacts whose CRM reminder is due.
     <Fact>
     Public Sub RemindersListsDueContacts()
         Dim r As New Ribbon14(F)
@@ -123,7 +123,7 @@ Partial Public Class AddInTests
         Assert.Contains("Fay Due", grid.Rows.Cast(Of DataGridViewRow)().Select(Function(row) CStr(row.Cells(0).Value)))
     End Sub
 
-    ' Job 33: Refresh Cache writes the INI caches of the CRM setup, drop-downs and system folders
+    ' Refresh Cache writes the INI caches of the CRM setup, drop-downs and system folders
     ' (on the settings tests' mailbox, drop-down and System Folder record, and a setup post).
     <Fact>
     Public Sub CacheWritesTheIniCaches()
@@ -139,7 +139,7 @@ Partial Public Class AddInTests
         Next
     End Sub
 
-    ' Job 20: the check boxes of a mail being written ask for read and delivery receipts and mark
+    ' the check boxes of a mail being written ask for read and delivery receipts and mark
     ' it personal (not to be filed); unchecked, they undo it.
     <Fact>
     Public Sub CheckBoxesSetReceiptsAndSensitivity()
@@ -165,7 +165,7 @@ Partial Public Class AddInTests
         Assert.True(reply.ReadReceiptRequested)
     End Sub
 
-    ' Job 21: an open task or appointment becomes the CRM form, saved and reopened.
+    ' an open task or appointment becomes the CRM form, saved and reopened.
     <Fact>
     Public Sub ConvertsTaskAndAppointmentToTheCrmForms()
         Dim r As New Ribbon14(F)
@@ -183,7 +183,7 @@ Partial Public Class AddInTests
         Assert.Equal("IPM.Appointment.JalviLinAppt", CType(r.Shown(), Outlook.AppointmentItem).MessageClass)
     End Sub
 
-    ' Job 22: CRM Setup opens the setup post beside Account r.Profiles.
+    ' CRM Setup opens the setup post beside Account Profiles.
     <Fact>
     Public Sub SetupOpensTheSetupPost()
         Dim r As New Ribbon14(F)
@@ -195,7 +195,7 @@ Partial Public Class AddInTests
         Assert.Equal("JalviLin Setup", r.Shown().Subject)
     End Sub
 
-    ' Job 23: Map It (shown over Account Profiles) sends the browser (here Internet Explorer) a
+    ' Map It (shown over Account Profiles) sends the browser (here Internet Explorer) a
     ' directions URL with one stop per selected account.
     <Fact>
     Public Sub MapItRoutesThroughTheSelectedAccounts()
@@ -219,7 +219,7 @@ Partial Public Class AddInTests
         Assert.Equal("https://www.google.com/maps/dir/1+Main+St+Dayton+OH/5+Elm+Rd+Akron+OH", browser.Text)
     End Sub
 
-    ' Job 24: Web to Lead reads the open web-form mail into a new lead in Leads, by the built-in
+    ' Web to Lead reads the open web-form mail into a new lead in Leads, by the built-in
     ' field labels (either template's), or by those of a Web2Lead drop-down; the lead's account name
     ' and manager (the user) are the fields every reader of a lead uses.
     <Fact>
@@ -267,7 +267,7 @@ Partial Public Class AddInTests
         Assert.Equal("Lead Co", lead.CompanyName)
     End Sub
 
-    ' Jobs 25, 19, 34, 37, 39: the buttons that open another window of the add-in open it.
+    ' the buttons that open another window of the add-in open it.
     <Fact>
     Public Sub ButtonsOpenTheirWindows()
         Dim r As New Ribbon14(F)
@@ -285,7 +285,7 @@ Partial Public Class AddInTests
         Assert.NotNull(r.Opened(Of SalesOutlookExcel.SearchAnyForm)())
     End Sub
 
-    ' Job 39: Search finds records by the search cache's definitions (sosystemfolder.ini); a
+    ' Search finds records by the search cache's definitions (sosystemfolder.ini); a
     ' double-click on a found row opens its record.
     <Fact>
     Public Sub SearchOpensTheFoundRecord()
@@ -319,7 +319,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 26: Users opens Outlook's Select Names dialog (closed here, which cancels it).
+    ' Users opens Outlook's Select Names dialog (closed here, which cancels it).
     <Fact>
     Public Sub UsersOpensSelectNames()
         Dim r As New Ribbon14(F)
@@ -338,7 +338,7 @@ Partial Public Class AddInTests
     End Sub
 
 
-    ' Job 27: the Excel dashboard lists the Excel reports and loads the chosen one in
+    ' the Excel dashboard lists the Excel reports and loads the chosen one in
     ' %ProgramFiles(x86)%\SalesOutlook\ExcelDashBoard.exe, spaces as "~".
     <Fact>
     Public Sub ExcelDashboardLoadsTheChosenReport()
@@ -368,7 +368,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 28: Power BI lists the .rdl reports and saves the chosen one's file to open it.
+    ' Power BI lists the .rdl reports and saves the chosen one's file to open it.
     <Fact>
     Public Sub PowerBISavesTheChosenReport()
         Dim r As New Ribbon14(F)
@@ -380,7 +380,7 @@ Partial Public Class AddInTests
         Assert.Equal("Pipeline.rdl", File.ReadAllText(Path.Combine(F.Dir, "appdata/SalesOutlook/Pipeline.rdl")))
     End Sub
 
-    ' Job 29: Crystal Reports lists the .RPT reports beside Account Profiles and shows the chosen
+    ' Crystal Reports lists the .RPT reports beside Account Profiles and shows the chosen
     ' one in the viewer.
     <Fact>
     Public Sub CrystalReportsShowsTheChosenReport()
@@ -398,7 +398,7 @@ Partial Public Class AddInTests
         Assert.EndsWith("SalesOutlook\Accounts.RPT", CStr(viewer.CrystalReportViewer1.ReportSource))
     End Sub
 
-    ' Job 30: Access Reports opens the reports database (the mapping's JalviLinReports.mdb) in
+    ' Access Reports opens the reports database (the mapping's JalviLinReports.mdb) in
     ' Access, visibly.
     <Fact>
     Public Sub AccessReportsOpensTheDatabase()
@@ -410,7 +410,7 @@ Partial Public Class AddInTests
         Assert.Equal("Microsoft Access - jalvilinreports.mdb", access.Text)
     End Sub
 
-    ' Job 31: Dashboard starts the CRM from %ProgramFiles(x86)%\JalviLin.
+    ' Dashboard starts the CRM from %ProgramFiles(x86)%\JalviLin.
     <Fact>
     Public Sub DashboardStartsTheCrm()
         Dim r As New Ribbon14(F)
@@ -439,7 +439,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 32: the folder buttons switch the explorer to the CRM folders; a Big Button setting
+    ' the folder buttons switch the explorer to the CRM folders; a Big Button setting
     ' sends one elsewhere.
     <Fact>
     Public Sub FolderButtonsSwitchTheExplorer()
@@ -459,7 +459,7 @@ Partial Public Class AddInTests
         End Try
     End Sub
 
-    ' Job 35: Open Contact on a received mail opens the sender's account contact, or makes one.
+    ' Open Contact on a received mail opens the sender's account contact, or makes one.
     <Fact>
     Public Sub OpenContactOpensTheSendersContact()
         Dim r As New Ribbon14(F)
@@ -490,7 +490,7 @@ Partial Public Class AddInTests
         Assert.Equal(1, note.Attachments.Count)
     End Sub
 
-    ' Job 36: a personal contact made an account contact (no account picked) and a lead: copies
+    ' a personal contact made an account contact (no account picked) and a lead: copies
     ' with the CRM class, moved to the CRM folders, owned by the user.
     <Fact>
     Public Sub PersonalContactBecomesAccountContactAndLead()
@@ -512,7 +512,7 @@ Partial Public Class AddInTests
         Assert.NotNull(personal.Items.Find("[Email1Address] = 'dee@personal.example'"))
     End Sub
 
-    ' Job 36: asked to search for an account, Make Account Contact opens the account list
+    ' asked to search for an account, Make Account Contact opens the account list
     ' (ContactList.List); cancelled, the contact is made without one.
     <Fact>
     Public Sub MakeAccountContactSearchesAccountsInTheContactList()
@@ -536,7 +536,7 @@ Partial Public Class AddInTests
         Assert.NotNull(r.Profiles.Folders("Account Contacts").Items.Find("[Email1Address] = 'gus@pick.example'"))
     End Sub
 
-    ' Job 37: Save as Template files a copy of the open mail, without recipients, as an
+    ' Save as Template files a copy of the open mail, without recipients, as an
     ' "Email Blast" drop-down.
     <Fact>
     Public Sub SaveAsTemplateFilesAnEmailBlastDropDown()
@@ -554,7 +554,7 @@ Partial Public Class AddInTests
         Assert.Equal("", template.To)
     End Sub
 
-    ' Job 40: Send Later defers the open mail's delivery; Remind Me flags it.
+    ' Send Later defers the open mail's delivery; Remind Me flags it.
     <Fact>
     Public Sub SendLaterAndRemindMe()
         Dim r As New Ribbon14(F)
@@ -571,7 +571,7 @@ Partial Public Class AddInTests
         r.Shown()
     End Sub
 
-    ' Job 41: the note type menu lists the "Note Type" drop-downs; picking one sets the type.
+    ' the note type menu lists the "Note Type" drop-downs; picking one sets the type.
     <Fact>
     Public Sub NoteTypePickerSetsTheNoteType()
         Dim r As New Ribbon14(F)

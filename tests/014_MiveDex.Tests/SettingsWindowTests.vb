@@ -50,7 +50,7 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
-    ' Job 1: the window shows the stored options; its panels switch; each option is written as it
+    ' the window shows the stored options; its panels switch; each option is written as it
     ' changes, under the key its readers use.
     <Fact>
     Public Sub OptionsAreShownAndWrittenAsTheyChange()
@@ -98,7 +98,7 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
-    ' Job 2: Select finds the Account Profiles folder in the mailbox, keeps its IDs (under both
+    ' Select finds the Account Profiles folder in the mailbox, keeps its IDs (under both
     ' product names) and the user's name, and maps it.
     <Fact>
     Public Sub SelectFindsTheCrmFolderStoresItAndMaps()

@@ -1,5 +1,5 @@
 Namespace My
-    ' Startup form of the program (the My Project application file was missing).
+    ' Startup form of the program.
     Partial Friend Class MyApplication
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
         Public Sub New()
