@@ -254,7 +254,7 @@ namespace SalesOutlookCRM
         /// Same Days rules as GetAccounts, applied to the "Opportunities" subfolder of HostFolder.
         /// The SQL orders rows by LastModificationTime, newest first.
         /// </summary>
-        private void GetOpportunties(Outlook.Folder HostFolder, Int16 Days)
+        private void GetOpportunities(Outlook.Folder HostFolder, Int16 Days)
         {
             Outlook.Folder MyFolder = (HostFolder.Folders["Opportunities"] as Outlook.Folder);
 

@@ -242,7 +242,7 @@ namespace SalesOutlookCRM
             dynamic ppAddIn = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlook.Connect");
 
             // Reads the "Notes" subfolder of the folder found by FolderID and StoreID.
-            Microsoft.Office.Interop.Outlook.Folder AlSent =
+            Microsoft.Office.Interop.Outlook.Folder notesFolder =
             (Microsoft.Office.Interop.Outlook.Folder)olapp.Session.GetFolderFromID(FolderID, StoreID)
             .Folders["Notes"] as Microsoft.Office.Interop.Outlook.Folder;
 
@@ -255,7 +255,7 @@ namespace SalesOutlookCRM
             sm.Show();
 
             ADODB.Recordset Items = new ADODB.Recordset();
-            Items = ppAddIn.GetServerRecordset(AlSent, Q);
+            Items = ppAddIn.GetServerRecordset(notesFolder, Q);
             // With no records the grid keeps whatever it showed before.
             if (!Items.EOF)
             {

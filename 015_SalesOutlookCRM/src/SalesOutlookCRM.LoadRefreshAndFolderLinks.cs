@@ -125,7 +125,7 @@ namespace SalesOutlookCRM
                 {
                     case "Recent - 30 days":
 
-                        GetOpportunties(HostFolder, 30);
+                        GetOpportunities(HostFolder, 30);
                         GetLeads(HostFolder, 30);
                         GetContacts(HostFolder, 30);
                         GetAccounts(HostFolder, 30);
@@ -134,7 +134,7 @@ namespace SalesOutlookCRM
                         GetDocuments(HostFolder, 30);
                         break;
                     case "Recent - 90 days":
-                        GetOpportunties(HostFolder, 90);
+                        GetOpportunities(HostFolder, 90);
                         GetLeads(HostFolder, 90);
                         GetContacts(HostFolder, 90);
                         GetAccounts(HostFolder, 90);
@@ -143,7 +143,7 @@ namespace SalesOutlookCRM
                         GetDocuments(HostFolder, 90);
                         break;
                     case "One Year":
-                        GetOpportunties(HostFolder, 365);
+                        GetOpportunities(HostFolder, 365);
                         GetLeads(HostFolder, 365);
                         GetContacts(HostFolder, 365);
                         GetAccounts(HostFolder, 365);
@@ -152,7 +152,7 @@ namespace SalesOutlookCRM
                         GetDocuments(HostFolder, 365);
                         break;
                     case "All My Items":
-                        GetOpportunties(HostFolder, 400);
+                        GetOpportunities(HostFolder, 400);
                         GetLeads(HostFolder, 400);
                         GetContacts(HostFolder, 400);
                         GetAccounts(HostFolder, 400);
@@ -161,7 +161,7 @@ namespace SalesOutlookCRM
                         GetDocuments(HostFolder, 400);
                         break;
                     case "All Items":
-                        GetOpportunties(HostFolder, 0);
+                        GetOpportunities(HostFolder, 0);
                         GetLeads(HostFolder, 0);
                         GetContacts(HostFolder, 0);
                         GetAccounts(HostFolder, 0);

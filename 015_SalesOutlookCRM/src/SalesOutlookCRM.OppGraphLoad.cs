@@ -128,11 +128,11 @@ namespace SalesOutlookCRM
 
 
                 //Set color schemes from chart 1 stored in registry
-                var chart1Pallette = openSubKey.GetValue("Chart1Palette", "BrightPastel").ToString();
+                var chart1Palette = openSubKey.GetValue("Chart1Palette", "BrightPastel").ToString();
                 // Matching is exact and case-sensitive. A value outside these cases has no default
                 // branch, so the palette keeps whatever was set at design time or by an earlier
                 // call.
-                switch (chart1Pallette)
+                switch (chart1Palette)
                 {
                     case "BrightPastel":
                         // Only the first series is styled. Any further series on the chart keep
@@ -176,10 +176,10 @@ namespace SalesOutlookCRM
                         break;
                 }
                 //Set color schemes from chart 2 stored in registry
-                var chart2Paallette = openSubKey.GetValue("Chart2Palette", "BrightPastel").ToString();
+                var chart2Palette = openSubKey.GetValue("Chart2Palette", "BrightPastel").ToString();
                 // Chart 2 follows the same exact-match rules as chart 1. The "BrightPastel"
                 // default is used only when Chart2Palette is absent.
-                switch (chart2Paallette)
+                switch (chart2Palette)
                 {
                     case "BrightPastel":
                         chart2.Series[0].Palette = ChartColorPalette.BrightPastel;
@@ -219,10 +219,10 @@ namespace SalesOutlookCRM
                         break;
                 }
                 //Set color schemes from chart 3 stored in registry
-                var chart3Paallette = openSubKey.GetValue("Chart3Palette", "BrightPastel").ToString();
+                var chart3Palette = openSubKey.GetValue("Chart3Palette", "BrightPastel").ToString();
                 // Chart 3 follows the same exact-match rules. The "BrightPastel" default is used
                 // only when Chart3Palette is absent.
-                switch (chart3Paallette)
+                switch (chart3Palette)
                 {
                     case "BrightPastel":
                         chart3.Series[0].Palette = ChartColorPalette.BrightPastel;

@@ -12,9 +12,9 @@ namespace SalesOutlookCRM
     {
         public void LoadGrids()
         {
-            Microsoft.Win32.RegistryKey massterkey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
-            FolderID = massterkey.GetValue("AccountProfileFolderID").ToString();
-            StoreID = massterkey.GetValue("SalesOutlookStoreID").ToString();
+            Microsoft.Win32.RegistryKey registryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
+            FolderID = registryKey.GetValue("AccountProfileFolderID").ToString();
+            StoreID = registryKey.GetValue("SalesOutlookStoreID").ToString();
             
                     try
                     {
@@ -29,9 +29,9 @@ namespace SalesOutlookCRM
                         HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Microsoft.Office.Interop.Outlook.Folder;
                     }
                 // CreateSubKey opens the key for writing and creates it if absent. UserName below
-                // is read from this key, so it must be read before massterkey is switched to
+                // is read from this key, so it must be read before registryKey is switched to
                 // SOFTWARE\SalesOutlook.
-                massterkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
+                registryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
                 // HostFolder is resolved again from the stored IDs on every call, so it matches
                 // the current registry values and the current olapp.
                 HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Microsoft.Office.Interop.Outlook.Folder;
@@ -41,7 +41,7 @@ namespace SalesOutlookCRM
             // Thirty days before the moment of the call. Only items modified in the last 30 × 24
             // hours pass the date part of the filter.
             _expiryDate = DateTime.Now - TimeSpan.FromDays(30);
-            WhoAmI = massterkey.GetValue("UserName").ToString();
+            WhoAmI = registryKey.GetValue("UserName").ToString();
             // The % signs around the name make the Team match a substring test. The date is pasted
             // in with DateTime's default string form, so its layout follows the current culture.
             MyDasl = "@SQL=" + "\""
@@ -52,7 +52,7 @@ namespace SalesOutlookCRM
                       + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Team"
                     + "\"" + " Like '%" + WhoAmI.Replace("'", "''") + "%'";
 
-            massterkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
+            registryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
             // The default range code is 30. A missing registry value reads as "30" and an empty
             // one keeps 30. A non-numeric value or one above 32767 falls into the catch and also
             // gives 30.
@@ -60,10 +60,10 @@ namespace SalesOutlookCRM
             string XMyDefault;
             try
             {
-                XMyDefault = Convert.ToString(massterkey.GetValue("DashBoardDefault", "30"));
+                XMyDefault = Convert.ToString(registryKey.GetValue("DashBoardDefault", "30"));
                 if (XMyDefault != "")
                 {                    
-                    myKeyValue = Convert.ToInt16(massterkey.GetValue("DashBoardDefault", "30"));
+                    myKeyValue = Convert.ToInt16(registryKey.GetValue("DashBoardDefault", "30"));
                 }
             }
             catch 
@@ -159,7 +159,7 @@ namespace SalesOutlookCRM
             }
             try
             {
-                GetOpportunties(HostFolder, myKeyValue);
+                GetOpportunities(HostFolder, myKeyValue);
             }
             catch
             {
@@ -203,7 +203,7 @@ namespace SalesOutlookCRM
             string XCellBorderStyle;
             // Read from SOFTWARE\SalesOutlook. A missing value becomes "" and matches no case, so
             // the grids keep their current style. CalendarGrid and TaskGrid are not restyled here.
-            XCellBorderStyle = Convert.ToString(massterkey.GetValue("CellBorderStyle"));
+            XCellBorderStyle = Convert.ToString(registryKey.GetValue("CellBorderStyle"));
             try
             {
                 switch (XCellBorderStyle)

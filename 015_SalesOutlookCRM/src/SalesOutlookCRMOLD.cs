@@ -35,29 +35,29 @@ namespace SalesOutlookCRM
 
             // The search component is bound late through its ProgID, so its members are resolved
             // only at run time. A misspelt member fails when the call runs, not at build time.
-            dynamic SalesOutlookCRM = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
+            dynamic searchList = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
 
             #region Lead New Data
             if (Tabs.SelectedIndex == 2)//  Leads  ////////////////////////////////////////////////////////////////////////////////////
             {
                 // Leads sits beside the host folder, under its parent. The other tabs use
                 // subfolders of the host folder.
-                MAPIFolder tgt = HostFolder.Parent.Folders["Leads"] as MAPIFolder;
+                MAPIFolder leadsFolder = HostFolder.Parent.Folders["Leads"] as MAPIFolder;
 
-                String fid = tgt.EntryID;
+                String fid = leadsFolder.EntryID;
 
                 // FolderID and StoreID must be set before searchany, which searches that folder.
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Leads", "Contact List");
+                searchList.searchany("Search Leads", "Contact List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 {
 
                     // Column 7 of row 0 holds the chosen record's entry ID. Only the first row is
                     // opened.
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     // Leads and Account Contacts hold contact items. The other tabs hold post
                     // items, and a cast to the wrong type throws.
                     ContactItem newitem2 = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
@@ -75,13 +75,13 @@ namespace SalesOutlookCRM
 
                 String fid = opps.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Opportunities", "Opportunity List");
-                if (SalesOutlookCRM.DialogCancel != true)
+                searchList.searchany("Search Opportunities", "Opportunity List");
+                if (searchList.DialogCancel != true)
                 {
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     PostItem newitem1 = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     newitem1.Display(false);
                 }
@@ -95,16 +95,16 @@ namespace SalesOutlookCRM
             {
                 String fid = HostFolder.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Accounts", "Account List");
+                searchList.searchany("Search Accounts", "Account List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 
                 {
 
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     PostItem newitem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     newitem.Display(false);
                 }
@@ -118,19 +118,19 @@ namespace SalesOutlookCRM
            
             if (Tabs.SelectedIndex == 3) //Contacts - Accounts //////////////////////////////////////////////////////////////////////
             {
-                MAPIFolder acccnt = HostFolder.Folders["Account Contacts"] as MAPIFolder;
+                MAPIFolder contactsFolder = HostFolder.Folders["Account Contacts"] as MAPIFolder;
 
-                String fid = acccnt.EntryID;
+                String fid = contactsFolder.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Contacts", "Contact List");
+                searchList.searchany("Search Contacts", "Contact List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 {
 
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     ContactItem newitem3 = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     newitem3.Display(false);
                 }
@@ -145,15 +145,15 @@ namespace SalesOutlookCRM
             {
                 String fid = HostFolder.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Accounts", "Account List");
+                searchList.searchany("Search Accounts", "Account List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 {
 
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     PostItem newitem4 = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     newitem4.Display(false);
                 }
@@ -167,14 +167,14 @@ namespace SalesOutlookCRM
                 MAPIFolder notes = HostFolder.Folders["Notes"] as MAPIFolder;
                 String fid = notes.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Activities", "Notes List");
+                searchList.searchany("Search Activities", "Notes List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 {
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     PostItem newNoteitem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     newNoteitem.Display(false);
                 }
@@ -189,14 +189,14 @@ namespace SalesOutlookCRM
                 MAPIFolder notes = HostFolder.Folders["Customer Service"] as MAPIFolder;
                 String fid = notes.EntryID;
 
-                SalesOutlookCRM.FolderID = fid;
-                SalesOutlookCRM.StoreID = hoststoreid;
+                searchList.FolderID = fid;
+                searchList.StoreID = hoststoreid;
 
-                SalesOutlookCRM.searchany("Search Inquiries", "Inquiry List");
+                searchList.searchany("Search Inquiries", "Inquiry List");
 
-                if (SalesOutlookCRM.DialogCancel != true)
+                if (searchList.DialogCancel != true)
                 {
-                    string eid = SalesOutlookCRM.slist[0, 7];
+                    string eid = searchList.slist[0, 7];
                     PostItem newItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     // The record opens before the name check, so the warning shows after the
                     // inquiry window is already up.
@@ -206,7 +206,7 @@ namespace SalesOutlookCRM
                     // that column both give the same warning.
                     try
                     {
-                        if (SalesOutlookCRM.slist[0, 0] == "")
+                        if (searchList.slist[0, 0] == "")
                         {
                             MessageBox.Show("Name Cannot be Blank, Try Again", "SalesOutlook");
                         }
