@@ -141,20 +141,20 @@ Partial Public Class SalesOutlook_AddIn
                     waitForm.Label1.Text = "Updating Global Tasks "
                     waitForm.Label1.Refresh()
 
-                    Dim rdaSession As Redemption.RDOSession
-                    rdaSession = CreateObject("JalviLinOMG.RDOSession")
-                    rdaSession.Logon()
+                    Dim redemptionSession As Redemption.RDOSession
+                    redemptionSession = CreateObject("JalviLinOMG.RDOSession")
+                    redemptionSession.Logon()
 
-                    Dim rdaTarget As Redemption.RDOFolder2
-                    rdaTarget = rdaSession.GetFolderFromID(targetfolder.entryid, targetfolder.storeid)
-                    Dim rdaTask As Redemption.RDOTaskItem
+                    Dim redemptionFolder As Redemption.RDOFolder2
+                    redemptionFolder = redemptionSession.GetFolderFromID(targetfolder.entryid, targetfolder.storeid)
+                    Dim redemptionTask As Redemption.RDOTaskItem
                     Dim NewTask As TaskItem
                     ' The source task is opened through Redemption using the store of the
                     ' task's own folder.
-                    rdaTask = rdaSession.GetMessageFromID(Item.EntryID, Item.Parent.storeid)
+                    redemptionTask = redemptionSession.GetMessageFromID(Item.EntryID, Item.Parent.storeid)
 
-                    rdaTask.CopyTo(rdaTarget)
-                    NewTask = Application.Session.GetItemFromID(rdaTask.EntryID)
+                    redemptionTask.CopyTo(redemptionFolder)
+                    NewTask = Application.Session.GetItemFromID(redemptionTask.EntryID)
 
                     ' Each property is registered in the folder's field list, which the
                     ' [TaskID] filters below depend on.
@@ -180,9 +180,9 @@ Partial Public Class SalesOutlook_AddIn
                     NewTask.UserProperties("TaskID").Value = Item.EntryID
                     NewTask.Save()
                     ' Releases the Redemption objects before the duplicate cleanup runs.
-                    rdaTask = Nothing
-                    rdaTarget = Nothing
-                    rdaSession = Nothing
+                    redemptionTask = Nothing
+                    redemptionFolder = Nothing
+                    redemptionSession = Nothing
 
                     waitForm.Hide()
 

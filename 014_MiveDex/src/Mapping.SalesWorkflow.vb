@@ -227,8 +227,8 @@ Partial Module Mapping
         ' The disable switch is read from a different key than the account settings. Only the
         ' exact value "1" stops the run.
         regAccount = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
-        Dim myDiasbleWorkFlow As String = Convert.ToString(regAccount.GetValue("DisableWorkFlow", ""))
-        If myDiasbleWorkFlow = "1" Then
+        Dim DisableWorkFlow As String = Convert.ToString(regAccount.GetValue("DisableWorkFlow", ""))
+        If DisableWorkFlow = "1" Then
             GoTo closeit
         End If
 

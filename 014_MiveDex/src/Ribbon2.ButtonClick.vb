@@ -37,7 +37,7 @@ Partial Public Class Ribbon2
         Dim saprofilefolderid = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim saprofilefolderstore = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
         Dim username = Convert.ToString(regKey.GetValue("UserName"))
-        Dim jalvilinaligment = Convert.ToString(regKey.GetValue("Alignment"))
+        Dim userAlignment = Convert.ToString(regKey.GetValue("Alignment"))
         On Error Resume Next
         ' Account Profiles folder, found by the entry ID and store ID kept under the Outlook
         ' options key above. Notes, Opportunities, Account Contacts, Customer Service and Drop
@@ -142,10 +142,10 @@ Partial Public Class Ribbon2
                 ' saved item is reopened by EntryID and store ID under the new class.
                 currentAppt.MessageClass = "IPM.Appointment.JalviLinAppt"
                 currentAppt.Save()
-                Dim IntoxEntryID As String = currentAppt.EntryID
-                Dim intoxStoreID As String = currentAppt.Parent.storeid
+                Dim itemEntryID As String = currentAppt.EntryID
+                Dim itemStoreID As String = currentAppt.Parent.storeid
                 currentAppt.Close(OlInspectorClose.olDiscard)
-                currentAppt = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(IntoxEntryID, intoxStoreID)
+                currentAppt = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(itemEntryID, itemStoreID)
                 currentAppt.Display()
             Case "ConvertTaskToJalviLin"
                 Dim currentTask As TaskItem = CType(Globals.JalviLin_AddIn.Application.ActiveInspector.CurrentItem, Microsoft.Office.Interop.Outlook.TaskItem)
@@ -153,10 +153,10 @@ Partial Public Class Ribbon2
                 ' the custom task form.
                 currentTask.MessageClass = "IPM.Task.JalviLinTask"
                 currentTask.Save()
-                Dim IntoxEntryID As String = currentTask.EntryID
-                Dim intoxStoreID As String = currentTask.Parent.storeid
+                Dim itemEntryID As String = currentTask.EntryID
+                Dim itemStoreID As String = currentTask.Parent.storeid
                 currentTask.Close(OlInspectorClose.olDiscard)
-                currentTask = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(IntoxEntryID, intoxStoreID)
+                currentTask = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(itemEntryID, itemStoreID)
                 currentTask.Display()
 
 
@@ -840,7 +840,7 @@ Partial Public Class Ribbon2
                 If selecteditem1 Is Nothing Then
                     NewItem.UserProperties.Item("Account Manager").Value = username
                     NewItem.UserProperties.Item("Team").Value = username
-                    NewItem.UserProperties.Item("Alignment").Value = jalvilinaligment
+                    NewItem.UserProperties.Item("Alignment").Value = userAlignment
                     NewItem.UserProperties.Item("Account Name").Value = NewItem.CompanyName
                 Else
                     NewItem.UserProperties.Find("Account Name").Value = selecteditem1.UserProperties.Item("Account Name").Value
@@ -984,7 +984,7 @@ Partial Public Class Ribbon2
                 If selecteditem1 Is Nothing Then
                     NewItem.UserProperties.Find("Account Manager").Value = username
                     NewItem.UserProperties.Find("Team").Value = username
-                    NewItem.UserProperties.Find("Alignment").Value = jalvilinaligment
+                    NewItem.UserProperties.Find("Alignment").Value = userAlignment
                     NewItem.UserProperties.Find("ContactID").Value = GenerateID()
                 Else
                     NewItem.UserProperties.Find("Account Name").Value = selecteditem1.UserProperties.Item("Account Name").Value

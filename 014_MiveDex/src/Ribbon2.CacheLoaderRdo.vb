@@ -38,11 +38,10 @@ Partial Public Class Ribbon2
         ' GetValue as Nothing, and Convert.ToString turns that into an empty string, so all three
         ' IDs below are empty rather than Nothing when unset.
         Dim SOinfo As Object = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        ' Despite the names, MyStoreID is read from AccountProfileFolderID and MyEntryID from
-        ' SalesOutlookStoreID. Every folder lookup below passes them as (folder entry ID, store
-        ' ID), which is the order GetFolderFromID takes, so the pair must stay in this order.
-        Dim MyStoreID As String = Convert.ToString(SOinfo.GetValue("AccountProfileFolderID"))
-        Dim MyEntryID As String = Convert.ToString(SOinfo.GetValue("SalesOutlookStoreID"))
+        ' Every folder lookup below passes them as (folder entry ID, store ID), the order
+        ' GetFolderFromID takes.
+        Dim accountFolderID As String = Convert.ToString(SOinfo.GetValue("AccountProfileFolderID"))
+        Dim storeID As String = Convert.ToString(SOinfo.GetValue("SalesOutlookStoreID"))
         Dim MySystemFolderID As String = Convert.ToString(SOinfo.GetValue("SystemFolderID"))
         Dim bFolder As Object
         Dim bItems As Object
@@ -70,7 +69,7 @@ Partial Public Class Ribbon2
             Case "SOFolderDropDowns.ini"
                 ' Drop-down items come from the "Drop Downs" subfolder of the account folder,
                 ' opened through the RDO session rather than the Outlook session.
-                bFolder = rdoSession.GetFolder(MyStoreID, MyEntryID)
+                bFolder = rdoSession.GetFolder(accountFolderID, storeID)
                 bItems = bFolder.Folders("Drop Downs").Items
                 ' The file ends up with one section per record type whatever the item order. The
                 ' sort only changes the order in which sections and keys first appear.
@@ -95,7 +94,7 @@ Partial Public Class Ribbon2
                 Next
 
             Case "SOSystemFolder.ini"
-                bFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(MyStoreID, MyEntryID)
+                bFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(accountFolderID, storeID)
                 ' An empty SystemFolderID means none was stored. The folder named "System Folder"
                 ' under the same parent as the account folder is used instead of an ID lookup.
                 If MySystemFolderID = "" Then
@@ -103,7 +102,7 @@ Partial Public Class Ribbon2
                 Else
                     ' The system folder is opened by ID in the same store as the account folder;
                     ' only the folder ID comes from SystemFolderID.
-                    bFolder = rdoSession.GetFolderFromID(MySystemFolderID, MyEntryID)
+                    bFolder = rdoSession.GetFolderFromID(MySystemFolderID, storeID)
                     If TypeName(bFolder) = "Nothing" Then
                         MsgBox("SalesOutlook System Folder not present or invalid!" & Chr(13) & "Please verify that SalesOutlook is configured correctly or contact your administrator.", MsgBoxStyle.Information, "SalesOutlook")
                         ' Exit Select leaves the outer Select Case. This message is therefore
@@ -386,7 +385,7 @@ Partial Public Class Ribbon2
                 End If
 
             Case "SOSetup.ini"
-                bFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(MyStoreID, MyEntryID)
+                bFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(accountFolderID, storeID)
                 ' The setup item is looked up in the parent of the account folder, not inside the
                 ' account folder itself.
                 bFolder = bFolder.Parent

@@ -66,10 +66,10 @@ Partial Public Class SalesOutlookFolderSettings
 
             Me.Show()
 
-            Dim frmWail As New frmWait
-            frmWail.Label1.Text = "Processing..." & intnum
-            frmWail.Show()
-            frmWail.Refresh()
+            Dim waitForm As New frmWait
+            waitForm.Label1.Text = "Processing..." & intnum
+            waitForm.Show()
+            waitForm.Refresh()
             Me.TopMost = False
             ' Leftover .msg files are cleared first, so the existence check after SaveAsFile
             ' reflects a save from this run.
@@ -143,12 +143,12 @@ Partial Public Class SalesOutlookFolderSettings
                     OneDrivePath = OneDrivePath & strFile
                 End If
 
-                frmWail.Show()
-                frmWail.Refresh()
+                waitForm.Show()
+                waitForm.Refresh()
                 ' The counter only advances for notes that passed the name checks, so skipped
                 ' notes are not counted.
-                frmWail.Label1.Text = intnum2 & " of " & intnum & " - " & myitem.UserProperties("Account Name").Value & "-" & myitem.Subject
-                frmWail.Refresh()
+                waitForm.Label1.Text = intnum2 & " of " & intnum & " - " & myitem.UserProperties("Account Name").Value & "-" & myitem.Subject
+                waitForm.Refresh()
                 ' Lets the wait form repaint during the long loop.
                 Application.DoEvents()
                 intnum2 = intnum2 + 1
@@ -296,8 +296,8 @@ Partial Public Class SalesOutlookFolderSettings
                 Next
             Next
 
-            frmWail.Hide()
-            frmWail.Close()
+            waitForm.Hide()
+            waitForm.Close()
             myRDO.Logoff()
             myRDO = Nothing
 

@@ -29,13 +29,13 @@ Partial Public Class dlgSend
         Dim storeid As String
         Dim desktopsearch As String
         Dim StoredEmailFolder As String
-        Dim salesAlingment As String
+        Dim salesAlignment As String
 
         acctfolderID = Convert.ToString(myReg.GetValue("AccountProfileFolderID"))
         storeid = Convert.ToString(myReg.GetValue("SalesOutlookStoreID"))
         desktopsearch = Convert.ToString(myReg.GetValue("EnableDesktopSearch"))
         StoredEmailFolder = Convert.ToString(myReg.GetValue("SavedEmailFolder"))
-        salesAlingment = Convert.ToString(myReg.GetValue("Alignment"))
+        salesAlignment = Convert.ToString(myReg.GetValue("Alignment"))
 
         ' From here on, every failing call is skipped silently. The Nothing checks further down
         ' depend on this, because a missing folder or item leaves its variable unset.
@@ -213,7 +213,7 @@ Partial Public Class dlgSend
                 objContact.UserProperties.Item("ContactID").Value = strAcctID
                 objContact.UserProperties.Item("Account Manager").Value = GetUserName()
                 objContact.UserProperties.Item("Team").Value = GetUserName()
-                objContact.UserProperties.Item("Alignment").Value = salesAlingment
+                objContact.UserProperties.Item("Alignment").Value = salesAlignment
                 objContact.UserProperties.Item("Account Name").Value = webname
                 objContact.CompanyName = webname
                 objContact.WebPage = Website
