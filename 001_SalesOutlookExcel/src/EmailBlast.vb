@@ -43,14 +43,14 @@ Public Class EmailBlast
         myOL = CreateObject("Outlook.Application")
         objMyAccount = myOL.Session.GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID)
         ComboBox1.Text = ""
-        Dim EmailTEmplatey = objMyAccount.Folders("Drop Downs").Items.Restrict("[RecordType] = 'Email Blast'")
+        Dim emailTemplates = objMyAccount.Folders("Drop Downs").Items.Restrict("[RecordType] = 'Email Blast'")
         ' Sorting by subject puts duplicates next to each other, so comparing with the previous
         ' subject adds each name only once.
-        EmailTEmplatey.sort("Subject")
+        emailTemplates.sort("Subject")
         Dim OldName As String
         OldName = ""
-        EmailTEmplatey.MoveFirst()
-        For Each SOData In EmailTEmplatey
+        emailTemplates.MoveFirst()
+        For Each SOData In emailTemplates
             If OldName <> SOData.subject Then
                 ComboBox1.Items.Add(SOData.subject)
             End If

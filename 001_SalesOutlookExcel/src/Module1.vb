@@ -130,7 +130,7 @@ Err_Routine:
  End Function
  '-------------------------------------------------------------------------------
  'Name   : GetKeyValueEx - This function reads a keys value based
- '         the Long LongHavent containing the key handle.
+ '         the Long hKey containing the key handle.
  '
  'Inputs : lKey = Registry key, sKeyName = the key path,
  '         sValueName = Value's name to read
@@ -141,15 +141,15 @@ Err_Routine:
  sKeyName As String, _
  sValueName As String) As Object
  On Error GoTo Err_GetKeyValueEx
- Dim lLongHavent As Long, lResult As Long
+ Dim hKey As Long, lResult As Long
  Dim vKeyValue As Object
  ' Starting with an empty string means a missing key or unreadable value still returns text, not
  ' Nothing.
  vKeyValue = vbNullString
  'Open the requested key
- lResult = OSRegOpenKey(lKey, sKeyName, lLongHavent)
+ lResult = OSRegOpenKey(lKey, sKeyName, hKey)
  'Get the value
- lResult = QueryValueEx(lLongHavent, _
+ lResult = QueryValueEx(hKey, _
  sValueName, _
  vKeyValue)
  'Do we have a null String, if so then strip null
@@ -161,7 +161,7 @@ Err_Routine:
  End If
  GetKeyValueEx = vKeyValue
  'Close the handle
- lResult = RegCloseKey(lLongHavent)
+ lResult = RegCloseKey(hKey)
 Err_GetKeyValueEx_Done:
  Exit Function
 Err_GetKeyValueEx:

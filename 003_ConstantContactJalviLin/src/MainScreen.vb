@@ -42,7 +42,7 @@ Public Class MainScreen
     ''' Returns up to 50 audience names, each followed by "&lt;br&gt;", for example
     ''' "A&lt;br&gt;B&lt;br&gt;". It blocks until the request finishes.
     ''' </summary>
-    Public Function GetMailChipLists()
+    Public Function GetMailChimpLists()
         Dim mylist As String = ""
 
         manager = New MailChimpManager("YOUR_MAILCHIMP_API_KEY")
