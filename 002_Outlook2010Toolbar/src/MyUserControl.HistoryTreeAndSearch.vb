@@ -75,11 +75,11 @@ Partial Public Class MyUserControl
                            & " like " & Chr(39) & "%" & Replace(Myd, "'", "''") & "%" & Chr(39)
                 End If
             End If
-            Dim myiii As Outlook.MAPIFolder
-            myiii = hostfolder.Folders("Notes")
+            Dim notesFolder As Outlook.MAPIFolder
+            notesFolder = hostfolder.Folders("Notes")
 
             Dim mynotes As Outlook.Items
-            mynotes = myiii.Items.Restrict(myFilter)
+            mynotes = notesFolder.Items.Restrict(myFilter)
             mynotes.Sort("[Received]", True)
 
             Dim Args(0) As Object
@@ -113,16 +113,16 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myiii = Nothing
+            notesFolder = Nothing
             mynotes = Nothing
             COMObj = Nothing
 
-            Dim myiiii As Outlook.MAPIFolder
+            Dim calendarFolder As Outlook.MAPIFolder
             ' Appointments and tasks come from the default Calendar and Tasks folders, not from
             ' subfolders of hostfolder.
-            myiiii = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+            calendarFolder = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
             Dim Notes As Outlook.Items
-            Notes = myiiii.Items.Restrict(myFilter)
+            Notes = calendarFolder.Items.Restrict(myFilter)
             Notes.Sort("Start", True)
 
             If Notes.Count > 0 Then
@@ -139,13 +139,13 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myiiii = Nothing
+            calendarFolder = Nothing
             Notes = Nothing
 
-            Dim myiiiii As Outlook.MAPIFolder
-            myiiiii = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
+            Dim tasksFolder As Outlook.MAPIFolder
+            tasksFolder = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
             Dim Tasks As Outlook.Items
-            Tasks = myiiiii.Items.Restrict(myFilter)
+            Tasks = tasksFolder.Items.Restrict(myFilter)
             Tasks.Sort("DueDate", True)
 
             If Tasks.Count > 0 Then
@@ -162,14 +162,14 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myiiii = Nothing
+            calendarFolder = Nothing
             Notes = Nothing
 
 
-            Dim myi As Outlook.MAPIFolder
-            myi = hostfolder.Folders.Item("Opportunities")
+            Dim opportunitiesFolder As Outlook.MAPIFolder
+            opportunitiesFolder = hostfolder.Folders.Item("Opportunities")
             Dim myoppts As Outlook.Items
-            myoppts = myi.Items.Restrict(myFilter)
+            myoppts = opportunitiesFolder.Items.Restrict(myFilter)
             If myoppts.Count > 0 Then
                 Dim myitem As TreeNode = TreeView1.Nodes.Add("Opportunities")
                 myitem.ImageIndex = 2
@@ -191,14 +191,14 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myi = Nothing
+            opportunitiesFolder = Nothing
             myoppts = Nothing
 
-            Dim myii As Outlook.MAPIFolder
-            myii = hostfolder.Folders.Item("Customer Service")
+            Dim customerServiceFolder As Outlook.MAPIFolder
+            customerServiceFolder = hostfolder.Folders.Item("Customer Service")
             Dim myinquiry As Outlook.Items
 
-            myinquiry = myii.Items.Restrict(myFilter)
+            myinquiry = customerServiceFolder.Items.Restrict(myFilter)
             myinquiry.Sort("[Received]", True)
             If myinquiry.Count > 0 Then
                 Dim myitem As TreeNode = TreeView1.Nodes.Add("Customer Service")
@@ -217,7 +217,7 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myii = Nothing
+            customerServiceFolder = Nothing
             myinquiry = Nothing
 
 
@@ -231,11 +231,11 @@ Partial Public Class MyUserControl
                       & " = " & Chr(39) & Replace(MyCurrentAccountID, "'", "''") & Chr(39)
             End If
 
-            Dim myiv As Outlook.MAPIFolder
-            myiv = hostfolder.Folders.Item("Sticky Notes")
+            Dim stickyNotesFolder As Outlook.MAPIFolder
+            stickyNotesFolder = hostfolder.Folders.Item("Sticky Notes")
 
             Dim newnotes As Outlook.Items
-            newnotes = myiv.Items.Restrict(myFilter)
+            newnotes = stickyNotesFolder.Items.Restrict(myFilter)
             If newnotes.Count > 0 Then
                 Dim myitem As TreeNode = TreeView1.Nodes.Add("Sticky Notes")
                 myitem.ImageIndex = 7
@@ -254,7 +254,7 @@ Partial Public Class MyUserControl
                 End While
                 myitem = Nothing
             End If
-            myiv = Nothing
+            stickyNotesFolder = Nothing
             newnotes = Nothing
 
             ' Contacts are listed only when an account ID is known.
@@ -281,7 +281,7 @@ Partial Public Class MyUserControl
                     myitem = Nothing
                 End If
             End If
-            myiv = Nothing
+            stickyNotesFolder = Nothing
             newnotes = Nothing
             mycontact = Nothing
 
