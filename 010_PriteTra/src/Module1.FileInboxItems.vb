@@ -37,7 +37,7 @@ Partial Module Module1
 		Dim strSent As String
 		Dim strSender As String
 		Dim i As Long
-		Dim ItemConunt As Long
+		Dim itemCount As Long
 		Dim objRecepients As Object
 		Dim objRecepient As Object
 
@@ -127,11 +127,11 @@ Partial Module Module1
 		' ends the run.
 		If fldInbox.UserDefinedProperties.Count = 0 Then Exit Sub
 
-		ItemConunt = colInboxItems.Count
+		itemCount = colInboxItems.Count
 
 		' Counting down keeps the lower indexes in place if a mail leaves the restricted
 		' collection while it is processed.
-		For i = ItemConunt To 1 Step -1
+		For i = itemCount To 1 Step -1
 			' The restriction already asks for IPM.Note. This check skips anything else that still
 			' appears in the collection.
 			If colInboxItems(i).MessageClass <> "IPM.Note" Then

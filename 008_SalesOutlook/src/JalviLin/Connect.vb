@@ -711,18 +711,18 @@ Public Class Connect
     Private Function SortArray(ByRef TheArray)
         On Error Resume Next
         Dim A As Long
-        Dim Two As Boolean
+        Dim sorted As Boolean
         Dim Swap As String
         Dim Worker
-        Two = False
-        Do While Not Two
-            Two = True
+        sorted = False
+        Do While Not sorted
+            sorted = True
             For A = 0 To UBound(TheArray) - 1
                 If TheArray(A) > TheArray(A + 1) Then
                     Swap = TheArray(A + 1)
                     TheArray(A + 1) = TheArray(A)
                     TheArray(A) = Swap
-                    Two = False
+                    sorted = False
                 End If
             Next A
         Loop
