@@ -18,7 +18,7 @@ namespace SalesOutlookCRM
             {
                 // The count is read only to probe the connection. Any exception here, including a
                 // null HostFolder, sends control to the reconnect below.
-                int check = (int)HostFolder.Parent.Items.Count;
+                int check = HostFolder.Parent.Items.Count;
             }
             catch
             {
@@ -85,7 +85,7 @@ namespace SalesOutlookCRM
             Tabs.Cursor = Cursors.AppStarting;
             try
             {
-                int check = (int)HostFolder.Parent.Items.Count;
+                int check = HostFolder.Parent.Items.Count;
             }
             catch
             {
@@ -134,7 +134,7 @@ namespace SalesOutlookCRM
             // if this fails for whatever reason creates a connection to outlook and then connects to the correct folder
             try
             {
-                int check = (int)HostFolder.Parent.Items.Count;
+                int check = HostFolder.Parent.Items.Count;
             }
             catch
             {
@@ -148,7 +148,7 @@ namespace SalesOutlookCRM
             {
                 // If the first probe succeeded or reconnected, this one only reads the count
                 // again.
-                int check = (int)HostFolder.Parent.Items.Count;
+                int check = HostFolder.Parent.Items.Count;
             }
             catch
             {
@@ -160,7 +160,7 @@ namespace SalesOutlookCRM
             // if this fails for whatever reason creates a connection to outlook and then connects to the correct folder
             try
             {
-                int check = (int)HostFolder.Parent.Items.Count;
+                int check = HostFolder.Parent.Items.Count;
             }
             catch
             {

@@ -25,7 +25,7 @@ namespace SalesOutlookCRM
                 // This refreshes the shared HostFolder field on every click from the IDs stored
                 // under the SalesOutlook options key. A missing key or value fails here and the new
                 // item is abandoned.
-                HostFolder = ((Outlookop._NameSpace)(olapp).Session).GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder;
+                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder;
                 Outlookop.Folder myFolder = olapp.Session.GetDefaultFolder(Outlookop.OlDefaultFolders.olFolderCalendar)  as Outlookop.Folder;
                 // The item is created with the custom message class before the tab is checked. If
                 // no case matches or the grid does not have exactly one selected row, an unfilled
@@ -46,7 +46,7 @@ namespace SalesOutlookCRM
                             // The record must be in the store named by SalesOutlookStoreID. If the
                             // item is not a PostItem, the "as" cast yields null and the first
                             // property read throws.
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             // UserProperties.Find returns null for a property the form does not
                             // define, so each of these names must exist on both the source item
                             // and the custom appointment form, or the assignment throws.
@@ -65,7 +65,7 @@ namespace SalesOutlookCRM
                         if (ContactGrid.SelectedRows.Count == 1)
                         {
                             EntryID = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
                             // Contact items carry the account and contact names in their built-in
                             // CompanyName and FullName fields. Only the IDs and the ownership
                             // fields come from user properties.
@@ -82,7 +82,7 @@ namespace SalesOutlookCRM
                         if (AccountGrid.SelectedRows.Count == 1)
                         {
                             EntryID = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             // Account records fill only the account, manager, team and alignment
                             // fields. Contact and opportunity fields stay empty.
                             appt.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
@@ -96,7 +96,7 @@ namespace SalesOutlookCRM
                         if (CustomerServiceGrid.SelectedRows.Count == 1)
                         {
                             EntryID = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             // Service records copy contact details but no opportunity fields.
                             appt.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             appt.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
@@ -160,7 +160,7 @@ namespace SalesOutlookCRM
                 RegistryKey set_key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
                 string AccountProfileID = set_key.GetValue("AccountProfileFolderID").ToString();
                 string myStoreID = set_key.GetValue("SalesOutlookStoreID").ToString();
-                HostFolder = ((Outlookop._NameSpace)(olapp).Session).GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder; ;
+                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder; ;
                 Outlookop.Folder myFolder = olapp.Session.GetDefaultFolder(Outlookop.OlDefaultFolders.olFolderTasks) as Outlookop.Folder;
                 // As with the appointment, the task is created and displayed even when nothing is
                 // selected or no tab case matches.
@@ -172,7 +172,7 @@ namespace SalesOutlookCRM
                         if (OpportunityGrid.SelectedRows.Count == 1)
                         {
                             EntryID = OpportunityGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("AccountID").Value = p.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
@@ -191,7 +191,7 @@ namespace SalesOutlookCRM
                             // other item type, and the next line then throws and the new task is
                             // abandoned.
                             EntryID = LeadGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
                             task.UserProperties.Find("Account Name").Value = contact.CompanyName;
                             task.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = contact.FullName;
@@ -205,7 +205,7 @@ namespace SalesOutlookCRM
                         if (ContactGrid.SelectedRows.Count == 1)
                         {
                             EntryID = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
                             task.UserProperties.Find("Account Name").Value = contact.CompanyName;
                             task.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = contact.FullName;
@@ -219,7 +219,7 @@ namespace SalesOutlookCRM
                         if (AccountGrid.SelectedRows.Count == 1)
                         {
                             EntryID = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("AccountID").Value = p.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Account Manager").Value = p.UserProperties.Find("Account Manager").Value;
@@ -231,7 +231,7 @@ namespace SalesOutlookCRM
                         if (CustomerServiceGrid.SelectedRows.Count == 1)
                         {
                             EntryID = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = ((Outlookop._NameSpace)(olapp).Session).GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
                             task.UserProperties.Find("ContactID").Value = p.UserProperties.Find("ContactID").Value;

@@ -46,7 +46,7 @@ namespace SalesOutlookCRM
                 // Tabs 0 and 4 search the account folder. Tab 1 uses Opportunities, 2 Leads, 3
                 // Account Contacts, 5 Notes and 6 Customer Service. Any other index opens no
                 // dialog.
-                switch (((TabControl)Tabs).SelectedIndex)
+                switch (Tabs.SelectedIndex)
                 {
                     case 0:
                         {
