@@ -41,7 +41,7 @@ Partial Module Module1
         ActivityDate = Mid(ActivityDate, 1, InStr(ActivityDate, " ") - 1)
 
         SaveExchangeEmail = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
-        MyInbox = MyNameSpace.GetDefaultFolder(6) ' Inbox
+        MyInbox = MyNameSpace.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
 
         ' Selects mail with empty billing information, received since the last run date, of class
         ' IPM.Note, and already read.
@@ -128,7 +128,7 @@ Partial Module Module1
                         End If
                     End If
                     ' Only this branch redirects a folder that has the Inbox's name to Notes.
-                    If myPath.Name = MyNameSpace.Session.GetDefaultFolder(6).Name Then
+                    If myPath.Name = MyNameSpace.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Name Then
                         myPath = aFolder.Folders("Notes")
                     End If
 
