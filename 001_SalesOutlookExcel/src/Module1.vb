@@ -115,9 +115,12 @@ Public Class Module1
  p1 = CreateObject("Adodb.connection")
  p1.Mode = 3 'adModeReadWrite
  p1.Open("SalesOutlookDocuments")
+ Try
  r1 = CreateObject("ADODB.Recordset")
- r1.Close()
+ If r1.State <> 0 Then r1.Close()
+ Finally
  p1.Close()
+ End Try
  r1 = Nothing
  p1 = Nothing
  End Sub
@@ -185,6 +188,7 @@ End Function
  Select Case lType
  Case REG_SZ
  'For strings
+ sValue = Space(CInt(cch))
  lrc = RegQueryValueExString(lhKey, szValueName, 0&, lType, sValue, cch)
  If lrc = ERROR_NONE Then
  ' The byte count from the size query includes the terminating null. So "abc" yields cch 4 and
