@@ -89,6 +89,7 @@ Public Class SearchAny
         Dim SalesOutlookKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\\Outlook\\Options\\SalesOutlook")
         Dim PathFolderID As String = Convert.ToString(SalesOutlookKey.GetValue("AccountProfileFolderID"))
         Dim StoreID As String = Convert.ToString(SalesOutlookKey.GetValue("SalesOutlookStoreID"))
+        SalesOutlookKey.Close()
         On Error Resume Next
         Dim mapifolder As Outlook.Folder = objApp.GetNamespace("MAPI").GetFolderFromID(PathFolderID, StoreID)
 
@@ -122,8 +123,12 @@ Public Class SearchAny
         Dim PathFolderID As String = Convert.ToString(SubkeyGroup.GetValue("AccountProfileFolderID"))
         Dim StoreID As String = Convert.ToString(SubkeyGroup.GetValue("SalesOutlookStoreID"))
         Dim Mymapifolder As Outlook.Folder
-        Mymapifolder = appOutlook.GetNamespace("MAPI").GetFolderFromID(PathFolderID, StoreID)
+        Try
+            Mymapifolder = appOutlook.GetNamespace("MAPI").GetFolderFromID(PathFolderID, StoreID)
+        Catch ex As Exception
+        End Try
         Dim SystemfolderID As String = Convert.ToString(SubkeyGroup.GetValue("SystemFolderID"))
+        SubkeyGroup.Close()
 
         MsgStr = ReadSections(mPath & Chr(92) & "sosystemfolder.ini")
 
@@ -271,7 +276,10 @@ Public Class SearchAny
         buff = Space(bufflen)
         Retval = Space(4096)
 
-        Bufflen = GetPrivateProfileSectionNames(buff, bufflen, mpath & Chr(92) & "sosystemfolder.ini")
+        Dim buffPtr As IntPtr = Marshal.StringToHGlobalAnsi(buff)
+        Bufflen = GetPrivateProfileSectionNames(buffPtr, CInt(bufflen), mpath & Chr(92) & "sosystemfolder.ini")
+        buff = Marshal.PtrToStringAnsi(buffPtr, CInt(Bufflen))
+        Marshal.FreeHGlobal(buffPtr)
 
         ' The final null is dropped before splitting, so the names split without a trailing empty
         ' element.
@@ -347,7 +355,7 @@ Public Class SearchAny
         CancelLoop = False
         lstItem.Rows.Clear()
         'The position of the chosen search entry in the list of filters displayed should be the same as the collection index created when initializing the form
-        For pos = 0 To UBound(ListDropDown)
+        For pos = 0 To SearchDropDowns.Count - 1
 
             If SearchDropDown.Text = SearchDropDowns.Item(pos) Then
                 Exit For
@@ -364,6 +372,7 @@ Public Class SearchAny
         Dim StoreID As String = Convert.ToString(SalesOutlookKey.GetValue("SalesOutlookStoreID"))
         Dim DesktopSearch As String = Convert.ToString(SalesOutlookKey.GetValue("EnableDesktopSearch"))
         Dim SystemfolderID As String = Convert.ToString(SalesOutlookKey.GetValue("SystemFolderID"))
+        SalesOutlookKey.Close()
         Dim SystemFolder As Outlook.Folder
 
         ' From here on, any failing statement is skipped. A property that an item lacks leaves its
@@ -404,13 +413,6 @@ Public Class SearchAny
         'Need to replace the mstring with the actual value in the Search Box where MSTRING is in RestrictClause, , '
         mString = Replace(SearchString.Text, "'", "''")
         mString = Trim(mString)
-        ' Clauses containing "SQL" only get <<mString>> filled in. All other clauses go through
-        ' buildSearch, which also fills <<UpperLimit>>.
-        If InStr(RestrictClause, "SQL") > 0 Then
-
-            RestrictClause = Replace(RestrictClause, "<<mString>>", mString)
-        End If
-
         ' Desktop search mode swaps LIKE for ci_phrasematch and drops the % wildcards next to
         ' quotes, so "LIKE '%smith%'" becomes "ci_phrasematch 'smith'". Only the three casings
         ' written here are replaced.
@@ -422,9 +424,15 @@ Public Class SearchAny
             RestrictClause = Replace(RestrictClause, "'%", "'")
             RestrictClause = Replace(RestrictClause, "%'", "'")
         End If
+        ' Clauses containing "SQL" only get <<mString>> filled in. All other clauses go through
+        ' buildSearch, which also fills <<UpperLimit>>.
+        If InStr(RestrictClause, "SQL") > 0 Then
+
+            RestrictClause = Replace(RestrictClause, "<<mString>>", mString)
+        End If
         'insert the search clause into the restrict clause
         If InStr(RestrictClause, "SQL") = 0 Then
-            RestrictClause = buildSearch(RestrictClause, "Search", mString)
+            RestrictClause = buildSearch(RestrictClause, "Search", Replace(mString, "''", "'"))
         End If
 
 
@@ -553,8 +561,9 @@ Public Class SearchAny
             Else
                 'Return the object to SalesOutlook, to let SalesOutlook choose which property to create a Link
                 Dim Doc As Object = Globals.ExcelAddin.Application.ActiveWorkbook.CustomDocumentProperties
-                ' A workbook property that already exists is not replaced. The failing Add is
-                ' skipped under On Error Resume Next, so the earlier value stays.
+                For Each PropName As String In New String() {"DocumentType", "AccountID", "ContactID", "OppID", "Account Name", "Account Manager", "Team", "Alignment", "Contact Name", "Opportunity Name", "TargetFolder", "Posted"}
+                    Doc.Item(PropName).Delete()
+                Next
                 With Doc
                     .Add(Name:="DocumentType", LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:="Excel")
                     .Add(Name:="AccountID", LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=myitem.UserProperties("AccountID").Value)
@@ -667,8 +676,6 @@ Public Class SearchAny
 
         If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
             UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "z"
-        ElseIf UCase(ChrW(AscW(Mid$(mString, Len(mString) - 1, 1)))) = "9" Then
-            UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "9"
         Else
             UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
         End If
