@@ -70,8 +70,13 @@ Public Class SearchAnyForm
         ' string.
         Dim AccountProfilesFolderID As String = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mykey.GetValue("SalesOutlookStoreID"))
-        Dim AcctProfilesFolder As Outlook.Folder = myoutlook.GetNamespace("MAPI").GetFolderFromID(AccountProfilesFolderID, SalesOutlookStoreID)
+        Dim AcctProfilesFolder As Outlook.Folder = Nothing
+        Try
+            AcctProfilesFolder = myoutlook.GetNamespace("MAPI").GetFolderFromID(AccountProfilesFolderID, SalesOutlookStoreID)
+        Catch ex As Exception
+        End Try
         Dim SystemFolderID As String = Convert.ToString(mykey.GetValue("SystemFolderID"))
+        mykey.Close()
         ReadSections(sPath & "\sosystemfolder.ini")
         ' The section-name buffer ends each name with a null, so Split leaves one empty element at
         ' the end. For example, "A\0B\0" splits to {"A","B",""}, and the loop stops before that
@@ -157,6 +162,7 @@ Public Class SearchAnyForm
         Dim mykey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim AccountProfilesFolderID As String = Convert.ToString(mykey.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mykey.GetValue("SalesOutlookStoreID"))
+        mykey.Close()
         ' KeyPreview sends key presses to the form first, which lets Esc cancel a search from any
         ' control.
         Me.KeyPreview = True
@@ -215,7 +221,10 @@ Public Class SearchAnyForm
         gerr = 4096
         sProfileName = Space(gerr)
         fieldvalue = Space(4096)
-        gerr = GetPrivateProfileSectionNames(CType(sProfileName, IntPtr), gerr, sPath & "\sosystemfolder.ini")
+        Dim bufferP As IntPtr = Marshal.AllocHGlobal(CInt(gerr))
+        gerr = GetPrivateProfileSectionNames(bufferP, gerr, sPath & "\sosystemfolder.ini")
+        sProfileName = Marshal.PtrToStringAnsi(bufferP, CInt(gerr))
+        Marshal.FreeHGlobal(bufferP)
         ' The section-name count includes the final null, so one character is dropped before
         ' splitting.
         sProfileName = sProfileName.Substring(0, gerr - 1)
@@ -279,11 +288,15 @@ Public Class SearchAnyForm
 
         ' The position of the chosen text in SearchDropDowns is the index into every
         ' per-definition list below.
-        For ix = 0 To UBound(ListDropDown)
+        For ix = 0 To SearchDropDowns.Count - 1
             If SearchDropDown.Text = SearchDropDowns(ix) Then
                 Exit For
             End If
         Next
+        If ix = SearchDropDowns.Count Then
+            SearchButton.Text = "Search"
+            Exit Sub
+        End If
 
         If SearchString.Text = "" Then
         End If
@@ -298,6 +311,7 @@ Public Class SearchAnyForm
         Dim SalesOutlookStoreID As String = Convert.ToString(mykey.GetValue("SalesOutlookStoreID"))
         Dim DesktopSearch As String = Convert.ToString(mykey.GetValue("EnableDesktopSearch"))
         Dim systemFolderID As String = Convert.ToString(mykey.GetValue("SystemFolderID"))
+        mykey.Close()
         ' From here on, a failing call is skipped. A property missing from an item leaves its cell
         ' empty, and the loop goes on.
         On Error Resume Next
@@ -325,9 +339,6 @@ Public Class SearchAnyForm
         ' O'Brien becomes O''Brien.
         MyHoldString = Replace(SearchString.Text, "'", "''")
         MyHoldString = Trim(MyHoldString)
-        If InStr(MyRestrictClause, "SQL") > 0 Then
-            MyRestrictClause = Replace(MyRestrictClause, "<<mString>>", MyHoldString)
-        End If
         ' With desktop search enabled, Like in the three listed casings becomes ci_phrasematch.
         ' The % wildcards next to quotes are stripped because phrase matching uses no wildcards.
         If DesktopSearch = "1" Then
@@ -337,10 +348,13 @@ Public Class SearchAnyForm
             MyRestrictClause = Replace(MyRestrictClause, "'%", "'")
             MyRestrictClause = Replace(MyRestrictClause, "%'", "'")
         End If
+        If InStr(MyRestrictClause, "SQL") > 0 Then
+            MyRestrictClause = Replace(MyRestrictClause, "<<mString>>", MyHoldString)
+        End If
 
         If InStr(MyRestrictClause, "SQL") = 0 Then
             'Actually this means we have a custom TTS restriction.
-            MyRestrictClause = buildSearch(MyRestrictClause, "Search", MyHoldString)
+            MyRestrictClause = buildSearch(MyRestrictClause, "Search", Trim(SearchString.Text))
         End If
 
 
@@ -464,6 +478,9 @@ Public Class SearchAnyForm
                 activeEmail = Nothing
             Else
                 Dim UProp As Object = Globals.ExcelAddin.Application.ActiveWorkbook.CustomDocumentProperties
+                For Each PropName As String In New String() {"DocumentType", "AccountID", "ContactID", "OppID", "Account Name", "Account Manager", "Team", "Alignment", "Contact Name", "Opportunity Name", "TargetFolder", "Posted"}
+                    UProp.Item(PropName).Delete()
+                Next
                 UProp.Add(Name:="DocumentType", LinkToContent:=False, Type:=4, Value:="Excel")
                 UProp.Add(Name:="AccountID", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("AccountID").Value)
                 UProp.Add(Name:="ContactID", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("ContactID").Value)
@@ -563,16 +580,11 @@ Public Class SearchAnyForm
         Dim UpperLimit As String
 
         ' When the last character is z or Z, a "z" is appended instead of incrementing, so "abz"
-        ' gives "abzz". When the second-to-last character is 9, a 9 is appended to the last
-        ' character, so "a91" gives "a919".
+        ' gives "abzz".
         If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
             mSearch = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "z"
         Else
-            If UCase(ChrW(AscW(Mid$(mString, Len(mString) - 1, 1)))) = "9" Then
-                mSearch = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "9"
-            Else
-                mSearch = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
-            End If
+            mSearch = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
         End If
 
         UpperLimit = Mid(mString, 1, Len(mString) - 1) & mSearch
