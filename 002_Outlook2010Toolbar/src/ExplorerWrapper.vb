@@ -12,7 +12,7 @@ Public Class ExplorerWrapper
 
     Public Sub New(ByVal Explorer As Outlook.Explorer)
 
-        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").Close()
 
         currentExplorer = Explorer
         explorerEvents = TryCast(currentExplorer, Outlook.ExplorerEvents_Event)
@@ -28,6 +28,7 @@ Public Class ExplorerWrapper
             ' Non-numeric text throws, and nothing here catches it.
             Dim panelHeight As String = CStr(Convert.ToDouble(panelKey.GetValue("SidePanelHeight")))
             Dim panelWidth As String = CStr(Convert.ToDouble(panelKey.GetValue("SidePanelWidth")))
+            panelKey.Close()
 
             ' Zero or negative means no saved width, so 335 pixels is used.
             If CDbl(panelWidth) > 0 Then
