@@ -14,6 +14,7 @@ Partial Public Class MyUserControl
         ' opens a linked note activity. Needs FolderID and StoreID to name a folder that has
         ' "Account Contacts" and "Notes" subfolders.
         On Error Resume Next
+        If TypeOf Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1) IsNot Outlook.MailItem Then Exit Function
 
         'Creates a New Account Item
         Dim myNameSpace As Outlook.NameSpace
@@ -117,11 +118,11 @@ Partial Public Class MyUserControl
 
             mycontact.CompanyName = myvariant.UserProperties("Account Name").Value
 
-            If TypeName(Me.mycontact.BusinessTelephoneNumber) = "Nothing" Then
+            If String.IsNullOrEmpty(mycontact.BusinessTelephoneNumber) Then
                 mycontact.BusinessTelephoneNumber = myvariant.UserProperties("AccountPhone").Value
             End If
 
-            If TypeName(Me.mycontact.BusinessAddress) = "Nothing" Then
+            If String.IsNullOrEmpty(mycontact.BusinessAddress) Then
                 mycontact.BusinessAddressStreet = myvariant.UserProperties("AccountAddress1").Value
                 mycontact.BusinessAddressCity = myvariant.UserProperties("AccountCity").Value
                 mycontact.BusinessAddressState = myvariant.UserProperties("AccountState").Value
@@ -165,6 +166,7 @@ Partial Public Class MyUserControl
         Dim _getkey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         Dim _onedrivepath As String = ""
         _onedrivepath = _getkey.GetValue("OneDrivePath", "")
+        _getkey.Close()
         If _onedrivepath <> "" Then
             ' Created late-bound by ProgID, so that component must be registered on the machine.
             Dim _saferecord As Object = CreateObject("JalviLinOMG.SafeMailItem")
@@ -174,6 +176,11 @@ Partial Public Class MyUserControl
             ' before "?", "&" and "*" become spaces, so pairs from those stay.
             _filename = Replace(_filename, ":", " ")
             _filename = Replace(_filename, "\", " ")
+            _filename = Replace(_filename, "/", " ")
+            _filename = Replace(_filename, """", " ")
+            _filename = Replace(_filename, "|", " ")
+            _filename = Replace(_filename, "<", " ")
+            _filename = Replace(_filename, ">", " ")
             _filename = Replace(_filename, "'", " ")
             _filename = Replace(_filename, ",", " ")
             _filename = Replace(_filename, ".", " ")
@@ -188,7 +195,11 @@ Partial Public Class MyUserControl
             _saferecord.SaveAs(_onedrivepath & "\" & _filename & ".eml", 1024)
             ' Only the file name is stored, so it resolves against whichever folder OneDrivePath
             ' names.
-            newActivity.UserProperties("OneDriveAttachment").Value = _filename & ".eml"
+            If System.IO.File.Exists(_onedrivepath & "\" & _filename & ".eml") Then
+                newActivity.UserProperties("OneDriveAttachment").Value = _filename & ".eml"
+            Else
+                newActivity.Attachments.Add(myitem, , 1)
+            End If
             _saferecord = Nothing
         Else
             'Add Attachment
@@ -245,7 +256,7 @@ Partial Public Class MyUserControl
     End Sub
 
     Private Sub PictureBox1_MouseHover(sender As Object, e As EventArgs) Handles PictureBox1.MouseHover
-        Dim SToolTip As New ToolTip
+        Static SToolTip As New ToolTip
         SToolTip.Show("Save Settings", PictureBox1)
     End Sub
 
