@@ -25,6 +25,7 @@ Partial Public Class MyUserControl
         ' Notes, Account Contacts and Opportunities are its subfolders.
         Dim myNSP As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
         Dim MySelectedItem As Outlook.MailItem = Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1)
+        If MySelectedItem Is Nothing Then Exit Sub
         Dim rdoSession As Object
         rdoSession = CreateObject("JalviLinOMG.RDOSession")
         rdoSession.Logon()
@@ -102,6 +103,7 @@ Partial Public Class MyUserControl
             Dim KeyPath As String = ""
             Dim Subj As String = ""
             fnamePath = CStr(MyOutlookRegistryKey.GetValue("OneDrivePath", ""))
+            MyOutlookRegistryKey.Close()
 
             ' With no sync folder configured, the email is attached to the note instead of being
             ' saved as a file.
@@ -193,6 +195,7 @@ Partial Public Class MyUserControl
                     End If
 
                     MyTempItem.SaveAs(fnamePath & VarFName & ".eml", 1024)
+                    If System.IO.File.Exists(fnamePath & VarFName & ".eml") Then
                     ' The path is stored relative to the sync root, for example "\Acme
                     ' Ltd\<name>.eml".
                     MyNote.UserProperties.Item("OneDriveAttachment").Value = Subj & VarFName & ".eml"
@@ -202,6 +205,9 @@ Partial Public Class MyUserControl
                         MyNote.HTMLBody = "Attachments " & MyTempItem.Attachments.Count & "<BR>" & "File Size " & MyTempItem.Size & "<BR>" & MyTempItem.HTMLBody
                     Else
                         MyNote.Body = "Attachments " & MyTempItem.Attachments.Count & vbCrLf & "File Size " & MyTempItem.Size & vbCrLf & vbCrLf & MyTempItem.Body
+                    End If
+                    Else
+                        MyNote.Attachments.Add(MySelectedItem, , 1)
                     End If
                     MyTempItem = Nothing
                 Else
@@ -214,6 +220,7 @@ Partial Public Class MyUserControl
             MyNote.Display()
         End If
 
+        rdoSession.Logoff()
         rdoSession = Nothing
         MyNote = Nothing
         MySelectedItem = Nothing
