@@ -90,11 +90,11 @@ Partial Public Class MyUserControl
 
             ' A note is logged only for plain mail messages. Other item types get just the
             ' opportunity.
-            If myselection.MessageClass = "IPM.Note" Then
+            If myselection IsNot Nothing AndAlso myselection.MessageClass = "IPM.Note" Then
                 'this is an email
                 mynote = oFolder.Folders("Notes").Items.Add("IPM.Post.Note")
-                mynote.UserProperties("Account Name").Value = rec.userproperties("Account Name").value
-                mynote.UserProperties("Contact Name").Value = rec.FullName
+                mynote.UserProperties("Account Name").Value = myopp.UserProperties("Account Name").Value
+                mynote.UserProperties("Contact Name").Value = myopp.UserProperties("Contact Name").Value
                 mynote.UserProperties("AccountID").Value = MyCurrentAccountID
                 mynote.UserProperties("ContactID").Value = MyCurrentContactID
                 mynote.UserProperties("NSAccountID").Value = rec.UserProperties("NSAccountID").Value
@@ -120,7 +120,7 @@ Partial Public Class MyUserControl
             ' OppID is copied to the note only after the opportunity has been displayed, so the
             ' note takes whatever value the opportunity holds at that point. Displaying the
             ' opportunity again brings it back in front of the note.
-            If myselection.MessageClass = "IPM.Note" Then
+            If myselection IsNot Nothing AndAlso myselection.MessageClass = "IPM.Note" Then
                 mynote.UserProperties("OppID").Value = myopp.UserProperties("OppID").Value
                 mynote.Display()
 
