@@ -7,8 +7,8 @@ Partial Public Class MyUserControl
 
 #Region "Move Email to Account"
     Private Sub PictureBox3_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox3.Click
-        ' Any failing call is skipped and the next line runs. With no selection, no linked record
-        ' or a missing property, the handler carries on with Nothing or empty values.
+        ' Any failing call is skipped and the next line runs. With no linked record or a missing
+        ' property, the handler carries on with Nothing or empty values.
         On Error Resume Next
         Dim LinkID As String : LinkID = ""
         Dim LinkItem As Object : LinkItem = Nothing
@@ -19,6 +19,7 @@ Partial Public Class MyUserControl
         ' Opportunities and Account Contacts subfolders are used below.
         Dim AccountFolder As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
         Email = Globals.ThisAddIn.Application.ActiveExplorer().Selection.Item(1)
+        If Email Is Nothing Then Exit Sub
         Dim NSObjSes As Object
         NSObjSes = CreateObject("SalesOutlookOMG.RDOSession")
         NSObjSes.logon()
@@ -86,6 +87,7 @@ Partial Public Class MyUserControl
             Dim FolderName As String = ""
             Dim OneDriveFolder As String = ""
             OneDrivelessDirectory = CStr(regkey.GetValue("OneDrivePath", ""))
+            regkey.Close()
             If OneDrivelessDirectory <> "" Then
                 ' If the account name is blank, the contact name is used instead. For example,
                 ' "Smith & Sons, Ltd." becomes "Smith   Sons Ltd.". The double-space collapse runs
@@ -183,7 +185,11 @@ Partial Public Class MyUserControl
                     MailItemAs.SaveAs(OneDriveFolder & NewFolder & ".eml", 1024)
                     ' The stored path is relative to the configured directory, for example
                     ' "\Acme\Acme-Sent-...eml".
-                    Note.UserProperties("OneDriveAttachment").Value = FolderName & NewFolder & ".eml"
+                    If System.IO.File.Exists(OneDriveFolder & NewFolder & ".eml") Then
+                        Note.UserProperties("OneDriveAttachment").Value = FolderName & NewFolder & ".eml"
+                    Else
+                        Note.Attachments.Add(Email, , 1)
+                    End If
                     ' This replaces the HTMLBody copied earlier. Attachment count and size are
                     ' placed ahead of the email text.
                     If MailItemAs.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
@@ -202,6 +208,7 @@ Partial Public Class MyUserControl
             End If
             Note.Display()
         End If
+        NSObjSes.Logoff()
         NSObjSes = Nothing
         Note = Nothing
         Email = Nothing
