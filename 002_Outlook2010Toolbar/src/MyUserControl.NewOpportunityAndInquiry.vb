@@ -94,12 +94,10 @@ Partial Public Class MyUserControl
             End If
 
             'BUILD NOTE POST IF EMAIL
-            If MySelectedObject.MessageClass = "IPM.Note" Then
+            If MySelectedObject IsNot Nothing AndAlso MySelectedObject.MessageClass = "IPM.Note" Then
                 MyCurrentDefaultItem2 = myFolder.Folders("Notes").Items.Add("IPM.Post.Note")
-                MyCurrentDefaultItem2.UserProperties.Item("Account Name").Value = MyCurrentIDObject.userproperties("Account Name").value
-                ' Only a contact item has FullName. When the match is an account profile or
-                ' opportunity post, this read fails and Contact Name stays empty.
-                MyCurrentDefaultItem2.UserProperties.Item("Contact Name").Value = MyCurrentIDObject.FullName
+                MyCurrentDefaultItem2.UserProperties.Item("Account Name").Value = MyCurrentDefaultItem.UserProperties.Item("Account Name").Value
+                MyCurrentDefaultItem2.UserProperties.Item("Contact Name").Value = MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value
                 MyCurrentDefaultItem2.UserProperties.Item("AccountID").Value = MyCurrentAccountID
                 MyCurrentDefaultItem2.UserProperties.Item("ContactID").Value = MyCurrentContactID
                 MyCurrentDefaultItem2.UserProperties.Item("NSAccountID").Value = MyCurrentIDObject.UserProperties("NSAccountID").Value
@@ -121,7 +119,7 @@ Partial Public Class MyUserControl
             End If
 
             MyCurrentDefaultItem.Display()
-            If MySelectedObject.MessageClass = "IPM.Note" Then
+            If MySelectedObject IsNot Nothing AndAlso MySelectedObject.MessageClass = "IPM.Note" Then
                 ' OppID is copied only after the opportunity is displayed, so the note gets
                 ' whatever value the opportunity holds at that moment.
                 MyCurrentDefaultItem2.UserProperties.Item("OppID").Value = MyCurrentDefaultItem.UserProperties.Item("OppID").Value
