@@ -207,9 +207,9 @@ Partial Public Class MyUserControl
                         ' box.
                         doc.LoadXml(resultsNameAccount)
                         Dim xnResults As XmlNode
-                        ' With no namespace manager, this matches only a root element named feed
-                        ' in no namespace. Otherwise no rows are added.
-                        xnResults = doc.SelectSingleNode("feed")
+                        ' The root element named feed is matched in any namespace. Otherwise no
+                        ' rows are added.
+                        xnResults = doc.SelectSingleNode("/*[local-name()='feed']")
 
                         If (xnResults IsNot Nothing) Then
 
@@ -232,7 +232,7 @@ Partial Public Class MyUserControl
                                                 ' empty, so the first column is blank.
                                                 subItem2.Text = setShortSubjectLine(searchType)
                                                 listItem.SubItems.Add(subItem2)
-                                                For Each childNode As XmlNode In xnResults.ChildNodes
+                                                For Each childNode As XmlNode In New XmlNode() {currentChildnode}
 
                                                     If childNode.Name = "entry" Then
                                                         For Each xnEntry As XmlNode In childNode.ChildNodes
@@ -345,6 +345,7 @@ Partial Public Class MyUserControl
                     ' conversion throws.
                     Dim olExplorer As Outlook.Explorer = Globals.ThisAddIn.Application.ActiveWindow
                     olExplorer.Activate()
+                    openEntry.Display()
 
         End Select
 
