@@ -66,6 +66,7 @@ Partial Public Class MyUserControl
     Public Sub New()
         InitializeComponent()
         ' From here Masterkey is the SalesOutlook key, which holds the panel size values.
+        Masterkey.Close()
         Masterkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         ' A missing value converts to 0. Height is then left at the designer value and width falls
         ' back to 300.
@@ -81,7 +82,10 @@ Partial Public Class MyUserControl
         End If
 
         ' Add any initialization after the InitializeComponent() call. 
-        Dim DPI As Single = CreateGraphics().DpiX
+        Dim DPI As Single
+        Using g As System.Drawing.Graphics = CreateGraphics()
+            DPI = g.DpiX
+        End Using
 
         If DPI = 96 OrElse DPI = 150 Then
 
@@ -143,7 +147,6 @@ Partial Public Class MyUserControl
         Dim appdatafolder = Environment.GetEnvironmentVariable("APPDATA") + "\SalesOutlook\"
         Dim AuditFile As String = String.Format(appdatafolder + "SidePanel.log")
 
-        If olExplore.Selection.Count = 0 Then Exit Sub
         Dim accountid As [String] = ""
         Dim city As [String] = ""
         Dim st As [String] = ""
@@ -171,6 +174,18 @@ Partial Public Class MyUserControl
         MyCurrentAccountID = ""
 
         mybody = ""
+
+        If olExplore.Selection.Count = 0 Then
+            LinkLabel1.Text = ""
+            Label2.Text = ""
+            LinkLabel3.Text = ""
+            Label3.Text = ""
+            Label4.Text = ""
+            Label5.Text = ""
+            Label6.Text = ""
+            Myd = ""
+            Exit Sub
+        End If
 
         ' The panel shows for the Inbox, the four sales folders, and any folder whose default item
         ' type is 0 (mail). Any other folder hides it and stops here.
@@ -236,7 +251,7 @@ Partial Public Class MyUserControl
             Dim safesender As [String] = Replace(sender, "'", "''")
             If FTI = 1 Then
                 ' A match on any of the three contact address properties counts.
-                myFilter = "@SQL=""" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" + """ ci_phrasematch '" + safesender & "' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" ci_phrasematch '%" + safesender & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" ci_phrasematch '%" + safesender + "%'"
+                myFilter = "@SQL=""" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" + """ ci_phrasematch '" + safesender & "' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" ci_phrasematch '" + safesender & "' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" ci_phrasematch '" + safesender + "'"
             Else
                 myFilter = "@SQL=""" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" + """ Like '%" & safesender & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & safesender & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" Like '%" & safesender & "%'"
 
@@ -266,9 +281,7 @@ Partial Public Class MyUserControl
 
             If items.Count = 0 Then
 
-                If items.Count > 0 Then
-                    System.IO.File.AppendAllText(AuditFile, "***NOT Found*** " & items.Item(1).subject & vbCrLf)
-                End If
+                System.IO.File.AppendAllText(AuditFile, "***NOT Found*** " & sender & vbCrLf)
 
 
             End If
@@ -368,8 +381,8 @@ Partial Public Class MyUserControl
             items = hostfolder.Folders("Account Contacts").Items.Restrict(myFilter)
 
             If items.Count = 0 Then
-                ' Reached only when nothing matched, so items.Item(1) fails here.
-                System.IO.File.AppendAllText(AuditFile, "Did not find Contact " & items.Item(1).subject & vbCrLf)
+                ' Reached only when nothing matched, so the filter is logged instead of an item.
+                System.IO.File.AppendAllText(AuditFile, "Did not find Contact " & myFilter & vbCrLf)
             End If
 
             If items.Count > 0 Then
@@ -574,6 +587,10 @@ Partial Public Class MyUserControl
 
         End If
 
+    End Sub
+
+    Private Sub MyUserControl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If Masterkey IsNot Nothing Then Masterkey.Close()
     End Sub
 
 End Class
