@@ -85,7 +85,7 @@ Partial Public Class MyUserControl
                 MyContact = myFolder.Items.Find(SearchText)
             End If
             If TypeName(MyContact) = "Nothing" Then
-                MyContact = myFolder.Items.Find("[FullName] like '%" & Replace(LinkLabel1.Text, "'", "''") & "%'")
+                MyContact = myFolder.Items.Find("@SQL=""urn:schemas:contacts:cn"" like '%" & Replace(LinkLabel1.Text, "'", "''") & "%'")
             End If
 
             If TypeName(MyContact) = "Nothing" Then
@@ -154,7 +154,7 @@ Partial Public Class MyUserControl
 
 
         Dim MyID As PostItem = hostfolder.Items.Find(AccountContactSearch)
-        MyID.Display()
+        If MyID IsNot Nothing Then MyID.Display()
 
 
     End Sub
@@ -181,7 +181,7 @@ Partial Public Class MyUserControl
                     ' 599. Math.Max keeps the start at 1 or more, as Mid requires.
                     CheckItem = Mid$(CheckItem, Math.Max(1, X - 256), 256)
                 Else
-                    CheckItem = Mid$(CheckItem, Math.Max(1, Len(CheckItem) - 256), 256)
+                    CheckItem = Mid$(CheckItem, Math.Max(1, Len(CheckItem) - 255), 256)
                 End If
             End If
 
@@ -199,7 +199,7 @@ Partial Public Class MyUserControl
     End Sub
 
     Private Sub TreeView1_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterSelect
-        On Error Resume Next
+        Try
         ' Select Case
 
         Select Case TreeView1.SelectedNode.Parent.FullPath
@@ -240,6 +240,8 @@ Partial Public Class MyUserControl
                 myform.Hide()
 
         End Select
+        Catch
+        End Try
 
     End Sub
 
