@@ -23,6 +23,7 @@ Partial Public Class MyUserControl
         ' The order of these images fixes the ImageIndex values used below: 0 note, 1 customer
         ' service, 2 opportunity, 3 calendar, 4 contact, 5 logo, 6 contacts, 7 sticky notes, 8
         ' task. Inserting an image shifts every later index.
+        If TreeView1.ImageList Is Nothing Then
         Dim mylist As New ImageList
         mylist.Images.Add(Image.FromFile(apppath & "JalviLin SidePanel\Images\Note.png"))
         mylist.Images.Add(Image.FromFile(apppath & "JalviLin SidePanel\Images\customer-service-icon.png"))
@@ -35,6 +36,7 @@ Partial Public Class MyUserControl
         mylist.Images.Add(Image.FromFile(apppath & "JalviLin SidePanel\Images\Task.png"))
 
         TreeView1.ImageList = mylist
+        End If
         ' Every selected node shows the logo, whatever its own icon is.
         TreeView1.SelectedImageIndex = 5
 
@@ -339,8 +341,11 @@ Partial Public Class MyUserControl
             If olExplore.CurrentFolder.Name = "Account Profiles" Or olExplore.CurrentFolder.Name = "Account Contacts" Or olExplore.CurrentFolder.Name = "Opportunities" Then
             Else
                 Dim ffff As Double
-                ffff = olExplore.CurrentFolder.DefaultItemType
-                ffff = CDbl("IPM.Note")
+                Try
+                    ffff = olExplore.CurrentFolder.DefaultItemType
+                    ffff = CDbl("IPM.Note")
+                Catch
+                End Try
             End If
         End If
 
@@ -406,7 +411,7 @@ Partial Public Class MyUserControl
             ' In Account Profiles the search is an exact Account Name match on the folder's own
             ' items. It replaces myitems from the contact search above.
             If olExplore.CurrentFolder.Name = "Account Profiles" Then
-                myFilter = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account Name" & Chr(34) _
+                myFilter = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name" & Chr(34) _
                   & " = " & Chr(39) & Replace(myChoice, "'", "''") + Chr(39)
                 myitems = hostfolder.Items.Restrict(myFilter)
                 If myitems.Count = 1 Then
