@@ -7,11 +7,11 @@ Partial Public Class MyUserControl
     Private Sub TreeView1_NodeMouseHover(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseHoverEventArgs) Handles TreeView1.NodeMouseHover
         Dim hover As System.Windows.Forms.TreeViewHitTestInfo
         ' On Error Resume Next makes every failing step in this handler get skipped silently. This
-        ' covers no node under the pointer, a node without a Parent, an unknown ID in Tag or a
-        ' missing user property; the remaining lines still run.
+        ' covers an unknown ID in Tag or a missing user property; the remaining lines still run.
         On Error Resume Next
 
         hover = TreeView1.HitTest(TreeView1.PointToClient(System.Windows.Forms.Control.MousePosition))
+        If hover.Node Is Nothing OrElse hover.Node.Parent Is Nothing Then Exit Sub
 
         ' The branch depends on the parent node's full path, so only children of the top-level
         ' "Notes" and "Customer Service" nodes trigger a preview here.
@@ -68,9 +68,9 @@ Partial Public Class MyUserControl
                 ' that holds that item.
                 Note = Globals.ThisAddIn.Application.Session.GetItemFromID(hover.Node.Tag, StoreID)
 
-                ' Hover shows the note's ReceivedTime, while click and location change show its
-                ' "Activity Date" user property.
-                myform.ActivityDate.Text = Note.ReceivedTime
+                ' Hover, click and location change all show the note's "Activity Date" user
+                ' property.
+                myform.ActivityDate.Text = Note.UserProperties("Activity Date").Value
                 myform.NoteType.Text = Note.UserProperties("Type").Value
                 myform.NoteSubject.Text = Note.Subject
                 myform.WebBrowser1.DocumentText = Note.HTMLBody
@@ -146,6 +146,7 @@ Partial Public Class MyUserControl
         On Error Resume Next
 
         hover = TreeView1.HitTest(TreeView1.PointToClient(System.Windows.Forms.Control.MousePosition))
+        If hover.Node Is Nothing OrElse hover.Node.Parent Is Nothing Then Exit Sub
 
         Select Case hover.Node.Parent.FullPath
             Case "Notes"
@@ -199,6 +200,7 @@ Partial Public Class MyUserControl
         Dim hover As System.Windows.Forms.TreeViewHitTestInfo
 
         hover = TreeView1.HitTest(TreeView1.PointToClient(System.Windows.Forms.Control.MousePosition))
+        If hover.Node Is Nothing OrElse hover.Node.Parent Is Nothing Then Exit Sub
 
         Select Case hover.Node.Parent.FullPath
             Case "Notes"
@@ -280,7 +282,7 @@ Partial Public Class MyUserControl
     End Function
 
     Private Sub Note_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox3.MouseHover
-        Dim MyToolTip As New ToolTip()
+        Static MyToolTip As New ToolTip()
         MyToolTip.Show("New Note", PictureBox3)
     End Sub
 
@@ -301,6 +303,7 @@ Partial Public Class MyUserControl
         ' Selection is 1-based. If nothing is selected or the first item is not a MailItem, the
         ' error is skipped and myMail stays Nothing.
         Dim myMail As Outlook.MailItem = Globals.ThisAddIn.Application.ActiveExplorer().Selection.Item(1)
+        If myMail Is Nothing Then Exit Sub
 
         If MyCurrentOpptID <> "" Then
             Selectid = MyCurrentOpptID
@@ -366,35 +369,36 @@ Partial Public Class MyUserControl
             ' The note is shown unsaved; it is stored only if the user saves it.
             NewItem.Display()
         End If
-        NewItem = Nothing
         ' Releases this code's COM reference to the selected e-mail.
         Marshal.ReleaseComObject(myMail)
         Marshal.ReleaseComObject(NewItem)
+        NewItem = Nothing
     End Sub
 
     Private Sub Opp_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Opp.MouseHover
-        Dim MyToolTip As New ToolTip()
+        Static MyToolTip As New ToolTip()
         MyToolTip.Show("New Opportuntiy", Opp)
     End Sub
 
     Private Sub Inquiry_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Inquiry.MouseHover
-        Dim MyToolTip As New ToolTip()
+        Static MyToolTip As New ToolTip()
         MyToolTip.Show("New Customer Inquiry", Inquiry)
     End Sub
 
     Private Sub Appt_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Appt.MouseHover
-        Dim MyToolTip As New ToolTip()
+        Static MyToolTip As New ToolTip()
         MyToolTip.Show("New Meeting", Appt)
     End Sub
 
     Private Sub Task_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Task.MouseHover
-        Dim MyToolTip As New ToolTip()
+        Static MyToolTip As New ToolTip()
         MyToolTip.Show("New Task", Task)
     End Sub
 
+    Private PictureBox8ToolTip As New ToolTip()
+
     Private Sub PictureBox8_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox8.MouseHover
-        Dim MyToolTip As New ToolTip()
-        MyToolTip.Show("New Contact", PictureBox8)
+        PictureBox8ToolTip.Show("New Contact", PictureBox8)
     End Sub
 
 End Class
