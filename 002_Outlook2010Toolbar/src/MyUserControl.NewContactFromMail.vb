@@ -13,9 +13,10 @@ Partial Public Class MyUserControl
 
     Private Sub PictureBox8_Click(sender As Object, e As EventArgs) Handles PictureBox8.Click
 
-        ' Any failing statement is skipped and the next one runs, so a missing folder, user
-        ' property or selected item leaves the later steps running on empty or Nothing values.
+        ' Any failing statement is skipped and the next one runs, so a missing folder or user
+        ' property leaves the later steps running on empty or Nothing values.
         On Error Resume Next
+        If TypeOf Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1) IsNot MailItem Then Exit Sub
         Dim mycontact As ContactItem = Nothing
         Dim newcontact As ContactItem = Nothing
         Dim myinquiry As PostItem = Nothing
@@ -126,7 +127,7 @@ Partial Public Class MyUserControl
 
         If newcontact Is Nothing Then
 
-            myaccount = Mid(Me.myemail, mycompanylen + 1, mycompanyend - mycompanylen - 1) ' account number
+            myaccount = Mid(Me.myemail, mycompanylen + 1, mycompanyend - mycompanylen - 2) ' account number
 
             myinquiry = myfolder.Items.Find("[Account Name] = '" & Replace(myaccount, "'", "''") & "'") ' we search through the inquiries to find the account
 
@@ -164,14 +165,14 @@ Partial Public Class MyUserControl
             mycontact.CompanyName = myinquiry.UserProperties("Account Name").Value
 
 
-            If TypeName(Me.mycontact.BusinessTelephoneNumber) = "Nothing" Then
+            If mycontact.BusinessTelephoneNumber = "" Then
 
                 mycontact.BusinessTelephoneNumber = myinquiry.UserProperties("AccountPhone").Value
 
 
             End If
 
-            If TypeName(Me.mycontact.BusinessAddress) = "Nothing" Then
+            If mycontact.BusinessAddress = "" Then
 
                 mycontact.BusinessAddressStreet = myinquiry.UserProperties("AccountAddress1").Value
                 mycontact.BusinessAddressCity = myinquiry.UserProperties("AccountCity").Value
@@ -222,6 +223,7 @@ Partial Public Class MyUserControl
         ' If OneDrivePath is not set, the whole archiving step is skipped and the note gets no
         ' attachment.
         mysubdirectory = myregistry.GetValue("OneDrivePath", "") ' root directory
+        myregistry.Close()
         If mysubdirectory <> "" Then
 
             'push file to the hard drive location
@@ -316,7 +318,11 @@ Partial Public Class MyUserControl
                 End If
                 myrdoitem.SaveAs(mysubdirectory + filename + ".eml", 1024)
                 ' Only the subfolder and file name are stored, not the OneDrivePath root.
-                myopportunity.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
+                If File.Exists(mysubdirectory + filename + ".eml") Then
+                    myopportunity.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
+                Else
+                    myopportunity.Attachments.Add(myemail, , 1)
+                End If
 
                 ' Format 2 takes the HTML branch and anything else takes the plain-text branch.
                 ' Both replace the body copied earlier with an attachment count, a size header and
@@ -345,6 +351,7 @@ Partial Public Class MyUserControl
         mycontact.Display()
 
         mycontact = Nothing
+        myrdo.Logoff()
 
 
     End Sub
