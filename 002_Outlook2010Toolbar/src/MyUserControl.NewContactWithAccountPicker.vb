@@ -15,9 +15,10 @@ Partial Public Class MyUserControl
     ''' is called.
     ''' </summary>
     Public Sub addcontactbackup()
-        ' Every failing statement is skipped silently, so a missing folder, property or selection
-        ' does not stop the routine. Later lines then run on whatever was left unset.
+        ' Every failing statement is skipped silently, so a missing folder or property does not
+        ' stop the routine. Later lines then run on whatever was left unset.
         On Error Resume Next
+        If TypeOf Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1) IsNot Outlook.MailItem Then Exit Sub
 
         Dim ptRecontactItem As Outlook.ContactItem
         Dim ptcontactOnFolder As Outlook.ContactItem
@@ -101,19 +102,19 @@ Partial Public Class MyUserControl
             ptcontactOnFolder = ptmapiFolder.Folders("Account Contacts").items.Find(MyLateBindingObjectRestrict)
 
             If ptcontactOnFolder Is Nothing Then
-                foundInquiry = ptmapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, loc1 + 1, loc2 - loc1 - 1) & "'")
+                foundInquiry = ptmapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, loc1 + 1, loc2 - loc1 - 2) & "'")
                 If foundInquiry Is Nothing Then
 
                     CheckContact(mybody, ptRecontactItem)
                 Else
                     ' The restrict clause must be set before searchany so the dialog opens
                     ' filtered.
-                    MyLateBindingObjectpar.restrictclause = "[Account Name] = '" & Mid(myemail, loc1 + 1, loc2 - loc1 - 1) & "'"
+                    MyLateBindingObjectpar.restrictclause = "[Account Name] = '" & Mid(myemail, loc1 + 1, loc2 - loc1 - 2) & "'"
                 End If
                 foundInquiry = Nothing
             Else
 
-                MyLateBindingObjectpar.restrictclause = "[Account Name] = '" & ptcontactOnFolder.CompanyName & "'"
+                MyLateBindingObjectpar.restrictclause = "[Account Name] = '" & Replace(ptcontactOnFolder.CompanyName, "'", "''") & "'"
             End If
             MyLateBindingObjectpar.searchany("Search Accounts", "Account List")
             Dim slist(1, 1) As Object
@@ -139,11 +140,11 @@ Partial Public Class MyUserControl
                 ptRecontactItem.UserProperties.Find("Team").Value = selectedInquiry.UserProperties.Item("Team").Value
                 ptRecontactItem.UserProperties.Find("Alignment").Value = selectedInquiry.UserProperties.Item("Alignment").Value
                 ptRecontactItem.CompanyName = selectedInquiry.UserProperties.Item("Account Name").Value
-                If TypeName(mycontact.BusinessTelephoneNumber) = "Nothing" Then
+                If ptRecontactItem.BusinessTelephoneNumber = "" Then
                     ptRecontactItem.BusinessTelephoneNumber = selectedInquiry.UserProperties.Item("AccountPhone").Value
                 End If
 
-                If TypeName(mycontact.BusinessAddress) = "Nothing" Then
+                If ptRecontactItem.BusinessAddress = "" Then
 
                     ptRecontactItem.BusinessAddressStreet = selectedInquiry.UserProperties.Item("AccountAddress1").Value
 
@@ -187,6 +188,7 @@ Partial Public Class MyUserControl
         Dim MyData As String = ""
         ' Retrieve data from the key
         MyData = CStr(Key1.GetValue("OneDrivePath", ""))
+        Key1.Close()
         ' IF OneDrive Then
         If MyData <> "" Then
             Dim myitem As Object
@@ -207,6 +209,11 @@ Partial Public Class MyUserControl
             mysaveitemname = Replace(mysaveitemname, "?", " ")
             mysaveitemname = Replace(mysaveitemname, "&", " ")
             mysaveitemname = Replace(mysaveitemname, "*", " ")
+            mysaveitemname = Replace(mysaveitemname, "/", " ")
+            mysaveitemname = Replace(mysaveitemname, """", " ")
+            mysaveitemname = Replace(mysaveitemname, "<", " ")
+            mysaveitemname = Replace(mysaveitemname, ">", " ")
+            mysaveitemname = Replace(mysaveitemname, "|", " ")
             ' The name is capped at 200 characters before ".eml" is added, to keep the full path
             ' short.
             If Len(mysaveitemname) >= 200 Then
@@ -215,7 +222,11 @@ Partial Public Class MyUserControl
             myitem.SaveAs(MyData & "\" & mysaveitemname & ".eml", 1024)
 
             ' The note holds only the file name, which is relative to the configured path.
-            ptmplogNewNoteItem.UserProperties.Item("OneDriveAttachment").Value = mysaveitemname & ".eml"
+            If System.IO.File.Exists(MyData & "\" & mysaveitemname & ".eml") Then
+                ptmplogNewNoteItem.UserProperties.Item("OneDriveAttachment").Value = mysaveitemname & ".eml"
+            Else
+                ptmplogNewNoteItem.Attachments.Add(EnterpriseEmail)
+            End If
             myitem = Nothing
         Else
 
