@@ -21,6 +21,7 @@ Partial Public Class MyUserControl
         ' Any failing statement is skipped and the next one runs, so later steps can see Nothing
         ' or values left unset by earlier ones.
         On Error Resume Next
+        If TypeOf Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1) IsNot Outlook.MailItem Then Exit Function
 
         Dim rdoContact As Outlook.ContactItem = Nothing
         Dim rdoContact2 As Outlook.ContactItem = Nothing
@@ -100,7 +101,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
         ' With no contact at that domain, the account item is looked up by name; otherwise it
         ' comes from the matching contact's AccountID.
         If rdoContact2 Is Nothing Then
-            rdoNote = mapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 1) & "'")
+            rdoNote = mapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 2) & "'")
             If rdoNote Is Nothing Then
                 Call CheckContact(mybody, rdoContact)
             End If
@@ -120,8 +121,8 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
             rdoContact.UserProperties.Find("Team").Value = rdoNote.UserProperties("Team").Value
             rdoContact.UserProperties.Find("Alignment").Value = rdoNote.UserProperties("Alignment").Value
             rdoContact.CompanyName = rdoNote.UserProperties("Account Name").Value
-            If TypeName(mycontact.BusinessTelephoneNumber) = "Nothing" Then rdoContact.BusinessTelephoneNumber = rdoNote.UserProperties("AccountPhone").Value
-            If TypeName(mycontact.BusinessAddress) = "Nothing" Then
+            If rdoContact.BusinessTelephoneNumber = "" Then rdoContact.BusinessTelephoneNumber = rdoNote.UserProperties("AccountPhone").Value
+            If rdoContact.BusinessAddress = "" Then
                 rdoContact.BusinessAddressStreet = rdoNote.UserProperties("AccountAddress1").Value
                 rdoContact.BusinessAddressCity = rdoNote.UserProperties("AccountCity").Value
                 rdoContact.BusinessAddressState = rdoNote.UserProperties("AccountState").Value
@@ -157,6 +158,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
         Dim mysettings As String = rdoReg.GetValue("UserName", "")
         Dim myOneDrive As String = ""
         myOneDrive = rdoReg.GetValue("OneDrivePath", "")
+        rdoReg.Close()
         Dim AccountName As String
         If myOneDrive <> "" Then
             AccountName = Trim(rdoPost.UserProperties("Account Name").Value)
@@ -247,7 +249,11 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
                 rdomail2.SaveAs(myOneDrive & OneDriveName & ".eml", 1024)
                 ' This stores only the account folder and file name, not the base path from the
                 ' registry.
-                rdoPost.UserProperties("OneDriveAttachment").Value = AccountName & OneDriveName & ".eml"
+                If File.Exists(myOneDrive & OneDriveName & ".eml") Then
+                    rdoPost.UserProperties("OneDriveAttachment").Value = AccountName & OneDriveName & ".eml"
+                Else
+                    rdoPost.Attachments.Add(rdoMail, , 1)
+                End If
 
                 ' 2 is olFormatHTML, so HTML bodies get <BR> breaks and others get CRLF. This
                 ' replaces the body copied at 143.
@@ -267,6 +273,9 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
         rdoPost.Display()
         rdoContact.Display()
         rdoContact = Nothing
+        rdoSession.Logoff()
+        Marshal.ReleaseComObject(rdoSession)
+        rdoSession = Nothing
 
     End Function
 End Class
