@@ -27,6 +27,7 @@ Partial Public NotInheritable Class ThisAddIn
         ' through Convert.ToString.
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         ToolBarLocation = Convert.ToString(regKey.GetValue("ToolBarLocation"))
+        regKey.Close()
         'Initial docking location values can be: "Left,Top,Right,Bottom,Floating"
 
         'Main loop for existing explorers
@@ -73,6 +74,7 @@ Partial Public NotInheritable Class ThisAddIn
                 w = Convert.ToDouble(regKey.GetValue("SidePanelHeight"))
                 ' The pane width is taken from SidePanelWidth, through h.
                 h = Convert.ToDouble(regKey.GetValue("SidePanelWidth"))
+                regKey.Close()
 
                 If h > 0 Then
                     myCustomTaskPane.Width = h
@@ -128,18 +130,21 @@ Partial Public NotInheritable Class ThisAddIn
         On Error Resume Next
         'Added on Aug 21th 2014 to avoid double jalvilin ribbon
         Dim SKey As RegistryKey
-        ' CreateSubKey creates this key if it is absent. The returned handle is replaced on the
-        ' next line without being used.
+        ' CreateSubKey creates this key if it is absent. The returned handle is closed without
+        ' being used.
         SKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+        SKey.Close()
 
         SKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\16.0\\Outlook\\AddIns\\JalviLin SidePanel")
         ' New Byte(23) makes 24 bytes, because 23 is the upper index. They are all zero and stored
         ' as a binary value.
         SKey.SetValue("1", New Byte(23) {})
+        SKey.Close()
 
         ' The same value is written under both the 16.0 and the 15.0 Office trees.
         SKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\15.0\\Outlook\\AddIns\\JalviLin SidePanel")
         SKey.SetValue("1", New Byte(23) {})
+        SKey.Close()
 
     End Sub
 
