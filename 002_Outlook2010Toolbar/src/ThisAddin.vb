@@ -68,7 +68,7 @@ Partial Public Class ThisAddIn
         doc = New XmlDocument
         doc.LoadXml(resultsMe)
         Dim xnResults As XmlNode
-        xnResults = doc.SelectSingleNode("feed")
+        xnResults = doc.SelectSingleNode("/*[local-name()='feed']")
         GetMyEntry = ""
 
         ' The message appears only when there is no feed element. A feed with no entries returns
@@ -141,7 +141,7 @@ Partial Public Class ThisAddIn
             Dim xnResults As XmlNode
 
 
-        xnResults = doc.SelectSingleNode("feed")
+        xnResults = doc.SelectSingleNode("/*[local-name()='feed']")
 
 
         If xnResults IsNot Nothing Then
@@ -172,7 +172,7 @@ Partial Public Class ThisAddIn
 
 
 
-                                For Each childNode As XmlNode In xnResults.ChildNodes
+                                For Each childNode As XmlNode In New XmlNode() {currentChildnode}
 
                                     If childNode.Name = "entry" Then
 
