@@ -111,6 +111,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
+        soRegistry.Close()
 
         Dim MyFolder As Outlook.Folder
 
@@ -149,9 +150,13 @@ Public Class SearchAny
 
         Dim MyFolderAcct As Outlook.Folder
 
-        MyFolderAcct = oApp.GetNamespace("MAPI").GetFolderFromID(MyNewFolderIDACCT, MyStoreIDACCT)
+        Try
+            MyFolderAcct = oApp.GetNamespace("MAPI").GetFolderFromID(MyNewFolderIDACCT, MyStoreIDACCT)
+        Catch ex As Exception
+        End Try
 
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
+        soRegistry.Close()
 
         ReadSections(AppDataPath & "\sosystemfolder.ini")
 
@@ -306,7 +311,10 @@ Public Class SearchAny
         textout = Space(4096)
 
 
-        n = GetPrivateProfileSectionNames(CLng(Sections), n, AppDataPath & "\sosystemfolder.ini")
+        Dim ptr As IntPtr = Marshal.StringToHGlobalAnsi(New String(vbNullChar, CInt(n)))
+        n = GetPrivateProfileSectionNames(ptr, CInt(n), AppDataPath & "\sosystemfolder.ini")
+        Sections = Marshal.PtrToStringAnsi(ptr, CInt(n))
+        Marshal.FreeHGlobal(ptr)
 
         Sections = Sections.Substring(0, n - 1)
         Items = Split(Sections, vbNullChar)
@@ -403,6 +411,7 @@ Public Class SearchAny
 
         Dim SosystemstoreOOM As Outlook.Folder
         SosystemstoreOOM = oApp.Session.GetFolderFromID(MySystemFolderID, MyStoreID)
+        soRegistry.Close()
 
         ' Index 0 is the list the constructor matched to SearchList.
         i = 0
@@ -439,12 +448,6 @@ Public Class SearchAny
 
         Dim sString As String = Replace(SearchString.Text, "'", "''")
         sString = Trim(sString)
-        ' A clause holding "SQL" is taken as a DASL query and gets the search text directly. Any
-        ' other clause goes through buildSearch below. The test is a case-sensitive substring
-        ' match anywhere in the clause.
-        If InStr(tString, "SQL") > 0 Then
-            tString = Replace(tString, "<<mString>>", sString)
-        End If
         ' With EnableDesktopSearch set to "1", Like comparisons become ci_phrasematch and the %
         ' next to a quote is stripped, so '%Smith%' becomes 'Smith'.
         If MyClient = "1" Then
@@ -454,8 +457,14 @@ Public Class SearchAny
             tString = Replace(tString, "'%", "'")
             tString = Replace(tString, "%'", "'")
         End If
+        ' A clause holding "SQL" is taken as a DASL query and gets the search text directly. Any
+        ' other clause goes through buildSearch below. The test is a case-sensitive substring
+        ' match anywhere in the clause.
+        If InStr(tString, "SQL") > 0 Then
+            tString = Replace(tString, "<<mString>>", sString)
+        End If
         If InStr(tString, "SQL") = 0 Then
-            tString = buildSearch(tString, "Search", sString)
+            tString = buildSearch(tString, "Search", Trim(SearchString.Text))
         End If
 
         ' An empty search box lists every item in the folder with no restriction at all.
@@ -713,8 +722,6 @@ Public Class SearchAny
         ' it instead, so "Liz" gives "Lizz".
         If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
             ul = ChrW(AscW(Mid$(mString, Len(mString), 1))) + "z"
-        ElseIf UCase(ChrW(AscW(Mid$(mString, Len(mString) - 1, 1)))) = "9" Then
-            ul = ChrW(AscW(Mid$(mString, Len(mString), 1))) + "9"
         Else
             ul = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
         End If
@@ -818,12 +825,17 @@ Public Class SearchAny
         SearchButton.Refresh()
         CancelLoop = False
         lstItem.Rows.Clear()
-        ' If no name matches, the loop leaves i at UBound(ListDropDown) + 1.
-        For i = 0 To UBound(ListDropDown)
-            If SearchName = SearchDropDowns(i) Then
+        ' If no name matches, the search stops with the grid left empty.
+        For i = 0 To SearchDropDown.Items.Count - 1
+            If SearchName = SearchDropDown.Items(i).ToString() Then
                 Exit For
             End If
         Next
+        If i > SearchDropDown.Items.Count - 1 Then
+            SearchButton.Text = "Search"
+            SearchButton.Refresh()
+            Exit Sub
+        End If
         Dim oApp As Outlook.Application
         oApp = New Outlook.Application
 
@@ -1004,6 +1016,7 @@ Public Class SearchAny
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
         Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
+        soRegistry.Close()
 
         On Error Resume Next
         Dim MyFolder As Outlook.Folder
@@ -1135,6 +1148,31 @@ Public Class SearchAny
         strColumn5 = Trim(Replace(strColumn5, "&H", "0x"))
         strColumn6 = Trim(Replace(strColumn6, "&H", "0x"))
 
+        If InStr(MyCol1Field(i), "schemas") > 0 Then
+            strfield1 = MyCol1Field(i)
+            strColumn1 = ""
+        End If
+        If InStr(MyCol2Field(i), "schemas") > 0 Then
+            strfield2 = MyCol2Field(i)
+            strColumn2 = ""
+        End If
+        If InStr(MyCol3Field(i), "schemas") > 0 Then
+            strfield3 = MyCol3Field(i)
+            strColumn3 = ""
+        End If
+        If InStr(MyCol4Field(i), "schemas") > 0 Then
+            strfield4 = MyCol4Field(i)
+            strColumn4 = ""
+        End If
+        If InStr(MyCol5Field(i), "schemas") > 0 Then
+            strfield5 = MyCol5Field(i)
+            strColumn5 = ""
+        End If
+        If InStr(MyCol6Field(i), "schemas") > 0 Then
+            strfield6 = MyCol6Field(i)
+            strColumn6 = ""
+        End If
+
         For Each curr In oContacts
 
             lstItem.Rows.Add()
@@ -1176,6 +1214,7 @@ Public Class SearchAny
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
         Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
+        soRegistry.Close()
         On Error Resume Next
         Dim MyFolder As Outlook.Folder
         MyFolder = oApp.Session.GetFolderFromID(MyNewFolderID, MyStoreID)
@@ -1225,6 +1264,7 @@ Public Class SearchAny
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
         Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
+        soRegistry.Close()
         On Error Resume Next
         Dim MyFolder As Outlook.Folder
         Dim MyContactsFolder As Outlook.Folder
@@ -1260,12 +1300,12 @@ Public Class SearchAny
                 copyOContact.MessageClass = "IPM.Contact.Account Contact"
                 copyOContact.Save()
 
-                Dim MoveContact As Outlook.ContactItem
+                Dim MoveContact As Outlook.ContactItem = Nothing
                 MoveContact = copyOContact.Move(MyContactsFolder)
 
 
 
-                copyOContact.Delete()
+                If MoveContact Is Nothing Then copyOContact.Delete()
 
                 ' The properties go on the item that Move returns, which is the one now living in
                 ' Account Contacts.
@@ -1273,7 +1313,7 @@ Public Class SearchAny
                 MoveContact.UserProperties("AccountID").Value = AppOutlook.UserProperties("AccountID").Value
                 MoveContact.CompanyName = AppOutlook.UserProperties("Account Name").Value
 
-                MoveContact.UserProperties("ContactID").Value = New Guid()
+                MoveContact.UserProperties("ContactID").Value = Guid.NewGuid()
                 MoveContact.Save()
             End If
         Next

@@ -132,7 +132,7 @@ Partial Public Class dlgSend
 
             'lets try a different approach.
 
-            restrict = buildSearch(restrict, "Search", SearchString1)
+            restrict = buildSearch(restrict, "Search", Trim(SearchString.Text))
         End If
 
         'ok, need to make adjustments to the restrict clause to give us the ability to build onto the restrict syntax.
@@ -388,7 +388,7 @@ Partial Public Class dlgSend
 
             'lets try a different approach.
 
-            restrict = buildSearch(restrict, "Search", SearchString1)
+            restrict = buildSearch(restrict, "Search", Trim(SearchString.Text))
         End If
 
         'ok, need to make adjustments to the restrict clause to give us the ability to build onto the restrict syntax.

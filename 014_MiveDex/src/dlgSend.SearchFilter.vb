@@ -21,11 +21,7 @@ Partial Public Class dlgSend
         If UCase(Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)))) = "Z" Then
             nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1))) + "z"
         Else
-            If UCase(Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString) - 1, 1)))) = "9" Then
-                nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1))) + "9"
-            Else
-                nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
-            End If
+            nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
         End If
 
         ' The upper bound swaps the last character, e.g. "Smith" gives "Smiti" and "Baz" gives
