@@ -339,9 +339,7 @@ Partial Public Class Form1
             ProgressBar1.Minimum = 0
             ProgressBar1.Maximum = xCount
             Dim xDED As String
-            ' This holds the current invoice's RefNumber for the line-item query. It is not
-            ' cleared per invoice, so an invoice with no RefNumber element keeps the previous
-            ' invoice's value.
+            ' This holds the RefNumber most recently read from an invoice.
             xDED = ""
 
 
@@ -406,11 +404,9 @@ Partial Public Class Form1
                 ' Without this flag the returned invoice carries no line list, and no line-item
                 ' rows would be written.
                 oILIQuery.IncludeLineItems.SetValue(True)
-                ' RefNumber is matched with "contains", so a ref number of 12 also matches 112 and
-                ' 1201. Only the first invoice in the response is read below.
-                oILIQuery.ORInvoiceQuery.InvoiceFilter.ORRefNumberFilter.RefNumberFilter.MatchCriterion.SetValue(ENMatchCriterion.mcContains)
-
-                oILIQuery.ORInvoiceQuery.InvoiceFilter.ORRefNumberFilter.RefNumberFilter.RefNumber.SetValue(xDED)
+                ' The invoice is matched by the TxnID of the row saved just above. Only the first
+                ' invoice in the response is read below.
+                oILIQuery.ORInvoiceQuery.TxnIDList.Add(CStr(rs.Fields("TxnID").Value))
                 Dim oResponseILI As IMsgSetResponse
                 oResponseILI = oSessionManager.DoRequests(requestMsgSet)
 

@@ -148,12 +148,20 @@ Public Class IInvoiceQuery
         End Get
     End Property
 
+    ' a TxnID list, when given, picks the invoices in place of the filter
+    Friend Overrides Function Keep(record As XElement) As Boolean
+        Dim ids = ORInvoiceQuery.TxnIDList.Items
+        If ids.Count > 0 Then Return ids.Contains(Text(record, "TxnID"))
+        Return MyBase.Keep(record)
+    End Function
+
     Friend Overrides Function Detail(records As List(Of XElement)) As Object
         Return New IInvoiceRetList(records)
     End Function
 End Class
 
 Public Class IORInvoiceQuery
+    Public ReadOnly Property TxnIDList As New IBSTRList
     Public ReadOnly Property InvoiceFilter As New ITxnFilter
 End Class
 
