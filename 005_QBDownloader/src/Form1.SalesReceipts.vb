@@ -36,6 +36,8 @@ Partial Public Class Form1
             req.ClearRequests()
             z = req.AppendSalesReceiptQueryRq
             z.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(rsCUST.Fields("FullName").Value)
+            resp = Nothing
+            squResp = ""
             resp = smgr.DoRequests(req)
             squResp = resp.ToXMLString
             xmlTR = New XmlDocument
@@ -77,7 +79,7 @@ Partial Public Class Form1
                             Case "BalanceRemaining"
                                 .Fields("BalanceRemaining").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
                             Case "TotalAmount"
-                                .Fields("SubTotal").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("Invoice Total").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
                         End Select
                     Next
                     .Fields("TxnType").Value = "Sales Receipt"
@@ -95,5 +97,7 @@ Partial Public Class Form1
         z = Nothing
         xx.Close()
         xx = Nothing
+        sdd.Close()
+        sdd = Nothing
     End Sub
 End Class
