@@ -19,9 +19,14 @@ Partial Public Class Form1
 
     Private Sub RunTimer_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RunTimer.CheckedChanged
         If RunTimer.Checked Then
-            ' Interval is in milliseconds and is converted implicitly from the text box, so
-            ' "60000" runs every minute. Non-numeric text throws, and so does zero or below.
-            Timer1.Interval = TimerTime.Text
+            ' Interval is in milliseconds, so "60000" runs every minute. Text that is not a
+            ' number, or that rounds outside the range Interval accepts, unticks the box.
+            Dim ms As Double
+            If Not Double.TryParse(TimerTime.Text, ms) OrElse Not (ms > 0.5 AndAlso ms <= Integer.MaxValue) Then
+                RunTimer.Checked = False
+                Return
+            End If
+            Timer1.Interval = CInt(ms)
             Timer1.Enabled = True
         Else
             Timer1.Enabled = False
@@ -44,8 +49,9 @@ Partial Public Class Form1
     ''' Settings reads the INI file in its constructor, so each opening shows the saved values.
     ''' </summary>
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        Dim C As New Settings
-        Call C.ShowDialog()
+        Using C As New Settings
+            Call C.ShowDialog()
+        End Using
 
     End Sub
 End Class
