@@ -343,7 +343,7 @@ Partial Public Class Form1
         ' Unattended run: at least two arguments are required, and only the first two are passed
         ' to runme. End then stops the process, so the form is never shown and the INI settings
         ' below are never read.
-        If My.Application.CommandLineArgs.Count > 0 Then
+        If My.Application.CommandLineArgs.Count > 1 Then
             Me.Hide()
             ' All rest goes here you refering to the running of the program.... no need to call the form.
             runme(My.Application.CommandLineArgs(0), My.Application.CommandLineArgs(1))
