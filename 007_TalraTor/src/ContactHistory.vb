@@ -21,10 +21,9 @@ Partial Public Class ContactHistory
     End Sub
 
     Private Sub ConstactHistory_FormRegionShowing(ByVal sender As Object, ByVal e As EventArgs) Handles Me.FormRegionShowing
-        ' Any error, from the registry, the history lookup or a short result row, is not reported.
-        ' Execution carries on at the next statement, so the grid can be left empty or partly
-        ' filled.
-        On Error Resume Next
+        ' Any error, from the registry, the history lookup or a short result row, is reported in
+        ' Label1. Rows added before the error stay in the grid.
+        On Error GoTo ShowError
         ' Get Token - if no token then prompt for new token - else load Constant History
         Dim MyToken As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "ConstantContactToken", "")
 
@@ -70,6 +69,10 @@ Partial Public Class ContactHistory
             TokenText.Visible = True
             SaveToken.Visible = True
         End If
+        Exit Sub
+ShowError:
+        Label1.Text = "Constant Contact History could not be loaded: " & Err.Description
+        Label1.Refresh()
     End Sub
 
     Private Sub ConstactHistory_FormRegionClosed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.FormRegionClosed
