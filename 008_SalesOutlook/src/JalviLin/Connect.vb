@@ -255,6 +255,7 @@ Public Class Connect
         Dim SearchSubFolders As Boolean = False
         Dim SubFolderSearchValue As String = ""
         SubFolderSearchValue = Convert.ToString(regKey.GetValue("EnableDesktopSearch"))
+        regKey.Close()
         If SubFolderSearchValue = "1" Then
 
             SearchSubFolders = True
@@ -325,8 +326,10 @@ Public Class Connect
             Case "System Folder"
                 GetFolderId = Convert.ToString(regKey.GetValue("SystemFolderID"))
             Case Else
+                regKey.Close()
                 Exit Function
         End Select
+        regKey.Close()
 
     End Function
     Public Function GetUserName() As String
@@ -334,6 +337,7 @@ Public Class Connect
         regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
         "Outlook\Options\JalviLin")
         GetUserName = Convert.ToString(regKey.GetValue("UserName"))
+        regKey.Close()
     End Function
     Public Function GenerateID() As String
         Dim myCustomerID As System.Guid = System.Guid.NewGuid
@@ -344,12 +348,14 @@ Public Class Connect
         regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
         "Outlook\Options\JalviLin")
         GetStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
+        regKey.Close()
     End Function
     Public Function GetAlignment() As String
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\" & _
         "Outlook\Options\JalviLin")
         GetAlignment = Convert.ToString(regKey.GetValue("Alignment"))
+        regKey.Close()
     End Function
     Public Function GetDLLPath() As String
         GetDLLPath = System.Environment.GetEnvironmentVariable("ProgramFiles(x86)") & "\JalviLin"
@@ -376,6 +382,7 @@ Public Class Connect
         Else
             SetCUReg = False
         End If
+        regKey.Close()
     End Function
     Public Function GetOutlookVersion() As String
         GetOutlookVersion = "14"
@@ -533,6 +540,7 @@ Public Class Connect
         OutlookItems = CreateObject("JalviLinOMG.MAPITable")
         OutlookItems.Item = colItems
         GetServerRecordset = OutlookItems.ExecSQL(MySelect)
+        omg.Logoff()
         omg = Nothing
         OutlookItems = Nothing
     End Function
@@ -594,6 +602,7 @@ Public Class Connect
         MyListID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim MyStoreID As String
         MyStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
+        regKey.Close()
         Dim myContactsFolder As Object
         objCurrentFolder = golapp.GetNamespace("MAPI").GetFolderFromID(MyListID, MyStoreID)
         objCurrentFolder = objCurrentFolder.Parent
@@ -681,6 +690,7 @@ Public Class Connect
         MyStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
         Dim MySystemFolderID As String
         MySystemFolderID = Convert.ToString(regKey.GetValue("SystemFolderID"))
+        regKey.Close()
         Dim sResult As String = Space(4096)
         Dim lRet As Long
         Dim lLen As Long
@@ -762,6 +772,7 @@ Public Class Connect
         Dim l As Integer
         Dim SpecialFolder As String
         SpecialFolder = System.Environment.GetEnvironmentVariable("APPDATA") + "\JalviLin"
+        MyViews = Array.CreateInstance(GetType(Object), subFolder.Views.Count() + 1)
         For l = 1 To subFolder.Views.Count()
             If subFolder.Views.Item(l).SaveOption = Outlook.OlViewSaveOption.olViewSaveOptionAllFoldersOfType Then GoTo NextOne
             If InStr(1, subFolder.Views.Item(l).Name, "...") > 0 Then GoTo NextOne
@@ -1002,7 +1013,7 @@ GoOn2:
                     Dim sdasd As String = Err.Description
                 End If
             End Try
-            If wslocations.Count <> 0 Then
+            If wslocations IsNot Nothing AndAlso wslocations.Count <> 0 Then
                 wslocation = wslocations(1)
                 mypostda = MSNWS.Locations _
                 .Item(wslocations(1).Code)
