@@ -100,15 +100,20 @@ Partial Public Class Main
                     SearchExistingAccount(myParam(3))
 
                 Case "Opportunity"
+                    MyItem = Nothing
                     MyItem = Hostfolder.Folders("Opportunities").Items.Find("[OppID] = " & "'" & myParam(2) & "'")
-                    Dim NSOppID As String = ""
-                    NSOppID = NSClient.NSEntity.AddOpportunityNS(myParam(1), "", "", 0.1, 0, Now())
-                    ' Saving the returned ID on the Outlook item keeps the link to the new
-                    ' NetSuite record.
-                    MyItem.UserProperties("NSOppID").Value() = NSOppID
-                    MyItem.Save()
-                    Dim URL As String = "https://" & NSCompany.Text & ".app.netsuite.com/app/accounting/transactions/opprtnty.nl?id=" & NSOppID & "&e=T"
-                    Process.Start(URL)
+                    Dim CanLink As Boolean = False
+                    CanLink = (MyItem IsNot Nothing AndAlso MyItem.UserProperties.Find("NSOppID") IsNot Nothing)
+                    If CanLink Then
+                        Dim NSOppID As String = ""
+                        NSOppID = NSClient.NSEntity.AddOpportunityNS(myParam(1), "", "", 0.1, 0, Now())
+                        ' Saving the returned ID on the Outlook item keeps the link to the new
+                        ' NetSuite record.
+                        MyItem.UserProperties("NSOppID").Value() = NSOppID
+                        MyItem.Save()
+                        Dim URL As String = "https://" & NSCompany.Text & ".app.netsuite.com/app/accounting/transactions/opprtnty.nl?id=" & NSOppID & "&e=T"
+                        Process.Start(URL)
+                    End If
             End Select
         Else
             ' Without parameters the form starts minimized and out of the taskbar.
