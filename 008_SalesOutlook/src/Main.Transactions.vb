@@ -36,12 +36,12 @@ Partial Public Class Main
                         ' contain a quote character.
                         Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Sales Order'")
                         For Each XItem As Outlook.PostItem In soItems
-                            TxList = ""
                             TxList = TxList & XItem.UserProperties("NSTXID").Value
                         Next
                         ' The search gets the account, the post's received time and the NSTXID
                         ' text gathered from this account's posts of the same type.
-                        Dim syncme As com.netsuite.webservices.SalesOrder = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                        Dim syncme As com.netsuite.webservices.SalesOrder = Nothing
+                        syncme = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                         If TypeName(syncme) <> "Nothing" Then
                             ' Once NSTXID is set and saved, the post no longer passes the IS NULL
                             ' filter, so later runs skip it.
@@ -57,10 +57,10 @@ Partial Public Class Main
                     Case "Invoice"
                         Dim invItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Invoice'")
                         For Each XItem As Outlook.PostItem In invItems
-                            TxList = ""
                             TxList = TxList & XItem.UserProperties("NSTXID").Value
                         Next
-                        Dim syncme As com.netsuite.webservices.Invoice = NSTrasactions.SearchInvoiceByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                        Dim syncme As com.netsuite.webservices.Invoice = Nothing
+                        syncme = NSTrasactions.SearchInvoiceByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                         If TypeName(syncme) <> "Nothing" Then
                             curItem.UserProperties("NSTXID").Value = syncme.internalId
                             curItem.UserProperties("TSDate").Value = syncme.tranDate
@@ -71,10 +71,10 @@ Partial Public Class Main
                     Case "Cash Sale"
                         Dim inReceipts As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Cash Sale'")
                         For Each XItem As Outlook.PostItem In inReceipts
-                            TxList = ""
                             TxList = TxList & XItem.UserProperties("NSTXID").Value
                         Next
-                        Dim syncme As com.netsuite.webservices.CashSale = NSTrasactions.SearchCashReceiptByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                        Dim syncme As com.netsuite.webservices.CashSale = Nothing
+                        syncme = NSTrasactions.SearchCashReceiptByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                         If TypeName(syncme) <> "Nothing" Then
                             curItem.UserProperties("NSTXID").Value = syncme.internalId
                             curItem.UserProperties("TSDate").Value = syncme.tranDate
@@ -85,10 +85,10 @@ Partial Public Class Main
                     Case "Quote"
                         Dim inEstimate As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Quote'")
                         For Each XItem As Outlook.PostItem In inEstimate
-                            TxList = ""
                             TxList = TxList & XItem.UserProperties("NSTXID").Value
                         Next
-                        Dim syncme As com.netsuite.webservices.Estimate = NSTrasactions.SearchQuoteByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                        Dim syncme As com.netsuite.webservices.Estimate = Nothing
+                        syncme = NSTrasactions.SearchQuoteByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                         If TypeName(syncme) <> "Nothing" Then
                             curItem.UserProperties("NSTXID").Value = syncme.internalId
                             curItem.UserProperties("TSDate").Value = syncme.tranDate
@@ -102,8 +102,8 @@ Partial Public Class Main
         End If
     End Sub
     ''' <summary>
-    ''' Runs the sales order search for every unmatched post in the folder, whatever its
-    ''' NSTransaction value.
+    ''' Runs the cash sale search for every unmatched post in the folder whose
+    ''' NSTransaction value is Cash Sale.
     ''' </summary>
     Private Sub CheckCashReceipts()
         On Error Resume Next
@@ -117,13 +117,15 @@ Partial Public Class Main
         If fItems.Count > 0 Then
             Dim curItem As Outlook.PostItem = Nothing
             For Each curItem In fItems
+                If curItem.UserProperties("NSTransaction").Value <> "Cash Sale" Then Continue For
                 Dim TxList As String = ""
-                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Sales Order'")
+                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Cash Sale'")
                 For Each XItem As Outlook.PostItem In soItems
                     ' Ids are joined with no separator, so stored ids 12 and 345 give "12345".
                     TxList = TxList & XItem.UserProperties("NSTXID").Value
                 Next
-                Dim syncme As com.netsuite.webservices.SalesOrder = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                Dim syncme As com.netsuite.webservices.CashSale = Nothing
+                syncme = NSTrasactions.SearchCashReceiptByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                 If TypeName(syncme) <> "Nothing" Then
                     curItem.UserProperties("NSTXID").Value = syncme.internalId
                     curItem.UserProperties("TSDate").Value = syncme.tranDate
@@ -135,8 +137,8 @@ Partial Public Class Main
         End If
     End Sub
     ''' <summary>
-    ''' Runs the sales order search for every unmatched post in the folder, whatever its
-    ''' NSTransaction value.
+    ''' Runs the quote search for every unmatched post in the folder whose
+    ''' NSTransaction value is Quote.
     ''' </summary>
     Private Sub CheckQuotes()
         On Error Resume Next
@@ -150,12 +152,14 @@ Partial Public Class Main
         If fItems.Count > 0 Then
             Dim curItem As Outlook.PostItem = Nothing
             For Each curItem In fItems
+                If curItem.UserProperties("NSTransaction").Value <> "Quote" Then Continue For
                 Dim TxList As String = ""
-                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Sales Order'")
+                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Quote'")
                 For Each XItem As Outlook.PostItem In soItems
                     TxList = TxList & XItem.UserProperties("NSTXID").Value
                 Next
-                Dim syncme As com.netsuite.webservices.SalesOrder = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                Dim syncme As com.netsuite.webservices.Estimate = Nothing
+                syncme = NSTrasactions.SearchQuoteByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                 If TypeName(syncme) <> "Nothing" Then
                     curItem.UserProperties("NSTXID").Value = syncme.internalId
                     curItem.UserProperties("TSDate").Value = syncme.tranDate
@@ -190,7 +194,8 @@ Partial Public Class Main
                 For Each XItem As Outlook.PostItem In soItems
                     TxList = TxList & XItem.UserProperties("NSTXID").Value
                 Next
-                Dim syncme As com.netsuite.webservices.SalesOrder = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
+                Dim syncme As com.netsuite.webservices.SalesOrder = Nothing
+                syncme = NSTrasactions.SearchSOByCustomer(curItem.UserProperties("NSAccountID").Value, curItem.ReceivedTime, TxList)
                 If TypeName(syncme) <> "Nothing" Then
                     curItem.UserProperties("NSTXID").Value = syncme.internalId
                     curItem.UserProperties("TSDate").Value = syncme.tranDate

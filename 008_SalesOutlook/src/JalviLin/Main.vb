@@ -318,7 +318,8 @@ Partial Public Class Main
                         ' containing a semicolon would therefore shift the fields that follow.
                         Shell("""" & IO.Path.Combine(Environment.GetEnvironmentVariable("ProgramFiles(x86)"), "JalviLin", "JalviLinUtility.exe") & """ Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
                     Else
-                        Dim MySearch As com.netsuite.webservices.SearchResult = NSEntity.GetCustomerByName(HosItem.UserProperties("Account Name").Value)
+                        Dim MySearch As com.netsuite.webservices.SearchResult = Nothing
+                        MySearch = NSEntity.GetCustomerByName(HosItem.UserProperties("Account Name").Value)
                         HosItem.UserProperties("NSAccountID").Value = CType(MySearch.recordList(0), com.netsuite.webservices.Customer).internalId
                         HosItem.Save()
                         Shell("""" & IO.Path.Combine(Environment.GetEnvironmentVariable("ProgramFiles(x86)"), "JalviLin", "JalviLinUtility.exe") & """ Update;" & HosItem.EntryID & ";AccountID;" & HosItem.UserProperties("AccountID").Value & ";Account Profiles;" & "Account Manager,Team,Alignment,Account Name,NSAccountID", AppWinStyle.MinimizedFocus)
@@ -401,7 +402,8 @@ Partial Public Class Main
                     Else
 
                         MyID2 = myhositem.FirstName + " " + LastName
-                        Dim MySearch As com.netsuite.webservices.ReadResponse = NSEntity.GetContactByName(MyID2)
+                        Dim MySearch As com.netsuite.webservices.ReadResponse = Nothing
+                        MySearch = NSEntity.GetContactByName(MyID2)
                         myhositem.UserProperties("NSAccountID").Value = CType(MySearch.record, com.netsuite.webservices.Contact).internalId
                         myhositem.Save()
                         myContactid = myhositem.UserProperties("NSAccountID").Value
