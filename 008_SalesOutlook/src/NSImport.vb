@@ -242,7 +242,7 @@ Public Class NSImport
         Dim MyExp As String = ""
 
         If MyItems.Checked = True Then
-            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & WhoAmI & "'")
+            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & Replace(WhoAmI, "'", "''") & "'")
         Else
             MyItems2 = Hostfolder.Items
         End If
@@ -285,7 +285,7 @@ Public Class NSImport
             If TypeName(myContact) = "Nothing" Then
                 Dim MyAcct As Outlook.PostItem = Nothing
                 If MyItems.Checked = True Then
-                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & WhoAmI & "'")
+                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & Replace(WhoAmI, "'", "''") & "'")
                 Else
                     MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "'")
                 End If
@@ -387,7 +387,7 @@ Public Class NSImport
 
         Dim MyExp As String = "AccountManager = '" & Replace(WhoAmI, "'", "''") & "'"
         If MyItems.Checked = True Then
-            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & WhoAmI & "'")
+            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & Replace(WhoAmI, "'", "''") & "'")
         Else
             MyItems2 = Hostfolder.Items
         End If
@@ -425,7 +425,7 @@ Public Class NSImport
             If TypeName(MyItem) = "Nothing" Then
                 Dim MyAcct As Outlook.PostItem = Nothing
                 If MyItems.Checked = True Then
-                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & WhoAmI & "'")
+                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & Replace(WhoAmI, "'", "''") & "'")
                 Else
                     MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "'")
                 End If
@@ -522,7 +522,7 @@ Public Class NSImport
         Dim MyExp As String = "AccountManager = '" & Replace(WhoAmI, "'", "''") & "'"
 
         If MyItems.Checked = True Then
-            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & WhoAmI & "'")
+            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & Replace(WhoAmI, "'", "''") & "'")
         Else
             MyItems2 = Hostfolder.Items
         End If
@@ -550,7 +550,7 @@ Public Class NSImport
 
 
         Dim drow As System.Data.DataRow
-        For Each drow In MyTxnSearchResults.Rows
+        For Each drow In MyRows
 
             checkoutlook(Err.Description)
             MetroLabel1.Text = "Checking " & drow("Subject")
@@ -567,7 +567,7 @@ Public Class NSImport
             If TypeName(MyItem) = "Nothing" Then
                 Dim MyAcct As Outlook.PostItem = Nothing
                 If MyItems.Checked = True Then
-                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & WhoAmI & "'")
+                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & Replace(WhoAmI, "'", "''") & "'")
                 Else
                     MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "'")
                 End If
@@ -613,7 +613,7 @@ Public Class NSImport
 
         Dim MyExp As String = "AccountManager = '" & Replace(WhoAmI, "'", "''") & "'"
         If MyItems.Checked = True Then
-            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & WhoAmI & "'")
+            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & Replace(WhoAmI, "'", "''") & "'")
         Else
             MyItems2 = Hostfolder.Items
         End If
@@ -641,7 +641,7 @@ Public Class NSImport
 
 
         Dim drow As System.Data.DataRow
-        For Each drow In MyTxnSearchResults.Rows
+        For Each drow In MyRows
 
             checkoutlook(Err.Description)
             MetroLabel1.Text = "Checking " & drow("Subject")
@@ -660,7 +660,7 @@ Public Class NSImport
                 ' DASL query over three named contact properties, each matched with Like
                 ' '%address%'. This is a substring match, so the first contact whose stored
                 ' address contains the row's address is used.
-                Dim myFind As String = "@SQL=""" & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & drow("Email") & "%' OR """ & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & drow("Email") & "%' OR """ & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & drow("Email") & "%'"
+                Dim myFind As String = "@SQL=""" & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(drow("Email"), "'", "''") & "%' OR """ & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(drow("Email"), "'", "''") & "%' OR """ & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(drow("Email"), "'", "''") & "%'"
 
                 myContact = Nothing
                 myContact = Hostfolder.Folders("Account Contacts").Items.Find(myFind)
@@ -726,7 +726,7 @@ Public Class NSImport
         Dim MyExp As String = "AccountManager = '" & Replace(WhoAmI, "'", "''") & "'"
 
         If MyItems.Checked = True Then
-            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & WhoAmI & "'")
+            MyItems2 = Hostfolder.Items.Restrict("[Account Manager]='" & Replace(WhoAmI, "'", "''") & "'")
         Else
             MyItems2 = Hostfolder.Items
         End If
@@ -765,7 +765,7 @@ Public Class NSImport
             If TypeName(MyItem) = "Nothing" Then
                 Dim MyAcct As Outlook.PostItem = Nothing
                 If MyItems.Checked = True Then
-                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & WhoAmI & "'")
+                    MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "' And [Account Manager] = '" & Replace(WhoAmI, "'", "''") & "'")
                 Else
                     MyAcct = Hostfolder.Items.Find("[NSAccountID] ='" & drow("NSAccountID") & "'")
                 End If
