@@ -1,6 +1,7 @@
 Imports Microsoft.Office.Interop
 Partial Public Class frmDispRpt11
     Public Shared DocType As String
+    Private mPosted As Boolean
 
     Public Sub New()
         MyViewer = Me
@@ -14,6 +15,7 @@ Partial Public Class frmDispRpt11
 
         ' Prompt to attach a document to current outlook window. 
         On Error Resume Next
+        If mPosted Then Exit Sub
         Me.Hide()
         mydocform = New frmDocType()
 
@@ -58,8 +60,8 @@ Partial Public Class frmDispRpt11
                 DocType = mydocform.ComboBox1.Text
                 MsgBox(DocType)
                 If DocType <> "" Then
-                    reportname = CrystalReportViewer1.ReportSource.ToString
-                    MsgBox(reportname)
+                    reportname = CrystalReportViewer1.ReportSource
+                    MsgBox(reportname.ToString)
                     With reportname
                         mRptType = mReportName.Text
                         If reportname.ReportTitle <> "" Then
@@ -69,7 +71,7 @@ Partial Public Class frmDispRpt11
                         End If
                         strFName = ""
 
-                        If DocType = "WORD" Then
+                        If UCase(DocType) = "WORD" Then
                             strFName = ".Doc"
                         End If
                         If DocType = "PDF" Then
@@ -79,7 +81,7 @@ Partial Public Class frmDispRpt11
 
                         .ExportOptions.DiskFileName = FilePath & "\" & mRptType & strFName
                         .ExportOptions.DestinationType = 1
-                        If DocType = "WORD" Then
+                        If UCase(DocType) = "WORD" Then
                             .ExportOptions.FormatType = 39
                         End If
                         If DocType = "PDF" Then
@@ -118,6 +120,7 @@ Partial Public Class frmDispRpt11
 
                     myitemoookoo.Save()
                     Me.Hide()
+                    mPosted = True
                     Me.Close()
 
                     myitemoookoo = Nothing
