@@ -93,7 +93,7 @@ Public Class frmDocType
                 objOptions = objReport.ExportOptions
 
                 strActReportName = .SummaryInfo.ReportSubject
-                If objReport.Name <> "" Then
+                If .SummaryInfo.ReportSubject <> "" Then
                     strActReportName = .SummaryInfo.ReportSubject
                 Else : strActReportName = "Saved Report"
                 End If
@@ -107,7 +107,7 @@ Public Class frmDocType
                 End If
                 ' With PDF, "Sales.rpt" becomes "Sales.Pdf"; any format other than PDF or Word
                 ' leaves the extension empty.
-                sPDFDocName = Replace(MyViewer.mReportName.Text, ".rpt", strDocExt)
+                sPDFDocName = Replace(MyViewer.mReportName.Text, ".rpt", strDocExt, Compare:=CompareMethod.Text)
 
                 With objOptions
                     .ExportDestinationType = CrystalDecisions.Shared.ExportDestinationType.DiskFile
@@ -131,6 +131,10 @@ Public Class frmDocType
                 Err.Clear()
                 .Export()
                 objFolderItems = oFolder.Items
+                If Err.Number <> 0 Then
+                    MsgBox("The report could not be saved: " & Err.Description)
+                    Exit Sub
+                End If
 
                 MySubject = strActReportName & " - " & DocType & " - " & Now
 
@@ -146,7 +150,13 @@ Public Class frmDocType
 
                 ' Type 1 attaches by value, so the file is copied into the item and can be deleted
                 ' once the post is saved.
+                Err.Clear()
                 objAttachment = objPDFAttachment.Add(sPDFDocName, 1, 1, MySubject)
+                If Err.Number <> 0 Then
+                    MsgBox("The report could not be attached: " & Err.Description)
+                    Kill(sPDFDocName)
+                    Exit Sub
+                End If
 
                 ' This replaces the subject set above; MySubject stays only as the attachment's
                 ' display name.
