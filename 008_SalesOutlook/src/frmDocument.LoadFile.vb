@@ -69,7 +69,7 @@ Partial Public Class frmDocument
             lngZ = Int(Rnd(2) * 100)
             strTargetfile = strAppDataTemp & "\" & lngZ & objEstAttachments.FileName
         End If
-        Kill(strAppDataTemp & "\" & strTargetfile)
+        Kill(strTargetfile)
         objEstAttachments.SaveAsFile(strTargetfile)
         System.IO.File.AppendAllText(sFilepath, strTargetfile & vbNewLine)
         System.IO.File.AppendAllText(sFilepath, pApplication & vbNewLine)
@@ -103,6 +103,7 @@ Partial Public Class frmDocument
                         strShortcut = ""
                         strSourcefile = ""
                         strMsg = ""
+                        objProps = New String() {}
                         ' The UserProperties reads below overwrite these. An assignment that
                         ' raises an error is skipped, so when a user property cannot be read, the
                         ' value read here stays.
@@ -126,7 +127,7 @@ Partial Public Class frmDocument
                             If objProps(0) = "Account Profiles" Then
                                 ' Find returns the first item whose key property equals the source
                                 ' message's value for the same property.
-                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & pSourceMessage.UserProperties(objProps(1)).Value & "'")
+                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
                                 strTomail = objFilteredContacts.userproperties(strSourcefile).Value
                                 ' Close with 1 discards changes, so the default form properties
                                 ' added to the item are not saved.
@@ -145,7 +146,7 @@ Partial Public Class frmDocument
                                     System.IO.File.AppendAllText(sFilepath, "myfolder " & objFolderContacts & vbNewLine)
                                 End If
                                 Err.Clear()
-                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & pSourceMessage.UserProperties(objProps(1)).Value & "'")
+                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
 
                                 ' With no FieldTag the value comes from the named user property.
                                 ' With one, FieldTag is passed to PropertyAccessor.GetProperty as
@@ -205,12 +206,16 @@ Partial Public Class frmDocument
                                     ' CBool accepts "True", "False" or a number. Any other text
                                     ' raises an error and the check box is left as it was.
                                     objApp.ActiveDocument.FormFields(objSortMessage.Subject).CheckBox.Value = CBool(strMsg)
-                                    objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.Text = strMsg
+                                    If objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.FormFields.Count = 0 Then
+                                        objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.Text = strMsg
+                                    End If
                                 Case "83"
                                     ' DropDown.Value is the 1-based index of the selected entry,
                                     ' so the value must be numeric here.
                                     objApp.ActiveDocument.FormFields(objSortMessage.Subject).DropDown.Value = strMsg
-                                    objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.Text = strMsg
+                                    If objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.FormFields.Count = 0 Then
+                                        objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.Text = strMsg
+                                    End If
                                 Case Else
                                     objApp.ActiveDocument.FormFields(objSortMessage.Subject).Result = strMsg
                                     objApp.ActiveDocument.Bookmarks(objSortMessage.Subject).Range.Text = strMsg
@@ -314,6 +319,7 @@ Partial Public Class frmDocument
 
                     prpDoc.Add(Name:="UserClosing", LinkToContent:=False, Type:=4, Value:=Convert.ToString(oRoot.GetValue("UserClosing")))
                     objApp.ActiveDocument.FormFields("UserClosing").Result = Convert.ToString(oRoot.GetValue("UserClosing") & "")
+                    oRoot.Close()
 
                     prpDoc = Nothing
 
@@ -371,6 +377,7 @@ Partial Public Class frmDocument
                         strTomail = ""
                         strShortcut = ""
                         strSourcefile = ""
+                        objProps = New String() {}
 
                         strSourcefile = objSortMessage.fields("Other")
                         objProps = objSortMessage.fields("Product Group")
@@ -381,7 +388,7 @@ Partial Public Class frmDocument
                         strShortcut = objSortMessage.UserProperties("FieldTag").Value
                         If UBound(objProps) > 0 Then
                             If objProps(0) = "Account Profiles" Then
-                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & pSourceMessage.UserProperties(objProps(1)).Value & "'")
+                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
                                 strTomail = objFilteredContacts.userproperties(strSourcefile).Value
                                 objFilteredContacts.close(1)
                                 objFilteredContacts = Nothing
@@ -394,7 +401,7 @@ Partial Public Class frmDocument
                                     objFolderContacts = objFolder.Folders(strName)
                                 End If
                                 Err.Clear()
-                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & pSourceMessage.UserProperties(objProps(1)).Value & "'")
+                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
 
                                 Err.Clear()
                                 strTomail = objFilteredContacts.UserProperties(strSourcefile).Value
@@ -499,6 +506,7 @@ Partial Public Class frmDocument
 
                     prpDoc.Add(Name:="UserClosing", LinkToContent:=False, Type:=4, Value:=Convert.ToString(objRoot.GetValue("UserClosing")))
                     objApp.ActiveSheet.Range("UserClosing").Value = Convert.ToString(objRoot.GetValue("UserClosing") & "")
+                    objRoot.Close()
 
                     prpDoc = Nothing
 
@@ -531,10 +539,10 @@ Partial Public Class frmDocument
             MsgBox("Invalid Source Message Encountered!" & vbCr & "Please verify your SalesOutlook Folder Settings under Tools|Options.", MsgBoxStyle.Critical, "SalesOutlook")
         End If
         objEstAttachments = Nothing
-        objApp = Nothing
         If TypeName(objApp) <> "Nothing" Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
         End If
+        objApp = Nothing
 
         ' Two collect-and-wait passes let COM wrappers freed by finalizers in the first pass be
         ' collected in the second, releasing their references to Outlook and Office objects.
