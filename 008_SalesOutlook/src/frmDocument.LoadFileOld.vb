@@ -92,12 +92,13 @@ Partial Public Class frmDocument
                         strDocPropName = ""
                         strUserPropertyValue = oItm.UserProperties("Other").Value 'GET VALUE OF SUBJECT ITEM FIELD
                         strFieldTagName = oItm.UserProperties("FieldTag").Value 'GET VALUE OF SUBJECT ITEM FIELD
+                        aProductGroup = New String() {}
                         aProductGroup = oItm.UserProperties("Product Group").Value 'CONTAINS SELECTION
                         '#Forgen value in dropdown
                         If UBound(aProductGroup) > 0 Then
                             If aProductGroup(0) = "Account Profiles" Then
                                 'USING GLOBAL VARIABLES LOOK UP THE APPROPRIATE SUB FOLDER OF FOLDER MESSAGE
-                                oMsg = folder.Items.Find("[" & aProductGroup(1) & "] = '" & pSourceMessage.UserProperties(aProductGroup(1)).Value & "'")
+                                oMsg = folder.Items.Find("[" & aProductGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(aProductGroup(1)).Value & "", "'", "''") & "'")
                                 strDocPropValue = oMsg.UserProperties(strUserPropertyValue).Value
                                 oMsg.close(olDiscard)
                                 oMsg = Nothing
@@ -119,7 +120,7 @@ Partial Public Class frmDocument
                                 ' Clears any error from the folder lookups before the item search.
                                 Err.Clear()
                                 'SET SUBFOLDER
-                                oMsg = oFolder.Items.Find("[" & aProductGroup(1) & "] = '" & pSourceMessage.UserProperties(aProductGroup(1)).Value & "'")
+                                oMsg = oFolder.Items.Find("[" & aProductGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(aProductGroup(1)).Value & "", "'", "''") & "'")
 
                                 If strFieldTagName = "" Then
                                     strDocPropValue = oMsg.UserProperties(strUserPropertyValue).Value
@@ -148,6 +149,7 @@ Partial Public Class frmDocument
                         End If
                         ' An empty value leaves the form field and bookmark as they are in the
                         ' template.
+                        strValue = ""
                         If strDocPropValue <> "" Then
                             strValue = ""
                             strValue = strDocPropValue
@@ -197,7 +199,7 @@ Partial Public Class frmDocument
 
                         ' Any failure of the Add shows one message per field, naming the property,
                         ' and the loop carries on.
-                        If Err.Number > 0 Then
+                        If Err.Number <> 0 Then
                             MsgBox(Err.Description & " Field " & strDocPropName)
                         End If
 
@@ -411,6 +413,7 @@ Partial Public Class frmDocument
 
 
         pAttachment = Nothing
+        If Not objReg Is Nothing Then objReg.Close()
 
         ' Releases this process's reference to the Office application. The double collect and wait
         ' let wrappers held in other variables be finalized as well, while the visible window
@@ -428,7 +431,7 @@ Partial Public Class frmDocument
         ' The source item is closed with olDiscard, so no change made while reading it is saved.
         pSourceMessage.close(olDiscard)
         pSourceMessage = Nothing
-        pFolderMessage.close()
+        pFolderMessage.close(olDiscard)
         pFolderMessage = Nothing
 
     End Sub
