@@ -90,6 +90,7 @@ Partial Public Class frmDocument
             .Item("Other Address Zip").Delete()
             .Item("Other Address Country").Delete()
             .Item("Other Address PO Box").Delete()
+            .Item("Mailing Address").Delete()
             .Item("Mailing Address Street").Delete()
             .Item("Mailing Address City").Delete()
             .Item("Mailing Address State").Delete()
@@ -128,13 +129,13 @@ Partial Public Class frmDocument
             .Add("Business Address City", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8046001F"))
             .Add("Business Address Country", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8049001F"))
             .Add("Business Postal Code", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8048001F"))
-            .Add("Business PO Box", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+            .Add("Business PO Box", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/804A001F"))
             .Add("Business State", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8047001F"))
             .Add("Business Street", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8045001F"))
             .Add("Business Fax", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A24001F"))
             .Add("Business Telephone", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A1B001F"))
             .Add("Company Name", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A16001F"))
-            .Add("Department", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+            .Add("Department", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A18001F"))
             .Add("First Name", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A06001F"))
             .Add("Home Address Street", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A5D001F"))
             .Add("Home Address City", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A59001F"))
@@ -185,6 +186,7 @@ Partial Public Class frmDocument
         fid = Convert.ToString(sKeyTemp.GetValue("AccountProfileFolderID"))
         sid = Convert.ToString(sKeyTemp.GetValue("SalesOutlookStoreID"))
         gFolderPath = Convert.ToString(sKeyTemp.GetValue("AccountProfileFolderName"))
+        sKeyTemp.Close()
 
 
         ' The stored folder and store IDs locate a folder, and its Parent is the folder whose
