@@ -183,6 +183,7 @@ Partial Public Class frmDocument
     Private Sub List1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles List1.Click
         ' List1, List2 and List3 must stay in the same order: index i of each belongs to the same
         ' template, with List2 holding its description.
+        If List1.SelectedIndex < 0 Then Exit Sub
         Text1.Text = List2.Items(List1.SelectedIndex)
     End Sub
 
@@ -220,13 +221,13 @@ Partial Public Class frmDocument
             If InStr(objAttachItemDocs.subject, ".xls") > 0 Then
                 ' Versions below 15 read the drop-down folder through the Outlook object model; 15
                 ' and later read it through the Redemption session.
-                If CDbl(oOutlook.Version) < 15 Then
+                If Val(oOutlook.Version) < 15 Then
                     LoadFile(objAttachItemDocs, objMessageItem, "Excel", objAttachFolder.Folders("Drop Downs"))
                 Else 'Use RDO
                     LoadFile(objAttachItemDocs, objMessageItem, "Excel", obj2Folder.Folders("Drop Downs"))
                 End If
             Else
-                If CDbl(oOutlook.Version) < 15 Then
+                If Val(oOutlook.Version) < 15 Then
                     LoadFile(objAttachItemDocs, objMessageItem, "Word", objAttachFolder.Folders("Drop Downs"))
                 Else 'Use RDO
                     LoadFile(objAttachItemDocs, objMessageItem, "Word", obj2Folder.Folders("Drop Downs"))
