@@ -293,6 +293,7 @@ Public Class frmSpreadsheet
 
                         strOtherInfo = objMessage.UserProperties("Other").Value
                         strFieldTag = objMessage.UserProperties("FieldTag").Value
+                        objGroup = New String() {}
                         objGroup = objMessage.UserProperties("Product Group").Value
 
                         ' At least two entries are needed: index 0 names where to look and index 1
@@ -307,7 +308,7 @@ Public Class frmSpreadsheet
                             If objGroup(0) = "Account Profiles" Then
                                 'get value from another site
 
-                                objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & pSourceMessage.UserProperties(objGroup(1)).Value & "'")
+                                objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
                                 strFieldName = objFound.UserProperties(strOtherInfo).Value
 
@@ -333,7 +334,7 @@ Public Class frmSpreadsheet
                                 End If
 
                                 Err.Clear()
-                                objFound = oSubFolder.Items.Find("[" & objGroup(1) & "] = '" & pSourceMessage.UserProperties(objGroup(1)).Value & "'")
+                                objFound = oSubFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
                                 ' An empty FieldTag reads the user property named by Other.
                                 ' Otherwise the value is read by MAPI schema name through
@@ -388,7 +389,7 @@ Public Class frmSpreadsheet
                                 Case "70" 'Text Field
                                     objApp.ActiveDocument.FormFields(objMessage.Subject).Result = strNewValue
 
-                                    objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
+                                    If Err.Number <> 0 Then objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
 
                                 Case "71" 'Check Box
                                     ' CBool accepts only "True", "False" or numeric text. Other
@@ -396,17 +397,17 @@ Public Class frmSpreadsheet
                                     ' over.
                                     objApp.ActiveDocument.FormFields(objMessage.Subject).CheckBox.Value = CBool(strNewValue)
 
-                                    objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
+                                    If Err.Number <> 0 Then objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
 
                                 Case "83" 'Drop Down Field
 
                                     objApp.ActiveDocument.FormFields(objMessage.Subject).DropDown.Value = strNewValue
 
-                                    objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
+                                    If Err.Number <> 0 Then objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
                                 Case Else
                                     objApp.ActiveDocument.FormFields(objMessage.Subject).Result = strNewValue
 
-                                    objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
+                                    If Err.Number <> 0 Then objApp.ActiveDocument.Bookmarks(objMessage.Subject).Range.Text = strNewValue
 
                             End Select
 
@@ -555,6 +556,7 @@ Public Class frmSpreadsheet
                            Value:=Convert.ToString(RegKey.GetValue("UserClosing")))
 
                     objApp.ActiveDocument.FormFields("UserClosing").Result = Convert.ToString(RegKey.GetValue("UserClosing") & "")
+                    RegKey.Close()
 
                     objNewField2 = Nothing
 
@@ -634,13 +636,14 @@ Public Class frmSpreadsheet
                         strOtherInfo = objMessage.UserProperties("Other").Value
                         strFieldTag = objMessage.UserProperties("FieldTag").Value
 
+                        objGroup = New String() {}
                         objGroup = objMessage.UserProperties("Product Group").Value
 
                         If UBound(objGroup) > 0 Then
 
                             If objGroup(0) = "Account Profiles" Then
 
-                                objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & pSourceMessage.UserProperties(objGroup(1)).Value & "'")
+                                objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
                                 strFieldName = objFound.UserProperties(strOtherInfo).Value
 
@@ -661,7 +664,7 @@ Public Class frmSpreadsheet
                                 End If
 
                                 Err.Clear()
-                                objFound = oSubFolder.Items.Find("[" & objGroup(1) & "] = '" & pSourceMessage.UserProperties(objGroup(1)).Value & "'")
+                                objFound = oSubFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
                                 Err.Clear()
                                 ' Unlike the Word branch, Excel always tries Other first and uses
@@ -829,6 +832,7 @@ Public Class frmSpreadsheet
                            Value:=Convert.ToString(RegKey.GetValue("UserClosing")))
 
                     objApp.ActiveSheet.Range("UserClosing").Value = Convert.ToString(RegKey.GetValue("UserClosing") & "")
+                    RegKey.Close()
 
                     objNewField = Nothing
 
@@ -984,6 +988,7 @@ Public Class frmSpreadsheet
             oProps("Mailing Address Zip").Delete()
             oProps("Mailing Address Country").Delete()
             oProps("Mailing Address PO Box").Delete()
+            oProps("Mailing Address").Delete()
             oProps("Other Fax").Delete()
             oProps("Other Phone").Delete()
             oProps("Spouse").Delete()
@@ -1042,7 +1047,7 @@ Public Class frmSpreadsheet
 
             .Add(Name:="Business PO Box", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/804A001F"))
 
             .Add(Name:="Business State", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
@@ -1066,7 +1071,7 @@ Public Class frmSpreadsheet
 
             .Add(Name:="Department", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A18001F"))
 
             .Add(Name:="First Name", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
@@ -1193,6 +1198,7 @@ Public Class frmSpreadsheet
         sid = Convert.ToString(RegKey.GetValue("SalesOutlookStoreID"))
 
         gFolderPath = Convert.ToString(RegKey.GetValue("AccountProfileFolderName"))
+        RegKey.Close()
 
         Dim MyAcctFolderX = oOutlook.Session.GetFolderFromID(fid, sid)
 
