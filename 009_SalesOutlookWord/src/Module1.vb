@@ -67,14 +67,14 @@ Public Class Module1
     Declare Function GetWindowTextLength Lib "user32" Alias "GetWindowTextLengthA" (ByVal hwnd As Long) As Long
     Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As Long, ByVal lpString As String, ByVal cch As Long) As Long
 
-    Declare Function OSRegOpenKey Lib "advapi32" Alias "RegOpenKeyA" (ByVal hKey As Long, ByVal lpszSubKey As String, ByVal phkResult As Long) As Long
+    Declare Function OSRegOpenKey Lib "advapi32" Alias "RegOpenKeyA" (ByVal hKey As Long, ByVal lpszSubKey As String, ByRef phkResult As Long) As Long
     Declare Function RegCloseKey Lib "advapi32.dll" (ByVal hKey As Long) As Long
     ''' <summary>
     ''' These three declarations share RegQueryValueExA and differ only in the lpData type, so one
     ''' API can size a value, read a string or read a number.
     ''' </summary>
-    Declare Function RegQueryValueExNULL Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Long, ByVal lpValueName As String, ByVal lpReserved As Long, ByVal lpType As Long, ByVal lpData As Long, ByVal lpcbData As Long) As Long
-    Declare Function RegQueryValueExString Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Long, ByVal lpValueName As String, ByVal lpReserved As Long, ByVal lpType As Long, ByVal lpData As String, ByVal lpcbData As Long) As Long
+    Declare Function RegQueryValueExNULL Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Long, ByVal lpValueName As String, ByVal lpReserved As Long, ByRef lpType As Long, ByVal lpData As Long, ByRef lpcbData As Long) As Long
+    Declare Function RegQueryValueExString Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Long, ByVal lpValueName As String, ByVal lpReserved As Long, ByRef lpType As Long, ByVal lpData As String, ByRef lpcbData As Long) As Long
     Declare Function RegQueryValueExLong Lib "advapi32.dll" Alias "RegQueryValueExA" (ByVal hKey As Long, ByVal lpValueName As String, ByVal lpReserved As Long, ByVal lpType As Long, ByVal lpData As Long, ByVal lpcbData As Long) As Long
 
     Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" ( _
@@ -174,9 +174,14 @@ Public Class Module1
         oCon = CreateObject("Adodb.connection")
         oCon.Mode = 3
         oCon.Open("SalesOutlookDocuments")
-        oADORecordset = CreateObject("ADODB.Recordset")
-        oADORecordset.Close()
-        oCon.Close()
+        Try
+            oADORecordset = CreateObject("ADODB.Recordset")
+            oADORecordset.CursorType = 3
+            oADORecordset.Open(sSQL, oCon)
+            oADORecordset.Close()
+        Finally
+            oCon.Close()
+        End Try
         oADORecordset = Nothing
         oCon = Nothing
 
@@ -254,7 +259,7 @@ GetKeyValueError:
     ''' </summary>
     Public Function QueryValueEx(ByVal lhKey As Long, _
          ByVal szValueName As String, _
-         ByVal vValue As Object) As Long
+         ByRef vValue As Object) As Long
 
         On Error GoTo GetValue
 
@@ -278,6 +283,7 @@ GetKeyValueError:
             ' trailing Chr(0).
             Case REG_SZ
                 'Collect a string value
+                szBuffer = Space(lDataBufferSize)
                 lResult = RegQueryValueExString(lhKey, szValueName, _
                 0&, lValueType, szBuffer, _
                lDataBufferSize)
@@ -296,6 +302,7 @@ GetKeyValueError:
         QueryValueEx = lResult
 ' Both the normal path and the error path leave through this label.
 GetValue:
+        If Err.Number <> 0 Then QueryValueEx = If(lResult <> ERROR_NONE, lResult, ERROR_BADKEY)
 Exit Function
 
     End Function
