@@ -72,6 +72,7 @@ Public Class Ribbon1
         oItem = CType(CType(oOutlook.GetNamespace("MAPI"), Microsoft.Office.Interop.Outlook._NameSpace).GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
 
         systemfolderid = Convert.ToString(key.GetValue("SystemFolderID"))
+        key.Close()
 
         Dim method As String
         method = "Insert Contact"
@@ -116,6 +117,7 @@ Public Class Ribbon1
         oItem = CType(CType(oOutlook.GetNamespace("MAPI"), Microsoft.Office.Interop.Outlook._NameSpace).GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
 
         systemfolderid = Convert.ToString(key.GetValue("SystemFolderID"))
+        key.Close()
 
         Dim method As String
         method = "Insert Account"
