@@ -88,6 +88,7 @@ Public Class SearchAny
 
         Dim AccountProfileFolderID As String = Convert.ToString(mKey0.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mKey0.GetValue("SalesOutlookStoreID"))
+        mKey0.Close()
         On Error Resume Next
         SearchDropDown.Enabled = False
         ' Double-click acts on one item, so only one row may be selected.
@@ -132,8 +133,12 @@ Public Class SearchAny
         Dim AccountProfileFolderID As String = Convert.ToString(mKey0.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(mKey0.GetValue("SalesOutlookStoreID"))
         Dim xParentFolder As Outlook.Folder
-        xParentFolder = mOutlook1.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID)
+        Try
+            xParentFolder = mOutlook1.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID)
+        Catch ex As Exception
+        End Try
         Dim SystemFolderID As String = Convert.ToString(mKey0.GetValue("SystemFolderID"))
+        mKey0.Close()
 
         ' Fills the shared ListDropDown, which the loop below needs.
         Call ReadSections(strAppDataPath & "\sosystemfolder.ini")
@@ -301,7 +306,10 @@ Public Class SearchAny
         strProfiles = Space(stRetval)
         Dim xResult As String
         Dim returnbuffer As String = Space(4096)
-        stRetval = GetPrivateProfileSectionNames(strProfiles, stRetval, strAppDataPath & "\sosystemfolder.ini")
+        Dim profilesPtr As IntPtr = Marshal.StringToHGlobalAnsi(strProfiles)
+        stRetval = GetPrivateProfileSectionNames(profilesPtr, CInt(stRetval), strAppDataPath & "\sosystemfolder.ini")
+        strProfiles = Marshal.PtrToStringAnsi(profilesPtr, CInt(stRetval))
+        Marshal.FreeHGlobal(profilesPtr)
         ' The terminator is dropped here, so no empty token is left and the loop below runs
         ' through UBound inclusive.
         strProfiles = strProfiles.Substring(0, stRetval - 1)
@@ -382,7 +390,7 @@ Public Class SearchAny
         lstItem.Rows.Clear()
         ' Finds the parallel-list index of the chosen folder. If no name matches, index ends one
         ' past the last section.
-        For index = 0 To UBound(ListDropDown)
+        For index = 0 To SearchDropDowns.Count - 1
             If SearchDropDown.Text = SearchDropDowns(index) Then
                 Exit For
             End If
@@ -399,6 +407,7 @@ Public Class SearchAny
         Dim SalesOutlookStoreID As String = Convert.ToString(mKey0.GetValue("SalesOutlookStoreID"))
         Dim EnableDesktopSearch As String = Convert.ToString(mKey0.GetValue("EnableDesktopSearch"))
         Dim SystemFolderID As String = Convert.ToString(mKey0.GetValue("SystemFolderID"))
+        mKey0.Close()
         On Error Resume Next
         Dim xParentFolder As Outlook.Folder
         xParentFolder = mOutlook0.Session.GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID)
@@ -427,12 +436,6 @@ Public Class SearchAny
         ' O'Brien becomes O''Brien. Only the search text ends up in mFilter.
         mFilter = Replace(SearchString.Text, "'", "''")
         mFilter = Trim(mFilter)
-        ' Clauses written as "@SQL=" DASL take the text directly. All other clauses go through
-        ' buildSearch below.
-        If InStr(mRestrictClause, "SQL") > 0 Then
-            mRestrictClause = Replace(mRestrictClause, "<<mString>>", mFilter)
-
-        End If
         ' When desktop search is on, Like/like/LIKE become ci_phrasematch and the % wildcards
         ' beside quotes are removed. Example: "like '%smith%'" becomes "ci_phrasematch 'smith'".
         ' Other casings of like are left as they are.
@@ -444,8 +447,14 @@ Public Class SearchAny
             mRestrictClause = Replace(mRestrictClause, "%'", "'")
 
         End If
+        ' Clauses written as "@SQL=" DASL take the text directly. All other clauses go through
+        ' buildSearch below.
+        If InStr(mRestrictClause, "SQL") > 0 Then
+            mRestrictClause = Replace(mRestrictClause, "<<mString>>", mFilter)
+
+        End If
         If InStr(mRestrictClause, "SQL") = 0 Then
-            mRestrictClause = buildSearch(mRestrictClause, "Search", mFilter)
+            mRestrictClause = buildSearch(mRestrictClause, "Search", Trim(SearchString.Text))
         End If
 
         outlookItemRestrict = xFolder.Items.Restrict(mRestrictClause)
@@ -652,13 +661,7 @@ Public Class SearchAny
 
             UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1))) & "z"
         Else
-            ' This tests the second-to-last character but appends "9" after the last one. Example:
-            ' "A9b" gives "A9b9".
-            If UCase(ChrW(AscW(Mid(mString, Len(mString) - 1, 1)))) = "9" Then
-                UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1))) & "9"
-            Else
-                UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
-            End If
+            UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
         End If
         UpperLimit = Mid(mString, 1, Len(mString) - 1) & UpperLimit
         If InStr(mString, "'") = 1 Then
@@ -712,9 +715,9 @@ Public Class SearchAny
             ' QAccount is used first and AccountNumbertxt second. A value that is "" or 0 counts
             ' as no account number.
             Somewhere = msg.UserProperties("QAccount").Value           ' See if this is an account or a contact-'
-            If Somewhere = "" Or CDbl(Somewhere) = 0 Then
+            If Somewhere = "" OrElse (IsNumeric(Somewhere) AndAlso CDbl(Somewhere) = 0) Then
                 Somewhere = msg.userproperties("AccountNumbertxt").value           ' See if this is an account or a contact-'
-                If Somewhere = "" Or CDbl(Somewhere) = 0 Then
+                If Somewhere = "" OrElse (IsNumeric(Somewhere) AndAlso CDbl(Somewhere) = 0) Then
                     Somewhere = "Account Number: None"
                 Else
                     Somewhere = "Account Number: " & msg.userproperties("AccountNumbertxt").value
