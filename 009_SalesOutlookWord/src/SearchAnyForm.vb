@@ -72,8 +72,13 @@ Public Class SearchAnyForm
 
         Dim AccountProfileFolderID As String = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
-        Dim myOlFolder As Outlook.Folder = DirectCast(DirectCast(outApp.GetNamespace("MAPI"), Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+        Dim myOlFolder As Outlook.Folder = Nothing
+        Try
+            myOlFolder = DirectCast(DirectCast(outApp.GetNamespace("MAPI"), Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+        Catch ex As Exception
+        End Try
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
+        regKey.Close()
 
 
         ReadSections(IniPath & "\sosystemfolder.ini")
@@ -172,6 +177,7 @@ Public Class SearchAnyForm
 
         Dim AccountProfileFolderID As String = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        regKey.Close()
         On Error Resume Next
 
         KeyPreview = True
@@ -256,7 +262,10 @@ Public Class SearchAnyForm
         nVer = 4096
         csVer = Space$(CInt(nVer))
         ListSection2 = Space(4096)
-        nVer = GetPrivateProfileSectionNames(csVer, CInt(nVer), IniPath & "\sosystemfolder.ini")
+        Dim pVer As IntPtr = Marshal.StringToHGlobalAnsi(csVer)
+        nVer = GetPrivateProfileSectionNames(pVer, CInt(nVer), IniPath & "\sosystemfolder.ini")
+        csVer = Marshal.PtrToStringAnsi(pVer, CInt(nVer))
+        Marshal.FreeHGlobal(pVer)
 
         ' Strip out the extra
         csVer = csVer.Substring(0, nVer - 1)
@@ -333,7 +342,7 @@ Public Class SearchAnyForm
 
         ' i is the shared index into SearchDropDowns and every MyCol and My list. All were filled
         ' in the same order in New, so entry i of each describes the same search.
-        For i = 0 To UBound(ListDropDown)
+        For i = 0 To SearchDropDowns.Count - 1
             If SearchDropDown.Text = SearchDropDowns.Item(i) Then Exit For
         Next i
 
@@ -348,6 +357,7 @@ Public Class SearchAnyForm
         Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         Dim EnableDesktopSearch As String = Convert.ToString(regKey.GetValue("EnableDesktopSearch"))
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
+        regKey.Close()
         On Error Resume Next
         Dim myOlFolder As Outlook.Folder = DirectCast(DirectCast(outApp.Session, Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
         Dim mySystemFolder As Outlook.Folder = DirectCast(DirectCast(outApp.Session, Outlook._NameSpace).GetFolderFromID(SystemFolderID, EntryID), Outlook.Folder)
@@ -380,12 +390,6 @@ Public Class SearchAnyForm
         ' O'Brien becomes O''Brien.
         Dim mString As String = Replace(SearchString.Text, Chr(39), Chr(39) + Chr(39))
         mString = Trim(mString)
-        ' A clause containing "SQL" is treated as a DASL query and gets the text substituted
-        ' directly. Any other clause goes through buildSearch below.
-        If InStr(RestrictClause, "SQL") > 0 Then
-            RestrictClause = Replace(RestrictClause, "<<mString>>", mString)
-        End If
-
         ' Desktop search mode turns LIKE into ci_phrasematch and drops the % wildcards next to
         ' quotes, since a phrase match takes the bare phrase. Only the three casings shown are
         ' replaced.
@@ -396,10 +400,15 @@ Public Class SearchAnyForm
             RestrictClause = Replace(RestrictClause, "'%", "'")
             RestrictClause = Replace(RestrictClause, "%'", "'")
         End If
+        ' A clause containing "SQL" is treated as a DASL query and gets the text substituted
+        ' directly. Any other clause goes through buildSearch below.
+        If InStr(RestrictClause, "SQL") > 0 Then
+            RestrictClause = Replace(RestrictClause, "<<mString>>", mString)
+        End If
 
 
         If InStr(RestrictClause, "SQL") = 0 Then
-            RestrictClause = buildSearch(RestrictClause, "Search", mString)
+            RestrictClause = buildSearch(RestrictClause, "Search", Trim(SearchString.Text))
         End If
         MyItems = olStore.Items.Restrict(RestrictClause)
         FirstEntry = Nothing
@@ -595,7 +604,7 @@ Public Class SearchAnyForm
             sString = ChrW(AscW(Mid(mString, Len(mString), 1))) & "z"
         Else
             If UCase(ChrW(AscW(Mid(mString, Len(mString) - 1, 1)))) = "9" Then
-                sString = ChrW(AscW(Mid(mString, Len(mString), 1))) & "9"
+                sString = ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
             Else
                 sString = ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
             End If
@@ -654,9 +663,9 @@ Public Class SearchAnyForm
             ' The account number comes from QAccount, falling back to AccountNumbertxt. It reads
             ' "None" when both are empty or zero.
             cString = myItem.UserProperties("QAccount").Value
-            If cString = "" Or cString = 0 Then
+            If cString = "" OrElse (IsNumeric(cString) AndAlso CDbl(cString) = 0) Then
                 cString = myItem.userproperties("AccountNumbertxt").value
-                If cString = "" Or cString = 0 Then
+                If cString = "" OrElse (IsNumeric(cString) AndAlso CDbl(cString) = 0) Then
                     cString = "Account Number: None"
                 Else
                     cString = "Account Number: " & myItem.userproperties("AccountNumbertxt").value
@@ -736,8 +745,8 @@ Public Class SearchAnyForm
         objCustDocuProps = wrdDoc.CustomDocumentProperties
         ' All existing custom properties are removed first, so the document is tied to one item at
         ' a time.
-        For Each objDocPropItem In wrdDoc.CustomDocumentProperties
-            objDocPropItem.Delete()
+        For idx As Integer = objCustDocuProps.Count To 1 Step -1
+            objCustDocuProps.Item(idx).Delete()
         Next
 
         ' Outlook currency and number map to Float, integer and percent to Number. User property
