@@ -60,7 +60,7 @@ Partial Public Class Form1
         ' key field.
         Dim pCurrentAccount = olapp.GetNamespace("MAPI").GetItemFromID(myParam(1), HostFolder.StoreID)
         Dim oItems As Outlook.Items
-        If pCurrentAccount = Nothing Then
+        If pCurrentAccount Is Nothing Then
             oItems = HostFolder.Items
             pCurrentAccount = oItems.Find("[" & myParam(2) & "] = '" & myParam(3) & "'")
         End If
@@ -327,6 +327,7 @@ ErrNet:
         ' here instead of an error.
         regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         GetUserName = Convert.ToString(regKey.GetValue("UserName"))
+        regKey.Close()
     End Function
     Public Function GetFolderId(FolderOption As String) As String
         On Error Resume Next
@@ -344,10 +345,12 @@ ErrNet:
                 GetFolderId = Convert.ToString(regKey.GetValue("SystemFolderID"))
 
         End Select
+        regKey.Close()
     End Function
     Function GetStoreID() As String
         Dim regKey As Microsoft.Win32.RegistryKey
         regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         GetStoreID = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
+        regKey.Close()
     End Function
 End Class
