@@ -373,7 +373,7 @@ Partial Public Class Form1
 
             If mySearchItems Is Nothing Then
                 OppEmailSubject = "Quote#"
-                OppDescBox = "Quote Number"
+                OppDescBox = "Quote%20Number"
                 OppDescBoxValue = 9
             Else
                 OppEmailSubject = mySearchItems.Subject
@@ -400,7 +400,7 @@ Partial Public Class Form1
                 ' into %20 so it can sit inside the named-property path.
                 sFilter2 = "@SQL=(""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppDescBox & """ Like '%" & Replace(strSubject, "'", "''") & "%')"
                 SearchItems = OppSearch.Items.Restrict(sFilter2)
-                If SearchItems.Count > 0 Then
+                If TypeName(SearchItems) <> "Nothing" AndAlso strSubject <> "" AndAlso SearchItems.Count > 0 Then
                     NoteExists = True
                     NoteExistsItem = SearchItems.Item(1)
                 End If
@@ -565,9 +565,9 @@ Partial Public Class Form1
                     aNote.SaveAs(OneDrivePath & cFileName & ".eml", 1024)
                     newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
                     If aNote.BodyFormat = 2 Then
-                        newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "Attachments " & aNote.Attachments.Count & "<BR>" & "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
+                        newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
                     Else
-                        newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body
+                        newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body
                     End If
                     ' The stored path is relative to the OneDrivepath base: the wrapped folder
                     ' name plus the file name.
@@ -653,7 +653,7 @@ Partial Public Class Form1
             custFilter = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%'"
             MyItems = tFolder.Folders.Item("Account Contacts").Items.Restrict(custFilter)
             If TypeName(MyItems) = "Nothing" Then
-                Exit Sub
+                GoTo NoteExists
             End If
             ' The first matching contact is used. The items are not sorted.
             If MyItems.Count > 0 Then
@@ -678,11 +678,12 @@ Partial Public Class Form1
             DoNotFile = False
             DoNotFile = s.UserProperties("Private Folder").Value
             If DoNotFile = True Then
+                saveFolder = Nothing
                 saveFolder = olapp.Session.GetFolderFromID(s.UserProperties("PrivateEntryID").Value, s.UserProperties("PrivateStoreID").Value)
                 If TypeName(saveFolder) = "Nothing" Then
                     saveFolder = tFolder.Folders.Item("Notes")
                 End If
-
+                ffolder = objRDOSession.GetFolderFromID(saveFolder.EntryID, saveFolder.StoreID)
             End If
             ' With SaveEmailOpportunity "1", the note takes the contact's opportunity sorted first
             ' by ReceivedTime, newest first. With no opportunity, OppID and the name stay empty.
@@ -868,7 +869,10 @@ Partial Public Class Form1
             If newNote.UserProperties("ContactID").Value <> "" Then
                 newNote.Save()
             End If
-            Err.Clear()
+            If Err.Number <> 0 Then
+                MsgBox("Note was not saved " & Err.Description)
+                GoTo NoteExists
+            End If
             ' An existing flag is kept, and only unflagged mail is marked complete.
             If aNote.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
                 aNote.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
