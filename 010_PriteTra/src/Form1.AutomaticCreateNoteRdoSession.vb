@@ -108,6 +108,7 @@ Partial Public Class Form1
         Dim DropDowns As String = "0"
         Dim SaveExchangeEmail As String = ""
         SaveExchangeEmail = Convert.ToDouble(MyNewRegkey.GetValue("SaveExchangeEmail"))
+        MyNewRegkey.Close()
         ' The reads below come from SOFTWARE\SalesOutlook, not the Office options key.
         MyNewRegkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         DropDowns = Convert.ToString(MyNewRegkey.GetValue("SaveEmailOpportunity"))
@@ -268,7 +269,7 @@ HaveAccountContact:
                 If MyOppItem Is Nothing Then
 
                     OppEmailSubject = "Quote#"
-                    OppCustomField = "Quote Number"
+                    OppCustomField = "Quote%20Number"
                     OppIDLength = 9
                 Else
                     OppEmailSubject = MyOppItem.Subject
@@ -308,7 +309,7 @@ HaveAccountContact:
                     mySearchstring = "@SQL=(""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppCustomField & """ Like '%" & Replace(OpportunityKey, "'", "''") & "%')"
 
                     FolderItems = OppFolder.Items.Restrict(mySearchstring)
-                    If FolderItems.Count > 0 Then
+                    If TypeName(FolderItems) <> "Nothing" AndAlso OpportunityKey <> "" AndAlso FolderItems.Count > 0 Then
                         Found = True
                         myOppFItem = FolderItems(1)
                     End If
@@ -513,9 +514,9 @@ HaveAccountContact:
                         NewNote.UserProperties.Add("OneDriveAttachment", Redemption.rdoUserPropertyType.olText)
 
                         If MySafeMailItem.BodyFormat = 2 Then
-                            NewNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>Attachments " & MySafeMailItem.Attachments.Count & "<BR>Attachments " & MySafeMailItem.Attachments.Count & "<BR>File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
+                            NewNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
                         Else
-                            NewNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbCrLf & "Attachments " & MySafeMailItem.Attachments.Count & vbCrLf & "File Size " & MySafeMailItem.Size & vbCrLf & vbCrLf & MySafeMailItem.Body
+                            NewNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbCrLf & "File Size " & MySafeMailItem.Size & vbCrLf & vbCrLf & MySafeMailItem.Body
                         End If
                         NewNote.UserProperties.Item("OneDriveAttachment").Value = OutlookSubfolder & NewFileName & ".eml"
 
@@ -601,7 +602,7 @@ HaveAccountContact:
 
 
                         If TypeName(myContactsList) = "Nothing" Then
-                            Exit Sub
+                            GoTo EXIT_SUB
                         Else
                             If myContactsList.Count > 0 Then
                                 AccountContact = myContactsList.Item(1)
@@ -634,11 +635,13 @@ HaveMeContact:
                     ContactPrivate = AccountContact.UserProperties.Item("Private Folder").Value
 
                     If ContactPrivate = True Then
+                        SEmailFolder = Nothing
                         SEmailFolder = olapp.Session.GetFolderFromID(AccountContact.UserProperties.Item("PrivateEntryID").Value, AccountContact.UserProperties.Item("PrivateStoreID").Value)
                         If TypeName(SEmailFolder) = "Nothing" Then
 
                             SEmailFolder = ProfileFolder.Folders("Notes")
                         End If
+                        rDOSalesOutlookFolder = oSession.GetFolderFromID(SEmailFolder.EntryID, SEmailFolder.StoreID)
 
                     End If
 
@@ -672,7 +675,8 @@ HaveMeContact:
 
                     On Error GoTo Errorhandler
 
-                    ' This note goes into the same e-mail folder as in the opportunity branch.
+                    ' This note goes into the contact's private folder when it has one, else the
+                    ' same e-mail folder as in the opportunity branch.
                     NewNote = rDOSalesOutlookFolder.Items.Add("IPM.Post.Note")
                     NewNote.UserProperties.AddDefaultFormProperties()
 
@@ -860,11 +864,15 @@ HaveMeContact:
                     End If
 
                     Err.Clear()
-                    ' The note is saved only when the contact has a ContactID; the mail is still
-                    ' flagged and saved afterwards.
+                    ' The note is saved only when the contact has a ContactID; the mail is then
+                    ' flagged and saved unless the note save failed.
                     If NewNote.UserProperties.Item("ContactID").Value <> "" Then
 
                         NewNote.Save()
+                    End If
+                    If Err.Number > 0 Then
+                        MsgBox("Note was not saved " & Err.Description)
+                        GoTo EXIT_SUB
                     End If
                     Err.Clear()
                     If MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
@@ -897,6 +905,7 @@ SkipOne:
 
 ' Every exit through this label releases the COM references and closes and disposes the wait form.
 EXIT_SUB:
+        MyNewRegkey.Close()
         oSession.Logoff()
         oSession = Nothing
         MySafeMailItem = Nothing
