@@ -21,7 +21,7 @@ Partial Public Class Form1
     ''' Files the email with EntryID MyEntryID as a note in the SalesOutlook notes folder. The note
     ''' is linked either to an opportunity whose number appears in the subject or to the contact
     ''' matching the sender, and the email is then marked as filed. Every early exit goes through
-    ''' exitsub except the one at 471.
+    ''' exitsub.
     ''' </summary>
     Public Sub AutomaticCreateNoteBACKUP82021(ByVal MyEntryID As String)
 
@@ -184,8 +184,8 @@ Partial Public Class Form1
                 If NotesFolder0.UserDefinedProperties.Count = 0 Then
                     GoTo exitsub
                 End If
-                ' rdoFolder is taken here, so reassigning NotesFolder0 at 500 does not change
-                ' where notes are created at 298 and 530.
+                ' rdoFolder is taken here and taken again at 500 when the contact has a private
+                ' folder; notes are created in it at 298 and 530.
                 Dim rdoFolder As RDOFolder = rdoSession1.GetFolderFromID(NotesFolder0.EntryID, NotesFolder0.StoreID)
                 Dim NewEmailItems As Outlook.Items = Nothing
                 ' Duplicate check. The GUID is the namespace Outlook uses for custom properties
@@ -288,7 +288,7 @@ Partial Public Class Form1
 
                     If OppFolderPath Is Nothing Then
                         SearchText = "Quote#"
-                        OppNumber = "Quote Number"
+                        OppNumber = "Quote%20Number"
                         OppNumberField = 9
                     Else
 
@@ -332,7 +332,7 @@ Partial Public Class Form1
                         Filter0 = "@SQL=(" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppNumber & Chr(34) & " Like '%" & Replace(opportunityNumber, "'", "''") & "%')"
                         Dim oppItems1 As Outlook.Items = AccountsFolder.Items.Restrict(Filter0)
 
-                        If oppItems1.Count > 0 Then
+                        If TypeName(oppItems1) <> "Nothing" AndAlso opportunityNumber <> "" AndAlso oppItems1.Count > 0 Then
                             FoundOpp = True
                             FoundOppItem = CType(oppItems1(1), Outlook.PostItem)
 
@@ -448,6 +448,7 @@ Partial Public Class Form1
                             srcDirectory = Replace(srcDirectory, "`", " ")
                             srcDirectory = Replace(srcDirectory, Chr(34), " ")
                             srcDirectory = Replace(srcDirectory, "~", " ")
+                            srcDirectory = Replace(srcDirectory, ":", " ")
                             ' Keeps OneDrivePath plus the name under 250 characters before "\" and
                             ' ".eml" are added. Example: a path of 60 and a name of 220 make 280,
                             ' so 30 characters are cut from the end of the name, giving 250 and a
@@ -553,9 +554,9 @@ Partial Public Class Form1
 
                         ContactFolders = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
                         If TypeName(ContactFolders) = "Nothing" Then
-                            ' Exit Sub skips exitsub, so the RDO session stays logged on and the
-                            ' wait form stays open.
-                            Exit Sub
+                            ' Cleanup at exitsub logs off the RDO session and closes the wait
+                            ' form.
+                            GoTo exitsub
                         End If
 
                         If ContactFolders.Count > 0 Then
@@ -587,8 +588,10 @@ Partial Public Class Form1
                         ' falls back to "Notes" if the stored IDs no longer resolve.
                         PrivateFolder = ContactItem.UserProperties("Private Folder").Value
                         If PrivateFolder = True Then
+                            NotesFolder0 = Nothing
                             NotesFolder0 = olapp.Session.GetFolderFromID(CType(ContactItem.UserProperties.Item("PrivateEntryID").Value, String), ContactItem.UserProperties.Item("PrivateStoreID").Value)
                             If TypeName(NotesFolder0) = "Nothing" Then NotesFolder0 = mfSalesOutlook.Folders("Notes")
+                            rdoFolder = rdoSession1.GetFolderFromID(NotesFolder0.EntryID, NotesFolder0.StoreID)
                         End If
 
                         Dim SaveOppID As String
@@ -714,6 +717,7 @@ Partial Public Class Form1
                             srcDirectory = Replace(srcDirectory, "`", " ")
                             srcDirectory = Replace(srcDirectory, Chr(34), " ")
                             srcDirectory = Replace(srcDirectory, "~", " ")
+                            srcDirectory = Replace(srcDirectory, ":", " ")
                             If Len(OneDrivePath & srcDirectory) >= 250 Then
                                 Dim Length0 As Int16
                                 Length0 = Len(OneDrivePath & srcDirectory) - 250
@@ -750,7 +754,10 @@ Partial Public Class Form1
                         If rdoNote.UserProperties.Item("ContactID").Value <> "" Then  'save it only if the contactrecord was found
                             rdoNote.Save()
                         End If
-                        Err.Clear()
+                        If Err.Number <> 0 Then
+                            MsgBox("Note was not saved " & Err.Description)
+                            GoTo exitsub
+                        End If
 
                         If safeMailItem.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olNoFlag Then
                             safeMailItem.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olFlagComplete
@@ -785,7 +792,7 @@ Partial Public Class Form1
         End If
 
 ' Cleanup releases the COM references, logs off the RDO session and closes the wait form. Every
-' exit except 471 lands here.
+' exit lands here.
 exitsub:
         rdoSession1.Logoff()
         rdoSession1 = Nothing
