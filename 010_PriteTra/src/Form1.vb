@@ -260,6 +260,7 @@ Partial Public Class Form1
                 ' This DASL filter reads user-defined fields from the public-strings property set.
                 ' With field "AccountID" and ID "A17", it matches items whose AccountID is 'A17'.
                 Search = "@SQL=(""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & myParam(2) & """ = '" & pNewID & "')"
+                Err.Clear()
                 tItems = oFolder.Items.Restrict(Search)
                 If TypeName(tItems) = "Nothing" Then
                 Else
@@ -280,10 +281,17 @@ Partial Public Class Form1
                             Case "IPM.CONT"
                                 n.CompanyName = myitem.UserProperties("Account Name").Value
                         End Select
+                        Err.Clear()
                         n.Save()
+                        If Err.Number <> 0 Then
+                            MsgBox("Update failed in folder '" & oFolder.Name & "': " & Err.Description)
+                            Err.Clear()
+                        End If
                     Next
                 End If
                 If Err.Number <> 0 Then 'Folder may be missing from Folder template or does not exists.Items count mismatch possible.So far fix is to recreate Folders.
+                    MsgBox("Update failed in folder '" & oFolder.Name & "': " & Err.Description)
+                    Err.Clear()
                 End If
             End If
             ' Recursion happens even for skipped folders, because the skip list only stops items
