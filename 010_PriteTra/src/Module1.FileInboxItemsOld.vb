@@ -75,13 +75,18 @@ Partial Module Module1
             myPath = aFolder.Folders("Notes")
         End If
         If TypeName(myPath) = "Nothing" Then
+            LogWriter.Close()
+            MyNameSpace.Logoff()
             Exit Sub
         End If
         ' The note fields below need user-defined properties on the target folder. Without them
         ' the run stops before any item is touched.
         If myPath.UserDefinedProperties.Count = 0 Then
+            LogWriter.Close()
+            MyNameSpace.Logoff()
             Exit Sub
         End If
+        Dim myDefaultPath As Outlook.MAPIFolder = myPath
 
         Dim i As Long, x As Long, UDP As Object, CF As Object
 
@@ -89,6 +94,7 @@ Partial Module Module1
         ' Counts down. When a saved item drops out of the restricted set, only the higher,
         ' already-visited indexes shift.
         For i = x To 1 Step -1
+            myPath = myDefaultPath
             If olItem.Item(i).MessageClass <> "IPM.Note" Then
                 GoTo NextItemToCheck
             End If
@@ -119,9 +125,9 @@ Partial Module Module1
                     dValue = False
                     dValue = myContactItem.UserProperties("Private Folder").Value
                     If dValue = True Then
-                        ' The private folder chosen here stays in myPath for later items, because
-                        ' myPath is not reset per item. If the IDs do not resolve, the Notes
-                        ' folder is used.
+                        ' The private folder chosen here is used for this item only; myPath is
+                        ' reset per item. If the IDs do not resolve, the Notes folder is used.
+                        myPath = Nothing
                         myPath = MyNameSpace.GetFolderFromID(myContactItem.UserProperties("PrivateEntryID").Value, myContactItem.UserProperties("PrivateStoreID").Value)
                         If TypeName(myPath) = "Nothing" Then
                             myPath = aFolder.Folders("Notes")
@@ -156,6 +162,7 @@ Partial Module Module1
                     ' An empty OneDrivePath means every message is attached to its note instead of
                     ' saved as a file.
                     mySaveExchangeEmail = objSubKey.GetValue("OneDrivePath", "")
+                    objSubKey.Close()
 
                     If mySaveExchangeEmail <> "" Then
                         ' need to determine account for external storage
@@ -255,13 +262,23 @@ Partial Module Module1
                             myLen = Len(mySaveExchangeEmail & SaveName) - 250
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
+                        Err.Clear()
                         objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", 1024)
+                        If Err.Number <> 0 Then
+                            LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
+                            GoTo NextItemToCheck
+                        End If
                         ' this creates the string for the url, onedrive and sharepoint are either / or \\ we need to cover all bases in command utility
                         NoteItem.UserProperties("OneDriveAttachment").Value = AccountPath + SaveName + ".eml"
                     End If
                     LogWriter.WriteLine("Saving Email: " & myContactItem.FullName & " " & NoteItem.Subject & " - Record: " & i)
                     ' The note is posted before the original is flagged and saved.
+                    Err.Clear()
                     NoteItem.Post()
+                    If Err.Number <> 0 Then
+                        LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
+                        GoTo NextItemToCheck
+                    End If
 
                     ' Only an unflagged message (0) gets status 1. An existing flag is left as it
                     ' is.
@@ -302,6 +319,7 @@ Partial Module Module1
                     dValue = False
                     dValue = myContactItem.UserProperties("Private Folder").Value
                     If dValue = True Then
+                        myPath = Nothing
                         myPath = MyNameSpace.GetFolderFromID(myContactItem.UserProperties("PrivateEntryID").Value, myContactItem.UserProperties("PrivateStoreID").Value)
                         If TypeName(myPath) = "Nothing" Then
                             myPath = aFolder.Folders("Notes")
@@ -329,6 +347,7 @@ Partial Module Module1
                     Dim objSubKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\" + "Microsoft\\" + "Office\\" + "9.0" + "\\Outlook\\Options\\" + "SalesOutlook" + "")
                     Dim mySaveExchangeEmail As String = ""
                     mySaveExchangeEmail = objSubKey.GetValue("OneDrivePath", "")
+                    objSubKey.Close()
 
                     If mySaveExchangeEmail <> "" Then
                         ' need to determine account for external storage
@@ -412,7 +431,12 @@ Partial Module Module1
                             myLen = Len(mySaveExchangeEmail & SaveName) - 250
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
+                        Err.Clear()
                         objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", 1024)
+                        If Err.Number <> 0 Then
+                            LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
+                            GoTo NextItemToCheck
+                        End If
                         ' this creates the string for the url, onedrive and sharepoint are either / or \\ we need to cover all bases in command utility
                         NoteItem.UserProperties("OneDriveAttachment").Value = AccountPath + SaveName + ".eml"
                     End If
@@ -423,6 +447,7 @@ Partial Module Module1
                     NoteItem.Post()
                     If Err.Number <> 0 Then
                         LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
+                        GoTo NextItemToCheck
                     End If
                     If objMsg.FlagStatus = 0 Then objMsg.FlagStatus = 1
                     objMsg.FlagRequest = "SO-Received" & " eMail Auto Filed"
