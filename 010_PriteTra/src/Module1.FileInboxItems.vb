@@ -122,16 +122,18 @@ Partial Module Module1
 		If TypeName(fldInbox) = "Nothing" Then
 			fldInbox = fldContactsRoot.Folders("Notes")
 		End If
-		If TypeName(fldInbox) = "Nothing" Then Exit Sub
+		If TypeName(fldInbox) = "Nothing" Then sw.Close() : Exit Sub
 		' Notes are filled through named user properties, so a target folder that defines none
 		' ends the run.
-		If fldInbox.UserDefinedProperties.Count = 0 Then Exit Sub
+		If fldInbox.UserDefinedProperties.Count = 0 Then sw.Close() : Exit Sub
+		Dim fldEmail As Outlook.MAPIFolder = fldInbox
 
 		itemCount = colInboxItems.Count
 
 		' Counting down keeps the lower indexes in place if a mail leaves the restricted
 		' collection while it is processed.
 		For i = itemCount To 1 Step -1
+			fldInbox = fldEmail
 			' The restriction already asks for IPM.Note. This check skips anything else that still
 			' appears in the collection.
 			If colInboxItems(i).MessageClass <> "IPM.Note" Then
@@ -169,6 +171,7 @@ Partial Module Module1
 						If bPrivate = True Then
 							' For a contact with a private folder, the folder comes from the
 							' stored entry and store IDs. When it cannot be opened, Notes is used.
+							fldInbox = Nothing
 							fldInbox = appOL.Session.GetFolderFromID(CStr(objContact.UserProperties("PrivateEntryID").Value), objContact.UserProperties("PrivateStoreID").Value)
 							If TypeName(fldInbox) = "Nothing" Then
 								fldInbox = fldContactsRoot.Folders("Notes")
@@ -207,6 +210,7 @@ Partial Module Module1
 						rkDocPath = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 						Dim DocumentPath As String = ""
 						DocumentPath = CStr(rkDocPath.GetValue("OneDrivePath", ""))
+						rkDocPath.Close()
 						If DocumentPath <> "" Then
 
 							' The folder name comes from the account name, or from the contact
@@ -302,10 +306,17 @@ Partial Module Module1
 
 							End If
 
+							Err.Clear()
 							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", 1024)
-							' The stored path is relative to OneDrivePath: it is the folder in
-							' backslashes plus the file name.
-							strNewNote.UserProperties("OneDriveAttachment").Value = strDocumentFolder & strFileName & ".eml"
+							If Err.Number <> 0 Then
+								sw.WriteLine("Error saving file: " & Err.Description & " - Record: " & i)
+								AttCollection = strNewNote.Attachments
+								AttCollection.Add(colInboxItems(i), , Outlook.OlAttachmentType.olByValue)
+							Else
+								' The stored path is relative to OneDrivePath: it is the folder in
+								' backslashes plus the file name.
+								strNewNote.UserProperties("OneDriveAttachment").Value = strDocumentFolder & strFileName & ".eml"
+							End If
 						Else
 							AttCollection = strNewNote.Attachments
 							' Without a OneDrive target, the original inbox item is attached to
@@ -315,7 +326,9 @@ Partial Module Module1
 						sw.WriteLine("Saving Email: " & objContact.FullName & " " & strNewNote.Subject & " - Record: " & i)
 						' The note is posted before the mail is marked. Setting BillingInformation
 						' is what removes the mail from later runs' filter.
+						Err.Clear()
 						strNewNote.Post()
+						If Err.Number <> 0 Then sw.WriteLine("Error saving record: " & Err.Description & " - Record: " & i) : GoTo NextEMail
 						' An existing flag state other than 0 is left as it is.
 						If objForwarded.FlagStatus = 0 Then
 							objForwarded.FlagStatus = 1
@@ -357,6 +370,7 @@ Partial Module Module1
 						bPrivate = False
 						bPrivate = objContact.UserProperties("Private Folder").Value
 						If bPrivate = True Then
+							fldInbox = Nothing
 							fldInbox = MAPINameSpace.GetFolderFromID(CStr(objContact.UserProperties("PrivateEntryID").Value), objContact.UserProperties("PrivateStoreID").Value)
 							If TypeName(fldInbox) = "Nothing" Then
 								fldInbox = fldContactsRoot.Folders("Notes")
@@ -385,6 +399,7 @@ Partial Module Module1
 						Dim DocumentPath As String = ""
 
 						DocumentPath = CStr(rkDocPath.GetValue("OneDrivePath", ""))
+						rkDocPath.Close()
 						If DocumentPath <> "" Then
 							strDocumentFolder = Trim(strNewNote.UserProperties("Account Name").Value)
 							If strDocumentFolder = "" Then strDocumentFolder = Trim(strNewNote.UserProperties("Contact Name").Value)
@@ -466,8 +481,15 @@ Partial Module Module1
 
 							End If
 
+							Err.Clear()
 							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", 1024)
-							strNewNote.UserProperties("OneDriveAttachment").Value = strDocumentFolder & strFileName & ".eml"
+							If Err.Number <> 0 Then
+								sw.WriteLine("Error saving file: " & Err.Description & " - Record: " & i)
+								AttCollection = strNewNote.Attachments
+								AttCollection.Add(colInboxItems(i), , Outlook.OlAttachmentType.olByValue)
+							Else
+								strNewNote.UserProperties("OneDriveAttachment").Value = strDocumentFolder & strFileName & ".eml"
+							End If
 						Else
 							AttCollection = strNewNote.Attachments
 							AttCollection.Add(colInboxItems(i), , Outlook.OlAttachmentType.olByValue)
@@ -475,7 +497,7 @@ Partial Module Module1
 						Err.Clear()
 						sw.WriteLine("Saving Email: " & objContact.FullName & " " & strNewNote.Subject & " - Record: " & i)
 						strNewNote.Post()
-						If Err.Number <> 0 Then sw.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
+						If Err.Number <> 0 Then sw.WriteLine("Error saving record: " & Err.Description & " - Record: " & i) : GoTo NextEMail
 
 						If objForwarded.FlagStatus = 0 Then
 							objForwarded.FlagStatus = 1

@@ -103,16 +103,18 @@ Partial Module Module1
         objUseFolder = objFolderAccount.Folders("Email")
         ' The Email folder is preferred and Notes is the fallback. The run stops if neither exists
         ' or the folder has no user-defined properties, because the note fields set below would be
-        ' missing. Stopping here also leaves the log open and the run date unchanged.
+        ' missing. Stopping here also leaves the run date unchanged.
         If TypeName(objUseFolder) = "Nothing" Then objUseFolder = objFolderAccount.Folders("Notes")
-        If TypeName(objUseFolder) = "Nothing" Then Exit Sub
-        If objUseFolder.UserDefinedProperties.Count = 0 Then Exit Sub
+        If TypeName(objUseFolder) = "Nothing" Then fLog.Close() : Exit Sub
+        If objUseFolder.UserDefinedProperties.Count = 0 Then fLog.Close() : Exit Sub
+        Dim objDefaultFolder As Microsoft.Office.Interop.Outlook.MAPIFolder = objUseFolder
 
         FolderCount = objItems.Count
         ' Counting down keeps the lower indexes valid if filing an item drops it out of the
         ' restricted collection. Filing sets BillingInformation, which the filter no longer
         ' matches.
         For Counter = FolderCount To 1 Step -1
+            objUseFolder = objDefaultFolder
             If objItems.Item(Counter).MessageClass <> "IPM.Note" Then GoTo ThisOneSkip
 
             objRDOMail = objRDO.GetRDOObjectFromOutlookObject(objItems.Item(Counter))
@@ -137,6 +139,7 @@ Partial Module Module1
                         PostDo = False
                         PostDo = objContact.UserProperties("Private Folder").Value
                         If PostDo Then
+                            objUseFolder = Nothing
                             objUseFolder = objOutlook.Session.GetFolderFromID(objContact.UserProperties("PrivateEntryID").Value, objContact.UserProperties("PrivateStoreID").Value)
                             If TypeName(objUseFolder) = "Nothing" Then objUseFolder = objFolderAccount.Folders("Notes")
                         End If
@@ -169,6 +172,7 @@ Partial Module Module1
                         UserRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                         Dim OneDrivePath As String = ""
                         OneDrivePath = UserRegKey.GetValue("OneDrivePath", "")
+                        UserRegKey.Close()
                         If OneDrivePath <> "" Then
                             ' The folder name is taken from the account name, or from the contact
                             ' name when the account is blank. Characters not wanted in a folder
@@ -272,9 +276,11 @@ Partial Module Module1
                             objAtch.Add(objRDOMail, , 1)
                         End If
                         fLog.WriteLine("Saving Email: " & objContact.FullName & " " & objNote.Subject & " - Record: " & Counter)
-                        ' The note is posted before the original is marked. In this branch a
-                        ' failed Post is not logged, and the original is still marked as filed.
+                        ' The note is posted before the original is marked. A failed Post is
+                        ' logged and the original is left unmarked.
+                        Err.Clear()
                         objNote.Post()
+                        If Err.Number <> 0 Then Call fLog.WriteLine("Error saving record: " & Err.Description & " - Record: " & Counter) : GoTo ThisOneSkip
                         ' The flag is set only on an unflagged mail, so an existing flag status is
                         ' kept.
                         If objRDOMail.FlagStatus = 0 Then
@@ -319,6 +325,7 @@ Partial Module Module1
                         PostDo = False
                         PostDo = objContact.UserProperties("Private Folder").Value
                         If PostDo Then
+                            objUseFolder = Nothing
                             objUseFolder = objOutlook.Session.GetFolderFromID(objContact.UserProperties("PrivateEntryID").Value, objContact.UserProperties("PrivateStoreID").Value)
                             If TypeName(objUseFolder) = "Nothing" Then objUseFolder = objFolderAccount.Folders("Notes")
                         End If
@@ -341,6 +348,7 @@ Partial Module Module1
                         UserRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                         Dim taltemexPath As String = ""
                         taltemexPath = UserRegKey.GetValue("OneDrivePath", "")
+                        UserRegKey.Close()
                         If taltemexPath <> "" Then
                             OneDriveAttachmentsPath = Trim(objNote.UserProperties("Account Name").Value)
                             If OneDriveAttachmentsPath = "" Then OneDriveAttachmentsPath = Trim(objNote.UserProperties("Contact Name").Value)
@@ -430,6 +438,7 @@ Partial Module Module1
                         objNote.Post()
                         If Err.Number <> 0 Then
                             Call fLog.WriteLine("Error saving record: " & Err.Description & " - Record: " & Counter)
+                            GoTo ThisOneSkip
                         End If
                         If objRDOMail.FlagStatus = 0 Then
                             objRDOMail.FlagStatus = 1
