@@ -113,7 +113,7 @@ Partial Module Module1
                 ' Each term is a Like with wildcards on both sides, so the address matches as a
                 ' substring of any of the three contact properties; Find returns the first contact
                 ' that matches.
-                strSearch = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & item.Fields(203358238) & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & item.Fields(203358238) & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & item.Fields(203358238) & "%'"
+                strSearch = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%'"
                 contactItem = oOlkCFolder.Items.Find(strSearch)
                 ' Find gives Nothing when no contact matches; the message is then left unmarked
                 ' and is looked up again next run.
@@ -127,11 +127,14 @@ Partial Module Module1
                     If fileInboxItems = True Then GoTo ExitThisSub
                     fileInboxItems = False
                     fileInboxItems = contactItem.UserProperties.Item("Private Folder").Value
+                    oOlkEFolder = Nothing
                     If fileInboxItems = True Then
                         oOlkEFolder = ns.GetFolderFromID(contactItem.UserProperties.Item("PrivateEntryID").Value, contactItem.UserProperties.Item("PrivateStoreID").Value)
-                        If TypeName(oOlkEFolder) = "Nothing" Then
-                            oOlkEFolder = oOlkPFolder.Folders("Notes")
-                        End If
+                    Else
+                        oOlkEFolder = oOlkPFolder.Folders("Email")
+                    End If
+                    If TypeName(oOlkEFolder) = "Nothing" Then
+                        oOlkEFolder = oOlkPFolder.Folders("Notes")
                     End If
                     ' Create a post
                     If oOlkEFolder.Name = ns.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Name Then
@@ -160,6 +163,7 @@ Partial Module Module1
                     Dim OneDriveKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                     Dim OneDrivePath As String = ""
                     OneDrivePath = OneDriveKey.GetValue("OneDrivePath", "")
+                    OneDriveKey.Close()
                     Dim accNameProcessed As String = ""
                     Dim numFiles As Double = 0
                     If OneDrivePath <> "" Then
@@ -254,15 +258,23 @@ Partial Module Module1
                             Dim trimLen As Int16 = Len(OneDrivePath & newSubj) - 250
                             newSubj = Mid(newSubj, 1, Len(newSubj) - trimLen)
                         End If
+                        Err.Clear()
                         item.SaveAs(OneDrivePath & newSubj & ".eml", 1024)
-                        ' The stored value starts with a backslash and the account folder, a path
-                        ' relative to OneDrivePath rather than a full path.
-                        detailItem.UserProperties.Item("OneDriveAttachment").Value = accNameProcessed & newSubj & ".eml"
+                        If Err.Number <> 0 Then
+                            myAttachments = detailItem.Attachments
+                            oAttachment = myAttachments.Add(item, , 1)
+                        Else
+                            ' The stored value starts with a backslash and the account folder, a path
+                            ' relative to OneDrivePath rather than a full path.
+                            detailItem.UserProperties.Item("OneDriveAttachment").Value = accNameProcessed & newSubj & ".eml"
+                        End If
                     Else
                         myAttachments = detailItem.Attachments
                         oAttachment = myAttachments.Add(item, , 1) 'ENSURES AN EML ATTACH...
                     End If
+                    Err.Clear()
                     detailItem.Post()
+                    If Err.Number <> 0 Then oFS.WriteLine("Error saving record: " & Err.Description & " - Record: " & myRecord) : GoTo ExitThisSub
                     ' DoEvents lets the Windows Forms message loop run between the slow Outlook
                     ' calls so the window keeps responding.
                     Application.DoEvents()
@@ -304,11 +316,14 @@ Partial Module Module1
                     If fileInboxItems = True Then GoTo ExitThisSub
                     fileInboxItems = False
                     fileInboxItems = contactItem.UserProperties.Item("Private Folder").Value
+                    oOlkEFolder = Nothing
                     If fileInboxItems = True Then
                         oOlkEFolder = ns.GetFolderFromID(contactItem.UserProperties.Item("PrivateEntryID").Value, contactItem.UserProperties.Item("PrivateStoreID").Value)
-                        If TypeName(oOlkEFolder) = "Nothing" Then
-                            oOlkEFolder = oOlkPFolder.Folders("Notes")
-                        End If
+                    Else
+                        oOlkEFolder = oOlkPFolder.Folders("Email")
+                    End If
+                    If TypeName(oOlkEFolder) = "Nothing" Then
+                        oOlkEFolder = oOlkPFolder.Folders("Notes")
                     End If
                     ' Create a post
                     detailItem = oOlkEFolder.Items.Add("IPM.Post.Note")
@@ -331,6 +346,7 @@ Partial Module Module1
                     Dim OneDriveKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                     Dim OneDrivePath As String = ""
                     OneDrivePath = OneDriveKey.GetValue("OneDrivePath", "")
+                    OneDriveKey.Close()
                     Dim accNameProcessed As String = ""
                     Dim numFiles As Double = 0
                     If OneDrivePath <> "" Then
@@ -411,13 +427,21 @@ Partial Module Module1
                             Dim trimLen As Int16 = Len(OneDrivePath & newSubj) - 250
                             newSubj = Mid(newSubj, 1, Len(newSubj) - trimLen)
                         End If
+                        Err.Clear()
                         item.SaveAs(OneDrivePath & newSubj & ".eml", 1024)
-                        detailItem.UserProperties.Item("OneDriveAttachment").Value = accNameProcessed & newSubj & ".eml"
+                        If Err.Number <> 0 Then
+                            myAttachments = detailItem.Attachments
+                            oAttachment = myAttachments.Add(item, , 1)
+                        Else
+                            detailItem.UserProperties.Item("OneDriveAttachment").Value = accNameProcessed & newSubj & ".eml"
+                        End If
                     Else
                         myAttachments = detailItem.Attachments
                         oAttachment = myAttachments.Add(item, , 1) 'ENSURES AN EML ATTACH...
                     End If
+                    Err.Clear()
                     detailItem.Post()
+                    If Err.Number <> 0 Then oFS.WriteLine("Error saving record: " & Err.Description & " - Record: " & myRecord) : GoTo ExitThisSub
                     Application.DoEvents()
                     If item.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
                         item.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
