@@ -99,11 +99,14 @@ Partial Module Module1
             oAccountFolder = oOwner.Folders("Notes")
         End If
         If TypeName(oAccountFolder) = "Nothing" Then
+            objWriter.Close()
             Exit Sub
         End If
         If oAccountFolder.UserDefinedProperties.Count = 0 Then
+            objWriter.Close()
             Exit Sub
         End If
+        Dim oDefaultFolder As Outlook.MAPIFolder = oAccountFolder
         i = itmItems.Count
         a = 1
         ' The loop counts down from the last index. If a saved item drops out of the restricted
@@ -119,8 +122,10 @@ Partial Module Module1
             ' must be set first.
             myEmail = CreateObject("SalesOutlookOMG.SafeMailItem")
             myEmail.Item = itmItems.Item(y)
+            bEX = False
             For z = 1 To myEmail.Recipients.Count
                 sSQL = ""
+                oAccountFolder = oDefaultFolder
                 sRecipient = myEmail.Recipients(z).Name
                 oRecipient = myEmail.Recipients.Item(z).AddressEntry
                 ' SMTP recipients go through the address search. Every other address type goes
@@ -172,12 +177,10 @@ Partial Module Module1
                                 bPrivateFolder = False
                                 bPrivateFolder = oContact.UserProperties("Private Folder").Value
                                 If bPrivateFolder = True Then
-                                    ' This reassignment is never undone. Later recipients and
-                                    ' later items keep using this private folder until another
-                                    ' contact replaces it. If the lookup raises, the previous
-                                    ' folder stays in use; only a Nothing result falls back to
-                                    ' Notes.
-                                    oAccountFolder = appOutlook.GetFolderFromID(oContact.UserProperties("PrivateEntryID").Value, oContact.UserProperties("PrivateStoreID").Value)
+                                    ' The default folder is restored for each recipient. If the
+                                    ' lookup fails, the note falls back to Notes.
+                                    oAccountFolder = Nothing
+                                    oAccountFolder = appNS.GetFolderFromID(oContact.UserProperties("PrivateEntryID").Value, oContact.UserProperties("PrivateStoreID").Value)
                                     If TypeName(oAccountFolder) = "Nothing" Then
                                         oAccountFolder = oOwner.Folders("Notes")
                                     End If
@@ -216,6 +219,7 @@ Partial Module Module1
                                 ' value. CloudDrive is already empty, so the attachment branch
                                 ' still runs.
                                 CloudDrive = CloudStorageRegistry.GetValue("OneDrivePath", "")
+                                CloudStorageRegistry.Close()
                                 If CloudDrive <> "" Then
                                     ' Falls back to the contact name when the company name is
                                     ' blank. Each listed character becomes a space, and double
@@ -313,10 +317,17 @@ Partial Module Module1
                                         FileSave = Mid(FileSave, 1, Len(FileSave) - At)
                                     End If
 
+                                    Err.Clear()
                                     myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", 1024)
-                                    ' The stored path is relative to OneDrivePath and starts with
-                                    ' the account subfolder.
-                                    oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    If Err.Number <> 0 Then
+                                        objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
+                                        objAttachments = oNote.Attachments
+                                        objAttachments.Add(myEmail, , 1)
+                                    Else
+                                        ' The stored path is relative to OneDrivePath and starts with
+                                        ' the account subfolder.
+                                        oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    End If
                                 Else
                                     ' Add the existing mail item as an attachment.
                                     objAttachments = oNote.Attachments
@@ -332,6 +343,7 @@ Partial Module Module1
                                 oNote.Post()
                                 If Err.Number <> 0 Then
                                     objWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & y)
+                                    GoTo NextRecipient
                                 End If
                                 ' In Outlook's FlagStatus, 0 means no flag and 1 means complete. A
                                 ' flag already set is left as it is.
@@ -369,7 +381,8 @@ Partial Module Module1
                                 bPrivateFolder = False
                                 bPrivateFolder = oContact.UserProperties("Private Folder").Value
                                 If bPrivateFolder = True Then
-                                    oAccountFolder = appOutlook.GetFolderFromID(oContact.UserProperties("PrivateEntryID").Value, oContact.UserProperties("PrivateStoreID").Value)
+                                    oAccountFolder = Nothing
+                                    oAccountFolder = appNS.GetFolderFromID(oContact.UserProperties("PrivateEntryID").Value, oContact.UserProperties("PrivateStoreID").Value)
                                     If TypeName(oAccountFolder) = "Nothing" Then
                                         oAccountFolder = oOwner.Folders("Notes")
                                     End If
@@ -474,8 +487,15 @@ Partial Module Module1
                                         FileSave = Mid(FileSave, 1, Len(FileSave) - At)
                                     End If
 
+                                    Err.Clear()
                                     myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", 1024)
-                                    oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    If Err.Number <> 0 Then
+                                        objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
+                                        objAttachments = oNote.Attachments
+                                        objAttachments.Add(myEmail, , 1)
+                                    Else
+                                        oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    End If
                                 Else
                                     ' Add the existing mail item as an attachment.
                                     objAttachments = oNote.Attachments
@@ -487,6 +507,7 @@ Partial Module Module1
                                 oNote.Post()
                                 If Err.Number <> 0 Then
                                     objWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & y)
+                                    GoTo NextRecipient
                                 End If
                                 If myEmail.FlagStatus = 0 Then
                                     myEmail.FlagStatus = 1
@@ -515,6 +536,8 @@ Partial Module Module1
                             ' From here on, the search uses the message sender's fields, not the
                             ' recipient's. The recipient fields read above only decide whether to
                             ' skip.
+                            If bEX Then GoTo NextRecipient
+                            bEX = True
                             oRecipient = myEmail.Sender
                             sSenderName = Trim(oRecipient.Fields(&H39FE001E))
                             xEmailServer = Trim(oRecipient.Fields(&H3003001E))
@@ -524,9 +547,13 @@ Partial Module Module1
                             If TypeName(oContact) = "ContactItem" Then
                                 objWriter.WriteLine("Contact Found: " & oContact.FullName & " - Record: " & y)
 
-                                ' This branch does not read Do Not Autofile or Private Folder. The
-                                ' note goes to whatever oAccountFolder holds now, which may be a
-                                ' private folder left by an earlier contact.
+                                bPrivateFolder = False
+                                bPrivateFolder = oContact.UserProperties("Do Not Autofile").Value
+                                If bPrivateFolder = True Then
+                                    GoTo NextRecipient
+                                End If
+                                ' This branch does not read Private Folder. The
+                                ' note goes to the default folder.
                                 oNote = oAccountFolder.Items.Add("IPM.Post.Note")
                                 oNote.UserProperties("AccountID").Value = oContact.UserProperties("AccountID").Value
                                 oNote.UserProperties("ContactID").Value = oContact.UserProperties("ContactID").Value
@@ -629,8 +656,15 @@ Partial Module Module1
 
                                     ' CloudDrive already ends with the backslash added to
                                     ' AcctName, so no separator is inserted here.
+                                    Err.Clear()
                                     myEmail.SaveAs(CloudDrive & FileSave & ".eml", 1024)
-                                    oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    If Err.Number <> 0 Then
+                                        objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
+                                        objAttachments = oNote.Attachments
+                                        objAttachments.Add(myEmail, , 1)
+                                    Else
+                                        oNote.UserProperties("OneDriveAttachment").Value = AcctName & FileSave & ".eml"
+                                    End If
                                 Else
                                     ' Add the existing mail item as an attachment.
                                     objAttachments = oNote.Attachments
@@ -642,6 +676,7 @@ Partial Module Module1
                                 oNote.Post()
                                 If Err.Number <> 0 Then
                                     objWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & y)
+                                    GoTo NextRecipient
                                 End If
                                 If myEmail.FlagStatus = 0 Then
                                     myEmail.FlagStatus = 1
