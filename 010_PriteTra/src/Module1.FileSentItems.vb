@@ -18,6 +18,7 @@ Partial Module Module1
     Sub FileSentItems()
 
         Dim bAutoFile As Boolean
+        Dim bEX As Boolean
         Dim oApp As Outlook.Application
         Dim strFilter As String
         Dim strEmail As String
@@ -119,10 +120,11 @@ Partial Module Module1
         ' Notes are posted to the "Email" folder, or to "Notes" when there is none. With neither
         ' folder, the run stops and the run date is not updated.
         If TypeName(oEmail) = "Nothing" Then oEmail = oProf.Folders("Notes")
-        If TypeName(oEmail) = "Nothing" Then Exit Sub
+        If TypeName(oEmail) = "Nothing" Then oWriter.Close() : Exit Sub
         ' Every field set on the note below is a user property, so the run stops when the folder
         ' defines none.
-        If oEmail.UserDefinedProperties.Count = 0 Then Exit Sub
+        If oEmail.UserDefinedProperties.Count = 0 Then oWriter.Close() : Exit Sub
+        Dim oDefaultEmail As Outlook.MAPIFolder = oEmail
 
         lngCount = oFiltered.Count
         lngRec = 1
@@ -148,8 +150,10 @@ Partial Module Module1
                 End If
                 ' Each recipient is handled on its own. A message sent to several known contacts
                 ' gets one note per contact and is re-marked and re-saved each time.
+                bEX = False
                 For lngFor = 1 To olAux.Recipients.Count
                     sSearch = ""
+                    oEmail = oDefaultEmail
                     strName = olAux.Recipients(lngFor).Name
                     olAddress = olAux.Recipients.Item(lngFor).AddressEntry
                     ' This is the address type of the recipient's address entry. SMTP recipients
@@ -188,10 +192,9 @@ Partial Module Module1
                                     sOD = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
                                     If sOD = "0" Then
                                         ' With SaveExchangeEmail set to "0", a recipient is
-                                        ' treated as internal and skipped when the user's domain
-                                        ' appears anywhere in the search text, which contains the
-                                        ' recipient address.
-                                        If InStr(1, sSearch, sDomain) > 0 Then '5/25/2015
+                                        ' treated as internal and skipped when the domain of its
+                                        ' address equals the user's domain.
+                                        If sDomain <> "" AndAlso StrComp(Trim(Mid(strEmail, InStr(1, strEmail, "@") + 1)), sDomain, CompareMethod.Text) = 0 Then '5/25/2015
                                             oWriter.WriteLine("Internal email skip out: " & olAux.Recipients(lngFor).Address)
                                             GoTo NextLine
                                         End If
@@ -229,6 +232,7 @@ Partial Module Module1
                                             ' the folder named by the stored entry and store IDs.
                                             ' The Notes folder is used when those IDs do not
                                             ' resolve.
+                                            oEmail = Nothing
                                             oEmail = oApp.Session.GetFolderFromID(olCont.UserProperties("PrivateEntryID").Value, olCont.UserProperties("PrivateStoreID").Value)
 
                                             If TypeName(oEmail) = "Nothing" Then oEmail = oProf.Folders("Notes")
@@ -267,6 +271,7 @@ Partial Module Module1
                                         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                                         Dim strTemp As String = ""
                                         strTemp = regKey.GetValue("OneDrivePath", "")
+                                        regKey.Close()
                                         If strTemp <> "" Then
                                             ' The folder is named after the account, or after the
                                             ' contact when the account name is blank. For example,
@@ -370,11 +375,18 @@ Partial Module Module1
                                                 strFileName = Mid(strFileName, 1, Len(strFileName) - icnt)
                                             End If
 
+                                            Err.Clear()
                                             olAux.SaveAs(strTemp & "\" & strFileName & ".eml", 1024)
-                                            ' The note stores the path relative to the OneDrive
-                                            ' root, which is the account folder plus the file
-                                            ' name.
-                                            olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                            If Err.Number <> 0 Then
+                                                oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
+                                                vAttach = olPost.Attachments
+                                                vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
+                                            Else
+                                                ' The note stores the path relative to the OneDrive
+                                                ' root, which is the account folder plus the file
+                                                ' name.
+                                                olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                            End If
                                         Else
                                             vAttach = olPost.Attachments
                                             ' The Outlook item itself is attached, not the object
@@ -384,12 +396,13 @@ Partial Module Module1
 
                                         Err.Clear()
                                         oWriter.WriteLine("Saving Email: " & olCont.FullName & " " & olPost.Subject & " - Record: " & CStr(lngNum))
-                                        ' If the post fails, it is logged, yet the message below
-                                        ' is still marked as filed.
+                                        ' If the post fails, it is logged and the message below
+                                        ' is left unmarked for this recipient.
                                         olPost.Post()
 
                                         If Err.Number <> 0 Then
                                             oWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & CStr(lngNum))
+                                            GoTo NextLine
                                         End If
 
                                         ' An existing flag status is kept, and only an unflagged
@@ -438,6 +451,7 @@ Partial Module Module1
                                         bAutoFile = False
                                         bAutoFile = olCont.UserProperties("Private Folder").Value
                                         If bAutoFile = True Then
+                                            oEmail = Nothing
                                             oEmail = oApp.Session.GetFolderFromID(olCont.UserProperties("PrivateEntryID").Value, olCont.UserProperties("PrivateStoreID").Value)
                                             If TypeName(oEmail) = "Nothing" Then oEmail = oProf.Folders("Notes")
                                         End If
@@ -462,6 +476,7 @@ Partial Module Module1
                                         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                                         Dim strTemp As String = ""
                                         strTemp = regKey.GetValue("OneDrivePath", "")
+                                        regKey.Close()
                                         If strTemp <> "" Then
                                             strOneDriveLocation = Trim(olPost.UserProperties("Account Name").Value)
                                             If strOneDriveLocation = "" Then
@@ -545,8 +560,15 @@ Partial Module Module1
                                                 strFileName = Mid(strFileName, 1, Len(strFileName) - icnt)
                                             End If
 
+                                            Err.Clear()
                                             olAux.SaveAs(strTemp & "\" & strFileName & ".eml", 1024)
-                                            olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                            If Err.Number <> 0 Then
+                                                oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
+                                                vAttach = olPost.Attachments
+                                                vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
+                                            Else
+                                                olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                            End If
                                         Else
                                             vAttach = olPost.Attachments
                                             vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
@@ -558,6 +580,7 @@ Partial Module Module1
 
                                         If Err.Number <> 0 Then
                                             oWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & CStr(lngNum))
+                                            GoTo NextLine
                                         End If
 
                                         If olAux.FlagStatus = 0 Then olAux.FlagStatus = 1
@@ -580,6 +603,8 @@ Partial Module Module1
                                 ' A recipient with an empty value in this field is skipped before
                                 ' the search is built.
                                 If strEmail = "" Then GoTo NextLine
+                                If bEX Then GoTo NextLine
+                                bEX = True
                                 olAddress = olAux.Sender
                                 strEmail = Trim(olAddress.Fields(&H39FE001E))
                                 strLastName = Trim(olAddress.Fields(&H3003001E))
@@ -595,9 +620,11 @@ Partial Module Module1
                                 If TypeName(olCont) = "ContactItem" Then
                                     oWriter.WriteLine("Contact Found: " & olCont.FullName & " - Record: " & CStr(lngNum))
 
-                                    ' Unlike the SMTP branch, this one applies neither "Do Not
-                                    ' Autofile" nor "Private Folder", and it posts to the folder
-                                    ' left in oEmail.
+                                    bAutoFile = False
+                                    bAutoFile = olCont.UserProperties("Do Not Autofile").Value
+                                    If bAutoFile = True Then GoTo NextLine
+                                    ' Unlike the SMTP branch, this one does not apply "Private
+                                    ' Folder"; it posts to the default folder in oEmail.
                                     olPost = oEmail.Items.Add("IPM.Post.Note")
                                     olPost.UserProperties("AccountID").Value = olCont.UserProperties("AccountID").Value
                                     olPost.UserProperties("ContactID").Value = olCont.UserProperties("ContactID").Value
@@ -620,6 +647,7 @@ Partial Module Module1
                                     regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                                     Dim strTemp As String = ""
                                     strTemp = regKey.GetValue("OneDrivePath", "")
+                                    regKey.Close()
                                     If strTemp <> "" Then
                                         strOneDriveLocation = Trim(olPost.UserProperties("Account Name").Value)
                                         If strOneDriveLocation = "" Then
@@ -708,8 +736,15 @@ Partial Module Module1
 
                                         ' No separator is added here because strOneDriveLocation
                                         ' already ends in "\".
+                                        Err.Clear()
                                         olAux.SaveAs(strTemp & strFileName & ".eml", 1024)
-                                        olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                        If Err.Number <> 0 Then
+                                            oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
+                                            vAttach = olPost.Attachments
+                                            vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
+                                        Else
+                                            olPost.UserProperties("OneDriveAttachment").Value = strOneDriveLocation + strFileName + ".eml"
+                                        End If
                                     Else
                                         vAttach = olPost.Attachments
                                         vAttach.Add(oMail, System.Reflection.Missing.Value, 1)
@@ -721,6 +756,7 @@ Partial Module Module1
 
                                     If Err.Number <> 0 Then
                                         oWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & CStr(lngNum))
+                                        GoTo NextLine
                                     End If
 
                                     If olAux.FlagStatus = 0 Then olAux.FlagStatus = 1

@@ -100,13 +100,16 @@ Partial Module Module1
         If TypeName(oInboxFolder) = "Nothing" Then
             ' Leaving here also skips writing FileSentRunDate, so the next run starts from the
             ' same date.
+            fs.Close()
             Exit Sub
         End If
         ' The notes set custom fields through UserProperties, so a target folder without
         ' user-defined properties ends the run.
         If oInboxFolder.UserDefinedProperties.Count = 0 Then
+            fs.Close()
             Exit Sub
         End If
+        Dim oDefaultFolder As Outlook.MAPIFolder = oInboxFolder
 
         Dim strConditionalSearch As String
         Dim intRecs As Long
@@ -152,6 +155,7 @@ Partial Module Module1
             ' creates two notes and is flagged and saved once per match.
             For i = 1 To oCurmail.Recipients.Count
                 strConditionalSearch = ""
+                oInboxFolder = oDefaultFolder
                 Dim strSearcher As String = oCurmail.Recipients(i).Name
                 If oCurmail.Recipients.Item(i).AddressEntry.type = "SMTP" Then
                     strCurEMail = oCurmail.Recipients(i).Address
@@ -211,6 +215,7 @@ Partial Module Module1
                                 ' For contacts flagged "Private Folder", the note goes to the
                                 ' folder named by PrivateEntryID and PrivateStoreID. If that
                                 ' folder cannot be opened, the "Notes" subfolder is used.
+                                oInboxFolder = Nothing
                                 oInboxFolder = oApp.Session.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
                                 If TypeName(oInboxFolder) = "Nothing" Then
                                     oInboxFolder = oAccountsFolder.Folders("Notes")
@@ -245,6 +250,7 @@ Partial Module Module1
                             Dim strOneDrivePath As String = ""
 
                             strOneDrivePath = objRegSubKey.GetValue("OneDrivePath", "")
+                            objRegSubKey.Close()
                             ' With no OneDrivePath set, the message is attached to the note below
                             ' instead of being saved as a file.
                             If strOneDrivePath <> "" Then
@@ -364,6 +370,7 @@ Partial Module Module1
                             oNewItem.Post()
                             If Err.Number <> 0 Then
                                 fs.WriteLine("Error saving record: " & Err.Description & " - Record: " & intCounter)
+                                GoTo Next2
                             End If
                             ' Only a FlagStatus of 0 is changed; any other existing flag status is
                             ' kept.
@@ -404,6 +411,7 @@ Partial Module Module1
                             blnAccountsStartup = False
                             blnAccountsStartup = oContactItem.UserProperties.Item("Private Folder").Value
                             If blnAccountsStartup = True Then
+                                oInboxFolder = Nothing
                                 oInboxFolder = oApp.Session.GetFolderFromID(oContactItem.UserProperties.Item("PrivateEntryID").Value, oContactItem.UserProperties.Item("PrivateStoreID").Value)
                                 If TypeName(oInboxFolder) = "Nothing" Then
                                     oInboxFolder = oAccountsFolder.Folders("Notes")
@@ -431,6 +439,7 @@ Partial Module Module1
                             Dim strOneDrivePath As String = ""
 
                             strOneDrivePath = objRegSubKey.GetValue("OneDrivePath", "")
+                            objRegSubKey.Close()
                             If strOneDrivePath <> "" Then
 
                                 strOneDrivePathSpecial = Trim(oNewItem.UserProperties.Item("Account Name").Value)
@@ -525,6 +534,7 @@ Partial Module Module1
                             oNewItem.Post()
                             If Err.Number <> 0 Then
                                 fs.WriteLine("Error saving record: " & Err.Description & " - Record: " & intCounter)
+                                GoTo Next2
                             End If
                             If oCurmail.FlagStatus = 0 Then
                                 oCurmail.FlagStatus = 1
@@ -585,6 +595,7 @@ Partial Module Module1
                             Dim strOneDrivePath As String = ""
 
                             strOneDrivePath = objRegSubKey.GetValue("OneDrivePath", "")
+                            objRegSubKey.Close()
                             If strOneDrivePath <> "" Then
 
                                 strOneDrivePathSpecial = Trim(oNewItem.UserProperties.Item("Account Name").Value)
@@ -683,6 +694,7 @@ Partial Module Module1
                             oNewItem.Post()
                             If Err.Number <> 0 Then
                                 fs.WriteLine("Error saving record: " & Err.Description & " - Record: " & intCounter)
+                                GoTo Next2
                             End If
                             If oCurmail.FlagStatus = 0 Then
                                 oCurmail.FlagStatus = 1
