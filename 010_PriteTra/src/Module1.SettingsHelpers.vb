@@ -43,7 +43,9 @@ Partial Module Module1
         ' CreateSubKey creates the key if it is missing. A missing value comes back as an empty
         ' string, not Nothing.
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Return Convert.ToString(regKey.GetValue("UserName"))
+        Dim userName As String = Convert.ToString(regKey.GetValue("UserName"))
+        regKey.Close()
+        Return userName
     End Function
 
     Public Function GetFolderId(ByVal FolderOption As String) As String
@@ -57,11 +59,14 @@ Partial Module Module1
         Select Case FolderOption
             Case "Account Profiles"
                 GetFolderId = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
+                regKey.Close()
                 Exit Function
             Case "System Folder"
                 GetFolderId = Convert.ToString(regKey.GetValue("SystemFolderID"))
+                regKey.Close()
                 Exit Function
         End Select
+        regKey.Close()
     End Function
 
     '''' the program can stored the accounts in any location in outlook
@@ -70,6 +75,7 @@ Partial Module Module1
         Dim regKey As Microsoft.Win32.RegistryKey ' declare variable to store registry information
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         GetStoreID = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        regKey.Close()
     End Function
 
     ''''locate the special file ini etc
