@@ -372,8 +372,8 @@ Partial Public Class Form1
             Dim InvoiceRefNumber As String
             InvoiceRefNumber = ""
             ' InvoiceRefNumber is declared outside the loop. An invoice without a RefNumber
-            ' element leaves the previous invoice's number in place for the line item lookup
-            ' below.
+            ' element leaves the previous invoice's number in place; the line item lookup
+            ' below uses the invoice's TxnID instead.
             For inv = 0 To count - 1
 
                 ProgressBar1.Value = inv + 1
@@ -432,11 +432,9 @@ Partial Public Class Form1
                 LocalInvoiceQuery = LocalobjReq.AppendInvoiceQueryRq
                 LocalInvoiceQuery.OwnerIDList.Add("0")
                 LocalInvoiceQuery.IncludeLineItems.SetValue(True)
-                LocalInvoiceQuery.ORInvoiceQuery.InvoiceFilter.ORRefNumberFilter.RefNumberFilter.MatchCriterion.SetValue(1)
-                ' The lookup is by RefNumber only, not by customer or TxnID. Only the first
-                ' invoice returned (GetAt(0) below) supplies line items, so where several invoices
-                ' share a RefNumber, their lines all come from that one.
-                LocalInvoiceQuery.ORInvoiceQuery.InvoiceFilter.ORRefNumberFilter.RefNumberFilter.RefNumber.SetValue(InvoiceRefNumber)
+                ' The lookup is by the TxnID of the invoice row just written, so exactly that
+                ' invoice is returned (GetAt(0) below) and supplies the line items.
+                LocalInvoiceQuery.ORInvoiceQuery.TxnIDList.Add(CStr(myCommand.Fields("TxnID").Value))
                 LocalobjResp = QBSession.DoRequests(LocalobjReq)
                 Dim LocalresponseList As IResponse
                 Dim LocalinvoiceqResponseList As IInvoiceRetList
