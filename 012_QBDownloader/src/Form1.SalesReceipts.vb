@@ -53,6 +53,8 @@ Partial Public Class Form1
             myReq.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(CStr(accounts.Fields("FullName").Value))
 
 
+            response = Nothing
+            XMLStr = ""
             response = smgr.DoRequests(rs)
 
             XMLStr = response.ToXMLString()
@@ -103,7 +105,7 @@ Partial Public Class Form1
                             Case "BalanceRemaining"
                                 .Fields("BalanceRemaining").Value = Val(node.Item(i).childNodes(n).innertext) * 1
                             Case "TotalAmount"
-                                .Fields("SubTotal").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("Invoice Total").Value = Val(node.Item(i).childNodes(n).innertext) * 1
                         End Select
 
                     Next
@@ -130,6 +132,8 @@ Partial Public Class Form1
         invoices.Close()
 
         invoices = Nothing
+        invoiceitems.Close()
+        invoiceitems = Nothing
 
     End Sub
 End Class
