@@ -14,9 +14,14 @@ Partial Public Class Form1
     Private Sub RunTimer_CheckedChanged(sender As Object, e As EventArgs) Handles RunTimer.CheckedChanged
 
         If (RunTimer.Checked = True) Then
-            ' CDbl accepts decimal text, which CInt rounds; non-numeric text throws, and Interval
-            ' rejects zero or negative values.
-            Timer1.Interval = CInt(CDbl(TimerTime.Text))
+            ' Decimal text is accepted and rounded by CInt; text that is not a number, or that
+            ' rounds outside the range Interval accepts, unticks the box.
+            Dim ms As Double
+            If Not Double.TryParse(TimerTime.Text, ms) OrElse Not (ms > 0.5 AndAlso ms <= Integer.MaxValue) Then
+                RunTimer.Checked = False
+                Return
+            End If
+            Timer1.Interval = CInt(ms)
             Timer1.Enabled = True
         Else
             Timer1.Enabled = False
