@@ -99,6 +99,7 @@ Partial Public Class SalesOutlookFormRegion
             Dim OneDrivePath = ""
             Dim Attachmentpath = ""
             OneDrivePath = RegKey.GetValue("OneDrivePath", "")
+            RegKey.Close()
 
             If OneDrivePath <> "" Then
                 ' The folder is named after the account, or after the contact when the account
@@ -199,7 +200,11 @@ Partial Public Class SalesOutlookFormRegion
                     ' most 204 characters.
                     If Len(SaveAsName) >= 200 Then SaveAsName = Mid(SaveAsName, 1, 200)
 
+                    Err.Clear()
                     objThisMailMessage.SaveAs(OneDrivePath & SaveAsName & ".eml", 1024)
+                    If Err.Number <> 0 Then
+                        objNote.Attachments.Add(objThisMailItem, , 1)
+                    Else
 
                     ' The path is stored relative to OneDrivePath, for example "\Acme
                     ' Inc.\<name>.eml".
@@ -211,6 +216,7 @@ Partial Public Class SalesOutlookFormRegion
                         objNote.HTMLBody = "Attachments " & objThisMailMessage.Attachments.Count & "<BR>" & "File Size " & objThisMailMessage.Size & "<BR>" & objThisMailMessage.HTMLBody
                     Else
                         objNote.Body = "Attachments " & objThisMailMessage.Attachments.Count & vbCrLf & "File Size " & objThisMailMessage.Size & vbCrLf & vbCrLf & objThisMailMessage.Body
+                    End If
                     End If
                     objThisMailMessage = Nothing
                 Else
@@ -225,6 +231,7 @@ Partial Public Class SalesOutlookFormRegion
             objNote.Display()
 
         End If
+        objRDOSession.Logoff()
         objRDOSession = Nothing
         objNote = Nothing
         objThisMailItem = Nothing
