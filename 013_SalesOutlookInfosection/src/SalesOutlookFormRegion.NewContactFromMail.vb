@@ -66,18 +66,18 @@ Partial Public Class SalesOutlookFormRegion
             myNewContact = myfolder2.Folders("Account Contacts").Items.Find(restrict)
 
             If myNewContact Is Nothing Then
-                ' Here the length is EmailEnd-EmailStart-1, so the account name searched for is
-                ' "acme." with the trailing dot.
-                mypost = myfolder2.Items.Find("[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 1) & "'")
+                ' Here the length is EmailEnd-EmailStart-2, so the account name searched for is
+                ' "acme".
+                mypost = myfolder2.Items.Find("[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 2) & "'")
 
                 If mypost Is Nothing Then
                     CheckContact(mybody, mycontact)
                 Else
-                    foundcontact.restrictclause = "[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 1) & "'"
+                    foundcontact.restrictclause = "[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 2) & "'"
                 End If
                 mypost = Nothing
             Else
-                foundcontact.restrictclause = "[Account Name] = '" & myNewContact.CompanyName & "'"
+                foundcontact.restrictclause = "[Account Name] = '" & Replace(myNewContact.CompanyName, "'", "''") & "'"
             End If
 
             foundcontact.searchany("Search Accounts", "Account List")
@@ -106,11 +106,11 @@ Partial Public Class SalesOutlookFormRegion
                 mycontact.UserProperties.Find("Alignment").Value = currentitem.UserProperties("Alignment").Value
                 mycontact.CompanyName = currentitem.UserProperties("Account Name").Value
 
-                ' Me.mycontact names the class field, not the local contact being built here.
-                If TypeName(Me.mycontact.BusinessTelephoneNumber) = "Nothing" Then
+                ' These checks read the local contact being built here.
+                If mycontact.BusinessTelephoneNumber = "" Then
                     mycontact.BusinessTelephoneNumber = currentitem.UserProperties("AccountPhone").Value
                 End If
-                If TypeName(Me.mycontact.BusinessAddress) = "Nothing" Then
+                If mycontact.BusinessAddress = "" Then
                     mycontact.BusinessAddressStreet = currentitem.UserProperties("AccountAddress1").Value
                     mycontact.BusinessAddressCity = currentitem.UserProperties("AccountCity").Value
                     mycontact.BusinessAddressState = currentitem.UserProperties("AccountState").Value
@@ -148,6 +148,7 @@ Partial Public Class SalesOutlookFormRegion
         reg = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim OneDrivePath As String = ""
         OneDrivePath = CStr(reg.GetValue("OneDrivePath", ""))
+        reg.Close()
 
         If OneDrivePath <> "" Then
             Dim safeitem As Object = CreateObject("SalesOutlookOMG.SafeMailItem")
@@ -164,15 +165,25 @@ Partial Public Class SalesOutlookFormRegion
             saveName = Replace(saveName, "?", " ")
             saveName = Replace(saveName, "&", " ")
             saveName = Replace(saveName, "*", " ")
+            saveName = Replace(saveName, "/", " ")
+            saveName = Replace(saveName, """", " ")
+            saveName = Replace(saveName, "<", " ")
+            saveName = Replace(saveName, ">", " ")
+            saveName = Replace(saveName, "|", " ")
             ' The cut is at 200 characters before ".eml" is added, so the file name is at most 204
             ' characters.
             If Len(saveName) >= 200 Then
                 saveName = Mid(saveName, 1, 200)
             End If
+            Err.Clear()
             safeitem.SaveAs(OneDrivePath & "\" & saveName & ".eml", 1024)
             ' The note records the saved file name in place of carrying the email as an
-            ' attachment.
-            mynewpost.UserProperties("OneDriveAttachment").Value = saveName & ".eml"
+            ' attachment; a failed save embeds the email instead.
+            If Err.Number <> 0 Then
+                mynewpost.Attachments.Add(mycurrentitem, , 1)
+            Else
+                mynewpost.UserProperties("OneDriveAttachment").Value = saveName & ".eml"
+            End If
             safeitem = Nothing
         Else
             Dim myattachments As Outlook.Attachments = mynewpost.Attachments
@@ -210,9 +221,9 @@ Partial Public Class SalesOutlookFormRegion
                     ' 999.
                     CheckItem = Mid(CheckItem, Math.Max(1, mytext - 256), 256)
                 Else
-                    ' Without any marker, the slice is the 256 characters starting at Len-256, so
-                    ' the final character is not included.
-                    CheckItem = Mid(CheckItem, Math.Max(1, Len(CheckItem) - 256), 256)
+                    ' Without any marker, the slice is the 256 characters starting at Len-255, so
+                    ' the final character is included.
+                    CheckItem = Mid(CheckItem, Math.Max(1, Len(CheckItem) - 255), 256)
                 End If
             End If
         End If

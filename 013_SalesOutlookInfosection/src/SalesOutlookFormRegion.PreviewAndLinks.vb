@@ -278,17 +278,17 @@ Partial Public Class SalesOutlookFormRegion
             lapp.folderid = FolderID
             myccontact = myaccountfolder.Folders("Account Contacts").Items.Find(restrictclause)
             If myccontact Is Nothing Then
-                restrictclause = "[Account Name] = '" + Mid(myemail, atlocation + 1, lastdot - atlocation - 1) + "'"
+                restrictclause = "[Account Name] = '" + Mid(myemail, atlocation + 1, lastdot - atlocation - 2) + "'"
                 mypostitem = myaccountfolder.Items.Find(restrictclause)
                 If mypostitem Is Nothing Then
                     CheckContact(mybody, newccontact)
                 Else
-                    lapp.restrictclause = ("[Account Name] = '" + Mid(myemail, atlocation + 1, lastdot - atlocation - 1) + "'")
+                    lapp.restrictclause = ("[Account Name] = '" + Mid(myemail, atlocation + 1, lastdot - atlocation - 2) + "'")
 
                 End If
                 mypostitem = Nothing
             Else
-                lapp.restrictclause = "[Account Name] = '" + myccontact.CompanyName + "'"
+                lapp.restrictclause = "[Account Name] = '" + Replace(myccontact.CompanyName, "'", "''") + "'"
 
             End If
 
@@ -323,10 +323,10 @@ Partial Public Class SalesOutlookFormRegion
                 newccontact.UserProperties.Find("Alignment").Value = newup.UserProperties("Alignment").Value
                 newccontact.CompanyName = newup.UserProperties("Account Name").Value
 
-                If mycontact.BusinessTelephoneNumber = "" Then
+                If newccontact.BusinessTelephoneNumber = "" Then
                     newccontact.BusinessTelephoneNumber = newup.UserProperties("AccountPhone").Value
                 End If
-                If mycontact.BusinessAddress = "" Then
+                If newccontact.BusinessAddress = "" Then
                     newccontact.BusinessAddressStreet = newup.UserProperties("AccountAddress1").Value
                     newccontact.BusinessAddressCity = newup.UserProperties("AccountCity").Value
                     newccontact.BusinessAddressState = newup.UserProperties("AccountState").Value
@@ -370,6 +370,7 @@ Partial Public Class SalesOutlookFormRegion
 
 
         onedrivepath = registryKey.GetValue("OneDrivePath", "")
+        registryKey.Close()
         If onedrivepath <> "" Then
             Dim tmpSafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
             tmpSafeMailItem.Item = myemailitem
@@ -395,9 +396,15 @@ Partial Public Class SalesOutlookFormRegion
             If Len(myemailfilename) >= 200 Then
                 myemailfilename = Mid(myemailfilename, 1, 200)
             End If
+            Err.Clear()
             tmpSafeMailItem.SaveAs(onedrivepath + "\" + myemailfilename + ".eml", 1024)
             ' Only the file name is stored on the note; the folder comes from the registry value.
-            newnote.UserProperties("OneDriveAttachment").Value = myemailfilename + ".eml"
+            ' A failed save embeds the email in the note instead.
+            If Err.Number <> 0 Then
+                newnote.Attachments.Add(myemailitem, , 1)
+            Else
+                newnote.UserProperties("OneDriveAttachment").Value = myemailfilename + ".eml"
+            End If
 
             tmpSafeMailItem = Nothing
         Else
