@@ -28,8 +28,8 @@ Public Class Connect
         T_FolderIDFilter = Convert.ToString(T_regkey.GetValue("AccountProfileFolderID")) 'on stock MAPI folder SearchFolders\Quick Views\To Me
         T_RESULTFOLDER = Convert.ToString(T_regkey.GetValue("SalesOutlookStoreID"))
 
-        ' From here any failing statement, such as GetFolderFromID with empty IDs, is skipped
-        ' silently and the next line runs.
+        ' From here until the list is set up, any failing statement, such as GetFolderFromID with
+        ' empty IDs, is skipped silently and the next line runs.
         On Error Resume Next
 
         MFolder = olapp.Session.GetFolderFromID(T_FolderIDFilter, T_RESULTFOLDER)
@@ -41,6 +41,7 @@ Public Class Connect
         T_STRINGFILTER = ""
 
         T_STRINGFILTER = Convert.ToString(T_regkey.GetValue("EnableDesktopSearch"))
+        T_regkey.Close()
         If T_STRINGFILTER = "1" Then
             filterd = True
 
@@ -62,6 +63,7 @@ Public Class Connect
             victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ Like '" & MyID & "'"
         End If
 
+        On Error GoTo 0
         MyList.filter = ""
 
         MyList.filterappend = ""
