@@ -276,7 +276,7 @@ Public Class EmailBlast
 
 
                 If blastEmail.Recipients.Count > 0 Then
-                    For y = 1 To blastEmail.Recipients.Count
+                    For y = blastEmail.Recipients.Count To 1 Step -1
                         blastEmail.Recipients.Remove(y)
                     Next
                 End If
@@ -469,6 +469,13 @@ Public Class EmailBlast
 
                     If InStr(blastEmail.HTMLBody, "%MYNAME%") > 0 Then
 
+                        Dim newstr As String = Replace(blastEmail.HTMLBody, "%MYNAME%", Convert.ToString(JalviLin.GetValue("UserName")))
+                        blastEmail.HTMLBody = newstr
+
+                    End If
+
+                    If InStr(blastEmail.HTMLBody, "%MYCOMPANY%") > 0 Then
+
                         Dim newstr As String = Replace(blastEmail.HTMLBody, "%MYCOMPANY%", Convert.ToString(JalviLin.GetValue("UserCompanyName")))
                         blastEmail.HTMLBody = newstr
 
@@ -478,12 +485,12 @@ Public Class EmailBlast
                 ' The signature is built outside the contact check, so %ME% is filled even when
                 ' the contact lookup gave nothing. Each profile field gets a line break only when
                 ' it is not empty, so missing fields leave no blank lines. With closing "Regards",
-                ' name "X" and the rest empty, the result is "Regards" + vertical tab + "X<br>".
+                ' name "X" and the rest empty, the result is "Regards<br>X<br>".
                 If InStr(blastEmail.HTMLBody, "%ME%") > 0 Then
                     Dim newsig As String = Convert.ToString(JalviLin.GetValue("UserClosing"))
 
                     If newsig <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserName"))
 
@@ -582,7 +589,11 @@ Public Class EmailBlast
 
                 End If
 
-                ' Only emails that reached the send step are counted. This number feeds the
+                If Err.Number <> 0 Then
+                    GoTo blah
+                End If
+
+                ' Only emails that were sent without an error are counted. This number feeds the
                 ' summary below.
                 counter = counter + 1
 
@@ -780,10 +791,12 @@ Oops:
                 DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
-            If dateday < Now.Month Then
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
-            Else
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM")
+            If dateday <> "" Then
+                If dateday < Now.Month Or (dateday = Now.Month And datemonth < Now.Day) Then
+                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                Else
+                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                End If
             End If
 
             ProcessCount = ProcessCount + 1
@@ -801,11 +814,14 @@ Oops:
             ' The spacing is added before the row is written, so the first step is already one
             ' interval away. Weekly gives now+7, +14, +21 days. Monthly gives +30, +60. Quarterly
             ' gives +90, +180. The count starts from the current time, not from MyDate.
-            DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
+            If dateday = "" Then
+                DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
+            End If
 
             ' Column order is fixed: subject, date, order, type. Button3_Click_1 reads the subject
             ' from Cells(0), the date from Cells(1) and the type from Cells(3).
             TemplatesView.Rows.Add(item.Subject, DeliveryDate, item.UserProperties("Other").Value, item.UserProperties("RecordType").Value)
+            dateday = ""
         Next
         ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
         TemplatesView.RefreshEdit()
@@ -1511,7 +1527,7 @@ Oops:
         Dim thisEmail As Outlook.PostItem
         Dim Name As String = ""
         Dim thisForm As Object
-        Dim ResearchHandle As New Microsoft.Office.Interop.Word.Document
+        Dim ResearchHandle As Microsoft.Office.Interop.Word.Document
         On Error Resume Next
 
         Dim JalviLin As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey( _
@@ -1651,9 +1667,9 @@ Oops:
                     birthmonth = TmpObj.Birthday.Month
 
                     If Now.Month > TmpObj.birthday.month Then
-                        duedate = birthmonth & "/" & birthday & "/" & TmpObj.Birthday.Year + 1 & " 8:00 AM"
+                        duedate = birthmonth & "/" & birthday & "/" & Now.Year + 1 & " 8:00 AM"
                     Else
-                        duedate = birthmonth & "/" & birthday & "/" & TmpObj.Birthday.Year & " 8:00 AM"
+                        duedate = birthmonth & "/" & birthday & "/" & Now.Year & " 8:00 AM"
                     End If
 
                     newTask.DueDate = duedate
@@ -2001,19 +2017,24 @@ Oops:
                 DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
-            If dateday < Now.Month Then
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
-            Else
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM")
+            If dateday <> "" Then
+                If dateday < Now.Month Or (dateday = Now.Month And datemonth < Now.Day) Then
+                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                Else
+                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                End If
             End If
 
             ProcessCount = ProcessCount + 1
 
-            DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
+            If dateday = "" Then
+                DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
+            End If
 
             ' Because the row is added before Days grows, the first step is due now. With Weekly
             ' the next ones follow at +7 and +14 days.
             TemplatesView.Rows.Add(item.Subject, DeliveryDate, item.UserProperties("Other").Value, item.UserProperties("RecordType").Value)
+            dateday = ""
 
             Select Case cbSpacing.Text
                 Case Is = "Weekly"

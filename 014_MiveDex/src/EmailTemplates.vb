@@ -107,7 +107,7 @@ Public Class EmailTemplates
         Dim AccountProfileFolderID As String
         Dim JalviLinStoreID As String, UserName As String
         Dim Folder1, SelectedItem As Object
-        Dim wordDoc As New Word.Document
+        Dim wordDoc As Word.Document
         Dim DestinationToUser As String = ""
 
 
