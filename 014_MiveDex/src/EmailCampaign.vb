@@ -409,7 +409,7 @@ Error_Handler:
         Dim objGroup As Object
         Dim mailitem1 As Object
         Dim sendto As String = ""
-        Dim wdDoc As New Microsoft.Office.Interop.Word.Document
+        Dim wdDoc As Microsoft.Office.Interop.Word.Document
         Dim i As Integer
         ' From here on, any failing statement is skipped and execution continues with the next
         ' one.
@@ -571,6 +571,7 @@ Error_Handler:
         End If
 
         Mapping.CheckforSalesWorkflow()
+        MsgBox("Campaign " & ComboBox1.Text & " Scheduled", MsgBoxStyle.OkOnly, "JalviLin")
 done:
         objPost = Nothing
         objMail = Nothing
@@ -584,9 +585,6 @@ done:
         mailitem1 = Nothing
 
         Me.Hide()
-        If Err.Number Then
-            MsgBox("Campaign " & ComboBox1.Text & " Scheduled", MsgBoxStyle.OkOnly, "JalviLin")
-        End If
         Me.Close()
         Me.Dispose()
         Exit Sub
@@ -644,6 +642,7 @@ Error_Handler:
         Dim strMonthOf As String
 
         For Each mitem In objPost2
+            mydatechanged = False
 
             ' Only this test ignores case. The holiday tests below are case sensitive, and when a
             ' subject matches more than one of them, the last match sets the date.
@@ -656,9 +655,9 @@ Error_Handler:
                 If objItem.Birthday.Year = "4501" Then
                     MsgBox("Please Enter a Birthday", MsgBoxStyle.OkOnly, "JalviLin")
                 End If
-                ' The string is built month first ("M/d/yyyy 8:00 AM"), and Date.Parse reads it by
-                ' the current culture's date order.
-                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM")
+                ' The string is built month first ("M/d/yyyy 8:00 AM"), and Date.Parse reads it with
+                ' the invariant culture's month-first order.
+                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
                 mydatechanged = True
             End If
             If InStr(mitem.Subject, "Anniversary") Then
@@ -771,15 +770,17 @@ Error_Handler:
                 mydatechanged = True
             End If
 
-            ' Whatever date a row got above, this line recomputes it from strMonthOf and strDayOf
-            ' alone, at 8:00 AM. A month before the current month goes to next year, and any other
-            ' month goes to this year. strMonthOf is a string, so VB converts it for the numeric
+            ' For a row that got a fixed date above, this recomputes it from strMonthOf and strDayOf
+            ' alone, at 8:00 AM. A date already past this year goes to next year, and any other
+            ' date goes to this year. strMonthOf is a string, so VB converts it for the numeric
             ' comparison. For example, in March a December date lands this December and a January
             ' date lands next January.
-            If strMonthOf < Now.Month Then
-                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear + 1 & " 8:00 AM")
-            Else
-                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM")
+            If mydatechanged = True Then
+                If strMonthOf < Now.Month Or (strMonthOf = Now.Month And strDayOf < Now.Day) Then
+                    checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear + 1 & " 8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                Else
+                    checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                End If
             End If
             linecnt = linecnt + 1
             ' Rows with no fixed date are spaced from today, and temp grows after each row. Weekly
@@ -947,6 +948,8 @@ Error_Handler:
         Dim strMonthOf As String
         Dim myyear As String = Year(Now)
         For Each mitem In objPost2
+            strDayOf = ""
+            strMonthOf = ""
             If InStr(UCase(mitem.Subject), "BIRTHDAY") Then
                 objItem = Globals.JalviLin_AddIn.Application.ActiveInspector().CurrentItem
                 strDayOf = objItem.Birthday.Day
@@ -1039,18 +1042,21 @@ Error_Handler:
                 strMonthOf = "06"
                 checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear + 1 & " 8:00 AM")
             End If
-            ' Same rule as the preview loop. The date set above is replaced by one built only from
-            ' month and day: a month earlier than now goes to next year, otherwise this year.
-            If strMonthOf < Now.Month Then
-                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear + 1 & " 8:00 AM")
-            Else
-                checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM")
+            ' Same rule as the preview loop. For a row with a fixed date, the date set above is
+            ' replaced by one built only from month and day: a date already past this year goes to
+            ' next year, otherwise this year.
+            If strMonthOf <> "" Then
+                If strMonthOf < Now.Month Or (strMonthOf = Now.Month And strDayOf < Now.Day) Then
+                    checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear + 1 & " 8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                Else
+                    checkdate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & myyear & " 8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                End If
             End If
             TemplatesView.Rows.Add(mitem.Subject, checkdate, mitem.UserProperties("Other").Value, mitem.UserProperties("RecordType").Value)
             linecnt = linecnt + 1
 
-            ' Spacing grows after the row has been added. The next row's date is still set again
-            ' by the month test above.
+            ' Spacing grows after the row has been added. The next row's date is set again by the
+            ' month test above only when it has a fixed date.
             Select Case cbSpacing
 
 
@@ -1062,9 +1068,7 @@ Error_Handler:
                     temp = temp + 90
 
             End Select
-            If cbSpacing <> "Weekly" Then
-                checkdate = DateAdd(DateInterval.Day, temp, Now)
-            End If
+            checkdate = DateAdd(DateInterval.Day, temp, Now)
 
         Next
         ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
