@@ -24,6 +24,7 @@ Partial Public Class SalesOutlookFolderSettings
         objFolderParent = objFolder
         Do While Err.Number = 0
             objParent = objFolderParent.Parent
+            If Err.Number <> 0 Then Exit Do
             ' Once a parent sitting directly under the NameSpace, Favorites or All Public Folders,
             ' or named with "JalviLin Version", is reached, blnSO stays True for every higher
             ' level.
@@ -193,6 +194,7 @@ Partial Public Class SalesOutlookFolderSettings
         Else
             oreg.SetValue("SyncAllContacts", "0")
         End If
+        oreg.Close()
     End Sub
 
     Private Sub CheckBox3_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox3.CheckedChanged
@@ -203,6 +205,7 @@ Partial Public Class SalesOutlookFolderSettings
         Else
             oreg.SetValue("PDAContactSync", "0")
         End If
+        oreg.Close()
     End Sub
 
     Private Sub CheckBox1_CheckedChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
@@ -214,6 +217,7 @@ Partial Public Class SalesOutlookFolderSettings
         Else
             oreg.SetValue("SaveEmailOpportunity", "0")
         End If
+        oreg.Close()
     End Sub
 
     ''' <summary>
@@ -244,6 +248,7 @@ Partial Public Class SalesOutlookFolderSettings
         oreg = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         ' The text is stored verbatim, including an empty string.
         oreg.SetValue("Alignment", Alignment.Text)
+        oreg.Close()
     End Sub
 
     Private Sub Button11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Publish.Click

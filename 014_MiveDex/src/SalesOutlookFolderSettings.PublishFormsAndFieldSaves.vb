@@ -114,59 +114,71 @@ Partial Public Class SalesOutlookFolderSettings
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName1", BigButtonName1.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonName2_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonName2.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName2", BigButtonName2.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonName3_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonName3.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName3", BigButtonName3.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonName4_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonName4.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName4", BigButtonName4.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonName5_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonName5.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName5", BigButtonName5.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonName6_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonName6.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonName6", BigButtonName6.Text)
+        SOKey.Close()
     End Sub
     Private Sub BigButtonFolder1_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder1.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder1", BigButtonFolder1.Text)
+        SOKey.Close()
     End Sub
     Private Sub BigButtonFolder2_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder2.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder2", BigButtonFolder2.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonFolder3_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder3.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder3", BigButtonFolder3.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonFolder4_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder4.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder4", BigButtonFolder4.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonFolder5_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder5.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder5", BigButtonFolder5.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub BigButtonFolder6_TextChanged(sender As System.Object, e As System.EventArgs) Handles BigButtonFolder6.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("BigButtonFolder6", BigButtonFolder6.Text)
+        SOKey.Close()
     End Sub
 
 
@@ -177,36 +189,42 @@ Partial Public Class SalesOutlookFolderSettings
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserFirstName", TextBox1.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox2_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox2.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserLastName", TextBox2.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox3_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox3.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserJobTitle", TextBox3.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox4_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox4.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserDepartment", TextBox4.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox8_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox8.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserCompanyName", TextBox8.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox7_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox7.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserCompanyAddress", TextBox7.Text)
 
+        SOKey.Close()
     End Sub
 
 
@@ -214,59 +232,69 @@ Partial Public Class SalesOutlookFolderSettings
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserCompanyAddress2", TextBox6.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox5_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox5.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserCompanyAddress3", TextBox5.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox10_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox10.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserPhoneOffice", TextBox10.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox9_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox9.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserPhoneCell", TextBox9.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox30_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox30.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserFax", TextBox30.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox29_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox29.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserEmail1", TextBox29.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox24_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox24.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserEmail2", TextBox24.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox20_TextChanged_1(sender As System.Object, e As System.EventArgs) Handles TextBox20.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserSalutation", TextBox20.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox11_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox11.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOKey.SetValue("UserClosing", TextBox11.Text)
 
+        SOKey.Close()
     End Sub
 
     Private Sub TextBox32_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox32.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("SiteID", TextBox32.Text)
+        SOKey.Close()
     End Sub
 
     Private Sub CheckBox5_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles CheckBox5.CheckedChanged
@@ -276,6 +304,7 @@ Partial Public Class SalesOutlookFolderSettings
         Else
             SOKey.SetValue("AutoNotesArchive", "0")
         End If
+        SOKey.Close()
     End Sub
 
     Private Sub DateTimePicker1_ValueChanged(sender As System.Object, e As System.EventArgs) Handles DateTimePicker1.ValueChanged
@@ -285,12 +314,14 @@ Partial Public Class SalesOutlookFolderSettings
         End If
 
 
+        SOKey.Close()
     End Sub
     Private Sub DateTimePicker2_ValueChanged(sender As System.Object, e As System.EventArgs) Handles DateTimePicker2.ValueChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         If DateTimePicker2.Text <> "" Then
             SOKey.SetValue("FileSentRunDate", DateTimePicker2.Text)
         End If
+        SOKey.Close()
     End Sub
 
 
@@ -298,5 +329,6 @@ Partial Public Class SalesOutlookFolderSettings
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         SOKey.SetValue("PWD", CCPassword.Text)
 
+        SOKey.Close()
     End Sub
 End Class
