@@ -17,6 +17,8 @@ Imports System.IO
 Partial Public Class SalesOutlookFolderSettings
     Inherits System.Windows.Forms.Form
 
+    Private Shared mSchemaDepth As Integer = 0
+
 
 #Region "Installer/Upgrade - Use this code for next time"
 
@@ -47,7 +49,9 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
     Dim LogFileName As String
     LogFileName = String.Format(gAppPath & "\JalviLin-CustomFields.log")
 
-    Kill(LogFileName)
+    If mSchemaDepth = 0 Then
+        Kill(LogFileName)
+    End If
 
 
     ' mFolder is late bound, so Folders is resolved at run time and must exist on whatever object
@@ -74,6 +78,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                 mfound = True
                 ' A section named "1 - Outlook - ..." is caught by this first branch and is
                 ' written under the "1 - 1033 - Outlook - ..." name.
+                inifile3.Sections.Remove("1 - 1033 - Outlook - " & mapiFolder.Name)
                 inifile3.Sections.Add("1 - 1033 - Outlook - " & mapiFolder.Name)
                 ' After this loop, MySection points at the section just added. Every Col and Index
                 ' key below goes into it, because VB treats mySection as the same variable.
@@ -91,6 +96,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                 System.IO.File.AppendAllText(LogFileName, "IdSize=" & msection.Keys.Item(0).Value & vbCrLf)
                 System.IO.File.AppendAllText(LogFileName, "IdBytes=" & msection.Keys.Item(1).Value & vbCrLf)
                 mfound = True
+                inifile3.Sections.Remove("1 - 1033 - Exchange - " & mapiFolder.Name)
                 inifile3.Sections.Add("1 - 1033 - Exchange - " & mapiFolder.Name)
                 For Each MySection In inifile3.Sections
                     If MySection.Name = ("1 - 1033 - Exchange - " & mapiFolder.Name) Then
@@ -166,7 +172,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
 
             Dim tmpmcount As Integer = 0
             For tmpmcount = 0 To msortedlist.Count - 1
-                MyMessage.Label1.Text = "Adding  " & mapiFolder.Name & " - " & TmpUDP.Name
+                MyMessage.Label1.Text = "Adding  " & mapiFolder.Name & " - " & msortedlist.Keys(tmpmcount)
                 MyMessage.Label1.Refresh()
                 ' The value is the quoted field name followed by the padded type. For example, a
                 ' text field named Region at mcount 1 gives Col1="Region" Char Width 510 with a
@@ -485,12 +491,10 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     ' olDiscard closes the first item without saving any change made to it while
                     ' it was wrapped.
                     myitem.Close(Outlook.OlInspectorClose.olDiscard)
-                    myitem = Nothing
                     If TypeName(myitem) <> "Nothing" Then
                         Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
                         Call GC.Collect()
                     End If
-                    myitem.Close(Outlook.OlInspectorClose.olDiscard)
                     myitem = Nothing
                     If TypeName(myitem) <> "Nothing" Then
                         Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
@@ -537,6 +541,12 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "% Complete" & Chr(34) & " Float")
                     mcount += 1
 
+                    If myitem IsNot Nothing Then
+                        myitem.Close(Outlook.OlInspectorClose.olDiscard)
+                        Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
+                    End If
+                    myitem = Nothing
+                    mySafeItem.close(1)
                     mySafeItem = Nothing
                 Case Outlook.OlItemType.olAppointmentItem
                     Dim myitem As Outlook.AppointmentItem
@@ -555,7 +565,12 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mcount += 1
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "MODIFIED BY" & Chr(34) & " Char Width 510 Tag 1073348638")
                     mcount += 1
+                    If myitem IsNot Nothing Then
+                        myitem.Close(Outlook.OlInspectorClose.olDiscard)
+                        Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
+                    End If
                     myitem = Nothing
+                    mySafeItem.close(1)
                     mySafeItem = Nothing
                 Case Outlook.OlItemType.olNoteItem
             End Select
@@ -606,8 +621,10 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
             ' this folder's section. Saving again afterwards would otherwise overwrite it.
             inifile3.Save(strALLUSERSAPPDATA & "\schema.JalviLin")
             If mapiFolder.Folders.Count > 0 Then
-                ' The recursive call starts by deleting the log file again.
+                ' The recursive call appends to the same log file.
+                mSchemaDepth += 1
                 UpdateSchemaINI(mapiFolder, myprofile)
+                mSchemaDepth -= 1
             End If
             mcount = 21
         End If

@@ -129,7 +129,7 @@ cNext:
 
             Dim s1 As Integer = 0
             For s1 = 0 To colE.Count - 1
-                MyMessage.Label1.Text = "Adding  " & mF.Name & " - " & UserDefProp.Name
+                MyMessage.Label1.Text = "Adding  " & mF.Name & " - " & colE.Keys(s1)
                 MyMessage.Label1.Refresh()
                 ' Example: a text field named Region with intCol 1 gives Col1="Region" Char Width
                 ' 510 .
@@ -414,11 +414,11 @@ cNext:
                     ' The contact is closed with olDiscard so that nothing set on it during the
                     ' lookups is saved back.
                     oContact.Close(OlInspectorClose.olDiscard)
-                    oContact = Nothing
                     If TypeName(oContact) <> "Nothing" Then
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(oContact)
                         GC.Collect()
                     End If
+                    oContact = Nothing
                     oSC.close(1)
                     oSC = Nothing
                 Case OlItemType.olTaskItem
@@ -450,7 +450,12 @@ cNext:
                     ' This column has no Tag and is matched by name.
                     myKey = iniSect.Keys.Add("Col" & intCol, """% Complete"" Float")
                     intCol = intCol + 1
+                    If otask IsNot Nothing Then
+                        otask.Close(OlInspectorClose.olDiscard)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(otask)
+                    End If
                     otask = Nothing
+                    oST.close(1)
                     oST = Nothing
                 Case OlItemType.olAppointmentItem
                     ' The appointment wrapper is given the folder's first appointment. Only
@@ -472,7 +477,12 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, """MODIFIED BY"" Char Width 510 Tag 1073348638")
                     intCol = intCol + 1
 
+                    If oappt IsNot Nothing Then
+                        oappt.Close(OlInspectorClose.olDiscard)
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(oappt)
+                    End If
                     oappt = Nothing
+                    oSA.close(1)
                     oSA = Nothing
                 Case OlItemType.olPostItem
 

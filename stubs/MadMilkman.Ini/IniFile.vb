@@ -84,6 +84,10 @@ Namespace MadMilkman.Ini
             End Get
         End Property
 
+        Public Function Remove(sectionName As String) As Boolean
+            Return _list.Remove(Item(sectionName))
+        End Function
+
         Friend Sub Clear()
             _list.Clear()
         End Sub
