@@ -132,6 +132,18 @@ Public Class ExcelAddInTests
         Assert.Equal(False, props("Posted").Value)
     End Sub
 
+    ' Add Workbook on a workbook tagged before: the properties take the new record's values
+    <Fact>
+    Public Sub TagReplacesTheValuesOfAnEarlierTag()
+        Dim props = CType(_excel.ActiveWorkbook.CustomDocumentProperties, Microsoft.Office.Core.DocumentProperties)
+        props.Add("AccountID", False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, "A-0")
+        Dialogs.Answer(Dialogs.Pick(_name, gridEvent:="OnCellContentClick"))
+        Press("OK")
+        _host.Start()
+        _host.Click("TagWorkbook")
+        Assert.Equal("A-1", props("AccountID").Value)
+    End Sub
+
     ' a double-click on a found item displays it in Outlook
     <Fact>
     Public Sub DoubleClickOpensTheItem()

@@ -253,6 +253,18 @@ Public Class SidePanelTests
         Assert.Equal({"Dana Smithers", "dana@acme.com", "Acme Corp", ""}, {"LinkLabel1", "Label2", "LinkLabel3", "Label7"}.Select(Function(n) Ctl(n).Text))
     End Sub
 
+    <Fact>
+    Public Sub TypingASearchInAnotherMailFolderDoesNotFail()
+        Dim sent = _f.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
+        Dim mail = sent.Items.Add("IPM.Note")
+        mail.Subject = "Sent quote"
+        mail.Save()
+        SelectItem(sent, mail)
+        Ctl("TextBox1").Text = "Smith"
+        Assert.Equal("Smith", Ctl("TextBox1").Text)
+        mail.Delete()
+    End Sub
+
     ' hovering over the tree builds the selected contact's related items
     Private Function Tree() As TreeView
         SelectItem(_f.Inbox, _f.FromAnn)
@@ -337,6 +349,7 @@ Public Class SidePanelTests
         Assert.Equal({"Quote please", "A1", "C1", "Acme Corp", "Ann Smith"}, {"Opportunity Name", "AccountID", "ContactID", "Account Name", "Contact Name"}.Select(Function(n) Prop(opp, n)))
         Dim note = Shown().Single(Function(x) x.MessageClass = "IPM.Post.Note")
         Assert.Equal(1, note.Attachments.Count)
+        Assert.Equal({"Acme Corp", "Ann Smith"}, {"Account Name", "Contact Name"}.Select(Function(n) Prop(note, n)))
     End Sub
 
     <Fact>

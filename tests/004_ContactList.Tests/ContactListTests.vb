@@ -99,6 +99,27 @@ Public Class ContactListTests
         Assert.Equal(Ids("Acme West"), list.slist(0, 7))
     End Sub
 
+    ' a search text with a 9 before its last letter lists the names that start with it
+    <Fact>
+    Public Sub SearchWithANineBeforeTheLastLetterFindsTheName()
+        Dim app As New Outlook.Application
+        Dim post As Outlook.PostItem = app.Session.GetFolderFromID(Accounts, Store).Items.Add("IPM.Post")
+        post.UserProperties.Add("Account Name", Outlook.OlUserPropertyType.olText).Value = "Unit 9AB"
+        post.Save()
+        Dim shown As String() = Nothing
+        Dim list As Object = CreateObject("ContactList.List")
+        list.storeid = Store
+        list.folderid = Accounts
+        WhenShown(Sub(f)
+                      Find(Of TextBox)(f, "SearchString").Text = "Unit 9A"
+                      Find(Of Button)(f, "SearchButton").PerformClick()
+                      shown = Rows(f)
+                      f.Close()
+                  End Sub)
+        list.searchany("Search Accounts", "Account List")
+        Assert.Equal({"Unit 9AB"}, shown)
+    End Sub
+
     ' A double-click on a row picks it (the event Mono raises) and gives the caller's window back.
     <Fact>
     Public Sub DoubleClickPicksAndLeavesTheCallerEnabled()

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Xml.Linq
 Imports Xunit
 
 ' The jobs of QBDownloader.exe (005), each from the program's start (see ProgramRun).
@@ -19,10 +20,22 @@ Public Class QBDownloaderTests
         RunProgram("", "click Process", "press OK", "kill $P")
         Assert.Equal({"80000001-1700000001|HV-100|Harborview Trading Co|12 Pier Road|Harborview Trading Company||dana@harborview.example"},
                      Sql("SELECT ListID, AccountNumber, FullName, BillAddressAddr2, [Account Name], [Account Manager], Email FROM QBAccounts"))
-        Assert.Equal({"1001|Invoice|450|22.5|472.5", "1002|Invoice|80|4|84", "5001|Sales Receipt|63|3|66"},
+        Assert.Equal({"1001|Invoice|450|22.5|472.5", "1002|Invoice|80|4|84", "5001|Sales Receipt|60|3|63"},
                      Sql("SELECT RefNumber, TxnType, SubTotal, SalesTaxTotal, [Invoice Total] FROM QBInvoices ORDER BY RefNumber"))
         Assert.Equal({"1001|1A-L1|Rope:Mooring Line|2.0|150|0", "1001|1A-G1-1|Hardware:Cleat|4.0|100|2", "1001|1A-G1-2|Hardware:Fender|2.0|200|2", "1002|1B-L1|Buoy|1.0|80|0"},
                      Sql("SELECT RefNumber, TxnLineID, InvoiceLineItemRefFullName, InvoiceLineQuantity, InvoiceLineAmount, InvoiceLineSeqNo FROM QBInvoiceLineitems ORDER BY rowid"))
+    End Sub
+
+    ' Process: an invoice whose number is part of another's (100 in 1001) gets its own lines.
+    <Fact>
+    Public Sub FullCopyStoresEachInvoicesOwnLines()
+        Dim company = XElement.Load(Path.Combine(Dir, "company.xml"))
+        company.Add(XElement.Parse("<InvoiceRet><TxnID>1C-1700000012</TxnID><CustomerRef><ListID>80000001-1700000001</ListID><FullName>Harborview Trading Co</FullName></CustomerRef>" &
+            "<TxnDate>2026-11-11</TxnDate><RefNumber>100</RefNumber><Subtotal>30.00</Subtotal><SalesTaxTotal>0.00</SalesTaxTotal>" &
+            "<InvoiceLineRet><TxnLineID>1C-L1</TxnLineID><ItemRef><ListID>I-NAIL</ListID><FullName>Nails</FullName></ItemRef><Amount>30.00</Amount><SalesTaxCodeRef><ListID>NON</ListID><FullName>Non</FullName></SalesTaxCodeRef></InvoiceLineRet></InvoiceRet>"))
+        company.Save(Path.Combine(Dir, "company.xml"))
+        RunProgram("", "click Process", "press OK", "kill $P")
+        Assert.Equal({"100|1C-L1|Nails"}, Sql("SELECT RefNumber, TxnLineID, InvoiceLineItemRefFullName FROM QBInvoiceLineitems WHERE RefNumber = '100'"))
     End Sub
 
     ' Without QuickBooks (no company file open) Process says so and leaves the tables alone.

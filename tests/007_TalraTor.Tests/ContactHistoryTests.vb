@@ -67,6 +67,15 @@ Public Class ContactHistoryTests
     End Sub
 
     <Fact>
+    Public Sub FailedHistoryLookupIsReported()
+        Registry.SetValue(Key, "ConstantContactToken", "token-1")
+        IO.File.WriteAllText(IO.Path.Combine(_dir, "ctct.xml"), "<ctct><contact id='101' email='ann@example.com'><activity campaign='9' type='send'/></contact></ctct>")
+        Dim region = ShowContact("ann@example.com")
+        Assert.Empty(Rows(region))
+        Assert.Equal("Constant Contact History could not be loaded: Campaign 9 not found", region.Controls("Label1").Text)
+    End Sub
+
+    <Fact>
     Public Sub WithoutTokenAsksForIt()
         Registry.SetValue(Key, "ConstantContactToken", "")
         Dim region = ShowContact("ann@example.com")

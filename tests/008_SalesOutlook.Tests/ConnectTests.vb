@@ -96,6 +96,19 @@ Public Class ConnectTests
         Assert.Equal("Dear Jane Doe" & vbCrLf & "of Springfield" & vbCrLf & "Bob", word.Controls(0).Text)
     End Sub
 
+    ' the record's key value with an apostrophe still finds the account the field is read from
+    <Fact>
+    Public Sub FillsAWordTemplateFromAnAccountWhoseKeyHasAnApostrophe()
+        Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=O'Brien Farms", "AccountCity=Springfield")
+        Dim note = Item(Folder("Notes").Items, "IPM.Post.Note", "AccountID=A1", "Account Name=O'Brien Farms")
+        Template("Farm.doc", {"word/document.xml",
+                 "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p>" & FormField("City") & "</w:p></w:body></w:document>"},
+                 "City=AccountCity=Account Profiles,Account Name")
+        FillFromList("DOCUMENT", note, "Farm.doc")
+        Dim word = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Farm.doc - Word")
+        Assert.Equal("Springfield", word.Controls(0).Text)
+    End Sub
+
     ' an Excel template from the spreadsheet-only list, its named cells filled from the
     ' note's account and the user's settings; Excel is left showing it
     <Fact>

@@ -223,6 +223,28 @@ Public Class NetSuiteSyncTests
         Assert.Equal("Open", Prop(post, "TSStatus"))
     End Sub
 
+    ' a new post skips the transactions the account's earlier posts of that type already hold
+    <Fact>
+    Public Sub LinksANewTransactionPostToAnUnlinkedTransaction()
+        Record("transactions", "NSTXID=20", "Type=_invoice", "NSAccountID=7", "TSDate=" & Date.Now.ToString("s"), "TSAmount=150", "TSStatus=Paid")
+        Record("transactions", "NSTXID=21", "Type=_invoice", "NSAccountID=7", "TSDate=" & Date.Now.ToString("s"), "TSAmount=99", "TSStatus=Paid")
+        Record("transactions", "NSTXID=22", "Type=_invoice", "NSAccountID=7", "TSDate=2026-01-05T00:00:00", "TSAmount=75", "TSStatus=Open")
+        Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "TXID=T1", "AccountID=A1", "NSAccountID=7", "NSTransaction=Invoice", "NSTXID=20")
+        Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "TXID=T2", "AccountID=A1", "NSAccountID=7", "NSTransaction=Invoice", "NSTXID=21")
+        Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "TXID=T3", "AccountID=A1", "NSAccountID=7", "NSTransaction=Invoice")
+        Start()
+        Run("CheckNSTransactions")
+        Assert.Equal("22", Prop(Saved("NS Transactions").Items.Find("[TXID] = 'T3'"), "NSTXID"))
+    End Sub
+
+    ' an opportunity id that no Outlook opportunity has creates nothing in NetSuite
+    <Fact>
+    Public Sub CreatesNoOpportunityForAnUnknownOutlookOpportunity()
+        Record("customers", "NetSuiteID=7", "Company=Acme", "AccountManager=Bob")
+        Start("Opportunity;7;O9")
+        Assert.Empty(Rows("opportunities"))
+    End Sub
+
     Private Shared ReadOnly HourAgo As String = Date.Now.AddHours(-1).ToString("s")
 
     ' whether the customer was written in the last minutes

@@ -105,6 +105,22 @@ Public Class WordAddInTests
         Assert.Equal("Dear customer," & vbCr & "Ann Lee" & Chr(11) & "Acme Corp" & Chr(11) & "1 Main St" & Chr(11) & "Springfield, IL 62701" & Chr(11) & "USA" & Chr(11) & "Phone: 555-0101" & Chr(11) & "Account Number: None", doc.Content.Text)
     End Sub
 
+    ' a name with an apostrophe is found as typed
+    <Fact>
+    Public Sub InsertAccountFindsANameWithAnApostrophe()
+        Dim other = _host.Application.Session.GetFolderFromID("FACCOUNTPROFILES000000000000000000000000").Items.Add("IPM.Post.Account")
+        other.Subject = "O'Neil Ltd"
+        For Each p In {"QAccount=1002", "AccountAddress1=2 Main St", "AccountCity=Springfield", "AccountState=IL", "Accountzip=62701", "AccountCountry=USA", "AccountPhone=555-0102"}
+            other.UserProperties.Add(p.Split("="c)(0), Outlook.OlUserPropertyType.olText).Value = p.Split("="c)(1)
+        Next
+        other.Save()
+        Dim doc = Letter()
+        Dialogs.Answer(Dialogs.Pick("O'Ne"))
+        Press("OK")
+        _host.Click("Button1")
+        Assert.StartsWith("Dear customer," & vbCr & "O'Neil Ltd" & Chr(11) & "2 Main St", doc.Content.Text)
+    End Sub
+
     ' Link: the document's custom properties become the picked account's user properties (by
     ' type), Posted = False and DocumentType = Word; what was there before goes.
     <Fact>

@@ -329,6 +329,36 @@ Public Class JalviLinUtilityTests
         Assert.Null(Field(Find(doc, "Inbox", "MAIL3"), "BillingInformation"))
     End Sub
 
+    ' a contact with a private folder has the mail filed there, not in Email
+    <Fact>
+    Public Sub AutoCreateNoteFilesIntoTheContactsPrivateFolder()
+        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "CompanyName=Acme Inc", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3",
+                       "u:PrivateEntryID=FACCNOTES0000000000000000000000000000000", "u:PrivateStoreID=" & StoreID)
+        ann.Add(New XElement("u", New XAttribute("n", "Private Folder"), New XAttribute("t", 6), "True"))
+        Mailbox(("Account Contacts", ann), ("Inbox", Mail("MAIL1", "ann@acme.com", Date.Now, "Pricing")))
+        Assert.Equal(0, Run("AutoCreateNote;MAIL1"))
+        Dim doc = Store()
+        Assert.Empty(Folder(doc, "Email").Elements("item"))
+        Assert.Equal("C3", Field(Folder(doc, "Notes").Elements("item").Single(), "ContactID"))
+    End Sub
+
+    ' a private folder of one sender is not used for the next sender's mail
+    <Fact>
+    Public Sub FileInboxFilesTheNextSendersMailInEmailAfterAPrivateFolder()
+        SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "FileSentRunDate", Date.Now.AddDays(-1).ToString())
+        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "CompanyName=Acme Inc", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3",
+                       "u:PrivateEntryID=FACCNOTES0000000000000000000000000000000", "u:PrivateStoreID=" & StoreID)
+        ann.Add(New XElement("u", New XAttribute("n", "Private Folder"), New XAttribute("t", 6), "True"))
+        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann),
+                ("Inbox", Mail("MAIL2", "ann@acme.com", Date.Now, "Hello")),
+                ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")))
+        Assert.Equal(0, Run("FileInbox"))
+        Dim doc = Store()
+        Assert.Equal("MAIL2", Field(Folder(doc, "Notes").Elements("item").Single(), "NoteID"))
+        Assert.Equal("MAIL1", Field(Folder(doc, "Email").Elements("item").Single(), "NoteID"))
+    End Sub
+
     ' FileInbox files the read Inbox mail, then the Sent Items, received since the day of the last
     ' run, of senders (recipients) found among the account contacts or else the leads
     <Fact>

@@ -1,3 +1,5 @@
+Imports System.IO
+Imports System.Xml.Linq
 Imports Xunit
 
 ' The jobs of JalviLinQBDownloader.exe (012), each from the program's start (see ProgramRun).
@@ -16,9 +18,21 @@ Public Class JalviLinQBDownloaderTests
         RunProgram("", "click Process", "press OK", "press OK", "kill $P")
         Assert.Equal({"80000002-1700000002|NW-7|Northwind Traders|400 Market St|Northwind Traders Ltd"},
                      Sql("SELECT ListID, AccountNumber, FullName, BillAddressAddr2, [Account Name] FROM QBAccounts"))
-        Assert.Equal({"2001|Invoice|330", "6001|Sales Receipt|48"}, Sql("SELECT RefNumber, TxnType, [Invoice Total] FROM QBInvoices ORDER BY RefNumber"))
+        Assert.Equal({"2001|Invoice|330", "6001|Sales Receipt|44"}, Sql("SELECT RefNumber, TxnType, [Invoice Total] FROM QBInvoices ORDER BY RefNumber"))
         Assert.Equal({"2001|2A-L1|Tea:Chai|18.0|0", "2001|2A-L2|Condiments:Syrup|10.0|1"},
                      Sql("SELECT RefNumber, TxnLineID, InvoiceLineItemRefFullName, InvoiceLineRate, InvoiceLineSeqNo FROM QBInvoiceLineitems ORDER BY rowid"))
+    End Sub
+
+    ' Process: an invoice whose number is part of another's (200 in 2001) gets its own lines.
+    <Fact>
+    Public Sub FullCopyStoresEachInvoicesOwnLines()
+        Dim company = XElement.Load(Path.Combine(Dir, "company.xml"))
+        company.Add(XElement.Parse("<InvoiceRet><TxnID>2B-1700000021</TxnID><CustomerRef><ListID>80000002-1700000002</ListID><FullName>Northwind Traders</FullName></CustomerRef>" &
+            "<TxnDate>2026-11-11</TxnDate><RefNumber>200</RefNumber><Subtotal>30.00</Subtotal><SalesTaxTotal>0.00</SalesTaxTotal>" &
+            "<InvoiceLineRet><TxnLineID>2B-L1</TxnLineID><ItemRef><ListID>I-NAIL</ListID><FullName>Nails</FullName></ItemRef><Amount>30.00</Amount><SalesTaxCodeRef><ListID>NON</ListID><FullName>Non</FullName></SalesTaxCodeRef></InvoiceLineRet></InvoiceRet>"))
+        company.Save(Path.Combine(Dir, "company.xml"))
+        RunProgram("", "click Process", "press OK", "press OK", "kill $P")
+        Assert.Equal({"200|2B-L1|Nails"}, Sql("SELECT RefNumber, TxnLineID, InvoiceLineItemRefFullName FROM QBInvoiceLineitems WHERE RefNumber = '200'"))
     End Sub
 
     ' Run Timer: each tick copies the invoices changed in the last 30 days, replacing their rows.

@@ -280,6 +280,28 @@ Public Class InfoSectionTests
         Assert.Equal(0, note.Attachments.Count)
     End Sub
 
+    ' a mail whose .eml cannot be written (its name is too long for the file system): the note
+    ' carries the mail itself, as without OneDrive
+    <Fact>
+    Public Sub FiledMailThatCannotBeArchivedIsAttached()
+        Dim mail = _f.Inbox.Items.Add("IPM.Note")
+        mail.Subject = String.Join(" ", Enumerable.Repeat("Коммерческое предложение", 6))
+        mail.SenderEmailAddress = "ann@acme.com"
+        mail.SenderName = "Ann Smith"
+        mail.SenderEmailType = "SMTP"
+        mail.Body = "Hello"
+        mail.Save()
+        InfoSectionFixture.SetOption("OneDrivePath", IO.Path.Combine(_f.Dir, "OneDrive"))
+        Try
+            CType(Ctl(Show(mail), "Note"), Button).PerformClick()
+        Finally
+            InfoSectionFixture.SetOption("OneDrivePath", "")
+        End Try
+        Dim note = Shown().Single()
+        Assert.Equal(1, note.Attachments.Count)
+        Assert.Equal("", CStr(Prop(note, "OneDriveAttachment")))
+    End Sub
+
     <Fact>
     Public Sub NewOpportunityFromTheMail()
         CType(Ctl(Show(_f.FromAnn), "Opp"), Button).PerformClick()

@@ -200,6 +200,23 @@ Public Class NotesEmailTests
         Assert.Equal("IPM.Task.JalviLinTask", tasks(0).MessageClass)
     End Sub
 
+    ' a holiday step (Christmas) is scheduled on its day, the next one still to come
+    <Fact>
+    Public Sub WorkflowSchedulesAHolidayStepOnTheHoliday()
+        DropDown("Email Blast", "Christmas greetings", "<p>Hi</p>", "Season", "1")
+        Dim fay = Contact("Fay Moss", "fay@acme.example")
+        SelectInExplorer("FACCACCOUNTCONTACTS000000000000000000000", fay)
+        WhenShown(Of MiveDex.EmailBlast)(Sub(w)
+                                              Find(Of TabControl)(w, "TabControl1").SelectedIndex = 1
+                                              Find(Of ComboBox)(w, "ComboBox2").SelectedItem = "Season"
+                                              Find(Of DataGridView)(w, "TemplatesView").EndEdit() ' a click elsewhere
+                                              Find(Of Button)(w, "Button3").PerformClick()
+                                          End Sub)
+        Answering(Sub() F.Host.Click("EmailBlast"), "OK")
+        Dim christmas = New Date(Today.Year, 12, 20)
+        Assert.Equal(If(christmas < Today, christmas.AddYears(1), christmas), Steps("C-Fay Moss").Single().DueDate.Date)
+    End Sub
+
     ' for the open contact (Sales Workflow, shown on it): the steps, a history line on the
     ' contact and the message that it is scheduled. The campaigns are listed from the mailbox's
     ' file (as after Outlook starts again); a click elsewhere after the choice keeps the steps.
