@@ -338,9 +338,6 @@ Partial Public Class Form1
             ProgressBar1.Visible = True
             ProgressBar1.Minimum = 0
             ProgressBar1.Maximum = xCount
-            Dim xDED As String
-            ' This holds the RefNumber most recently read from an invoice.
-            xDED = ""
 
 
             For xcntr1 = 0 To xCount - 1
@@ -365,7 +362,6 @@ Partial Public Class Form1
                                 .Fields("TxnDate").Value = oInvoiceNodeList.Item(xcntr1).childNodes(Node).innertext
                             Case "RefNumber"
                                 .Fields("RefNumber").Value = oInvoiceNodeList.Item(xcntr1).childNodes(Node).innertext
-                                xDED = oInvoiceNodeList.Item(xcntr1).childNodes(Node).innertext
                             Case "Subtotal"
                                 ' Val reads the leading number using "." as the decimal point
                                 ' regardless of culture. Val("1234.50") gives 1234.5, and an empty

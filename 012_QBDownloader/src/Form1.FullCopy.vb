@@ -369,11 +369,6 @@ Partial Public Class Form1
             ProgressBar1.Visible = True
             ProgressBar1.Minimum = 0
             ProgressBar1.Maximum = count
-            Dim InvoiceRefNumber As String
-            InvoiceRefNumber = ""
-            ' InvoiceRefNumber is declared outside the loop. An invoice without a RefNumber
-            ' element leaves the previous invoice's number in place; the line item lookup
-            ' below uses the invoice's TxnID instead.
             For inv = 0 To count - 1
 
                 ProgressBar1.Value = inv + 1
@@ -394,7 +389,6 @@ Partial Public Class Form1
                             myCommand.Fields("TxnDate").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
                         Case "RefNumber"
                             myCommand.Fields("RefNumber").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
-                            InvoiceRefNumber = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
                         Case "Subtotal"
 
                             ' Val reads the leading number with "." as the decimal point, e.g.
