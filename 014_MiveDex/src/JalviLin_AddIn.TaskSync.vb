@@ -35,6 +35,7 @@ Partial Public Class SalesOutlook_AddIn
             Dim SOTasks As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
             Dim Planner As Object
             Planner = SOTasks.GetValue("PlannerTask", "")
+            SOTasks.Close()
             If Convert.ToString(Planner) = "1" Then
                 Dim Account As String
                 Dim Contact As String
@@ -136,18 +137,20 @@ Partial Public Class SalesOutlook_AddIn
         GlobalToggle = Convert.ToString(SOTasks.GetValue("EnableGlobalTasks"))
         ' Only an explicit "0" disables this; a missing value reads as "" and processing
         ' continues.
-        If GlobalToggle = "0" Then Exit Sub
+        If GlobalToggle = "0" Then SOTasks.Close() : Exit Sub
         Dim AccountProfileID As String
         AccountProfileID = Convert.ToString(SOTasks.GetValue("AccountProfileFolderID"))
 
         StoreID = Convert.ToString(SOTasks.GetValue("JalviLinStoreID"))
         If StoreID = "" Then
+            SOTasks.Close()
             Exit Sub
         End If
 
         ' GlobalTasks holds the name of the team task folder, a sibling of the account profile
         ' folder; empty means "Global Tasks".
         GlobalToggle = Convert.ToString(SOTasks.GetValue("GlobalTasks"))
+        SOTasks.Close()
         Hostfolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(AccountProfileID, StoreID)
         If Hostfolder Is Nothing Then
             Exit Sub
@@ -207,7 +210,7 @@ Partial Public Class SalesOutlook_AddIn
                         ' TaskID is set to the task's own EntryID; this value is the key used
                         ' below to find its copy in the team folder and duplicates in both
                         ' folders.
-                        item.UserProperties.Add("TaskID", vbString)
+                        item.UserProperties.Add("TaskID", OlUserPropertyType.olText)
                         item.UserProperties.Item("TaskID").Value = item.EntryID
                         item.BillingInformation = "SO Auto Filed"
                         item.Save()
@@ -263,6 +266,7 @@ Partial Public Class SalesOutlook_AddIn
                                 RDCommunication.CopyTo(GFolder)
                                 RDCommunication = Nothing
                                 GFolder = Nothing
+                                objRDOSession.Logoff()
                                 objRDOSession = Nothing
 
                                 GoTo Skip
@@ -311,10 +315,11 @@ Partial Public Class SalesOutlook_AddIn
                                 GFolder = objRDOSession.GetFolderFromID(GlobalFolderObj.entryid, GlobalFolderObj.storeid)
                                 Dim RDCommunication As Redemption.RDOTaskItem
 
-                                RDCommunication = objRDOSession.GetMessageFromID(item.EntryID)
+                                RDCommunication = objRDOSession.GetMessageFromID(item.EntryID, item.Parent.storeid)
                                 RDCommunication.CopyTo(GFolder)
                                 RDCommunication = Nothing
                                 GFolder = Nothing
+                                objRDOSession.Logoff()
                                 objRDOSession = Nothing
                             End If
                             Append = False
@@ -361,20 +366,15 @@ Skip:
         End If
 
 
-        ' Shared fields record the last handled task: hour and second come from its modified time,
-        ' the minute from the current time.
-        CurrentTaskHour = Hour(CObj(item).modified)
-        CurrentTaskMin = Minute(Now)
-        CurrentTaskSec = Second(CObj(item).modified)
+        ' Shared fields record the last handled task: hour, minute and second come from its
+        ' modified time.
+        CurrentTaskHour = Hour(item.LastModificationTime)
+        CurrentTaskMin = Minute(item.LastModificationTime)
+        CurrentTaskSec = Second(item.LastModificationTime)
         CurrentTaskSubject = item.Subject
 
 NextBad:
 
-        RootFolder = Nothing
-        objItems = Nothing
-        GlobalFolderObjOLD = Nothing
-        GlobalFolderObj = Nothing
-        PostNote = Nothing
         If (TypeName(RootFolder) <> "Nothing") Then
             ReleaseComObject(RootFolder)
         End If
@@ -384,6 +384,11 @@ NextBad:
         If (TypeName(GlobalFolderObjOLD) <> "Nothing") Then
             ReleaseComObject(GlobalFolderObjOLD)
         End If
+        RootFolder = Nothing
+        objItems = Nothing
+        GlobalFolderObjOLD = Nothing
+        GlobalFolderObj = Nothing
+        PostNote = Nothing
 
     End Sub
 
