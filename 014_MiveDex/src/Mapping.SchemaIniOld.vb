@@ -53,6 +53,7 @@ Partial Module Mapping
                 ' prefix plus outlookFolder.Name exactly.
                 If OLSection.Name = "1 - 1033 - Outlook - " & outlookFolder.Name Then Exit For
             Next
+            If OLSection IsNot Nothing AndAlso OLSection.Name <> "1 - 1033 - Outlook - " & outlookFolder.Name Then OLSection = Nothing
             ' Refresh repaints the label straight away, since this loop keeps the UI thread busy.
             MyMessage.Label1.Text = "Adding Custom Fields for " & outlookFolder.Name
             MyMessage.Label1.Refresh()
@@ -158,12 +159,14 @@ Partial Module Mapping
                     Dim sItem, safeitem, SafeTask, safeContact
                     Dim cItem As Outlook.ContactItem
                     ' Resolving the named IDs goes through the SafeContactItem wrapper. The
-                    ' wrapper needs a real item, taken from the first item in the folder.
+                    ' wrapper needs a real item, taken from the first item in the folder, or a new
+                    ' unsaved contact when that first item is missing or not a contact.
                     safeContact = CreateObject("SalesOutlookOMG.SafeContactItem")
-                    cItem = outlookFolder.Items.GetFirst
+                    cItem = TryCast(outlookFolder.Items.GetFirst, Outlook.ContactItem)
+                    If cItem Is Nothing Then cItem = outlookFolder.Items.Add(Outlook.OlItemType.olContactItem)
                     File.AppendAllText(logFile, "Default Contact " & cItem.Subject & vbCrLf)
                     safeContact.item = cItem
-                    File.AppendAllText(logFile, "typename(safeitem) & vbcrlf")
+                    File.AppendAllText(logFile, TypeName(safeContact) & vbCrLf)
 
                     t = OLSection.Keys.Add("Col" & colnum, "GIVEN_NAME Char Width 510 Tag 973471774")
                     colnum = colnum + 1
@@ -178,7 +181,7 @@ Partial Module Mapping
                     t = OLSection.Keys.Add("Col" & colnum, """TITLE"" Char Width 510 Tag -3317366753")
                     colnum = colnum + 1
                     Dim sLongID As Integer
-                    sLongID = ""
+                    sLongID = 0
                     ' Every named lookup in this branch passes the same GUID and only the number
                     ' changes. The Tag is the resolved ID ORed with property_dispatch_id.
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32773) Or property_dispatch_id
@@ -186,23 +189,23 @@ Partial Module Mapping
                     colnum = colnum + 1
                     t = OLSection.Keys.Add("Col" & colnum, "WEB_PAGE Char Width 510 Tag -2143158242")
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32898) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, "EMAIL1ADDRESSTYPE Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32896) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, "EMAIL1DISPLAYNAME Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32899) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, "EMAIL1 Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32915) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, "EMAIL2 Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32931) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, "EMAIL3 Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
@@ -218,23 +221,23 @@ Partial Module Mapping
                     colnum = colnum + 1
                     t = OLSection.Keys.Add("Col" & colnum, "PROFESSION Char Width 510 Tag -3317301217")
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32795) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """BUSINESSADDRESS"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32837) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """BUSINESSADDRESSSTREET"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32838) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """BUSINESSADDRESSCITY"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32839) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """BUSINESSADDRESSSTATE"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32840) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """BUSINESSADDRESSPOSTALCODE"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
@@ -262,7 +265,7 @@ Partial Module Mapping
                     t = OLSection.Keys.Add("Col" & colnum, "PRIMARY_TELEPHONE_NUMBER Char Width 510 Tag -3320184801")
                     colnum = colnum + 1
                     'change home address
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32794) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """HOMEADDRESS"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
@@ -280,7 +283,7 @@ Partial Module Mapping
                     colnum = colnum + 1
                     t = OLSection.Keys.Add("Col" & colnum, "HOME_ADDRESS_COUNTRY Char Width 510 Tag -3315990497")
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32796) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """OTHERADDRESS"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
@@ -308,19 +311,19 @@ Partial Module Mapping
                     colnum = colnum + 1
                     t = OLSection.Keys.Add("Col" & colnum, """MODIFIED BY"" Char Width 510 Tag 1073348638")
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32847) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """USER1"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32848) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """USER2"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32849) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """USER3"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
-                    sLongID = ""
+                    sLongID = 0
                     sLongID = safeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32850) Or property_dispatch_id
                     t = OLSection.Keys.Add("Col" & colnum, """USER4"" Char Width 510 Tag " & sLongID)
                     colnum = colnum + 1
