@@ -77,7 +77,7 @@ Partial Module Mapping
     End Sub
 
     Public Sub PublishSOForms()
-        On Error Resume Next
+        On Error GoTo PublishFailed
         Dim SOFolder As Outlook.MAPIFolder
         Dim AppLocalData As String
         Dim SOErrFolder As Outlook.MAPIFolder
@@ -98,8 +98,8 @@ Partial Module Mapping
         FileCopy(appDir & "Forms.pst", AppLocalData & "Forms.pst")
         Globals.SalesOutlook_AddIn.Application.Session.AddStore(AppLocalData & "Forms.pst")
         ' The copied file is expected to hold "Personal Forms" with "Task Folder" and "Calendar
-        ' Folder" beneath it. If attaching failed, these lookups fail silently and nothing is
-        ' published.
+        ' Folder" beneath it. If attaching failed, these lookups fail and the error is passed on
+        ' to the caller.
         oStore = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Task Folder")
         ' This is the root of the forms store, kept so the store can be detached at the end.
         oParent = oStore.Parent
@@ -114,6 +114,7 @@ Partial Module Mapping
         Dim objForm2 As Outlook.FormDescription = objItem2.FormDescription
 
         objForm2.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, SOFolder)
+        On Error Resume Next
 
         ' These items are never saved. The True argument also registers each field on the folder
         ' the item belongs to.
@@ -173,6 +174,13 @@ Partial Module Mapping
         objItem = Nothing
         objItem3 = Nothing
         oStore = Nothing
+        Exit Sub
+
+PublishFailed:
+        ' Detach the forms store when it was found before the failure, then pass the error on.
+        Dim publishErr As System.Exception = Err.GetException()
+        If oParent IsNot Nothing Then Globals.SalesOutlook_AddIn.Application.Session.RemoveStore(oParent)
+        Throw publishErr
     End Sub
 
   
