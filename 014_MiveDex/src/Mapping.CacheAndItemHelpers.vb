@@ -151,7 +151,9 @@ Partial Module Mapping
         ' CreateSubKey makes the key if it is absent, so a first run gets an empty string rather
         ' than an error.
         mykey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Return Convert.ToString(mykey.GetValue("UserName"))
+        Dim userValue As String = Convert.ToString(mykey.GetValue("UserName"))
+        mykey.Close()
+        Return userValue
     End Function
 
     Function GenerateID() As String
@@ -229,7 +231,7 @@ Partial Module Mapping
 
         cat.ActiveConnection = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & pdb.Name
         ' Goes downward so deleting a table does not shift the indexes still to be visited.
-        For i = cat.Tables.Count To 0 Step -1
+        For i = cat.Tables.Count - 1 To 0 Step -1
             ado_tbl = cat.Tables(i)
 
             If ado_tbl.Type = "LINK" Then
@@ -289,7 +291,7 @@ Partial Module Mapping
             MyWindow.Refresh()
 
             i = 1
-            For itemIndex = myItems.Count + 1 To i Step -1
+            For itemIndex = myItems.Count To i Step -1
                 olitem = myItems.Item(itemIndex)
                 MyWindow.Label1.Text = itemIndex & " of " & myItems.Count & " " & olitem.subject & " - " & Err.Description
                 MyWindow.Show()
