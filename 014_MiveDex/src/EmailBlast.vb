@@ -1083,48 +1083,48 @@ Oops:
                     Dim newsig As String = Convert.ToString(JalviLin.GetValue("UserClosing"))
 
                     If newsig <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserName"))
 
                     If Convert.ToString(JalviLin.GetValue("UserName")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress2"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress2")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress3"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress3")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserPhoneOffice"))
 
                     If Convert.ToString(JalviLin.GetValue("UserPhoneOffice")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserPhoneCell"))
 
                     If Convert.ToString(JalviLin.GetValue("UserPhoneCell")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserEmail1"))
 
                     If Convert.ToString(JalviLin.GetValue("UserEmail1")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     Dim newstr As String = Replace(blastEmail.HTMLBody, "%ME%", newsig)
@@ -1402,48 +1402,48 @@ Oops:
                     Dim newsig As String = Convert.ToString(JalviLin.GetValue("UserClosing"))
 
                     If newsig <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserName"))
 
                     If Convert.ToString(JalviLin.GetValue("UserName")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress2"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress2")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserCompanyAddress3"))
 
                     If Convert.ToString(JalviLin.GetValue("UserCompanyAddress3")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserPhoneOffice"))
 
                     If Convert.ToString(JalviLin.GetValue("UserPhoneOffice")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserPhoneCell"))
 
                     If Convert.ToString(JalviLin.GetValue("UserPhoneCell")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     newsig = newsig & Convert.ToString(JalviLin.GetValue("UserEmail1"))
 
                     If Convert.ToString(JalviLin.GetValue("UserEmail1")) <> "" Then
-                        newsig = newsig & vbVerticalTab
+                        newsig = newsig & "<br>"
 
                     End If
                     Dim newstr As String = Replace(blastEmail.HTMLBody, "%ME%", newsig)

@@ -462,48 +462,48 @@ Public Class EmailTemplates
 
 
         ' The signature lists the closing, name, three address lines, office phone, mobile and
-        ' email. Each one is followed by a vertical tab only when it is non-empty, so blank values
-        ' leave no empty lines. For example, closing C and name N with nothing else give C, tab,
-        ' N, tab.
+        ' email. Each one is followed by an HTML line break only when it is non-empty, so blank values
+        ' leave no empty lines. For example, closing C and name N with nothing else give C, break,
+        ' N, break.
         If InStr(MailItem2.HTMLBody, "%ME%") > 0 Then
             Dim strOutput2 As String = Convert.ToString(MyRegistry.GetValue("UserClosing"))
             If strOutput2 <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserName"))
             If Convert.ToString(MyRegistry.GetValue("UserName")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserCompanyAddress"))
             If Convert.ToString(MyRegistry.GetValue("UserCompanyAddress")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserCompanyAddress2"))
             If Convert.ToString(MyRegistry.GetValue("UserCompanyAddress2")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserCompanyAddress3"))
             If Convert.ToString(MyRegistry.GetValue("UserCompanyAddress3")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserPhoneOffice"))
             If Convert.ToString(MyRegistry.GetValue("UserPhoneOffice")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserPhoneCell"))
             If Convert.ToString(MyRegistry.GetValue("UserPhoneCell")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
 
             strOutput2 = strOutput2 & Convert.ToString(MyRegistry.GetValue("UserEmail1"))
             If Convert.ToString(MyRegistry.GetValue("UserEmail1")) <> "" Then
-                strOutput2 = strOutput2 & vbVerticalTab
+                strOutput2 = strOutput2 & "<br>"
             End If
             Dim strOutput As String = Replace(MailItem2.HTMLBody, "%ME%", strOutput2)
             MailItem2.HTMLBody = strOutput

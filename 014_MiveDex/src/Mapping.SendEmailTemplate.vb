@@ -9,7 +9,7 @@ Partial Module Mapping
     ''' <summary>
     ''' Sends the stored campaign template to one contact or lead and returns True once it is sent
     ''' or displayed. It returns False when the campaign name is empty, when the contact is in
-    ''' neither folder, or when no template has that name.
+    ''' neither folder, when no template has that name, or when the send or display fails.
     ''' </summary>
     Public Function SendEmailTemplate(ByVal mycampaign As String, ByVal contactid As String, ByVal Readrec As String, ByVal DeliveryRec As String, ByVal openme As Boolean) As Boolean
         Dim myfolder As Outlook.Folder
@@ -31,7 +31,7 @@ Partial Module Mapping
 
 
         ' From here on, a failing statement is skipped and execution continues with the next line.
-        ' The function can reach Return True even after an earlier step has failed.
+        ' A failure of the final send or display step makes the function return False.
         On Error Resume Next
         Dim username As String
         ' CreateSubKey opens the key, or creates it empty. Every value read from it below becomes
@@ -42,13 +42,14 @@ Partial Module Mapping
         Dim myusername As String = Convert.ToString(Registrykey.GetValue("UserName"))
         Dim myperm As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         ' Single quotes are doubled because both values are placed inside quoted Find filters
-        ' below. The doubled form is also what gets written into the contact's note.
+        ' below. The contact's note is written with the original, undoubled form.
         mycampaign = Replace(mycampaign, "'", "''")
         contactid = Replace(contactid, "'", "''")
 
 
 
         If mycampaign = "" Then
+            Registrykey.Close()
             Return False
         End If
 
@@ -59,14 +60,7 @@ Partial Module Mapping
 
         If TypeName(mycontact) = "Nothing" Then
             mycontact = myfolder.Parent.Folders("Leads").Items.Find("[ContactID] ='" & contactid & "'")
-            If TypeName(mycontact) = "Nothing" Then Exit Function
-        End If
-
-        ' The note is saved before the template is looked up. So the send is logged even when the
-        ' lookup below returns False, and even if the email is only displayed and never sent.
-        If InStr(mycontact.MessageClass, "IPM.Contact") > 0 Then
-            mycontact.Body = Now & " Email Campaign '" & mycampaign & "' was sent. " & Now & "-" & myusername & vbCr & mycontact.Body
-            mycontact.Save()
+            If TypeName(mycontact) = "Nothing" Then Registrykey.Close() : Exit Function
         End If
 
         Dim firstcontact As Integer
@@ -77,6 +71,7 @@ Partial Module Mapping
         myPost = myfolder.Folders("Drop Downs").Items.Find("[Subject] = '" & mycampaign & "'")
 
         If myPost Is Nothing Then
+            Registrykey.Close()
             Return False
         Else
 
@@ -239,27 +234,27 @@ Partial Module Mapping
                 Dim mystring = Replace(MyEmailTemplate.HTMLBody, "%MYCLOSING%", Convert.ToString(Registrykey.GetValue("UserClosing")))
                 MyEmailTemplate.HTMLBody = mystring
             End If
-            ' %ME% becomes a signature block. Each non-empty value is followed by a vertical tab,
+            ' %ME% becomes a signature block. Each non-empty value is followed by an HTML line break,
             ' and empty values are skipped with no separator. For example, with only UserClosing
-            ' and UserName set, the result is closing, tab, name, tab.
+            ' and UserName set, the result is closing, break, name, break.
             If InStr(MyEmailTemplate.HTMLBody, "%ME%") > 0 Then
 
                 Dim mystring As String = Convert.ToString(Registrykey.GetValue("UserClosing"))
-                If mystring <> "" Then mystring = mystring & vbVerticalTab
+                If mystring <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserName"))
-                If Convert.ToString(Registrykey.GetValue("UserName")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserName")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserCompanyAddress"))
-                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserCompanyAddress2"))
-                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress2")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress2")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserCompanyAddress3"))
-                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress3")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserCompanyAddress3")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserPhoneOffice"))
-                If Convert.ToString(Registrykey.GetValue("UserPhoneOffice")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserPhoneOffice")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserPhoneCell"))
-                If Convert.ToString(Registrykey.GetValue("UserPhoneCell")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserPhoneCell")) <> "" Then mystring = mystring & "<br>"
                 mystring = mystring & Convert.ToString(Registrykey.GetValue("UserEmail1"))
-                If Convert.ToString(Registrykey.GetValue("UserEmail1")) <> "" Then mystring = mystring & vbVerticalTab
+                If Convert.ToString(Registrykey.GetValue("UserEmail1")) <> "" Then mystring = mystring & "<br>"
 
                 mystring = Replace(MyEmailTemplate.HTMLBody, "%ME%", mystring)
                 MyEmailTemplate.HTMLBody = mystring
@@ -273,12 +268,22 @@ Partial Module Mapping
                 MyEmailTemplate.OriginatorDeliveryReportRequested = True
             End If
             ' When openme is True the email is shown for review and not sent here.
+            Err.Clear()
             If openme = True Then
                 MyEmailTemplate.Display()
 
             Else
                 MyEmailTemplate.Send()
 
+            End If
+            If Err.Number <> 0 Then
+                Registrykey.Close()
+                Return False
+            End If
+            ' The note is saved only once the email has been sent or displayed.
+            If InStr(mycontact.MessageClass, "IPM.Contact") > 0 Then
+                mycontact.Body = Now & " Email Campaign '" & Replace(mycampaign, "''", "'") & "' was sent. " & Now & "-" & myusername & vbCr & mycontact.Body
+                mycontact.Save()
             End If
             MyEmailTemplate = Nothing
             var = Nothing
@@ -290,6 +295,7 @@ Partial Module Mapping
             myMessage = Nothing
             myNewPostitem = Nothing
             var = Nothing
+            Registrykey.Close()
             Return True
         End If
 
