@@ -56,7 +56,7 @@ Public Class EmailCampaign
         myAppdataTempFolder = System.Environment.GetEnvironmentVariable("APPDATA") & "\S"
 
 
-        Dim daName As String = Replace(ComboBox1.Text, "'", "''")
+        Dim daName As String = ComboBox1.Text
         If daName = "" Then
             MsgBox("An invalid Campaign was selected.  Please select a valid Campaign and try again.", MsgBoxStyle.Information, "JalviLin")
             GoTo done
@@ -440,7 +440,7 @@ Error_Handler:
         myAccountProfileStore = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
         myUserName = Convert.ToString(regKey.GetValue("UserName"))
         myAppdataSOFolder = System.Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin"
-        Dim daName As String = Replace(ComboBox1.Text, "'", "''")
+        Dim daName As String = ComboBox1.Text
         If daName = "" Then
             MsgBox("An invalid Campaign was selected.  Please select a valid Campaign and try again.", MsgBoxStyle.Information, "JalviLin")
             GoTo done

@@ -39,9 +39,9 @@ Partial Module Mapping
         Dim StoreID As String = Convert.ToString(regAccount.GetValue("SalesOutlookStoreID"))
         Dim UserName As String = Convert.ToString(regAccount.GetValue("UserName"))
         Dim AppPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
-        ' Apostrophes are doubled from here on, so a campaign of O'Neil is used as O''Neil in the
+        regAccount.Close()
+        ' The campaign is used as given, so a campaign of O'Neil stays O'Neil in the
         ' contact note and the task subject.
-        mycampaign = Replace(mycampaign, "'", "''")
         Dim MyCnt As Integer
         ' Leaving before CreateTask is set returns False. The caller then leaves the workflow
         ' entry incomplete, so it is tried again on the next run.
@@ -137,9 +137,9 @@ Partial Module Mapping
         Dim StoreID As String = Convert.ToString(regAccount.GetValue("SalesOutlookStoreID"))
         Dim UserName As String = Convert.ToString(regAccount.GetValue("UserName"))
         Dim AppPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
-        ' Apostrophes are doubled, as in CreateTask, so a campaign of O'Neil is used as O''Neil in
+        regAccount.Close()
+        ' The campaign is used as given, as in CreateTask, so a campaign of O'Neil stays O'Neil in
         ' the note and the subject.
-        mycampaign = Replace(mycampaign, "'", "''")
         Dim MyCnt As Integer
         If mycampaign = "" Then
             Exit Function
@@ -154,7 +154,7 @@ Partial Module Mapping
             End If
         End If
         If InStr(myContact.MessageClass, "IPM.Contact") > 0 Then
-            myContact.Body = Now & " Sales Workflow  " & "'" & mycampaign & "'" & " Task Created. " & Now & "-" & UserName & vbCr & myContact.Body
+            myContact.Body = Now & " Sales Workflow  " & "'" & mycampaign & "'" & " Appointment Created. " & Now & "-" & UserName & vbCr & myContact.Body
             myContact.Save()
         End If
 
@@ -226,6 +226,7 @@ Partial Module Mapping
         Dim AppPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         ' The disable switch is read from a different key than the account settings. Only the
         ' exact value "1" stops the run.
+        regAccount.Close()
         regAccount = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
         Dim DisableWorkFlow As String = Convert.ToString(regAccount.GetValue("DisableWorkFlow", ""))
         If DisableWorkFlow = "1" Then
@@ -253,7 +254,7 @@ Partial Module Mapping
         myWorkflowwindow.ContactReminders.ClearSelection()
         ' "Global Tasks" is looked up beside the account folder, under the same parent.
         myInnerfolder = myInnerfolder.Folders("Global Tasks")
-        If TypeName(myInnerfolder) = Nothing Then
+        If TypeName(myInnerfolder) = "Nothing" OrElse StrComp(myInnerfolder.Name, "Global Tasks", CompareMethod.Text) <> 0 Then
             GoTo closeit
         End If
 
@@ -268,7 +269,7 @@ Partial Module Mapping
         """" & "http://schemas.microsoft.com/mapi/id/{00062003-0000-0000-C000-000000000046}/811c000b" & """" & " = 0 "
         myqueryitems = myInnerfolder.Items.Restrict(myfilterstring)
         If myqueryitems.Count = 0 Then
-            GoTo closeit
+            GoTo checktasks
         Else
 
 
@@ -312,6 +313,7 @@ Partial Module Mapping
                 GoTo closeit
             End If
         End If
+checktasks:
         'Lets Check the Events.
 
         myfilterstring = "@SQL=" & """" & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Manager" & """" & " = '" & myUserName & "'"
@@ -371,6 +373,7 @@ closeit:
         myInnerfolder = Nothing
         myOuterFolder = Nothing
         myqueryitems = Nothing
+        regAccount.Close()
         regAccount = Nothing
     End Sub
 
