@@ -195,7 +195,7 @@ Partial Module Mapping
                 If intCount > 10 Then
                     intCount = 10
                 End If
-                For intIndex As Integer = 1 To intCount
+                For intIndex As Integer = intCount To 1 Step -1
                     myContact = myItems.Item(intIndex)
                     myPropertyAccessor = myContact.PropertyAccessor()
                     strUrn = "urn:schemas:httpmail:messageflag"
@@ -246,7 +246,7 @@ Partial Module Mapping
                 If intCount > 10 Then
                     intCount = 10
                 End If
-                For intIndex As Integer = 1 To intCount
+                For intIndex As Integer = intCount To 1 Step -1
                     myContact = myItems.Item(intIndex)
                     strUrn = "urn:schemas:httpmail:messageflag"
                     myPropertyAccessor = myContact.PropertyAccessor()
