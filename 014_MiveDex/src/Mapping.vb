@@ -121,7 +121,8 @@ Partial Module Mapping
         Dim ctdf As TableDefs
 
         ctdf = db.TableDefs
-        For Each tdf In ctdf
+        For i As Integer = ctdf.Count - 1 To 0 Step -1
+            tdf = ctdf(i)
             ' Only links whose connect string starts with "Outlook" are removed here. "Exchange
             ' 4.0" links are replaced later by the delete-by-name in LinkExchangeRecurse.
             If Mid(tdf.Connect, 1, 7) = "Outlook" Then
@@ -190,7 +191,7 @@ Partial Module Mapping
         mBitness = CStr(myKey.GetValue("Bitness"))
 
         If mBitness = "x64" Then
-            oPath = Environment.GetEnvironmentVariable("ProgramFiles(x86)")
+            oPath = Environment.GetEnvironmentVariable("ProgramW6432")
         Else
             oPath = Environment.GetEnvironmentVariable("ProgramFiles(x86)")
             ' On 32-bit Windows ProgramFiles(x86) is unset and comes back as Nothing, which VB
@@ -266,15 +267,15 @@ Partial Module Mapping
 
                 Do
                     Err.Clear()
-                    ado_rst.Open("[" & tblLink.Name & "]", ado_cnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly, &H66)
-
                     Try
+                        ado_rst.Open("[" & tblLink.Name & "]", ado_cnn, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly, &H66)
+                        Exit Do
+                    Catch
                         Err.Clear()
                         rc = rc + 1
-                        ' rc counts passes through the loop. The table is reported on the tenth
-                        ' pass and the loop ends.
+                        ' rc counts failed opens. The table is reported after the tenth
+                        ' failure and the loop ends.
                         If rc < 10 Then
-                            ado_rst.Close()
                             Continue Do
                         End If
 
@@ -284,16 +285,14 @@ Partial Module Mapping
 
                         MsgBox("Could not open " & tblLink.Name & " Possible duplicate folder names")
                         Exit Do
-                    Catch
-                        Exit Do
                     End Try
                 Loop
             End If
 
-            ado_rst.Close()
+            If ado_rst.State <> ObjectStateEnum.adStateClosed Then ado_rst.Close()
         Next
 
-        ado_rst.Close()
+        If ado_rst.State <> ObjectStateEnum.adStateClosed Then ado_rst.Close()
 
         ado_cnn.Close()
         o = Nothing

@@ -54,6 +54,18 @@ Namespace Microsoft.Office.Interop.Access.Dao
             Return list.GetEnumerator()
         End Function
 
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Enumerable.Count(Enumerable.Cast(Of TableDef)(Me))
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As TableDef
+            Get
+                Return Enumerable.ElementAt(Enumerable.Cast(Of TableDef)(Me), index)
+            End Get
+        End Property
+
         Public Sub Delete(Name As String)
             EnsureLinks()
             Using cmd As New SqliteCommand("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @p0", _db.Db)
