@@ -54,9 +54,8 @@ Partial Public Class Ribbon2
 
             Case "aWeek4"
 
-                ' This adds 36 days, which is always later than aMonth1, since one month adds at
-                ' most 31.
-                ac_Selected.DeferredDeliveryTime = DateAdd(DateInterval.Day, 36, Now)
+                ' This adds 28 days, four whole weeks.
+                ac_Selected.DeferredDeliveryTime = DateAdd(DateInterval.Day, 28, Now)
 
             Case "aMonth1"
 
@@ -115,7 +114,7 @@ Partial Public Class Ribbon2
                     .FlagRequest = "Call " & ac_Selected.SenderName
                     .ReminderSet = True
                     .ReminderTime = DateAdd(DateInterval.Day, 2, Now)
-                    ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                    .FlagStatus = OlFlagStatus.olFlagMarked
                     .Save()
                 End With
 
@@ -125,7 +124,7 @@ Partial Public Class Ribbon2
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 3, Now)
                 ac_Selected.ReminderSet = True
                 ac_Selected.ReminderTime = DateAdd(DateInterval.Day, 3, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
                 ac_Selected.Save()
 
             Case "Day4"
@@ -159,105 +158,106 @@ Partial Public Class Ribbon2
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 5, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Day6"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 6, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Day7"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 7, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Week1"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 7, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Week2"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 14, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Week3"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 21, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Week4"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
-                ' This is the same 36-day span as aWeek4.
-                ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 36, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ' This is the same 28-day span as aWeek4.
+                ac_Selected.FlagDueBy = DateAdd(DateInterval.Day, 28, Now)
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month1"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 1, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month2"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 2, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month3"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 3, Now)
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month4"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 4, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month5"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 5, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Month6"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Month, 6, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Year1"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Year, 1, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
             Case "Year2"
 
                 ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
                 ac_Selected.FlagRequest = "Follow Up on - " & ac_Selected.Subject
                 ac_Selected.FlagDueBy = DateAdd(DateInterval.Year, 2, Now)
-                ac_Selected.FlagStatus = OlFlagStatus.olNoFlag 'reset
+                ac_Selected.FlagStatus = OlFlagStatus.olFlagMarked
 
         End Select
 
