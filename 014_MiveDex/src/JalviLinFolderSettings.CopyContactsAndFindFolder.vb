@@ -387,11 +387,13 @@ Foundone:
             regkey.SetValue("AccountProfileFolderID", fFolder.EntryID)
             regkey.SetValue("AccountProfileFolderName", foldername)
             regkey.SetValue("UserName", whoami)
+            regkey.Close()
             ' the SalesOutlook-named readers (add-in start, cache) take the folder from here
             regkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
             regkey.SetValue("SalesOutlookStoreID", fFolder.StoreID)
             regkey.SetValue("AccountProfileFolderID", fFolder.EntryID)
             regkey.SetValue("UserName", whoami)
+            regkey.Close()
 
             Dim frm = New SalesOutlookFolderSettings()
             Mapping.map(True)

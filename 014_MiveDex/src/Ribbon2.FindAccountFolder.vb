@@ -100,6 +100,7 @@ Returned:
             regKey.SetValue("AccountProfileFolderID", SubFolder.EntryID)
             regKey.SetValue("AccountProfileFolderName", SalesOutlookFolder)
             regKey.SetValue("UserName", whoami)
+            regKey.Close()
 
             Mapping.map(True)
             Application.DoEvents()
