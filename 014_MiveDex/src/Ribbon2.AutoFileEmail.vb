@@ -45,6 +45,7 @@ Partial Public Class Ribbon2
         Dim strEmailAddress As String
         Dim varDoCandidateSearch As String
         Dim addr As Redemption.RDOAddressEntry
+        Dim bAutoFileHeld As Boolean = False
 
         ' Only this exact value with the STARTUP suffix exits here. The plain "SO Auto Filed"
         ' written below does not match.
@@ -74,6 +75,7 @@ Partial Public Class Ribbon2
         Dim strSaveExchangeCheck As String = ""
 
         strSaveExchangeCheck = Convert.ToDouble(masterKey.GetValue("SaveExchangeEmail"))
+        masterKey.Close()
         masterKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
         varSaveEmailOpportunity = System.Convert.ToString(masterKey.GetValue("SaveEmailOpportunity"))
         ' A missing value converts to 0. That 0 is replaced by the 1,200,000 byte default just
@@ -286,7 +288,7 @@ Partial Public Class Ribbon2
                         objRDOMail.UserProperties("Activity Date").Value = Now
                         'save received info
                         objRDOMail.UserProperties("Activity Date").Value = y.SentOn
-                        objRDOMail.UserProperties("Original Sender").Value = GetUserName()
+                        objRDOMail.UserProperties("Original Sender").Value = y.SenderName
                         objRDOMail.UserProperties("Original Sent Time").Value = y.SentOn
 
                         Err.Clear()
@@ -507,9 +509,10 @@ Partial Public Class Ribbon2
                         objRDOMail.UserProperties("Activity Date").Value = Now
                         'save received info
                         objRDOMail.UserProperties("Activity Date").Value = y.SentOn
-                        objRDOMail.UserProperties("Original Sender").Value = GetUserName()
+                        objRDOMail.UserProperties("Original Sender").Value = y.SenderName
                         objRDOMail.UserProperties("Original Sent Time").Value = y.SentOn
                         Err.Clear()
+                        objRDOMail.Save()
 
                         If Err.Number > 0 Then
                             MsgBox("Note was not saved " & Err.Description)
@@ -557,11 +560,13 @@ Partial Public Class Ribbon2
 
                         ' Same guard as in the opportunity branch: AutoFileEmails is "0" during
                         ' the save and DoEvents, so a call triggered there ends at the str check.
+                        bAutoFileHeld = True
                         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "AutoFileEmails", "0")
 
                         pMessage.Save()
                         System.Windows.Forms.Application.DoEvents()
                         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "AutoFileEmails", "1")
+                        bAutoFileHeld = False
                         On Error Resume Next
                         If Err.Number > 0 Then
                             MsgBox("The note was not saved. " & Err.Description, MsgBoxStyle.Critical, "JalviLin Create Note")
@@ -579,10 +584,15 @@ Partial Public Class Ribbon2
 ' The exits above jump here to release the COM references and close the wait form.
 OutOfHere:
 
+        If masterKey IsNot Nothing Then masterKey.Close()
+        If RDO IsNot Nothing Then
+            RDO.Logoff()
+            If System.Runtime.InteropServices.Marshal.IsComObject(RDO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(RDO)
+        End If
         RDO = Nothing
         y = Nothing
         x = Nothing
-        objRDOMail = Nothing 'redemption automatically logs off...
+        objRDOMail = Nothing
         objContact = Nothing
         objOpp = Nothing
         objFwdMsg = Nothing
@@ -603,6 +613,9 @@ ErrorHandler:
         ' Reached only from code running under On Error GoTo ErrorHandler. It shows the error,
         ' then cleans up.
         MsgBox(Err.Number & " - " & Err.Description, MsgBoxStyle.Critical, "JalviLin")
+        If bAutoFileHeld Then
+            My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin", "AutoFileEmails", "1")
+        End If
         GoTo OutOfHere
 
     End Sub

@@ -239,7 +239,7 @@ Partial Public Class dlgSend
                 NewPostItem.UserProperties.Item("NoteID").Value = oSafeCurMail.EntryID
                 NewPostItem.UserProperties.Item("Type").Value = "Email (Received)"
                 NewPostItem.Subject = oSafeCurMail.Subject
-                NewPostItem.UserProperties.Item("Original Sender").Value = GetUserName()
+                NewPostItem.UserProperties.Item("Original Sender").Value = oSafeCurMail.SenderName
                 NewPostItem.UserProperties.Item("Original Sent Time").Value = oSafeCurMail.SentOn
                 NewPostItem.UserProperties.Item("Activity Date").Value = oSafeCurMail.SentOn
                 NewPostItem.Body = vbCrLf & vbCrLf & oSafeCurMail.Body
