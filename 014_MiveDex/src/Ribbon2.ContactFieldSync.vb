@@ -477,9 +477,9 @@ Partial Public Class Ribbon2
 
             Dim mystring1 As String
             Dim sqlstring As String
-            ' Starting at character 21 keeps the space after "for". For example, "Open Opportunity
-            ' for Acme" (25 characters) gives " Acme".
-            mystring1 = Mid(e.Result.Text, 21, Len(e.Result.Text) - 20)
+            ' Starting at character 22 skips the space after "for". For example, "Open Opportunity
+            ' for Acme" (25 characters) gives "Acme".
+            mystring1 = Mid(e.Result.Text, 22, Len(e.Result.Text) - 21)
             sqlstring = "@SQL=" & Chr(34) & "urn:schemas:httpmail:subject" & Chr(34) & " Like '%" & Replace(mystring1, "'", "''") & "%'"
             Dim MyResults As Outlook.Items
             MyResults = VoiceHostFolder.Items.Restrict(sqlstring)
@@ -492,7 +492,7 @@ Partial Public Class Ribbon2
 
             Dim mystring1 As String
             Dim sqlstring As String
-            mystring1 = Mid(e.Result.Text, 15, Len(e.Result.Text) - 15)
+            mystring1 = Mid(e.Result.Text, 17, Len(e.Result.Text) - 16)
             sqlstring = "@SQL=" & Chr(34) & "urn:schemas:httpmail:subject" & Chr(34) & " Like '%" & Replace(mystring1, "'", "''") & "%'"
 
             Dim ContactResults As Outlook.ContactItem
