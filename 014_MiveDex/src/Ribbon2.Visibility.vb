@@ -156,10 +156,10 @@ Partial Public Class Ribbon2
         If ribbonID.Context.Class = 74 Then
             Dim oi As Outlook.ContactItem
 
-            ' Only the first selected item (index 1) is checked. Assigning it to ContactItem
-            ' requires that item to be a contact.
-            oi = Globals.SalesOutlook_AddIn.Application.ActiveExplorer().Selection.Item(1)
-            If oi.MessageClass = "IPM.Contact.Account Contact" Or oi.MessageClass = "IPM.Contact.Lead" Then
+            ' Only the first selected item (index 1) is checked. TryCast gives Nothing when
+            ' that item is not a contact.
+            oi = TryCast(Globals.SalesOutlook_AddIn.Application.ActiveExplorer().Selection.Item(1), Outlook.ContactItem)
+            If oi IsNot Nothing AndAlso (oi.MessageClass = "IPM.Contact.Account Contact" Or oi.MessageClass = "IPM.Contact.Lead") Then
                 MyTab_GetVisibleContactExplorer = True
             Else
                 MyTab_GetVisibleContactExplorer = False
@@ -174,8 +174,8 @@ Partial Public Class Ribbon2
         If ribbonID.Context.Class = 74 Then
             Dim oi As Outlook.ContactItem
 
-            oi = Globals.SalesOutlook_AddIn.Application.ActiveExplorer().Selection.Item(1)
-            If oi.MessageClass = "IPM.Contact" Then
+            oi = TryCast(Globals.SalesOutlook_AddIn.Application.ActiveExplorer().Selection.Item(1), Outlook.ContactItem)
+            If oi IsNot Nothing AndAlso oi.MessageClass = "IPM.Contact" Then
                 ' A plain contact counts as personal only when CustomerID is empty. One with a
                 ' CustomerID returns the default False.
                 If oi.CustomerID = "" Then
@@ -271,6 +271,7 @@ Partial Public Class Ribbon2
         regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         PropNum = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         PropNam = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        regKey.Close()
         ' From here on, failed lookups do not raise. They leave getfolder at its last successful
         ' folder, or Nothing.
         On Error Resume Next
@@ -287,6 +288,7 @@ Partial Public Class Ribbon2
         Dim myform As New EmailBlast
         ' ShowDialog is modal, so the ribbon callback returns only after the form closes.
         myform.ShowDialog()
+        myform.Dispose()
     End Function
 
 
