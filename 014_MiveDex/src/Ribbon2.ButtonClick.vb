@@ -502,9 +502,10 @@ Partial Public Class Ribbon2
                 Else
                     Dim oContact As Outlook.ContactItem = saFolderApp.Parent.Folders("Leads").Items.find(email)
                     oContact.Display()
-                    If CObj(oContact).Count = 0 Then
+                    If oContact Is Nothing Then
                         Dim mymail As MailItem = CType(Globals.JalviLin_AddIn.Application.ActiveInspector.CurrentItem, Microsoft.Office.Interop.Outlook.MailItem)
                         Dim sEmail As String = mymail.SenderEmailAddress
+                        If mymail.Parent.name = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(OlDefaultFolders.olFolderSentMail).Name Then sEmail = mymail.Recipients(1).Address
                         Dim stitle As String = mymail.SenderName
                         Dim intResult As Integer = MsgBox("JalviLin Account/Contact " & sEmail & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "JalviLin")
                         If intResult = vbYes Then
@@ -575,8 +576,7 @@ Partial Public Class Ribbon2
                             newNote.UserProperties.Item("NoteID").Value = mymail.EntryID
                             newNote.UserProperties.Item("Type").Value = "Email (Received)"
                             newNote.Subject = mymail.Subject
-                            ' Original Sender records the current user, not the mail's sender.
-                            newNote.UserProperties.Item("Original Sender").Value = GetUserName()
+                            newNote.UserProperties.Item("Original Sender").Value = mymail.SenderName
                             newNote.UserProperties.Item("Original Sent Time").Value = mymail.SentOn
                             newNote.UserProperties.Item("Activity Date").Value = mymail.SentOn
                             newNote.Body = vbCrLf & vbCrLf & mymail.Body
@@ -639,6 +639,7 @@ Partial Public Class Ribbon2
                     If oContact.Count = 0 Then
                         Dim mymail As MailItem = CType(Globals.JalviLin_AddIn.Application.ActiveExplorer.Selection.Item(1), Microsoft.Office.Interop.Outlook.MailItem)
                         Dim sEmail As String = mymail.SenderEmailAddress
+                        If mymail.Parent.name = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(OlDefaultFolders.olFolderSentMail).Name Then sEmail = mymail.Recipients(1).Address
                         Dim stitle As String = mymail.SenderName
                         Dim intResult As Integer = MsgBox("JalviLin Account/Contact " & sEmail & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "JalviLin")
                         If intResult = vbYes Then
@@ -700,7 +701,7 @@ Partial Public Class Ribbon2
                             newNote.UserProperties.Item("NoteID").Value = mymail.EntryID
                             newNote.UserProperties.Item("Type").Value = "Email (Received)"
                             newNote.Subject = mymail.Subject
-                            newNote.UserProperties.Item("Original Sender").Value = GetUserName()
+                            newNote.UserProperties.Item("Original Sender").Value = mymail.SenderName
                             newNote.UserProperties.Item("Original Sent Time").Value = mymail.SentOn
                             newNote.UserProperties.Item("Activity Date").Value = mymail.SentOn
                             newNote.Body = vbCrLf & vbCrLf & mymail.Body
@@ -768,7 +769,7 @@ Partial Public Class Ribbon2
                 ' Without an e-mail address the literal "NoEmail" is searched for, so in practice
                 ' the full-name clause decides the match.
                 Dim strEmail = "NoEmail"
-                If Not selecteditem.Email1Address Is Nothing Then
+                If Not String.IsNullOrEmpty(selecteditem.Email1Address) Then
                     strEmail = selecteditem.Email1Address
                 Else
                 End If
@@ -797,7 +798,7 @@ Partial Public Class Ribbon2
                     If intResult2 = vbYes Then
                         ' The preset restriction lists only accounts whose Account Name equals the
                         ' contact's company name.
-                        ccl.restrictclause = "[Account Name] = '" & selecteditem.CompanyName & "'"
+                        ccl.restrictclause = "[Account Name] = '" & Replace(selecteditem.CompanyName, "'", "''") & "'"
                         ccl.searchany("Search Accounts", "Account List")
                         Dim results(1, 1) As Object
                         If Not ccl.DialogCancel Then
@@ -842,6 +843,7 @@ Partial Public Class Ribbon2
                     NewItem.UserProperties.Item("Team").Value = username
                     NewItem.UserProperties.Item("Alignment").Value = userAlignment
                     NewItem.UserProperties.Item("Account Name").Value = NewItem.CompanyName
+                    NewItem.UserProperties.Item("ContactID").Value = GenerateID()
                 Else
                     NewItem.UserProperties.Find("Account Name").Value = selecteditem1.UserProperties.Item("Account Name").Value
                     NewItem.UserProperties.Find("AccountID").Value = selecteditem1.UserProperties.Item("AccountID").Value
@@ -855,14 +857,14 @@ Partial Public Class Ribbon2
                     NewItem.CompanyName = selecteditem1.UserProperties.Item("Account Name").Value
                     ' Address and phone are taken from the account only when the contact has none
                     ' of its own.
-                    If NewItem.BusinessAddressStreet Is Nothing Then
+                    If NewItem.BusinessAddressStreet = "" Then
                         NewItem.BusinessAddressStreet = selecteditem1.UserProperties.Item("AccountAddress1").Value
                         NewItem.BusinessAddressCity = selecteditem1.UserProperties.Item("AccountCity").Value
                         NewItem.BusinessAddressState = selecteditem1.UserProperties.Item("AccountState").Value
                         NewItem.BusinessAddressPostalCode = selecteditem1.UserProperties.Item("Accountzip").Value
                         NewItem.BusinessAddressCountry = selecteditem1.UserProperties.Item("AccountCountry").Value
                     End If
-                    If NewItem.BusinessTelephoneNumber Is Nothing Then
+                    If NewItem.BusinessTelephoneNumber = "" Then
                         NewItem.BusinessTelephoneNumber = selecteditem1.UserProperties.Item("AccountPhone").Value
                     End If
 
@@ -884,7 +886,7 @@ Partial Public Class Ribbon2
                     End If
                 End If
                 Dim strEmail = "NoEmail"
-                If Not selecteditem.Email1Address Is Nothing Then
+                If Not String.IsNullOrEmpty(selecteditem.Email1Address) Then
                     strEmail = selecteditem.Email1Address
                 Else
                 End If
@@ -930,7 +932,7 @@ Partial Public Class Ribbon2
                     End If
                 End If
                 Dim strEmail = "NoEmail"
-                If Not selecteditem.Email1Address Is Nothing Then
+                If Not String.IsNullOrEmpty(selecteditem.Email1Address) Then
                     strEmail = selecteditem.Email1Address
                 Else
                 End If
@@ -950,7 +952,7 @@ Partial Public Class Ribbon2
                     ccl.folderid = saprofilefolderid
                     Dim intResult2 As Integer = MsgBox("Would you like to Search For an Account? ", vbYesNo, "JalviLin")
                     If intResult2 = vbYes Then
-                        ccl.restrictclause = "[Account Name] = '" & selecteditem.CompanyName & "'"
+                        ccl.restrictclause = "[Account Name] = '" & Replace(selecteditem.CompanyName, "'", "''") & "'"
                         ccl.searchany("Search Accounts", "Account List")
                         Dim results(1, 1) As Object
                         If Not ccl.DialogCancel Then
@@ -998,14 +1000,14 @@ Partial Public Class Ribbon2
                     NewItem.UserProperties.Find("Team").Value = selecteditem1.UserProperties.Item("Team").Value
                     NewItem.UserProperties.Find("Alignment").Value = selecteditem1.UserProperties.Item("Alignment").Value
                     NewItem.CompanyName = selecteditem1.UserProperties.Item("Account Name").Value
-                    If NewItem.BusinessAddressStreet Is Nothing Then
+                    If NewItem.BusinessAddressStreet = "" Then
                         NewItem.BusinessAddressStreet = selecteditem1.UserProperties.Item("AccountAddress1").Value
                         NewItem.BusinessAddressCity = selecteditem1.UserProperties.Item("AccountCity").Value
                         NewItem.BusinessAddressState = selecteditem1.UserProperties.Item("AccountState").Value
                         NewItem.BusinessAddressPostalCode = selecteditem1.UserProperties.Item("Accountzip").Value
                         NewItem.BusinessAddressCountry = selecteditem1.UserProperties.Item("AccountCountry").Value
                     End If
-                    If NewItem.BusinessTelephoneNumber Is Nothing Then
+                    If NewItem.BusinessTelephoneNumber = "" Then
                         NewItem.BusinessTelephoneNumber = selecteditem1.UserProperties.Item("AccountPhone").Value
                     End If
                 End If
@@ -1024,7 +1026,7 @@ Partial Public Class Ribbon2
                     End If
                 End If
                 Dim strEmail = "NoEmail"
-                If Not selecteditem.Email1Address Is Nothing Then
+                If Not String.IsNullOrEmpty(selecteditem.Email1Address) Then
                     strEmail = selecteditem.Email1Address
                 Else
                 End If
