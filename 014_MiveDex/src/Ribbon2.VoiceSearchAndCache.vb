@@ -17,6 +17,7 @@ Partial Public Class Ribbon2
         ' string through Convert.ToString.
         key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         userName = Convert.ToString(key.GetValue("UserName"))
+        key.Close()
 
         Return userName
     End Function
@@ -39,6 +40,7 @@ Partial Public Class Ribbon2
             profileFolderEntryID = Convert.ToString(key.GetValue("AccountProfileFolderID"))
             soESMNStoreEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
             SystemFolderEntryID = Convert.ToString(key.GetValue("SystemFolderID"))
+            key.Close()
 
             SOConnection = CreateObject("SalesOutlook.connect")
             DropDown = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
@@ -72,15 +74,20 @@ Partial Public Class Ribbon2
 
             ' The copy ends up in the "Drop Downs" subfolder of the account profile folder whose
             ' IDs were read from the registry.
+            Err.Clear()
             mynewitem.Move(DropDown.Folders("Drop Downs"))
+            Dim templateMoved As Boolean = (Err.Number = 0)
 
-            myitem = Nothing
             If TypeName(myitem) <> "Nothing" Then
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
             End If
-            MsgBox("Email Template '" & strSubject & "' Created.", MsgBoxStyle.OkOnly, "SalesOutlook")
             myitem = Nothing
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
+            If templateMoved Then
+                MsgBox("Email Template '" & strSubject & "' Created.", MsgBoxStyle.OkOnly, "SalesOutlook")
+            Else
+                MsgBox("Email Template '" & strSubject & "' could not be created.", MsgBoxStyle.OkOnly, "SalesOutlook")
+            End If
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(mynewitem)
 
             mynewitem = Nothing
             DropDown = Nothing
@@ -117,6 +124,7 @@ Partial Public Class Ribbon2
             profileFolderEntryID = Convert.ToString(key.GetValue("AccountProfileFolderID"))
             soESMNStoreEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
             userName = Convert.ToString(key.GetValue("UserName"))
+            key.Close()
 
             VoiceHostFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
             RDOVoiceFolder = RDOVoicenameSpace.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
@@ -149,13 +157,14 @@ Partial Public Class Ribbon2
                         VoiceCommands.Add("Open Account " & MyContact.CompanyName)
                         VoiceCommands.Add("Open Opportunity for " & MyContact.CompanyName)
                     End If
-                    If MyContact.FirstName & " " & MyContact.LastName <> "" Then
+                    If MyContact.FirstName & MyContact.LastName <> "" Then
                         VoiceCommands.Add("Open Contact " & MyContact.FirstName & " " & MyContact.LastName)
-                        VoiceCommands.Add("Open Opportuntiy for  " & MyContact.FirstName & " " & MyContact.LastName)
+                        VoiceCommands.Add("Open Opportunity for  " & MyContact.FirstName & " " & MyContact.LastName)
                         VoiceCommands.Add("Create Note for  " & MyContact.FirstName & " " & MyContact.LastName)
                     End If
                 End If
 ErrorCatcher:
+                On Error GoTo -1
             Next
             ' Errors are resumed again from here, so the recognizer setup runs to the end and any
             ' failure is reported once below.
