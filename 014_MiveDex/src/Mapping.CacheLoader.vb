@@ -67,6 +67,7 @@ Partial Module Mapping
         SOAcctProFolderID = Convert.ToString(SORootFolder.GetValue("AccountProfileFolderID"))
         SalesOutlookStoreID = Convert.ToString(SORootFolder.GetValue("SalesOutlookStoreID"))
         SystemFolderID = Convert.ToString(SORootFolder.GetValue("SystemFolderID"))
+        SORootFolder.Close()
         info = New IniFile()
         ' There is one log file per cache file. For example, pIniFile "SOFolderDropDowns.ini" logs
         ' to %APPDATA%\SalesOutlook\SalesOutlook-SOFolderDropDowns.ini.log.
@@ -150,7 +151,7 @@ Partial Module Mapping
                         SOItems = SysFolder.Items
                         SysFolder = Nothing
                     End If
-                    MyWindow.Label1.Text = "Checking System Folder" & SOFolder.Parent.Folders("System Folder")
+                    MyWindow.Label1.Text = "Checking System Folder" & SOFolder.Parent.Folders("System Folder").Name
                     ' Refresh repaints the label at once. Without it, the text would not change
                     ' until the loop returns control to the message loop.
                     MyWindow.Label1.Refresh()
@@ -413,6 +414,7 @@ Partial Module Mapping
                 If itm Is Nothing Then
                 Else
                     ' All setup options share the single section [SalesOutlookSetup Form].
+                    Err.Clear()
                     Profile = "SalesOutlookSetup Form"
                     key = "Allow all to reassign"
                     keyvalue = itm.UserProperties.Item("Allow all to reassign").Value

@@ -30,6 +30,7 @@ Partial Public Class Ribbon2
         Dim strAccountProfileFolderID As String = Convert.ToString(objSettings.GetValue("AccountProfileFolderID"))
         Dim strSalesOutlookStoreID As String = Convert.ToString(objSettings.GetValue("SalesOutlookStoreID"))
         Dim strSystemFolderID As String = Convert.ToString(objSettings.GetValue("SystemFolderID"))
+        objSettings.Close()
 
         Dim objAttachments As Redemption.RDOItems
         Dim objDroppingDiversion As Redemption.RDOFolder2
@@ -77,7 +78,7 @@ Partial Public Class Ribbon2
                     ' folder is skipped without logging.
                     If objTarget.messageclass = "IPM.Post.Drop Down" Then
 
-                        strItemType = oPost("RecordType")
+                        strItemType = objTarget.userproperties("RecordType").value
 
                         Dim strType As String = ""
                         Dim strKeyName As String = ""
@@ -89,7 +90,11 @@ Partial Public Class Ribbon2
                         ' The section is named by the item's RecordType, and the key and value are
                         ' both the item's subject. For example, an item with RecordType "Status"
                         ' and subject "Open" becomes the line Open=Open under [Status].
-                        bSections = objIniFile.Sections.Add(objTarget.userproperties("RecordType").value)
+                        If objIniFile.Sections.Contains(CStr(objTarget.userproperties("RecordType").value)) Then
+                            bSections = objIniFile.Sections(CStr(objTarget.userproperties("RecordType").value))
+                        Else
+                            bSections = objIniFile.Sections.Add(objTarget.userproperties("RecordType").value)
+                        End If
                         bTarget = bSections.AddKey(strKeyName)
                         bTarget.Value = strType
 
@@ -139,7 +144,7 @@ Partial Public Class Ribbon2
                         objTargetON7 = Nothing
                     End If
 
-                    MyWindow.Label1.Text = "Checking System Folder" & objFolder.Parent.Folders("System Folder")
+                    MyWindow.Label1.Text = "Checking System Folder" & objFolder.Parent.Folders("System Folder").Name
                     MyWindow.Label1.Refresh()
 
                     ' Sorting ascending by subject means sections are appended to the file in
@@ -268,6 +273,7 @@ Partial Public Class Ribbon2
                     ' fallback then writes a default instead. Flags default to "False" and text
                     ' values default to "". Clearing Err inside each check matters: a stale error
                     ' would make the next key overwrite its real value with the default.
+                    Err.Clear()
                     lgReturn = WritePrivateProfileString("SalesOutlookSetup Form", "Allow all to reassign", objTarget.UserProperties("Allow all to reassign").Value, String.Concat(strSOFolderPath, "\", pIniFile))
                     If Err.Number() <> 0 Then
                         Err.Clear()
