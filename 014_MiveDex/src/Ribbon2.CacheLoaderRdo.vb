@@ -43,6 +43,7 @@ Partial Public Class Ribbon2
         Dim accountFolderID As String = Convert.ToString(SOinfo.GetValue("AccountProfileFolderID"))
         Dim storeID As String = Convert.ToString(SOinfo.GetValue("SalesOutlookStoreID"))
         Dim MySystemFolderID As String = Convert.ToString(SOinfo.GetValue("SystemFolderID"))
+        SOinfo.Close()
         Dim bFolder As Object
         Dim bItems As Object
         Dim bItem As Object
@@ -117,7 +118,7 @@ Partial Public Class Ribbon2
                 ' then gets the same message, and no file is written.
                 If Not bFolder Is Nothing Then
                     bItems = bFolder.Items
-                    bItems.Sort(1, CdoPR_NORMALIZED_SUBJECT)
+                    bItems.Sort("Subject")
 
                     For Each bItem In bItems
                         ' Only the three record types below are written. Items of any other type
