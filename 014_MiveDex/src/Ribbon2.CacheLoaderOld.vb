@@ -37,6 +37,7 @@ Partial Public Class Ribbon2
         strProfileID = System.Convert.ToString(regAcctProfile.GetValue("AccountProfileFolderID"))
         strComputerStoreID = System.Convert.ToString(regAcctProfile.GetValue("SalesOutlookStoreID"))
         strSystemFolderID = System.Convert.ToString(regAcctProfile.GetValue("SystemFolderID"))
+        regAcctProfile.Close()
         ' From here on, every statement that fails is passed over and execution goes on with the
         ' next line. A failed assignment leaves its target unchanged. A failed lookup of a folder
         ' or item leaves the variable Nothing, or holding its previous value. The Err.Number
@@ -59,7 +60,7 @@ Partial Public Class Ribbon2
             Case "SOFolderDropDowns.ini"
                 ' Drop-down entries live in the "Drop Downs" subfolder of the profile folder.
                 itmsFolderDropDowns = ndsFolder.Folders("Drop Downs").Items
-                itmsFolderDropDowns.Sort(0, nugrplist.UserProperties("RecordType"))
+                itmsFolderDropDowns.Sort("[RecordType]")
                 For Each nugrplist In itmsFolderDropDowns
                     Dim icode As Long
                     Dim strRecordType As String
@@ -100,7 +101,7 @@ Partial Public Class Ribbon2
                         itmsSOSystem = fldrSysFolderID.Items
                         fldrSysFolderID = Nothing
                     End If
-                    MyWindow.Label1.Text = "Checking System Folder" & ndsFolder.Parent.Folders("System Folder")
+                    MyWindow.Label1.Text = "Checking System Folder" & ndsFolder.Parent.Folders("System Folder").Name
                     MyWindow.Label1.Refresh()
                     ' Sorting by subject makes the index keys in each record-type section appear
                     ' in alphabetical order.
@@ -335,6 +336,7 @@ Partial Public Class Ribbon2
 
                 If Not nugrplist Is Nothing Then
 
+                    Err.Clear()
                     strSection = "SalesOutlookSetup Form"
                     strKey = "Allow all to reassign"
                     ' When the item has no user property by this name, UserProperties returns
