@@ -87,7 +87,7 @@ Partial Public Class Ribbon2
 
     Friend ribbon As IRibbonUI
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal milliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" (ByVal milliseconds As Integer)
 
 
 
