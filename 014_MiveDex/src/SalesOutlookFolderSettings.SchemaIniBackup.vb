@@ -119,9 +119,9 @@ Partial Class SalesOutlookFolderSettings
                         objFile.Keys(9).Value = "BODY Memo Tag 268435486"
                 End Select
                 mUserFields = mapiFolder2.UserDefinedProperties
-                ' Custom columns are numbered from 1. Each one lands at Keys(mSingleDataField + 1)
-                ' under the name Col & mSingleDataField.
-                mSingleDataField = 1
+                ' Custom columns are numbered from 9, after the eight standard columns. Each one
+                ' lands at Keys(mSingleDataField + 1) under the name Col & mSingleDataField.
+                mSingleDataField = 9
 
                 Select Case mapiFolder2.DefaultItemType
                     Case OlItemType.olAppointmentItem
@@ -168,15 +168,15 @@ Partial Class SalesOutlookFolderSettings
                 Dim path As String
                 Dim index As Integer = 0
                 ' With no usable custom fields this loop does not run, and the type-specific
-                ' columns start at 1.
+                ' columns start at 9.
                 For index = 0 To myCustomFields.Count - 1 Step 1
                     path = ""
                     MyMessage.Label1.Text = "Adding  " & mapiFolder2.Name & " - " & myCustomFields.Keys(index)
                     MyMessage.Label1.Refresh()
-                    ' For contacts, whether a key already has a name at the current position
+                    ' For contacts, whether a key already exists at the position to be written
                     ' decides between overwriting in place and appending.
                     If mapiFolder2.DefaultItemType = OlItemType.olContactItem Then
-                        If objFile.Keys(mSingleDataField).Name <> "" Then
+                        If objFile.Keys.Count > mSingleDataField + 1 Then
                             objFile.Keys(mSingleDataField + 1).Name = "Col" & mSingleDataField
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & myCustomFields.Keys(index) & Chr(34) & myCustomFields.Values(index)
                         Else
@@ -196,7 +196,7 @@ Partial Class SalesOutlookFolderSettings
 
                     End If
                     mSingleDataField += 1
-                    ' Stops after column 250. With numbering from 1, at most 250 custom fields are
+                    ' Stops after column 250. With numbering from 9, at most 242 custom fields are
                     ' written, and any further fields are dropped without a log entry.
                     If mSingleDataField > 250 Then Exit For
                 Next
@@ -215,7 +215,8 @@ Partial Class SalesOutlookFolderSettings
                         ' are not written as constants below. For an empty folder GetFirst returns
                         ' Nothing.
                         Dim oSafeContact = CreateObject("SalesOutlookOMG.SafeContactItem")
-                        Dim pContact As Outlook.ContactItem = mapiFolder2.Items.GetFirst
+                        Dim pContact As Outlook.ContactItem = TryCast(mapiFolder2.Items.GetFirst, Outlook.ContactItem)
+                        If pContact Is Nothing Then pContact = mapiFolder2.Items.Add(Outlook.OlItemType.olContactItem)
                         oSafeContact.item = pContact
                         ' If a key already exists past the current position, only the values are
                         ' replaced and each key keeps whatever name it had. Otherwise new keys
@@ -233,7 +234,7 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "TITLE" & Chr(34) & " Char Width 510 Tag -3317366753"
                             mSingleDataField += 1
-                            Dim thisitems As Integer = CInt("")
+                            Dim thisitems As Integer = 0
                             ' Every call passes the same GUID string with a different numeric id.
                             ' The result ORed with objprops becomes this column's Tag.
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32773) Or objprops
@@ -241,23 +242,23 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "WEB_PAGE" & Chr(34) & " Char Width 510 Tag -2143158242"
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32898) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "EMAIL1ADDRESSTYPE" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32896) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "EMAIL1DISPLAYNAME" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32899) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "EMAIL1" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32915) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "EMAIL2" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32931) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "EMAIL3" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
@@ -273,23 +274,23 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "PROFESSION" & Chr(34) & " Char Width 510 Tag -3317301217"
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32795) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "BUSINESSADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32837) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "BUSINESSADDRESSSTREET" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32838) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "BUSINESSADDRESSCITY" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32839) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "BUSINESSADDRESSSTATE" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32840) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "BUSINESSADDRESSPOSTALCODE" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
@@ -315,7 +316,7 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "PRIMARY_TELEPHONE_NUMBER" & Chr(34) & " Char Width 510 Tag -3320184801"
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32794) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "HOMEADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
@@ -333,13 +334,13 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "HOME_ADDRESS_COUNTRY" & Chr(34) & " Char Width 510 Tag -3315990497"
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32796) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHERADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHER_ADDRESS_STREET" & Chr(34) & " Char Width 510 Tag -3315662817"
+                            objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHER_ADDRESS_STREET" & Chr(34) & " Char Width 510 Tag 979566622"
                             mSingleDataField += 1
-                            objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHER_ADDRESS_CITY" & Chr(34) & " Char Width 510 Tag 973471774"
+                            objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHER_ADDRESS_CITY" & Chr(34) & " Char Width 510 Tag -3315662817"
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "OTHER_ADDRESS_STATE_OR_PROVINCE" & Chr(34) & " Char Width 510 Tag -3315466209"
                             mSingleDataField += 1
@@ -357,19 +358,19 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "MODIFIED BY" & Chr(34) & " Char Width 510 Tag 1073348638"
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32847) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "USER1" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
-                            thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 2128) Or objprops
+                            thisitems = 0
+                            thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32848) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "USER2" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32849) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "USER3" & Chr(34) & " Char Width 510 Tag " & thisitems
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32850) Or objprops
                             objFile.Keys(mSingleDataField + 1).Value = Chr(34) & "USER4" & Chr(34) & " Char Width 510 Tag " & thisitems
                         Else
@@ -388,30 +389,30 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "TITLE" & Chr(34) & " Char Width 510 Tag -3317366753")
                             mSingleDataField += 1
-                            Dim thisitems As Integer = CInt("")
+                            Dim thisitems As Integer = 0
 
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32773) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "FILE AS" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, "WEB_PAGE Char Width 510 Tag -2143158242")
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32898) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, "EMAIL1ADDRESSTYPE Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32896) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, "EMAIL1DISPLAYNAME Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32899) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, "EMAIL1 Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32915) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, "EMAIL2 Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32931) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, "EMAIL3 Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
@@ -427,23 +428,23 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, "PROFESSION Char Width 510 Tag -3317301217")
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32795) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "BUSINESSADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32837) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "BUSINESSADDRESSSTREET" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32838) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "BUSINESSADDRESSCITY" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32839) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "BUSINESSADDRESSSTATE" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32840) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "BUSINESSADDRESSPOSTALCODE" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
@@ -469,7 +470,7 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, "PRIMARY_TELEPHONE_NUMBER Char Width 510 Tag -3320184801")
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32794) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "HOMEADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
@@ -487,7 +488,7 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, "HOME_ADDRESS_COUNTRY Char Width 510 Tag -3315990497")
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32796) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "OTHERADDRESS" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
@@ -515,19 +516,19 @@ Partial Class SalesOutlookFolderSettings
                             mSingleDataField += 1
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "MODIFIED BY" & Chr(34) & " Char Width 510 Tag 1073348638")
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32847) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "USER1" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
-                            thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 2128) Or objprops
+                            thisitems = 0
+                            thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32848) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "USER2" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32849) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "USER3" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
-                            thisitems = CInt("")
+                            thisitems = 0
                             thisitems = oSafeContact.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32850) Or objprops
                             objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "USER4" & Chr(34) & " Char Width 510 Tag " & thisitems)
                             mSingleDataField += 1
