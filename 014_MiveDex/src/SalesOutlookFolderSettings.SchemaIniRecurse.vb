@@ -53,6 +53,7 @@ Partial Public Class SalesOutlookFolderSettings
                 ' folder name.
                 If iSection.Name = "1 - 1033 - Outlook - " & fldr.Name Then Exit For
             Next
+            If iSection IsNot Nothing AndAlso iSection.Name <> "1 - 1033 - Outlook - " & fldr.Name Then iSection = Nothing
             MyMessage.Label1.Text = "Adding Custom Fields for " & fldr.Name
             MyMessage.Label1.Refresh()
 
@@ -87,9 +88,8 @@ Partial Public Class SalesOutlookFolderSettings
             System.IO.File.AppendAllText(tf, (TypeName(ujp) & vbCrLf))
             System.IO.File.AppendAllText(tf, (ujp.Count & vbCrLf))
 
-            ' User-defined fields are numbered from Col1 again and reuse the same key slots as the
-            ' fixed columns.
-            mColcnt = 1
+            ' User-defined fields are numbered on from Col9, after the fixed columns.
+            mColcnt = 9
             Select Case fldr.DefaultItemType
                 Case Outlook.OlItemType.olAppointmentItem
                 Case Outlook.OlItemType.olTaskItem
@@ -139,14 +139,19 @@ Partial Public Class SalesOutlookFolderSettings
                 If mColcnt > 253 Then Exit For
 
             Next
+            If Not iSection.Keys.Contains("Index1") Then iniKey = iSection.Keys.Add("Index1", "Primary +Subject` 10")
+            ' Saved before recursing because the nested call loads schema.ini from disk into its
+            ' own IniFile.
+            ini.Save(mAppPath + "\schema.ini")
             Dim mprofileid As Integer = 30
             Select Case fldr.DefaultItemType
-                Case Outlook.OlItemType.olJournalItem
+                Case Outlook.OlItemType.olContactItem
                     Dim safeitemby As Object = CreateObject("SalesOutlookOMG.SafeContactItem","")
-                    Dim myitem As Outlook.ContactItem = fldr.Items.GetFirst()
-                    System.IO.File.AppendAllText(tf, CStr("Default Contact " & CObj(myitem).Subjecte & vbCrLf))
+                    Dim myitem As Outlook.ContactItem = TryCast(fldr.Items.GetFirst(), Outlook.ContactItem)
+                    If myitem Is Nothing Then myitem = fldr.Items.Add(Outlook.OlItemType.olContactItem)
+                    System.IO.File.AppendAllText(tf, CStr("Default Contact " & CObj(myitem).Subject & vbCrLf))
                     safeitemby.item = myitem
-                    System.IO.File.AppendAllText(tf, "typename(safeitem) & vbcrlf")
+                    System.IO.File.AppendAllText(tf, TypeName(safeitemby) & vbCrLf)
                     myitem.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
                     System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
                     System.GC.Collect()
@@ -183,13 +188,10 @@ Partial Public Class SalesOutlookFolderSettings
                 Case Outlook.OlItemType.olNoteItem
             End Select
 
-            iniKey = iSection.Keys.Add("Index1", "Primary +Subject` 10")
-            ' Saved before recursing because the nested call loads schema.ini from disk into its
-            ' own IniFile.
-            ini.Save(mAppPath + "\schema.ini")
-
             ' Only folders that have subfolders are descended into.
             If fldr.Folders.Count > 0 Then UpdateSchemaINIRecurse(fldr, myprofile)
+            ini = New MadMilkman.Ini.IniFile
+            ini.Load(mAppPath + "\schema.ini")
             mColcnt = 21
         Next
         ini = Nothing

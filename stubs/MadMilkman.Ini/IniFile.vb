@@ -128,6 +128,10 @@ Namespace MadMilkman.Ini
             End Get
         End Property
 
+        Public Function Contains(keyName As String) As Boolean
+            Return Item(keyName) IsNot Nothing
+        End Function
+
         Public Function GetEnumerator() As IEnumerator(Of IniKey) Implements IEnumerable(Of IniKey).GetEnumerator
             Return _list.GetEnumerator()
         End Function
