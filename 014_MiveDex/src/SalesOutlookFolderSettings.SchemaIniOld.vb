@@ -55,21 +55,21 @@ Partial Public Class SalesOutlookFolderSettings
                     ' they don't overwrite these keys.
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col1", """Importance"" " & "Integer", dirPath & "\Schema.ini")
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col2", """MESSAGE CLASS"" " & "Char Width 510 Tag 1703966", dirPath & "\Schema.ini")
-                    ' Under On Error Resume Next these boxes show whatever Err holds at that
-                    ' moment, so a failed write does not interrupt the folder.
-                    MsgBox(fldr.Name & Err.Description)
+                    ' Under On Error Resume Next these boxes show only when Err holds an error
+                    ' at that moment, so a failed write does not interrupt the folder.
+                    If Err.Number <> 0 Then MsgBox(fldr.Name & Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col3", """From"" " & "Char Width 510 Tag 4325406", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col4", """SUBJECT"" " & "Char Width 510 Tag 3604510", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col5", """RECEIVED"" " & "DateTime Tag 235274304", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col6", """CREATED"" " & "DateTime Tag 805765184", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col7", """MODIFIED"" " & "DateTime Tag 805830720", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col8", """BODY"" " & "Memo Tag 268435486", dirPath & "\Schema.ini")
-                    MsgBox(Err.Description)
+                    If Err.Number <> 0 Then MsgBox(Err.Description) : Err.Clear()
 
             End Select
             Dim u As UserDefinedProperties
@@ -150,13 +150,12 @@ Partial Public Class SalesOutlookFolderSettings
                     mSafeMapi = CreateObject("SalesOutlookOMG.SafeContactItem")
 
                     Dim mItem As ContactItem
-                    ' GetFirst returns Nothing when the folder has no items. Under On Error Resume
-                    ' Next the calls that use it fail without stopping, while the literal-tag
-                    ' columns are still written.
-                    mItem = fldr.Items.GetFirst
+                    ' An empty folder gives a new unsaved contact, so the lookups have an item.
+                    mItem = TryCast(fldr.Items.GetFirst, ContactItem)
+                    If mItem Is Nothing Then mItem = fldr.Items.Add(OlItemType.olContactItem)
                     File.AppendAllText(logFilePath, "Default Contact " & mItem.Subject & vbCrLf)
                     mSafeMapi.item = mItem
-                    File.AppendAllText(logFilePath, "typename(safeitem) & vbcrlf")
+                    File.AppendAllText(logFilePath, TypeName(mSafeMapi) & vbCrLf)
                     ' Contact columns continue from wherever the custom fields ended. Their column
                     ' numbers therefore shift with the number of custom fields in the folder.
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "GIVEN_NAME Char Width 510 Tag 973471774", dirPath & "\Schema.ini")
@@ -177,7 +176,7 @@ Partial Public Class SalesOutlookFolderSettings
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """TITLE"" Char Width 510 Tag -3317366753", dirPath & "\Schema.ini")
 
                     x = x + 1
-                    Dim myval As Integer = ""
+                    Dim myval As Integer = 0
                     ' Tags for these columns come from GetIDsFromNames for the given property-set
                     ' GUID and id, instead of being literals like the neighbouring columns. Each
                     ' call overwrites myval, so a tag is written right after it is fetched.
@@ -188,27 +187,27 @@ Partial Public Class SalesOutlookFolderSettings
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "WEB_PAGE Char Width 510 Tag -2143158242", dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32898) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "EMAIL1ADDRESSTYPE Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32896) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "EMAIL1DISPLAYNAME Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32899) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "EMAIL1 Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32915) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "EMAIL2 Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32931) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "EMAIL3 Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
@@ -234,27 +233,27 @@ Partial Public Class SalesOutlookFolderSettings
 
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32795) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """BUSINESSADDRESS"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32837) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """BUSINESSADDRESSSTREET"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32838) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """BUSINESSADDRESSCITY"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32839) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """BUSINESSADDRESSSTATE"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32840) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """BUSINESSADDRESSPOSTALCODE"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
@@ -292,7 +291,7 @@ Partial Public Class SalesOutlookFolderSettings
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "PRIMARY_TELEPHONE_NUMBER Char Width 510 Tag -3320184801", dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32794) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """HOMEADDRESS"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
@@ -318,7 +317,7 @@ Partial Public Class SalesOutlookFolderSettings
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "HOME_ADDRESS_COUNTRY Char Width 510 Tag -3315990497", dirPath & "\Schema.ini")
 
                     x = x + 1
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32796) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """OTHERADDRESS"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
@@ -368,22 +367,22 @@ Partial Public Class SalesOutlookFolderSettings
                     x = x + 1
 
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32847) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """USER1"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
-                    myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 2128) Or sendx
+                    myval = 0
+                    myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32848) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """USER2"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32849) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """USER3"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
                     x = x + 1
 
-                    myval = ""
+                    myval = 0
                     myval = mSafeMapi.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32850) Or sendx
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, """USER4"" Char Width 510 Tag " & myval, dirPath & "\Schema.ini")
 
