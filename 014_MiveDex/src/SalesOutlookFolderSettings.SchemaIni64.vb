@@ -158,7 +158,7 @@ Partial Public Class SalesOutlookFolderSettings
                     j = j + 1
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "BUSINESSADDRESSPOSTALCODE Char Width 510 Tag -2131951585", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "BUSINESSADDRESSPOSTOFFICEBOX Char Width 510 Tag 979042334", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "BUSINESSADDRESSPOSTOFFICEBOX Char Width 510 Tag 975896606", mypath1 & "\Schema.ini")
                     j = j + 1
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "BUSINESS_ADDRESS_COUNTRY Char Width 510 Tag 975568926", mypath1 & "\Schema.ini")
                     j = j + 1
@@ -192,13 +192,13 @@ Partial Public Class SalesOutlookFolderSettings
                     j = j + 1
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "OTHER_TELEPHONE_NUMBER Char Width 510 Tag 975110174", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "LOCALITY Char Width 510 Tag 975503390", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "LOCALITY Char Width 510 Tag 975634462", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "STATE_OR_PROVINCE Char Width 510 Tag 975503390", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "STATE_OR_PROVINCE Char Width 510 Tag 975699998", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "STREET_ADDRESS Char Width 510 Tag 975503390", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "STREET_ADDRESS Char Width 510 Tag 975765534", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "POSTAL_CODE Char Width 510 Tag 975503390", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "POSTAL_CODE Char Width 510 Tag 975831070", mypath1 & "\Schema.ini")
                     j = j + 1
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "MIDDLE_NAME Char Width 510 Tag 977535006", mypath1 & "\Schema.ini")
                     j = j + 1
