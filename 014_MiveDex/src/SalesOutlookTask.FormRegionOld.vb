@@ -93,8 +93,8 @@ Partial Public Class SalesOutlookTask
 
             userProperty = itemUserProperties.Add("TaskID", Outlook.OlUserPropertyType.olText, True, 1 'Outlook.OlFormatText.olFormatTextText
             )
-            ' Each selection handler below overwrites TaskID with the task's EntryID. This
-            ' generated value therefore lasts only until the first link is picked.
+            ' Each selection handler below overwrites TaskID with the task's EntryID once the
+            ' task has been saved, so an unsaved task keeps this generated value.
             userProperty.Value = GenerateID()
 
             userProperty = itemUserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True, 1 'Outlook.OlFormatText.olFormatTextText
@@ -138,6 +138,7 @@ Partial Public Class SalesOutlookTask
         ' empty string.
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         ' These lines run before On Error Resume Next, so a failed registry or folder lookup
         ' throws out of the handler instead of being skipped.
         Dim acctprofilefolder As Outlook.Folder = Application.GetNamespace("MAPI").GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
@@ -178,9 +179,9 @@ Partial Public Class SalesOutlookTask
                 bizcard.UserProperties.Item("NSAccountID").Value = SalesOutlookRecipientsEnum.UserProperties("NSAccountID").Value
                 bizcard.userproperties.item("NSContactID").value = SalesOutlookRecipientsEnum.UserProperties("NSContactID").Value
                 bizcard.userproperties.item("NSOppID").value = SalesOutlookRecipientsEnum.UserProperties("NSOppID").Value
-                ' Outlook assigns EntryID only once an item has been saved, so on a task that was
-                ' never saved this stores an empty value.
-                bizcard.userproperties.item("TaskID").value = bizcard.entryid
+                ' Outlook assigns EntryID only once an item has been saved, so a task that was
+                ' never saved keeps its generated TaskID.
+                If bizcard.entryid <> "" Then bizcard.userproperties.item("TaskID").value = bizcard.entryid
 
             End If
 
@@ -195,6 +196,7 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctprofilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         Dim selector As Object
 
@@ -233,7 +235,7 @@ Partial Public Class SalesOutlookTask
                 bizcard.UserProperties.Item("NSAccountID").Value = SalesOutlookRecipientsEnum.UserProperties("NSAccountID").Value
                 bizcard.userproperties.item("NSContactID").value = SalesOutlookRecipientsEnum.UserProperties("NSContactID").Value
                 bizcard.userproperties.item("NSOppID").value = SalesOutlookRecipientsEnum.UserProperties("NSOppID").Value
-                bizcard.userproperties.item("TaskID").value = bizcard.entryid
+                If bizcard.entryid <> "" Then bizcard.userproperties.item("TaskID").value = bizcard.entryid
 
                 AccountName.Text = SalesOutlookRecipientsEnum.CompanyName
                 ContactName.Text = SalesOutlookRecipientsEnum.FirstName & " " & SalesOutlookRecipientsEnum.LastName
@@ -251,6 +253,7 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctprofilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         Dim selector As Object
 
@@ -288,7 +291,7 @@ Partial Public Class SalesOutlookTask
                 bizcard.UserProperties.Item("NSAccountID").Value = SalesOutlookRecipientsEnum.UserProperties("NSAccountID").Value
                 bizcard.userproperties.item("NSContactID").value = SalesOutlookRecipientsEnum.UserProperties("NSContactID").Value
                 bizcard.userproperties.item("NSOppID").value = SalesOutlookRecipientsEnum.UserProperties("NSOppID").Value
-                bizcard.userproperties.item("TaskID").value = bizcard.entryid
+                If bizcard.entryid <> "" Then bizcard.userproperties.item("TaskID").value = bizcard.entryid
 
                 AccountName.Text = SalesOutlookRecipientsEnum.UserProperties.Find("Account Name").Value
                 ContactName.Text = SalesOutlookRecipientsEnum.UserProperties.Find("Contact Name").Value
@@ -308,6 +311,7 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctprofilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         Dim selector As Object
 
@@ -343,7 +347,7 @@ Partial Public Class SalesOutlookTask
                 bizcard.UserProperties.Item("NSAccountID").Value = SalesOutlookRecipientsEnum.UserProperties("NSAccountID").Value
                 bizcard.userproperties.item("NSContactID").value = SalesOutlookRecipientsEnum.UserProperties("NSContactID").Value
                 bizcard.userproperties.item("NSOppID").value = SalesOutlookRecipientsEnum.UserProperties("NSOppID").Value
-                bizcard.userproperties.item("TaskID").value = bizcard.entryid
+                If bizcard.entryid <> "" Then bizcard.userproperties.item("TaskID").value = bizcard.entryid
 
                 AccountName.Text = SalesOutlookRecipientsEnum.UserProperties.Find("Account Name").Value
                 ContactName.Text = SalesOutlookRecipientsEnum.UserProperties.Find("Contact Name").Value
@@ -380,9 +384,11 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         ' Opens the record in the account profile folder whose AccountID matches the task's
         ' AccountID. Find returns the first match.
-        CType(CType(CType(Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID), Outlook.MAPIFolder), Outlook.Folder).Items.Find("[AccountID] = '" & OutlookItem.userproperties("AccountID").value & "'"), Outlook.PostItem).Display()
+        Dim acctrecord As Outlook.PostItem = CType(CType(CType(Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID), Outlook.MAPIFolder), Outlook.Folder).Items.Find("[AccountID] = '" & OutlookItem.userproperties("AccountID").value & "'"), Outlook.PostItem)
+        If acctrecord IsNot Nothing Then acctrecord.Display()
     End Sub
 
     Private Sub Contact_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Contact.LinkClicked
@@ -390,6 +396,7 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctProfilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         Dim ContactRecord As Outlook.ContactItem = acctProfilefolder.Folders("Account Contacts").Items.Find("[ContactID] = '" & Me.OutlookItem.userproperties("ContactID").value & "'")
 
@@ -398,7 +405,7 @@ Partial Public Class SalesOutlookTask
         If TypeName(ContactRecord) = "Nothing" Then
             ContactRecord = acctProfilefolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & Me.OutlookItem.userproperties("ContactID").value & "'")
         End If
-        ContactRecord.Display()
+        If ContactRecord IsNot Nothing Then ContactRecord.Display()
         ContactRecord = Nothing
 
     End Sub
@@ -408,11 +415,12 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctProfilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         ' Opportunities are matched on OppID in the Opportunities subfolder.
         Dim opptyrecord As Outlook.PostItem = acctProfilefolder.Folders("Opportunities").Items.Find("[OppID] = '" & Me.OutlookItem.userproperties("OppID").value & "'")
 
-        opptyrecord.Display()
+        If opptyrecord IsNot Nothing Then opptyrecord.Display()
     End Sub
 
     Private Sub Inquiry_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles Inquiry.LinkClicked
@@ -420,11 +428,12 @@ Partial Public Class SalesOutlookTask
         Dim RegAccess As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sAcctProfileFolderID As String = Convert.ToString(RegAccess.GetValue("AccountProfileFolderID"))
         Dim sSalesOutlookStoreID As String = Convert.ToString(RegAccess.GetValue("SalesOutlookStoreID"))
+        RegAccess.Close()
         Dim acctProfilefolder As Outlook.Folder = Application.Session.GetFolderFromID(sAcctProfileFolderID, sSalesOutlookStoreID)
         ' Inquiries are matched on the "Inquiry ID" field in the Customer Service subfolder.
         Dim inquiryrecord As Outlook.PostItem = acctProfilefolder.Folders("Customer Service").Items.Find("[Inquiry ID] = '" & Me.OutlookItem.userproperties("Inquiry ID").value & "'")
 
-        inquiryrecord.Display()
+        If inquiryrecord IsNot Nothing Then inquiryrecord.Display()
 
     End Sub
 #End Region

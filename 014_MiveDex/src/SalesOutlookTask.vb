@@ -72,7 +72,7 @@ Partial Public Class SalesOutlookTask
             myColumn.Value = ""
             myColumn = myColumns.Add("TaskID", OlUserPropertyType.olText, True, 1)
             ' Only TaskID starts with a value, and the pick handlers later replace it with the
-            ' task's EntryID.
+            ' task's EntryID once the task has been saved.
             myColumn.Value = Mapping.GenerateID
             myColumn = myColumns.Add("NSAccountID", OlUserPropertyType.olText, True, 1)
             myColumn.Value = ""
@@ -110,6 +110,7 @@ Partial Public Class SalesOutlookTask
         ' GetValue returns Nothing for a missing name, and Convert.ToString turns that into "".
         Dim sContactFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         ' The registry reads and this lookup run before On Error Resume Next, so a missing folder
         ' or store raises out of the handler.
@@ -159,9 +160,9 @@ Partial Public Class SalesOutlookTask
                 myItem.UserProperties("NSAccountID").Value = OutlookItem.UserProperties("NSAccountID").Value
                 myItem.UserProperties("NSContactID").Value = OutlookItem.UserProperties("NSContactID").Value
                 myItem.UserProperties("NSOppID").Value = OutlookItem.UserProperties("NSOppID").Value
-                ' TaskID follows the task's own EntryID after every pick. Outlook assigns EntryID
-                ' only when an item is saved, so an unsaved task gets an empty TaskID.
-                myItem.UserProperties("TaskID").Value = myItem.EntryID
+                ' TaskID follows the task's own EntryID after every pick on a saved task. Outlook assigns EntryID
+                ' only when an item is saved, so an unsaved task keeps its generated TaskID.
+                If myItem.EntryID <> "" Then myItem.UserProperties("TaskID").Value = myItem.EntryID
             End If
         End If
     End Sub
@@ -176,6 +177,7 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sContactFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myFolder As Folder = DirectCast(oOutlook.Session.GetFolderFromID(sContactFolderEntryID, sStoreID), Folder)
 
@@ -222,7 +224,7 @@ Partial Public Class SalesOutlookTask
                 myItem.UserProperties("NSAccountID").Value = OutlookItem.UserProperties("NSAccountID").Value
                 myItem.UserProperties("NSContactID").Value = OutlookItem.UserProperties("NSContactID").Value
                 myItem.UserProperties("NSOppID").Value = OutlookItem.UserProperties("NSOppID").Value
-                myItem.UserProperties("TaskID").Value = myItem.EntryID
+                If myItem.EntryID <> "" Then myItem.UserProperties("TaskID").Value = myItem.EntryID
 
                 AccountName.Text = OutlookItem.CompanyName
                 ContactName.Text = OutlookItem.FirstName & " " & OutlookItem.LastName
@@ -242,6 +244,7 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sContactFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myFolder As Folder = DirectCast(oOutlook.Session.GetFolderFromID(sContactFolderEntryID, sStoreID), Folder)
 
@@ -286,7 +289,7 @@ Partial Public Class SalesOutlookTask
                 myItem.UserProperties("NSAccountID").Value = OutlookItem.UserProperties("NSAccountID").Value
                 myItem.UserProperties("NSContactID").Value = OutlookItem.UserProperties("NSContactID").Value
                 myItem.UserProperties("NSOppID").Value = OutlookItem.UserProperties("NSOppID").Value
-                myItem.UserProperties("TaskID").Value = myItem.EntryID
+                If myItem.EntryID <> "" Then myItem.UserProperties("TaskID").Value = myItem.EntryID
 
                 AccountName.Text = CStr(OutlookItem.UserProperties.Find("Account Name").Value)
                 ContactName.Text = CStr(OutlookItem.UserProperties.Find("Contact Name").Value)
@@ -307,6 +310,7 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sContactFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myFolder As Folder = DirectCast(oOutlook.Session.GetFolderFromID(sContactFolderEntryID, sStoreID), Folder)
 
@@ -349,7 +353,7 @@ Partial Public Class SalesOutlookTask
                 myItem.UserProperties("NSAccountID").Value = OutlookItem.UserProperties("NSAccountID").Value
                 myItem.UserProperties("NSContactID").Value = OutlookItem.UserProperties("NSContactID").Value
                 myItem.UserProperties("NSOppID").Value = OutlookItem.UserProperties("NSOppID").Value
-                myItem.UserProperties("TaskID").Value = myItem.EntryID
+                If myItem.EntryID <> "" Then myItem.UserProperties("TaskID").Value = myItem.EntryID
 
                 AccountName.Text = CStr(OutlookItem.UserProperties.Find("Account Name").Value)
                 ContactName.Text = CStr(OutlookItem.UserProperties.Find("Contact Name").Value)
@@ -391,6 +395,7 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sProfileFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myAccountManagerFolder As Folder = DirectCast(oOutlookApp.Session.GetFolderFromID(sProfileFolderEntryID, sStoreID), Folder)
 
@@ -399,7 +404,7 @@ Partial Public Class SalesOutlookTask
         ' out of the handler.
         Dim olistitem As PostItem = myAccountManagerFolder.Items.Find("[AccountID] = '" & Me.OutlookItem.userproperties("AccountID").value & "'")
 
-        olistitem.Display()
+        If olistitem IsNot Nothing Then olistitem.Display()
         olistitem = Nothing
 
     End Sub
@@ -409,6 +414,7 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sProfileFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myAccountManagerFolder As Folder = DirectCast(oOutlookApp.Session.GetFolderFromID(sProfileFolderEntryID, sStoreID), Folder)
 
@@ -421,7 +427,7 @@ Partial Public Class SalesOutlookTask
             OutlookItem = myAccountManagerFolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & Me.OutlookItem.userproperties("ContactID").value & "'")
         End If
 
-        OutlookItem.Display()
+        If OutlookItem IsNot Nothing Then OutlookItem.Display()
         OutlookItem = Nothing
 
     End Sub
@@ -431,12 +437,13 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sProfileFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myAccountManagerFolder As Folder = DirectCast(oOutlookApp.Session.GetFolderFromID(sProfileFolderEntryID, sStoreID), Folder)
 
         ' The search covers only the Opportunities subfolder of the profile folder, by OppID.
         Dim OutlookItem As PostItem = myAccountManagerFolder.Folders.Item("Opportunities").Items.Find("[OppID] = '" & Me.OutlookItem.userproperties("OppID").value & "'")
-        OutlookItem.Display()
+        If OutlookItem IsNot Nothing Then OutlookItem.Display()
         OutlookItem = Nothing
     End Sub
 
@@ -445,12 +452,13 @@ Partial Public Class SalesOutlookTask
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim sProfileFolderEntryID As String = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         Dim sStoreID As String = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        regkey.Close()
 
         Dim myAccountManagerFolder As Folder = DirectCast(oOutlookApp.Session.GetFolderFromID(sProfileFolderEntryID, sStoreID), Folder)
 
         ' The brackets let the filter name a property that contains a space.
         Dim OutlookItem As PostItem = myAccountManagerFolder.Folders.Item("Customer Service").Items.Find("[Inquiry ID] = '" & Me.OutlookItem.userproperties("Inquiry ID").value & "'")
-        OutlookItem.Display()
+        If OutlookItem IsNot Nothing Then OutlookItem.Display()
         OutlookItem = Nothing
 
     End Sub
