@@ -42,28 +42,29 @@ Partial Public Class SalesOutlook_AddIn
         End If
 
         ' Stops unless the watched task folder defines custom fields.
-        If goTasks.Parent.UserDefinedProperties.Count = 0 Then Exit Sub
+        If goTasks.Parent.UserDefinedProperties.Count = 0 Then RegKey.Close() : Exit Sub
         CurrentTaskID = Item.EntryID
-        CurrentTaskHour = Hour(CObj(Item).modified)
-        CurrentTaskMin = Minute(Now)
-        CurrentTaskSec = Second(CObj(Item).modified)
+        CurrentTaskHour = Hour(Item.LastModificationTime)
+        CurrentTaskMin = Minute(Item.LastModificationTime)
+        CurrentTaskSec = Second(Item.LastModificationTime)
         CurrentTaskSubject = Item.Subject
 
         Dim XFolder As Object
         Dim targetfolder As Object
         Dim CLItems As Object
         Dim pi As PostItem
-        Dim waitForm As New frmWait
+        Dim waitForm As frmWait
 
         'Find out if we want global tasks
         task = Convert.ToString(RegKey.GetValue("EnableGlobalTasks"))
         ' Only an explicit "0" turns global tasks off. A missing value reads as "" and filing
         ' goes ahead.
-        If task = "0" Then Exit Sub
+        If task = "0" Then RegKey.Close() : Exit Sub
         GlobalTask = True
         Dim exchg_id As String = Convert.ToString(RegKey.GetValue("AccountProfileFolderID"))
         Dim exchg_store As String = Convert.ToString(RegKey.GetValue("JalviLinStoreID"))
         Dim temp As String = Convert.ToString(RegKey.GetValue("GlobalTasks"))
+        RegKey.Close()
         Dim dirOrig As String
         Dim dirLOG As String
 
@@ -137,6 +138,7 @@ Partial Public Class SalesOutlook_AddIn
                 ' folder.
                 targetfolder = XFolder.Parent.Folders(temp)
                 If TypeName(targetfolder) <> "Nothing" Then
+                    waitForm = New frmWait
                     waitForm.Show()
                     waitForm.Label1.Text = "Updating Global Tasks "
                     waitForm.Label1.Refresh()
@@ -182,9 +184,10 @@ Partial Public Class SalesOutlook_AddIn
                     ' Releases the Redemption objects before the duplicate cleanup runs.
                     redemptionTask = Nothing
                     redemptionFolder = Nothing
+                    redemptionSession.Logoff()
                     redemptionSession = Nothing
 
-                    waitForm.Hide()
+                    waitForm.Close()
 
                     ' TaskID was set to this task's EntryID above, so this filter finds every
                     ' copy stamped from the same source task.
@@ -207,7 +210,7 @@ Partial Public Class SalesOutlook_AddIn
                         CLItems = targetfolder.Items.Restrict("[TaskID] = '" & Item.UserProperties.Find("TaskID").Value & "'")
                         If CLItems.Count > 1 Then
                             itemindex = CLItems.Count
-                            While itemindex >= 1
+                            While itemindex >= 2
                                 CLItems.Item(itemindex).Delete()
                                 itemindex = itemindex - 1
                             End While
@@ -282,6 +285,7 @@ Partial Public Class SalesOutlook_AddIn
                 Item.MessageClass = "IPM.Task"
                 Item.Save()
             End If
+            RegKey.Close()
 
         End If
 

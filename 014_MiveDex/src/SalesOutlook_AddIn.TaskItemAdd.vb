@@ -83,28 +83,30 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 ' The handler stops once the original is deleted, so this pass never files the
                 ' copy.
                 Item.Delete()
+                regSettings.Close()
                 Exit Sub
             End If
         End If
 
-        If goTasks.Parent.UserDefinedProperties.Count = 0 Then Exit Sub
+        If goTasks.Parent.UserDefinedProperties.Count = 0 Then regSettings.Close() : Exit Sub
 
         CurrentTaskID = Item.EntryID
-        CurrentTaskHour = Hour(Item.modified)
-        CurrentTaskMin = Minute(Now)
-        CurrentTaskSec = Second(Item.modified)
+        CurrentTaskHour = Hour(Item.LastModificationTime)
+        CurrentTaskMin = Minute(Item.LastModificationTime)
+        CurrentTaskSec = Second(Item.LastModificationTime)
         CurrentTaskSubject = Item.subject
-        Dim WaitForm As New frmWait
+        Dim WaitForm As frmWait
 
 
         'check to see if setting to add any global tasks as notes has been enabled
         ADONotFoundOption = Convert.ToString(regSettings.GetValue("EnableGlobalTasks"))
         ' Only an explicit "0" turns filing off. A missing value lets it run.
-        If ADONotFoundOption = "0" Then Exit Sub
+        If ADONotFoundOption = "0" Then regSettings.Close() : Exit Sub
         GlobalTask = True
         Dim strAccountFolderID As String = Convert.ToString(regSettings.GetValue("AccountProfileFolderID"))
         Dim strStoreID2 As String = Convert.ToString(regSettings.GetValue("SalesOutlookStoreID"))
         ADONotFoundOption = Convert.ToString(regSettings.GetValue("GlobalTasks"))
+        regSettings.Close()
         Dim strAppPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         Dim strGlobalTasksLogPath As String = String.Format(strAppPath & "\SalesOutlook-GlobalTasks.log")
         If strStoreID2 = "" Then Exit Sub
@@ -164,6 +166,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 ' the same parent.
                 GlobalTasksPath = MapiWk.Parent.Folders(ADONotFoundOption)
                 If TypeName(GlobalTasksPath) <> "Nothing" Then
+                    WaitForm = New frmWait
                     WaitForm.Show()
 
 
@@ -185,8 +188,9 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     'release memory
                     rdoMessage = Nothing
                     folderGlobalTasks = Nothing
+                    Session.Logoff()
                     Session = Nothing
-                    WaitForm.Hide()
+                    WaitForm.Close()
                     If Item.UserProperties("TaskID").Value <> "" Then
                         ' Copies in the task's own folder share its TaskID. Counting down from the
                         ' end keeps indexes valid as items are deleted. For example, 3 matches
@@ -206,7 +210,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                         ' Copies in the shared folder are found by the same TaskID.
                         ItemToRemove = GlobalTasksPath.Items.Restrict("[TaskID] = '" & Item.UserProperties.Find("TaskID").Value & "'")
                         If ItemToRemove.Count > 1 Then
-                            For X = ItemToRemove.Count To 1 Step -1
+                            For X = ItemToRemove.Count To 2 Step -1
                                 ItemToRemove(X).Delete()
                             Next
                         End If
