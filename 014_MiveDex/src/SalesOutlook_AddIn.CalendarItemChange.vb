@@ -16,7 +16,9 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
             'Check that this is actually a SalesOutlook Appointment
             If Item.MessageClass = "IPM.Appointment.SalesOutlookAppt" Then
                 'Retrieve value of registry key
-                keyValue = Convert.ToString(Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").GetValue("ConvertApptToDefault", ""))
+                Using regKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
+                    keyValue = Convert.ToString(regKey.GetValue("ConvertApptToDefault", ""))
+                End Using
                 'Check if registry key is empty
                 If keyValue = "" Then
                     ' Only a missing or empty ConvertApptToDefault value reaches here; any other
