@@ -78,7 +78,11 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         Dim wait As New frmWait
 
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Dim globalcalendarfolder As String = ""
+        Dim globalcalendarfolder As String = Convert.ToString(regkey.GetValue("GlobalCalendar"))
+        storeid = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
+        salesoutlookstore = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
+        allowBlankGC = Convert.ToString(regkey.GetValue("AllowBlankGC"))
+        regkey.Close()
 
 
         If globalcalendarfolder = "0" Then
@@ -92,13 +96,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         End If
 
 
-        storeid = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
-        salesoutlookstore = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-
-
         'Open the global calendar
-        allowBlankGC = Convert.ToString(regkey.GetValue("AllowBlankGC"))
-        globalcalendarfolder = Convert.ToString(regkey.GetValue("GlobalCalendar"))
         ' Both IDs come from the registry. If either is missing or stale, accountfolder stays
         ' Nothing and the routine exits.
         accountfolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(storeid, salesoutlookstore)
@@ -218,6 +216,7 @@ CheckNote:
                                 item1.CopyTo(selectedcopy)
                                 item1 = Nothing
                                 selectedcopy = Nothing
+                                myrdo.Logoff()
                                 myrdo = Nothing
                                 GoTo EndSub
 
@@ -275,6 +274,7 @@ CheckNote:
                                 item1.CopyTo(selectedcopy)
                                 item1 = Nothing
                                 selectedcopy = Nothing
+                                myrdo.Logoff()
                                 myrdo = Nothing
                             End If
                         End If
@@ -311,7 +311,7 @@ CheckNote:
                     Else
                         If allowBlankGC = "1" Then
                             If NoGCNeeded <> 1 Then
-                                NoGCNeeded = 0
+                                NoGCNeeded = 1
                                 GoTo CheckNote
                             End If
                         End If
@@ -329,16 +329,16 @@ EndSub:
         ' Only the minute of the hour (0–59) is kept, with no date or hour.
         CurrentApptMin = Minute(Now)
 
+        If TypeName(folderitems) <> "Nothing" Then Marshal.ReleaseComObject(folderitems)
+        If TypeName(folderfolderitems) <> "Nothing" Then Marshal.ReleaseComObject(folderfolderitems)
+        If TypeName(itemfolderitems) <> "Nothing" Then Marshal.ReleaseComObject(itemfolderitems)
+
         folderitems = Nothing
         folderfolderitems = Nothing
         itemfolderitems = Nothing
         accountfolder = Nothing
         calendarfolder = Nothing
         foundnote = Nothing
-
-        If TypeName(folderitems) <> "Nothing" Then Marshal.ReleaseComObject(folderitems)
-        If TypeName(folderfolderitems) <> "Nothing" Then Marshal.ReleaseComObject(folderfolderitems)
-        If TypeName(itemfolderitems) <> "Nothing" Then Marshal.ReleaseComObject(itemfolderitems)
 
     End Sub
 End Class
