@@ -75,13 +75,15 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     Inspector.CurrentItem.UserProperties("Account Name").value = taskitem.UserProperties("Account Name").value
                     Inspector.CurrentItem.UserProperties("Alignment").value = taskitem.UserProperties("Alignment").value
                     Inspector.CurrentItem.UserProperties("Account Manager").value = taskitem.UserProperties("Account Manager").value
-                    Inspector.CurrentItem.UserProperties("Team").value = taskitem.UserProperties("Account Manager").value
+                    Inspector.CurrentItem.UserProperties("Team").value = taskitem.UserProperties("Team").value
                     Inspector.CurrentItem.UserProperties("OppID").value = taskitem.UserProperties("OppID").value
                     Inspector.CurrentItem.UserProperties("Opportunity Name").value = taskitem.UserProperties("Opportunity Name").value
                     Inspector.CurrentItem.UserProperties("TaskID").value = taskitem.UserProperties("TaskID").value
                     Inspector.CurrentItem.UserProperties("NSTaskID").value = taskitem.UserProperties("NSTaskID").value
                     Inspector.CurrentItem.UserProperties("NSAccountID").value = taskitem.UserProperties("NSAccountID").value
                     Inspector.CurrentItem.UserProperties("NSContactID").value = taskitem.UserProperties("NSContactID").value
+                    Inspector.CurrentItem.UserProperties("Inquiry Name").value = taskitem.UserProperties("Inquiry Name").value
+                    Inspector.CurrentItem.UserProperties("Inquiry ID").value = taskitem.UserProperties("Inquiry ID").value
 
                 End If
 
