@@ -19,7 +19,11 @@ Public Class SetFilter
         ByVal dwFlags As Long, ByVal dx As Long, ByVal dy As Long,
         ByVal cButtons As Long, ByVal dwExtraInfo As Long)
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal milliseconds As Long)
+    Public Declare Sub Sleep Lib "kernel32" (ByVal milliseconds As Integer)
+
+    Private Shared Function EscapeSendKeys(ByVal text As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(text, "[+^%~(){}\[\]]", "{$0}")
+    End Function
 
     Public Sub New()
 
@@ -33,6 +37,7 @@ Public Class SetFilter
         ' Nothing and Convert.ToString turns it into an empty string.
         SOUserTeam = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOUserTeamStr = Convert.ToString(SOUserTeam.GetValue("UserName"))
+        SOUserTeam.Close()
         FilterText.Text = SOUserTeamStr
 
     End Sub
@@ -46,13 +51,14 @@ Public Class SetFilter
         SOProfileFolder = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOProfileFolderID = Convert.ToString(SOProfileFolder.GetValue("AccountProfileFolderID"))
         SOStoreID = Convert.ToString(SOProfileFolder.GetValue("SalesOutlookStoreID"))
+        SOProfileFolder.Close()
         ' The folder is found by its entry ID together with its store ID, both read from the
         ' registry.
         ProfileFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(SOProfileFolderID, SOStoreID)
 
-        ' From here on a failing step does not stop the walk; execution carries on with the next
-        ' statement.
-        On Error Resume Next
+        ' From here on a failing step stops the walk, shows this form again and reports the
+        ' error.
+        On Error GoTo WalkFailed
         ' Hidden so the keystrokes reach the Outlook window rather than this form.
         Me.Hide()
         Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder = ProfileFolder
@@ -101,12 +107,12 @@ Public Class SetFilter
                     SendKeys.Send("{Right 2}")
                     SendKeys.Send("{TAB}")
                     SendKeys.Send("{TAB}")
-                    ' SendKeys treats characters such as + ^ % ~ ( ) { } as commands, so a field
-                    ' name or value containing them is not typed as entered.
-                    SendKeys.Send(FilterField.Text)
+                    ' SendKeys treats characters such as + ^ % ~ ( ) { } as commands, so each of
+                    ' them in a field name or value is wrapped in braces before sending.
+                    SendKeys.Send(EscapeSendKeys(FilterField.Text))
                     SendKeys.Send("{TAB}")
                     SendKeys.Send("{TAB}")
-                    SendKeys.Send(FilterText.Text)
+                    SendKeys.Send(EscapeSendKeys(FilterText.Text))
                     ' Confirms the filter and closes the open dialogs in turn.
                     SendKeys.Send("{ENTER 3}")
                     SendKeys.Send("{TAB}")
@@ -154,10 +160,10 @@ Public Class SetFilter
                     SendKeys.Send("{Right 2}")
                     SendKeys.Send("{TAB}")
                     SendKeys.Send("{TAB}")
-                    SendKeys.Send(FilterField.Text)
+                    SendKeys.Send(EscapeSendKeys(FilterField.Text))
                     SendKeys.Send("{TAB}")
                     SendKeys.Send("{TAB}")
-                    SendKeys.Send(FilterText.Text)
+                    SendKeys.Send(EscapeSendKeys(FilterText.Text))
                     SendKeys.Send("{ENTER 3}")
                     SendKeys.Send("{TAB}")
                     SendKeys.Send("{ENTER}")
@@ -167,6 +173,10 @@ Public Class SetFilter
             End Select
 
         Next
+        Exit Sub
+WalkFailed:
+        Me.Show()
+        MessageBox.Show("Setting the filters stopped: " & Err.Description)
     End Sub
 
     ''' <summary>
@@ -182,9 +192,10 @@ Public Class SetFilter
         SOProfileFolder = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         SOProfileFolderID = Convert.ToString(SOProfileFolder.GetValue("AccountProfileFolderID"))
         SOStoreID = Convert.ToString(SOProfileFolder.GetValue("SalesOutlookStoreID"))
+        SOProfileFolder.Close()
         ProfileFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(SOProfileFolderID, SOStoreID)
 
-        On Error Resume Next
+        On Error GoTo WalkFailed
         Me.Hide()
         Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder = ProfileFolder
 
@@ -269,6 +280,10 @@ Public Class SetFilter
                     Sleep(1000)
             End Select
         Next
+        Exit Sub
+WalkFailed:
+        Me.Show()
+        MessageBox.Show("Clearing the filters stopped: " & Err.Description)
     End Sub
 
 End Class
