@@ -77,6 +77,7 @@ Public NotInheritable Class SplashScreen1
         Version = Convert.ToString(mykey2.GetValue("JalviLin Version"))
         'Load the CRM at startup
         LOADCRM = Convert.ToString(mykey.GetValue("LoadCRMAtStartup"))
+        Dim MarkSentItems As String = Convert.ToString(mykey.GetValue("MarkSentItems"))
 
         'NetSuite User Name
         mykey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin\\NetSuite")
@@ -138,7 +139,6 @@ Public NotInheritable Class SplashScreen1
             'need to check for a Bcc or Cc recipient and must
             'process the contacts.
             If AutoFileSent = "1" Then
-                Dim MarkSentItems As String = Convert.ToString(mykey.GetValue("MarkSentItems"))
                 Dim accts As Outlook.Accounts = Globals.JalviLin_AddIn.Application.Session.Accounts
                 ' Outlook collections are 1-based, so this checks only the first account's type.
                 Dim acct As Outlook.Account = accts.Item(1)
@@ -188,6 +188,7 @@ Public NotInheritable Class SplashScreen1
         MyCurrentUser = Convert.ToString(mykey.GetValue("UserName"))
         FileDirectorySalesWorkflow = System.Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin"
 
+        mykey.Close()
         mykey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
         MyFOlder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(MyFolderID, MyStoreID)
 
@@ -264,6 +265,7 @@ reminders:
         ResultFolder = Nothing
         MyFOlder = Nothing
         myResults = Nothing
+        mykey.Close()
         mykey = Nothing
     End Sub
     Private Sub updaterecurse(ByVal MyFOlder As Outlook.Folder)
