@@ -65,6 +65,7 @@ Public Class ContactReminder
                     MyItem.ReminderTime = DateAdd(DateInterval.Month, 2, MyItem.ReminderTime)
             End Select
             MyItem.Save()
+            MyItem = Nothing
         Next
         ' Runs even if some rows failed, since errors are resumed.
         CheckReminders()

@@ -68,6 +68,7 @@ Public Class WorkFlowReminder
                     emailItem.DueDate = DateAdd(DateInterval.Month, 2, emailItem.DueDate)
             End Select
             emailItem.Save()
+            emailItem = Nothing
         Next
         Mapping.CheckforSalesWorkflow()
     End Sub
