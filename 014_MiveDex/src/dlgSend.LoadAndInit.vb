@@ -50,6 +50,7 @@ Partial Public Class dlgSend
         iPersonalRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
         Dim mRecentFolder As String = Convert.ToString(iPersonalRegKey.GetValue("AccountProfileFolderID"))
         Dim mJalviLinStoreID As String = Convert.ToString(iPersonalRegKey.GetValue("JalviLinStoreID"))
+        iPersonalRegKey.Close()
         '------------------------------------------------------------------
         'Get the hotlink for user defined folder
         '------------------------------------------------------------------
@@ -100,6 +101,7 @@ Partial Public Class dlgSend
         '--------------------------------------------------------------        
         Dim sSystemFolderID As String
         sSystemFolderID = Convert.ToString(iPersonalRegKey.GetValue("SystemFolderID"))
+        iPersonalRegKey.Close()
 
         Dim RightClick As Boolean = False
         If MyRightCLick = False Then
@@ -115,7 +117,7 @@ Partial Public Class dlgSend
 
             ' An unsent item in the inspector is mail being composed, so it is treated as
             ' outgoing.
-            If oSafeCurMail.Sent = False Then
+            If oSafeCurMail IsNot Nothing AndAlso oSafeCurMail.Sent = False Then
                 RightClick = True
             End If
         Else
@@ -209,7 +211,7 @@ Partial Public Class dlgSend
                 lRet = GetPrivateProfileString(hold, "Folderpath", "", aKeys1, lLen, FINIPath & "\sosystemfolder.ini")
                 MyFolderID.Add(aKeys1.Substring(0, lRet).ToString)
                 lRet = GetPrivateProfileString(hold, "RestrictionClause", "", aKeys1, lLen, FINIPath & "\sosystemfolder.ini")
-                lRet = GetPrivateProfileString(hold, "RestrictionClause", "", aKeys1, lRet, FINIPath & "\sosystemfolder.ini")
+                lRet = GetPrivateProfileString(hold, "RestrictionClause", "", aKeys1, lLen, FINIPath & "\sosystemfolder.ini")
                 MyRestrictClause.Add(aKeys1.Substring(0, lRet).ToString)
             End If
         Next
@@ -254,6 +256,7 @@ Partial Public Class dlgSend
         For Each oRecipient In oSafeCurMail.Recipients()
             oPA = oRecipient.PropertyAccessor
             ' PR_SMTP_ADDRESS gives the SMTP form even for Exchange recipients.
+            smtpAddress = Nothing
             smtpAddress = oPA.GetProperty(PR_SMTP_ADDRESS).ToString
             If TypeName(smtpAddress) = "Nothing" Then Continue For
             lstItem.Rows.Add()
@@ -344,7 +347,10 @@ Partial Public Class dlgSend
         lSize = 4096
         sTemp = Space(lSize)
         aKeys2 = Space(4096)
-        lSize = GetPrivateProfileSectionNames(CLng(sTemp), lSize, FINIPath & "\sosystemfolder.ini")
+        Dim pvBuffer As IntPtr = Marshal.StringToHGlobalAnsi(sTemp)
+        lSize = GetPrivateProfileSectionNames(pvBuffer, lSize, FINIPath & "\sosystemfolder.ini")
+        sTemp = Marshal.PtrToStringAnsi(pvBuffer, CInt(lSize))
+        Marshal.FreeHGlobal(pvBuffer)
 
         sTemp = sTemp.Substring(0, lSize - 1)
         iKey = Split(sTemp, Chr(0))
