@@ -24,6 +24,7 @@ Partial Public Class dlgSend
         'Show that the search is running so users don't click the search button over and over.
 
         SearchButton.Text = "Searching..."
+        SearchButton.Enabled = False
         SearchButton.Refresh()
 
         ' Reset before the loop, so a cancel from an earlier search does not stop this one.
@@ -78,6 +79,7 @@ Partial Public Class dlgSend
         SalesOutlookStoreID = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         EnableDesktopSearch = Convert.ToString(regKey.GetValue("EnableDesktopSearch"))
         SystemEntryID = Convert.ToString(regKey.GetValue("SystemFolderID"))
+        regKey.Close()
 
 
         On Error Resume Next
@@ -270,6 +272,7 @@ Partial Public Class dlgSend
 
         ' Reached after a normal finish, after a cancel and after errors.
         SearchButton.Text = "Search"
+        SearchButton.Enabled = True
         SearchButton.Refresh()
 
     End Sub
@@ -294,6 +297,7 @@ Partial Public Class dlgSend
         'Show that the search is running so users don't click the search button over and over.
 
         SearchButton.Text = "Searching..."
+        SearchButton.Enabled = False
         SearchButton.Refresh()
 
         CancelLoop = False
@@ -342,6 +346,7 @@ Partial Public Class dlgSend
         SalesOutlookStoreID = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         EnableDesktopSearch = Convert.ToString(regKey.GetValue("EnableDesktopSearch"))
         SystemEntryID = Convert.ToString(regKey.GetValue("SystemFolderID"))
+        regKey.Close()
 
         On Error Resume Next
         Dim AccountFolder As Microsoft.Office.Interop.Outlook.Folder
@@ -507,6 +512,7 @@ Partial Public Class dlgSend
         Next
 
         SearchButton.Text = "Search"
+        SearchButton.Enabled = True
         SearchButton.Refresh()
 
     End Sub
