@@ -107,10 +107,11 @@ Partial Public Class dlgSend
                         End If
 
                         FullDomain = "www." & Mid(SearchID, InStr(1, SearchID, "@") + 1, Len(SearchID))
-                        ' The generated ID is used as ContactID only when the account search is
-                        ' cancelled.
+                        ' The generated ID is the new contact's ContactID unless a picked account
+                        ' supplies one.
                         Dim SoInquiry As String = Mapping.GenerateID()
                         InqContactItem = SOFileFolder.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
+                        InqContactItem.UserProperties("ContactID").Value = SoInquiry
                         ' The body is read from the active inspector's item, not from
                         ' oSafeCurMail. With no inspector open, this step fails and no address or
                         ' phone is filled.
@@ -156,6 +157,7 @@ Partial Public Class dlgSend
                                 ' reaching CLOSE_DIALOG.
                                 If SList(0, 0) = "" Then
                                     MsgBox("Name cannot be blank, Please try again.", vbExclamation, "SalesOutlook")
+                                    user_key.Close()
                                     Exit Sub
                                 End If
                                 Dim AccountEntryID As Object = SList(0, 7)
@@ -170,7 +172,7 @@ Partial Public Class dlgSend
                                 InqContactItem.UserProperties("Team").Value = AccountItem.UserProperties("Team").Value
                                 InqContactItem.UserProperties("Alignment").Value = AccountItem.UserProperties("Alignment").Value
                                 InqContactItem.UserProperties("NSAccountID").Value = AccountItem.UserProperties("NSAccountID").Value
-                                InqContactItem.UserProperties("NSAContactID").Value = AccountItem.UserProperties("NSAccountID").Value
+                                InqContactItem.UserProperties("NSContactID").Value = AccountItem.UserProperties("NSContactID").Value
                                 tCompany = AccountItem.UserProperties("Account Name").Value
                                 InqContactItem.CompanyName = AccountItem.UserProperties("Account Name").Value
                                 ' The phone and address parsed from the body take precedence.
@@ -222,6 +224,7 @@ Partial Public Class dlgSend
                         NewNote.UserProperties("Original Sender").Value = oSafeCurMail.SenderName
                         NewNote.UserProperties("Original Sent Time").Value = oSafeCurMail.SentOn
                         NewNote.UserProperties("Activity Date").Value = oSafeCurMail.SentOn
+                        user_key.Close()
                         user_key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                         ' This reads the registry value OneDrivePath. That value is separate from
                         ' the add-in's OneDrivePath, which decided whether RDOFile was opened.
@@ -342,7 +345,7 @@ Partial Public Class dlgSend
                         ' errors skipped earlier.
                         Err.Clear()
                         NewNote.Save()
-                        If Err.Number > 0 Then
+                        If Err.Number <> 0 Then
                             MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
                         End If
                         Me.Hide()
@@ -453,6 +456,7 @@ Partial Public Class dlgSend
             InquiryItem.UserProperties("Type").Value = cbEmailType.Text
             InquiryItem.Subject = txtSubject.Text
             InquiryItem.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
+            user_key.Close()
             user_key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
             OnDeskPath = user_key.GetValue("OneDrivePath", "")
             If OnDeskPath <> "" Then
@@ -497,7 +501,7 @@ Partial Public Class dlgSend
                 End If
                 FileCount = Directory.GetFiles(OnDeskPath, "*.eml").Count()
                 ' An account folder holding more than 49,990 .eml files has its path cleared. The
-                ' save below then receives only the file name.
+                ' mail is then attached to the note instead of saved.
                 If FileCount > 49990 Then
                     OnDeskPath = ""
                 End If
@@ -535,12 +539,23 @@ Partial Public Class dlgSend
                 End If
                 RDOMail = RDOFile.GetRDOObjectFromOutlookObject(oSafeCurMail)
                 Err.Clear()
-                RDOMail.SaveAs(OnDeskPath & FileName & ".eml", 1024)
-                InquiryItem.UserProperties("OneDriveAttachment").Value = AcntSubFolder & FileName & ".eml"
+                If OnDeskPath <> "" Then
+                    RDOMail.SaveAs(OnDeskPath & FileName & ".eml", 1024)
+                    InquiryItem.UserProperties("OneDriveAttachment").Value = AcntSubFolder & FileName & ".eml"
+                Else
+                    oSAttachments = InquiryItem.Attachments
+                    oSAttachments.Add(oSafeCurMail, , 1)
+                End If
                 SafeMailItem = Nothing
             Else
                 oSAttachments = InquiryItem.Attachments
                 oSAttachments.Add(oSafeCurMail, , 1)
+            End If
+            Err.Clear()
+            InquiryItem.Save()
+            If Err.Number <> 0 Then
+                MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
+                GoTo CLOSE_DIALOG
             End If
             ' Only messages with Sent set are marked. A flag that is already set is kept, and only
             ' an unflagged message becomes complete.
@@ -552,7 +567,6 @@ Partial Public Class dlgSend
                 oSafeCurMail.BillingInformation = "SO Auto Filed"
                 oSafeCurMail.Save()
             End If
-            InquiryItem.Save()
         End If
 
 ' All paths that finish filing meet here, release the mail and Redemption references, and close
@@ -561,6 +575,7 @@ CLOSE_DIALOG:
         Me.Hide()
         oSafeCurMail = Nothing
         RDOFile = Nothing
+        user_key.Close()
         Close()
         MyBase.Dispose()
     End Sub
