@@ -203,6 +203,7 @@ Partial Public Class dlgSend
                             ' stays open.
                             If slist5(0, 0) = "" Then
                                 MsgBox("Name cannot be blank, Please try again.", vbExclamation + vbOKOnly, "SalesOutlook")
+                                rkey.Close()
                                 Exit Sub
                             End If
                             ' Column 7 of the picker result is used as the account's entry ID.
@@ -244,6 +245,7 @@ Partial Public Class dlgSend
                     ' already holds that account's name, so the value is unchanged.
                     NewContact4.UserProperties("Account Name").Value = AccountName1
                     NewContact4.CompanyName = AccountName1
+                    NewContact4.UserProperties("ContactID").Value = CurrentID
 
                     NewContact4.WebPage = url
 
@@ -278,6 +280,7 @@ Partial Public Class dlgSend
                     InsertNote.UserProperties("Original Sent Time").Value = oSafeCurMail.SentOn
                     InsertNote.UserProperties("Activity Date").Value = oSafeCurMail.SentOn
 
+                    rkey.Close()
                     rkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                     OneDrivePath = CStr(rkey.GetValue("OneDrivePath", ""))
 
@@ -394,7 +397,7 @@ Partial Public Class dlgSend
                     Err.Clear()
                     InsertNote.Save()
 
-                    If Err.Number > 0 Then MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
+                    If Err.Number <> 0 Then MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
 
                     ' The new-contact path ends here and skips the filing steps below.
                     Me.Hide()
@@ -521,6 +524,7 @@ Partial Public Class dlgSend
         InsertNote.Subject = txtSubject.Text
         ' The note body is the mail's HTML preceded by two blank lines.
         InsertNote.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
+            rkey.Close()
             rkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
             OneDrivePath = CStr(rkey.GetValue("OneDrivePath", ""))
 
@@ -615,8 +619,13 @@ Partial Public Class dlgSend
                     rdoMail = db.GetRDOObjectFromOutlookObject(oSafeCurMail)
                     Err.Clear()
 
-                    rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", 1024)
-                    InsertNote.UserProperties("OneDriveAttachment").Value = lastpath & tempPath & ".eml"
+                    If OneDrivePath <> "" Then
+                        rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", 1024)
+                        InsertNote.UserProperties("OneDriveAttachment").Value = lastpath & tempPath & ".eml"
+                    Else
+                        oAttachments = InsertNote.Attachments
+                        oAttachments.Add(oSafeCurMail, , 1)
+                    End If
 
                 SafeMail = Nothing
 
@@ -626,7 +635,12 @@ Partial Public Class dlgSend
                 oAttachments.Add(oSafeCurMail, , 1)
             End If
 
+        Err.Clear()
         InsertNote.Save()
+        If Err.Number <> 0 Then
+            MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
+            GoTo Cleanup
+        End If
 
         ' Only sent or received mail is marked. An existing flag is kept, and only an unflagged
         ' mail is set to complete. FlagRequest and BillingInformation record that the mail was
@@ -644,6 +658,7 @@ Partial Public Class dlgSend
 ' instance is used once.
 Cleanup:
         Me.Hide()
+        rkey.Close()
         oSafeCurMail = Nothing
         db = Nothing
         Me.Close()

@@ -255,7 +255,7 @@ Partial Public Class dlgSend
                 ' earlier.
                 Err.Clear()
                 NewPostItem.Display()
-                If Err.Number > 0 Then
+                If Err.Number <> 0 Then
                     MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
                 End If
 
