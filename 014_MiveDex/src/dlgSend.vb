@@ -311,8 +311,8 @@ Partial Public Class dlgSend
    (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String,
    ByVal lpFileName As String) As Integer
     Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" _
-   (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Long,
-   ByVal lpName As String) As Long
+   (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Integer,
+   ByVal lpName As String) As Integer
     Private Declare Function GetSections Lib "kernel32.dll" Alias "GetPrivateProfileSectionNamesA" _
     (ByVal lpszReturnBuffer As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 
