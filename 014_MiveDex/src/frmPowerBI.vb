@@ -40,6 +40,7 @@ Public Class frmPowerBI
         fid = Convert.ToString(objSOkey.GetValue("AccountProfileFolderID"))
         sid = Convert.ToString(objSOkey.GetValue("SalesOutlookStoreID"))
         gFolderPath = Convert.ToString(objSOkey.GetValue("AccountProfileFolderName"))
+        objSOkey.Close()
         Dim oFolder As Object = oOutlook.Session.GetFolderFromID(fid, sid)
 
         Dim oProfile As Object = oFolder.folders("Reports")
@@ -80,8 +81,8 @@ Public Class frmPowerBI
                 List3.Items.Add(objmess.EntryID)
                 objmess.close(1)
 
-                objmess = Nothing
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objmess)
+                objmess = Nothing
                 oAccessor = Nothing
 
             Next
@@ -109,11 +110,15 @@ Public Class frmPowerBI
         If inReportFolder Then
             ' Any earlier copy is deleted first; if none exists, the error is skipped.
             Kill(targetPath)
+            Err.Clear()
             ' With duplicate subjects the first match is used, and only its first attachment is
             ' saved.
-            Dim myOlitem = oFolder.folders("Reports").items.find("[Subject]='" + Filename + "'")
+            Dim myOlitem = oFolder.folders("Reports").items.find("[Subject]='" + Filename.Replace("'", "''") + "'")
             Dim oAttachments As Outlook.Attachments = myOlitem.Attachments
             oAttachments.Item(1).SaveAsFile(targetPath)
+            If Err.Number <> 0 Then
+                MsgBox("The report could not be saved.", MsgBoxStyle.Critical, "SalesOutlook")
+            End If
             System.Diagnostics.Process.Start(targetPath)
         End If
         attachment = Nothing
