@@ -28,6 +28,7 @@ Public Class frmReports
         ' Error Resume Next, and the grid stays empty.
         Dim oFolder As Outlook.Folder = olapp.GetNamespace("MAPI").GetFolderFromID(sFolderName, sStoreID)
         Dim sSysFolderID As String = Convert.ToString(mySalesOutlookKey.GetValue("SystemFolderID"))
+        mySalesOutlookKey.Close()
         ' Reports are read from the parent of the account profile folder, not from that folder
         ' itself.
         Dim nFolder As Outlook.Folder = oFolder.Parent
@@ -79,8 +80,8 @@ Public Class frmReports
             ' Closing with olDiscard drops any changes to the item.
             myItem.Close(Outlook.OlInspectorClose.olDiscard)
             olAttachments = Nothing
-            myItem = Nothing
             System.Runtime.InteropServices.Marshal.ReleaseComObject(myItem)
+            myItem = Nothing
             Kill(gReportName)
         End If
     End Sub
@@ -109,17 +110,19 @@ Public Class frmReports
         End If
 
         For Each Myrow In Me.lstItem.SelectedRows
+            Err.Clear()
             Dim myItem As Outlook.DocumentItem = olapp.Session.GetItemFromID(lstItem.Rows(Myrow.index).Cells(3).Value.ToString)
             Dim olAttachments As Outlook.Attachments = myItem.Attachments
             gReportName = gAppPath & olAttachments.Item(1).FileName.ToString
 
             olAttachments.Item(1).SaveAsFile(gReportName)
-            RunReports(gReportName)
+            Dim bSaved As Boolean = (Err.Number = 0)
+            If bSaved Then RunReports(gReportName)
             myItem.Close(Outlook.OlInspectorClose.olDiscard)
             olAttachments = Nothing
-            myItem = Nothing
             System.Runtime.InteropServices.Marshal.ReleaseComObject(myItem)
-            Kill(gReportName)
+            myItem = Nothing
+            If bSaved Then Kill(gReportName)
         Next
     End Sub
 
