@@ -85,6 +85,7 @@ Public Class frmSpreadsheet
         fid = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
         sid = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         gFolderPath = Convert.ToString(regKey.GetValue("AccountProfileFolderName"))
+        regKey.Close()
         Dim oFolder
         oFolder = CType(oOutlook.Session, Outlook._NameSpace).GetFolderFromID(fid, sid)
 
@@ -118,8 +119,8 @@ Public Class frmSpreadsheet
                 Me.List2.Items.Add((ItemDocHead & ""))
                 Me.List3.Items.Add(itm.EntryID)
                 itm.close(1)
-                itm = Nothing
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(itm)
+                itm = Nothing
                 attachsSubjsDesc = Nothing
             Next
         Else
