@@ -29,6 +29,7 @@ Public Class frmWait
         SalesOutlookRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         strAccountProfileFolderID = Convert.ToString(SalesOutlookRegistry.GetValue("AccountProfileFolderID"))
         strGUID = Convert.ToString(SalesOutlookRegistry.GetValue("SalesOutlookStoreID"))
+        SalesOutlookRegistry.Close()
         rdoSession = CreateObject("SalesOutlookOMG.RDOSession")
 
 
@@ -104,6 +105,7 @@ Public Class frmWait
             End If
         Next
         rdoItems = Nothing
+        rdoSession.Logoff()
         rdoSession = Nothing
     End Sub
 
