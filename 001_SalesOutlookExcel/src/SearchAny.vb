@@ -674,15 +674,7 @@ Public Class SearchAny
         Dim sC As Integer
         Dim [cChar] As String
 
-        If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
-            UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "z"
-        Else
-            UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
-        End If
-        UL_mString = Mid(mString, 1, Len(mString) - 1) & UL_mString
-
-        ' One leading and one trailing quote are removed. Remaining quotes pass through a ~
-        ' placeholder and come back as '', so any ~ in the configured clause also ends up as ''.
+        ' One leading and one trailing quote are removed.
         If InStr(mString, "'") = 1 Then
             mString = Mid(mString, 2, Len(Trim(mString)))
 
@@ -690,6 +682,15 @@ Public Class SearchAny
         If InStr(mString, "'") = Len(Trim(mString)) Then
             mString = Mid(mString, 1, Len(Trim(mString)) - 1)
         End If
+        If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
+            UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1))) & "z"
+        Else
+            UL_mString = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
+        End If
+        UL_mString = Mid(mString, 1, Len(mString) - 1) & UL_mString
+
+        ' Remaining quotes pass through a ~ placeholder and come back as '', so any ~ in the
+        ' configured clause also ends up as ''.
         mString = Replace(mString, "'", "~")
         UL_mString = Replace(UL_mString, "'", "~")
         newString = RestrictClause

@@ -579,6 +579,12 @@ Public Class SearchAnyForm
         Dim mSearch As String
         Dim UpperLimit As String
 
+        If InStr(mString, "'") = 1 Then
+            mString = Mid(mString, 2, Len(Trim(mString))) 'remove the starting single quote
+        End If
+        If InStr(mString, "'") = Len(Trim(mString)) Then
+            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
+        End If
         ' When the last character is z or Z, a "z" is appended instead of incrementing, so "abz"
         ' gives "abzz".
         If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
@@ -589,12 +595,6 @@ Public Class SearchAnyForm
 
         UpperLimit = Mid(mString, 1, Len(mString) - 1) & mSearch
 
-        If InStr(mString, "'") = 1 Then
-            mString = Mid(mString, 2, Len(Trim(mString))) 'remove the starting single quote
-        End If
-        If InStr(mString, "'") = Len(Trim(mString)) Then
-            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
-        End If
         mString = Replace(mString, "'", "~")
         UpperLimit = Replace(UpperLimit, "'", "~")
         RC = RestrictClause

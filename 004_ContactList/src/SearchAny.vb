@@ -718,6 +718,13 @@ Public Class SearchAny
         Dim ResultRestrict As String = ""
         Dim ul As String
         Dim whereCondition As String
+        ' A single quote at the very start or end of the text is dropped before substitution.
+        If InStr(mString, "'") = 1 Then
+            mString = Mid$(mString, 2, Len(Trim(mString)))
+        End If
+        If InStr(mString, "'") = Len(Trim(mString)) Then
+            mString = Mid$(mString, 1, Len(Trim(mString)) - 1)
+        End If
         ' A last character of "z" or "Z" is not raised past the alphabet. A "z" is appended after
         ' it instead, so "Liz" gives "Lizz".
         If UCase(ChrW(AscW(Mid$(mString, Len(mString), 1)))) = "Z" Then
@@ -726,14 +733,6 @@ Public Class SearchAny
             ul = ChrW(AscW(Mid$(mString, Len(mString), 1)) + 1)
         End If
         whereCondition = Mid$(mString, 1, Len(mString) - 1) + ul
-
-        ' A single quote at the very start or end of the text is dropped before substitution.
-        If InStr(mString, "'") = 1 Then
-            mString = Mid$(mString, 2, Len(Trim(mString)))
-        End If
-        If InStr(mString, "'") = Len(Trim(mString)) Then
-            mString = Mid$(mString, 1, Len(Trim(mString)) - 1)
-        End If
 
         mString = Replace(mString, "'", "~")
         whereCondition = Replace(whereCondition, "'", "~")

@@ -657,6 +657,12 @@ Public Class SearchAny
         Dim returnValue As String = ""
         On Error Resume Next
 
+        If InStr(mString, "'") = 1 Then
+            mString = Mid(mString, 2, Len(Trim(mString)))
+        End If
+        If InStr(mString, "'") = Len(Trim(mString)) Then
+            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
+        End If
         If UCase(ChrW(AscW(Mid(mString, Len(mString), 1)))) = "Z" Then
 
             UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1))) & "z"
@@ -664,12 +670,6 @@ Public Class SearchAny
             UpperLimit = ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
         End If
         UpperLimit = Mid(mString, 1, Len(mString) - 1) & UpperLimit
-        If InStr(mString, "'") = 1 Then
-            mString = Mid(mString, 2, Len(Trim(mString)))
-        End If
-        If InStr(mString, "'") = Len(Trim(mString)) Then
-            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
-        End If
         ' Quotes are parked as ~ until the placeholders are filled and then each becomes ''. Any ~
         ' already in the clause is also turned into ''.
         mString = Replace(mString, "'", "~")

@@ -600,6 +600,14 @@ Public Class SearchAnyForm
         Dim sString As String
         Dim uString As String
 
+        ' A single quote at the very start or end of the search text is dropped before
+        ' substitution.
+        If InStr(mString, "'") = 1 Then
+            mString = Mid(mString, 2, Len(Trim(mString)))
+        End If
+        If InStr(mString, "'") = Len(Trim(mString)) Then
+            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
+        End If
         If UCase(ChrW(AscW(Mid(mString, Len(mString), 1)))) = "Z" Then
             sString = ChrW(AscW(Mid(mString, Len(mString), 1))) & "z"
         Else
@@ -610,14 +618,6 @@ Public Class SearchAnyForm
             End If
         End If
         uString = Mid(mString, 1, Len(mString) - 1) & sString
-        ' A single quote at the very start or end of the search text is dropped before
-        ' substitution.
-        If InStr(mString, "'") = 1 Then
-            mString = Mid(mString, 2, Len(Trim(mString)))
-        End If
-        If InStr(mString, "'") = Len(Trim(mString)) Then
-            mString = Mid(mString, 1, Len(Trim(mString)) - 1)
-        End If
         ' Quotes are parked as "~" while the placeholders are filled. Then every "~" in the
         ' finished clause becomes two quotes, so a "~" already in the clause or the search text
         ' also ends up as ''.

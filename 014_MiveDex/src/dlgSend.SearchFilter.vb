@@ -18,16 +18,6 @@ Partial Public Class dlgSend
         Dim tempstring As String
         Dim nextletter As String
 
-        If UCase(Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)))) = "Z" Then
-            nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1))) + "z"
-        Else
-            nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
-        End If
-
-        ' The upper bound swaps the last character, e.g. "Smith" gives "Smiti" and "Baz" gives
-        ' "Bazz". It is built before the outer quotes are stripped, so it keeps them.
-        tempstring = Microsoft.VisualBasic.Left(mString, Len(mString) - 1) & nextletter
-
         'fix for single quotes
         If InStr(mString, "'") = 1 Then
             mString = Mid(mString, 2, Len(Trim(mString)))
@@ -35,6 +25,16 @@ Partial Public Class dlgSend
         If InStr(mString, "'") = Len(Trim(mString)) Then
             mString = Mid(mString, 1, Len(Trim(mString)) - 1)
         End If
+
+        If UCase(Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)))) = "Z" Then
+            nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1))) + "z"
+        Else
+            nextletter = Microsoft.VisualBasic.ChrW(AscW(Mid(mString, Len(mString), 1)) + 1)
+        End If
+
+        ' The upper bound swaps the last character, e.g. "Smith" gives "Smiti" and "Baz" gives
+        ' "Bazz". It is built after the outer quotes are stripped, so it does not keep them.
+        tempstring = Microsoft.VisualBasic.Left(mString, Len(mString) - 1) & nextletter
 
         ' Quotes become "~" first so only inserted text is doubled and the clause's own quotes
         ' stay single. A typed "~" also ends up as two quotes.
@@ -49,7 +49,7 @@ Partial Public Class dlgSend
     End Function
 
     Private Sub SearchString_KeyDown(sender As Object, e As KeyEventArgs) Handles SearchString.KeyDown
-        If e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter AndAlso SearchButton.Enabled Then
             ' Enter runs the same search as Button2.
             Button2_Click(sender, e)
         End If
