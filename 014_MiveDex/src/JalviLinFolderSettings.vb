@@ -199,7 +199,8 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mySafeItem = CreateObject("JalviLinOMG.SafeContactItem")
                     System.IO.File.AppendAllText(LogFileName, " Safe Contact " & TypeName(mySafeItem) & vbCrLf)
 
-                    Dim myitem As Outlook.ContactItem = mapiFolder.Items.GetFirst
+                    Dim myitem As Outlook.ContactItem = TryCast(mapiFolder.Items.GetFirst, Outlook.ContactItem)
+                    If myitem Is Nothing Then myitem = mapiFolder.Items.Add(Outlook.OlItemType.olContactItem)
                     mySafeItem.Item = myitem
                     ' Tags written as literals are fixed values. Only the columns built from
                     ' GetIDsFromNames depend on what the store returns.
@@ -215,7 +216,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mcount += 1
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "Prefix" & Chr(34) & " Char Width 510 Tag -3317366753")
                     mcount += 1
-                    Dim intPropID As Integer = ""
+                    Dim intPropID As Integer = 0
                     'FILE AS
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32773) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "FILE AS" & Chr(34) & " Char Width 510 Tag " & intPropID)
@@ -226,32 +227,32 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mcount += 1
 
                     'EMAIL1ADDRESSTYPE
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32898) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "EMAIL1ADDRESSTYPE Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'EMAIL1DISPLAYNAME
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32896) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "EMAIL1DISPLAYNAME Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'EMAIL1
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32899) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "EMAIL1 Char Width 510 Tag " & intPropID)
                     System.IO.File.AppendAllText(LogFileName, " Safe Contact Email 1 " & intPropID & vbCrLf)
                     mcount += 1
 
                     'EMAIL2
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32915) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "EMAIL2 Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'EMAIL3
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32931) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "EMAIL3 Char Width 510 Tag " & intPropID)
                     mcount += 1
@@ -307,27 +308,27 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "PROFESSION Char Width 510 Tag -3317301217")
                     mcount += 1
                     'ADDRESS
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32795) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "BUSINESSADDRESS" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
                     'ADDRESS1
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32837) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "BUSINESSADDRESSSTREET" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
                     'CITY
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32838) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "BUSINESSADDRESSCITY" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
                     'STATE
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32839) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "BUSINESSADDRESSSTATE" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
                     'ZIP
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32840) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "BUSINESSADDRESSPOSTALCODE" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
@@ -371,7 +372,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mcount += 1
 
                     'HOMEADDRESS
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32794) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "HOMEADDRESS" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
@@ -401,7 +402,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, "HOME_ADDRESS_COUNTRY Char Width 510 Tag -3315990497")
                     mcount += 1
                     'OTHERADDRESS
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32796) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "OTHERADDRESS" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
@@ -448,26 +449,26 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mcount += 1
 
                     'USER1 - User Selected
-                    intPropID = ""
-                    intPropID = ""
+                    intPropID = 0
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32847) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "USER1" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'USER2 - User Selected
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32848) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "USER2" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'USER3 - User Selected
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32849) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "USER3" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
 
                     'USER4 - User Selected
-                    intPropID = ""
+                    intPropID = 0
                     intPropID = mySafeItem.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", 32850) Or iwidth
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "USER4" & Chr(34) & " Char Width 510 Tag " & intPropID)
                     mcount += 1
@@ -514,7 +515,8 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     mySafeItem = CreateObject("JalviLinOMG.SafeTaskItem")
                     ' As for contacts, the wrapper needs the folder's first item before
                     ' GetIDsFromNames is called on it.
-                    myitem = mapiFolder.Items.GetFirst
+                    myitem = TryCast(mapiFolder.Items.GetFirst, Outlook.TaskItem)
+                    If myitem Is Nothing Then myitem = mapiFolder.Items.Add(Outlook.OlItemType.olTaskItem)
                     mySafeItem.Item = myitem
                     mIniKey = mySection.Keys.Add("Col" & mcount.ToString, Chr(34) & "MODIFIED BY" & Chr(34) & " Char Width 510 Tag 1073348638")
                     mcount += 1
@@ -552,7 +554,8 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                     Dim myitem As Outlook.AppointmentItem
                     Dim mySafeItem As Object
                     mySafeItem = CreateObject("JalviLinOMG.SafeAppointmentItem")
-                    myitem = mapiFolder.Items.GetFirst
+                    myitem = TryCast(mapiFolder.Items.GetFirst, Outlook.AppointmentItem)
+                    If myitem Is Nothing Then myitem = mapiFolder.Items.Add(Outlook.OlItemType.olAppointmentItem)
                     mySafeItem.item = myitem
 
                     'START DATE, END DATE, LOCATION

@@ -52,6 +52,7 @@ Partial Module Mapping
                     System.IO.File.AppendAllText(appPath, "IdBytes=" & s.Keys(1).Value & vbCrLf)
 
                     isSectionfound = True
+                    iniNewSCH.Sections.Remove("1 - 1033 - Outlook - " & mF.Name)
                     iniNewSCH.Sections.Add("1 - 1033 - Outlook - " & mF.Name)
                     ' Exit For leaves iniSect on the section just added. Every column and index
                     ' key below is written through iniSect, so this search has to run before any
@@ -153,13 +154,13 @@ cNext:
             Select Case mF.DefaultItemType
                 Case OlItemType.olContactItem
                     ' Lookups go through this late-bound wrapper, with the folder's first contact
-                    ' set as its item. The fixed contact columns follow, one key each. Every added
+                    ' (or a new unsaved one when the folder has no contact first) set as its item.
+                    ' The fixed contact columns follow, one key each. Every added
                     ' column must advance intCol, or the next Add reuses the same Col key.
                     Dim oSC = CreateObject("SalesOutlookOMG.SafeContactItem")
-                    Dim oContact As ContactItem = mF.Items.GetFirst
+                    Dim oContact As ContactItem = TryCast(mF.Items.GetFirst, ContactItem)
+                    If oContact Is Nothing Then oContact = mF.Items.Add(OlItemType.olContactItem)
                     oSC.item = oContact
-                    myKey = iniSect.Keys.Add("Col" & intCol, "BODY Memo Tag 268435486")
-                    intCol = intCol + 1
                     myKey = iniSect.Keys.Add("Col" & intCol, "GIVEN_NAME Char Width 510 Tag 973471774")
                     intCol = intCol + 1
                     myKey = iniSect.Keys.Add("Col" & intCol, "SURNAME Char Width 510 Tag 974192670")
@@ -175,7 +176,7 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, """PREFIX"" Char Width 510 Tag -3317366753")
                     intCol = intCol + 1
 
-                    Dim propId As Integer = ""
+                    Dim propId As Integer = 0
                     ' Example: if the lookup returns &H80010000, OR-ing in PT_STRING8 (&H1E) gives
                     ' &H8001001E. The result is written into the key as a decimal number. Every
                     ' contact lookup in this block uses the same property-set GUID with a
@@ -187,31 +188,31 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, "WEB_PAGE Char Width 510 Tag -2143158242")
                     intCol = intCol + 1
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8082) Or PT_STRING8)
 
                     myKey = iniSect.Keys.Add("Col" & intCol, "EMAIL1ADDRESSTYPE Char Width 510 Tag " & propId)
                     intCol = intCol + 1
 
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8080) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, "EMAIL1DISPLAYNAME Char Width 510 Tag " & propId)
                     intCol = intCol + 1
 
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8083) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, "EMAIL1 Char Width 510 Tag " & propId)
                     intCol = intCol + 1
 
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8093) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, "EMAIL2 Char Width 510 Tag " & propId)
                     intCol = intCol + 1
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H80A3) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, "EMAIL3 Char Width 510 Tag " & propId)
                     intCol = intCol + 1
@@ -256,23 +257,23 @@ cNext:
                     intCol = intCol + 1
 
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H801B) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """BUSINESSADDRESS"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8045) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """BUSINESSADDRESSSTREET"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8046) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """BUSINESSADDRESSCITY"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8047) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """BUSINESSADDRESSSTATE"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8048) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """BUSINESSADDRESSPOSTALCODE"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
@@ -309,7 +310,7 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, "PRIMARY_TELEPHONE_NUMBER Char Width 510 Tag -3320184801")
                     intCol = intCol + 1
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H801A) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """HOMEADDRESS"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
@@ -336,7 +337,7 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, "HOME_ADDRESS_COUNTRY Char Width 510 Tag -3315990497")
                     intCol = intCol + 1
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H801C) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """OTHERADDRESS"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
@@ -378,23 +379,23 @@ cNext:
                     myKey = iniSect.Keys.Add("Col" & intCol, """MODIFIED BY"" Char Width 510 Tag 1073348638")
                     intCol = intCol + 1
 
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H804F) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """USER1"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8050) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """USER2"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8051) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """USER3"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8052) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """USER4"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
-                    propId = ""
+                    propId = 0
                     propId = CInt(oSC.GetIDsFromNames("{00062004-0000-0000-C000-000000000046}", &H8062) Or PT_STRING8)
                     myKey = iniSect.Keys.Add("Col" & intCol, """IM Address"" Char Width 510 Tag " & propId)
                     intCol = intCol + 1
@@ -422,10 +423,12 @@ cNext:
                     oSC.close(1)
                     oSC = Nothing
                 Case OlItemType.olTaskItem
-                    ' The task wrapper is given the folder's first task. Its lookups use their own
-                    ' property-set GUID, and the results are kept as strings.
+                    ' The task wrapper is given the folder's first task (or a new unsaved one when
+                    ' the folder has no task first). Its lookups use their own property-set GUID,
+                    ' and the results are kept as strings.
                     Dim oST = CreateObject("SalesOutlookOMG.SafeTaskItem")
-                    Dim otask As TaskItem = mF.Items.GetFirst
+                    Dim otask As TaskItem = TryCast(mF.Items.GetFirst, TaskItem)
+                    If otask Is Nothing Then otask = mF.Items.Add(OlItemType.olTaskItem)
                     oST.item = otask
                     myKey = iniSect.Keys.Add("Col" & intCol, """MODIFIED BY"" Char Width 510 Tag 1073348638")
                     intCol = intCol + 1
@@ -458,10 +461,12 @@ cNext:
                     oST.close(1)
                     oST = Nothing
                 Case OlItemType.olAppointmentItem
-                    ' The appointment wrapper is given the folder's first appointment. Only
-                    ' LOCATION needs a lookup; the date columns use fixed tags.
+                    ' The appointment wrapper is given the folder's first appointment (or a new
+                    ' unsaved one when the folder has no appointment first). Only LOCATION needs
+                    ' a lookup; the date columns use fixed tags.
                     Dim oSA = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
-                    Dim oappt As AppointmentItem = mF.Items.GetFirst
+                    Dim oappt As AppointmentItem = TryCast(mF.Items.GetFirst, AppointmentItem)
+                    If oappt Is Nothing Then oappt = mF.Items.Add(OlItemType.olAppointmentItem)
                     oSA.item = oappt
 
                     myKey = iniSect.Keys.Add("Col" & intCol, """Start_Date"" DateTime Tag -2147155904")
