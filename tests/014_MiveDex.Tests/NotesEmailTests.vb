@@ -267,12 +267,14 @@ Public Class NotesEmailTests
     ' runs a job with the Global Tasks copy of saved tasks (the add-in's Tasks events, another job)
     ' switched off
     Private Shared Sub WithoutGlobalTasks(job As Action)
-        Dim keys = {"SalesOutlook", "JalviLin"}.Select(Function(n) AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\" & n)).ToList()
-        keys.ForEach(Sub(k) k.SetValue("EnableGlobalTasks", "0"))
+        ' The keys are opened anew each time: under Mono, a key the add-in closes detaches every
+        ' other open key of its path.
+        Dim keys = Function() {"SalesOutlook", "JalviLin"}.Select(Function(n) AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\" & n)).ToList()
+        keys().ForEach(Sub(k) k.SetValue("EnableGlobalTasks", "0"))
         Try
             job()
         Finally
-            keys.ForEach(Sub(k) k.DeleteValue("EnableGlobalTasks", False))
+            keys().ForEach(Sub(k) k.DeleteValue("EnableGlobalTasks", False))
         End Try
     End Sub
 
