@@ -173,4 +173,21 @@ Public Class AddInTests
             Assert.True(helper.WaitForExit(5000))
         End Using
     End Sub
+
+    ' with Mark Sent Items on (under the JalviLin options, beside AutoFileSentEmails) the
+    ' start-up timer hooks the Sent Items.
+    <Fact>
+    Public Sub SplashHooksSentItemsWhenMarkSentItemsIsOn()
+        Dim JalviLin = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+        Try
+            JalviLin.SetValue("AutoFileSentEmails", "1")
+            JalviLin.SetValue("MarkSentItems", "1")
+            Dim splash = F.Field("SplashScreen")
+            splash.GetType().GetMethod("Timer1_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(splash, {Nothing, EventArgs.Empty})
+            Assert.NotNull(F.Field("goSentItems"))
+        Finally
+            JalviLin.SetValue("AutoFileSentEmails", "0")
+            JalviLin.SetValue("MarkSentItems", "0")
+        End Try
+    End Sub
 End Class

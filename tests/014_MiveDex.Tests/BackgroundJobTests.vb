@@ -424,4 +424,67 @@ Partial Public Class AddInTests
             ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
         End Try
     End Sub
+    ' with AllowBlankGC on and no team calendar of the configured name, a changed CRM
+    ' appointment still gets its note, and the change returns (the retry runs once).
+    <Fact>
+    Public Sub ChangedAppointmentWithoutTheTeamCalendarIsNotedAndReturns()
+        CrmDatabaseChosen()
+        Options("GlobalCalendar", "No Such Calendar", "AllowBlankGC", "1")
+        Try
+            Dim appt As Outlook.AppointmentItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment.SalesOutlookAppt")
+            appt.Subject = "Lunch"
+            appt.UserProperties("ContactID").Value = "C-ANN"
+            appt.UserProperties.Add("ApptID", Outlook.OlUserPropertyType.olText).Value = appt.EntryID
+            appt.Save()
+            appt.Location = "Cafe"
+            Dim changed = Threading.Tasks.Task.Run(Sub() appt.Save())
+            Assert.True(changed.Wait(TimeSpan.FromSeconds(30)), "the appointment change never returned")
+            Assert.Single(InFolder("FACCNOTES0000000000000000000000000000000", "NoteID", appt.EntryID))
+        Finally
+            For Each name In {"GlobalCalendar", "AllowBlankGC"}
+                AddInFixture.Key(OptionsSO).DeleteValue(name, False)
+                AddInFixture.Key(OptionsJL).DeleteValue(name, False)
+            Next
+        End Try
+    End Sub
+
+    ' a task opened from its Global Tasks entry takes the entry's team and inquiry (not its
+    ' account manager as the team, nor empty inquiry fields).
+    <Fact>
+    Public Sub OpenedTaskGetsItsTeamAndInquiryFromGlobalTasks()
+        Dim task As Outlook.TaskItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Add("IPM.Task")
+        task.Subject = "Synced team task"
+        task.Save()
+        While task.UserProperties.Count > 0
+            task.UserProperties.Remove(1)
+        End While
+        task.Save()
+        Dim entry As Outlook.TaskItem = CrmFolder("FGLOBALTASKS0000000000000000000000000000").Items.Add("IPM.Task")
+        For Each kv In {"TaskID=" & task.EntryID, "ContactID=C-TEAM", "Account Manager=Jo", "Team=East", "Inquiry ID=I-7", "Inquiry Name=Late delivery"}
+            entry.UserProperties.Add(kv.Split("="c)(0), Outlook.OlUserPropertyType.olText).Value = kv.Split("="c)(1)
+        Next
+        entry.Save()
+        task.Display()
+        Try
+            Assert.Equal("East", task.UserProperties("Team").Value)
+            Assert.Equal("I-7", task.UserProperties("Inquiry ID").Value)
+            Assert.Equal("Late delivery", task.UserProperties("Inquiry Name").Value)
+        Finally
+            CType(task.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
+        End Try
+    End Sub
+
+    ' the note of a filed mail keeps the mail's sender as its Original Sender.
+    <Fact>
+    Public Sub FiledMailKeepsItsSenderAsOriginalSender()
+        CrmDatabaseChosen()
+        Options("AutoFileEmails", "1")
+        AccountContact("Olga Orig", "olga@acme.example", "C-OLGA")
+        Dim mail = InboxMail("Order 44", "olga@acme.example", "Thanks.")
+        mail.UnRead = False
+        mail.Save()
+        Dim note = NotesWithNoteID("FACCEMAIL0000000000000000000000000000000", mail.EntryID).Single()
+        Assert.Equal("olga@acme.example", note.UserProperties("Original Sender").Value)
+    End Sub
+
 End Class

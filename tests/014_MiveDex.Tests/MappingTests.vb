@@ -137,4 +137,21 @@ Public Class MappingTests
         Assert.Contains(section, Function(l) l.TrimEnd().EndsWith("=""Next Steps-Memo"" Memo"))
         Assert.DoesNotContain(section, Function(l) l.Contains("Longer Than"))
     End Sub
+
+    ' A second folder of one name (the mailbox has "NS Transactions" in Account Profiles and at the
+    ' top) shares its section in schema.ini, with one set of keys, and a contact folder names its
+    ' BODY column once (the common columns carry it): Jet refuses a column set that names a column
+    ' twice.
+    <Fact>
+    Public Sub SchemaIniNamesEachFolderAndColumnOnce()
+        Mailbox(F)
+        Dim window = Settings()
+        Answering(Sub() Click(window, "MapButton"), "OK")
+        window.Close()
+        Dim schema = File.ReadAllLines(Path.Combine(F.Dir, "appdata/Microsoft/Access/schema.ini"))
+        Dim section = Function(name As String) schema.SkipWhile(Function(l) l <> "[1 - 1033 - Outlook - " & name & "]").Skip(1).TakeWhile(Function(l) Not l.StartsWith("[")).ToList()
+        Assert.Single(schema, Function(l) l = "[1 - 1033 - Outlook - NS Transactions]")
+        Assert.Single(section("NS Transactions"), Function(l) l.StartsWith("IdSize="))
+        Assert.Single(section("Account Contacts"), Function(l) l.Contains("=BODY Memo"))
+    End Sub
 End Class

@@ -414,4 +414,53 @@ Public Class NotesEmailTests
             Session.RemoveStore(other.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox))
         End Try
     End Sub
+    ' Create Note reads each Find definition of the system-folder cache; its restriction clause
+    ' is kept whole.
+    <Fact>
+    Public Sub CreateNoteKeepsTheWholeRestrictionClause()
+        Dim ini = Path.Combine(F.Dir, "appdata/SalesOutlook/sosystemfolder.ini")
+        Dim before = If(File.Exists(ini), File.ReadAllText(ini), Nothing)
+        File.WriteAllText(ini, "[People]" & vbCrLf & "Display in=Toolbar, Find" & vbCrLf & "FindDefinition=People Find" & vbCrLf &
+                               "[People Find]" & vbCrLf & "RestrictionClause=[CompanyName] >= '<<mString>>'" & vbCrLf)
+        Try
+            F.Host.Click("CreateNoteItemEx")
+            Dim dialog = Shown(Of MiveDex.dlgSend)()
+            dialog.Close()
+            Assert.Equal("[CompanyName] >= '<<mString>>'", CStr(dialog.MyRestrictClause(0)))
+        Finally
+            If before Is Nothing Then File.Delete(ini) Else File.WriteAllText(ini, before)
+        End Try
+    End Sub
+
+    ' an e-mail step whose mail cannot go out (its contact has no address) stays pending in the
+    ' workflow window, and the contact is not noted as having been sent the campaign.
+    <Fact>
+    Public Sub WorkflowMailThatCannotGoOutStaysPending()
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("UserName", "Jo")
+        DropDown("Email Blast", "Kay mail", "<p>Dear %FIRSTNAME%</p>")
+        Dim kay = Contact("Kay Orr", "")
+        Dim mailStep = DueStep("Kay mail", "Email Blast", "C-Kay Orr")
+        Answering(Sub() F.Host.Click("CRMReminder"), "OK")
+        Dim window = Shown(Of MiveDex.WorkFlowReminder)()
+        Dim grid = Find(Of DataGridView)(window, "ContactReminders")
+        grid.ClearSelection()
+        grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "Kay mail").Selected = True
+        Find(Of Button)(window, "Run").PerformClick()
+        Assert.False(CType(Session.GetItemFromID(mailStep.EntryID), Outlook.TaskItem).Complete)
+        Assert.DoesNotContain("was sent", CType(Session.GetItemFromID(kay.EntryID), Outlook.ContactItem).Body)
+        window.Close()
+    End Sub
+
+    ' a due Task step becomes the user's task (step done) also when no e-mail step is due.
+    <Fact>
+    Public Sub DueTaskStepWithNoMailStepMakesTheTask()
+        AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook").SetValue("UserName", "Jo")
+        Contact("Lou Park", "lou@acme.example")
+        Dim callStep = DueStep("Call Lou", "Task", "C-Lou Park")
+        Answering(Sub() F.Host.Click("CRMReminder"), "OK")
+        Dim tasks = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Cast(Of Object)().OfType(Of Outlook.TaskItem)()
+        Assert.Contains(tasks, Function(t) t.Subject.StartsWith("Call Lou Lou Park - Acme"))
+        Assert.True(CType(Session.GetItemFromID(callStep.EntryID), Outlook.TaskItem).Complete)
+    End Sub
+
 End Class

@@ -591,4 +591,67 @@ Partial Public Class AddInTests
         Assert.Equal("Site Visit", GetType(MiveDex.Ribbon2).Assembly.GetType("MiveDex.Mapping").GetField("MyNoteType").GetValue(Nothing))
     End Sub
 
+    ' a report whose name holds an apostrophe is found and saved too
+    <Fact>
+    Public Sub PowerBISavesAReportWithAnApostrophe()
+        Dim r As New Ribbon14(F)
+        r.Report(r.Profiles.Folders("Reports"), "O'Neil Pipeline.rdl")
+        r.Click("PowerBI")
+        Dim window = Application.OpenForms.OfType(Of MiveDex.frmPowerBI)().Last()
+        CType(window.Controls.Find("List1", True).Single(), ListBox).SelectedItem = "O'Neil Pipeline.rdl"
+        MappingTests.Answering(Sub() MappingTests.Click(window, "LoadDocument"), "OK")
+        Assert.Equal("O'Neil Pipeline.rdl", File.ReadAllText(Path.Combine(F.Dir, "appdata/SalesOutlook/O'Neil Pipeline.rdl")))
+    End Sub
+
+    ' a personal contact without an e-mail address is made an account contact with its own
+    ' ContactID; the other account contacts do not count as found.
+    <Fact>
+    Public Sub PersonalContactWithoutEmailBecomesAccountContact()
+        Dim r As New Ribbon14(F)
+        r.Contact(r.Profiles.Folders("Account Contacts"), "IPM.Contact.Account Contact", "Ona", "There", "ona@there.example")
+        Dim eve = r.Contact(r.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts), "IPM.Contact", "Eve", "Blank", "")
+        eve.Display()
+        r.Click("CreateContact", "No", "OK")
+        r.Shown()
+        Assert.Single(r.Profiles.Folders("Account Contacts").Items.Cast(Of Object)().OfType(Of Outlook.ContactItem)().
+            Where(Function(c) c.FullName = "Eve Blank" AndAlso Convert.ToString(c.UserProperties("ContactID")?.Value) <> ""))
+    End Sub
+
+    ' Send Later 4 Weeks defers the open mail 28 days; Remind Me 4 Weeks flags it, due in 28 days.
+    <Fact>
+    Public Sub FourWeeksAndRemindMeFlagsTheMail()
+        Dim r As New Ribbon14(F)
+        Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
+        mail.Subject = "Flag me"
+        mail.Display()
+        r.Click("SendLater")
+        r.Click("aWeek4")
+        Assert.Equal(Now.AddDays(28).Date, mail.DeferredDeliveryTime.Date)
+        r.Click("RemindMe")
+        r.Click("Week4")
+        Assert.Equal(Outlook.OlFlagStatus.olFlagMarked, mail.FlagStatus)
+        Assert.Equal(Now.AddDays(28).Date, mail.FlagDueBy.Date)
+        r.Shown()
+    End Sub
+
+    ' Refresh Cache keeps the setup post's "Allow all to reassign" when no SOSetup.ini was
+    ' there before it.
+    <Fact>
+    Public Sub CacheKeepsTheSetupPostsAllowAllToReassign()
+        Dim r As New Ribbon14(F)
+        MappingTests.Mailbox(F)
+        Dim root = CType(r.Profiles.Parent, Outlook.MAPIFolder)
+        ' the cache reads the first setup post, so this one is made the only one
+        root.Items.Cast(Of Object)().OfType(Of Outlook.PostItem)().Where(Function(p) p.MessageClass = "IPM.Post.SalesOutlookSetup").ToList().ForEach(Sub(p) p.Delete())
+        Dim setup = root.Items.Add("IPM.Post.SalesOutlookSetup")
+        setup.Subject = "Setup"
+        setup.UserProperties.Add("Allow all to reassign", Outlook.OlUserPropertyType.olYesNo).Value = True
+        setup.Save()
+        Dim ini = Path.Combine(F.Dir, "appdata/SalesOutlook/SOSetup.ini")
+        File.Delete(ini)
+        r.Click("Cache")
+        setup.Delete()
+        Assert.Contains("Allow all to reassign=True", File.ReadAllText(ini))
+    End Sub
+
 End Class
