@@ -18,7 +18,7 @@ namespace SalesOutlookCRM
                     object value = recordset.Fields[i].Value;
                     if (!table.Columns.Contains(name))
                     {
-                        table.Columns.Add(name, value == null || value is DBNull ? typeof(string) : (Type)value.GetType());
+                        table.Columns.Add(name, value == null || value is DBNull ? typeof(string) : value.GetType());
                     }
                 }
                 DataRow row = table.NewRow();

@@ -74,11 +74,11 @@ namespace SalesOutlookCRM
 
         private void CalendarGrid_MouseHover(object sender, EventArgs e)
         {
-            // ActiveForm is null when no form of this app is active, so the cast throws and is
-            // ignored. Clearing TopMost lets Outlook come in front again.
+            // ActiveForm is null when no form of this app is active, so setting TopMost throws and
+            // is ignored. Clearing TopMost lets Outlook come in front again.
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
             // The tip appears after 1000 ms, stays for 5000 ms and reshows after 500 ms;
@@ -94,7 +94,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
             this.toolTip1.IsBalloon = true;
@@ -108,7 +108,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
             this.toolTip1.IsBalloon = true;
@@ -122,7 +122,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
             this.toolTip1.IsBalloon = true;
@@ -137,7 +137,7 @@ namespace SalesOutlookCRM
            {
                try
                {
-                   ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                   MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
                }
                catch { }
                this.toolTip1.IsBalloon = true;
@@ -151,7 +151,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
         }
@@ -159,7 +159,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
         }
@@ -201,7 +201,7 @@ namespace SalesOutlookCRM
             try
             {
                 CheckOutlook();
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
         }
@@ -209,7 +209,7 @@ namespace SalesOutlookCRM
         {
             try
             {
-                ((Form)(MetroFramework.Forms.MetroForm.ActiveForm)).TopMost = false;
+                MetroFramework.Forms.MetroForm.ActiveForm.TopMost = false;
             }
             catch { }
             this.toolTip1.IsBalloon = true;
@@ -244,7 +244,7 @@ namespace SalesOutlookCRM
             // Reads the "Notes" subfolder of the folder found by FolderID and StoreID.
             Microsoft.Office.Interop.Outlook.Folder notesFolder =
             (Microsoft.Office.Interop.Outlook.Folder)olapp.Session.GetFolderFromID(FolderID, StoreID)
-            .Folders["Notes"] as Microsoft.Office.Interop.Outlook.Folder;
+            .Folders["Notes"];
 
             // The column order of this query fixes grid indexes 0 to 5 below: date, type, subject,
             // company, contact, EntryID. The newest-modified notes come first.
@@ -315,7 +315,7 @@ namespace SalesOutlookCRM
             // by FolderID and StoreID.
             try
             {
-                int count = ((dynamic)HostFolder.Parent).Items.Count;
+                int count = HostFolder.Parent.Items.Count;
             }
             catch
             {
@@ -328,7 +328,7 @@ namespace SalesOutlookCRM
             // the folder looked up a second time.
             try
             {
-                int count = ((dynamic)HostFolder.Parent).Items.Count;
+                int count = HostFolder.Parent.Items.Count;
             }
             catch
             {

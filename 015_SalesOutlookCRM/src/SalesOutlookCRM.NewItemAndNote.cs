@@ -45,7 +45,7 @@ namespace SalesOutlookCRM
 
                             // Leads are found in a sibling of the host folder, through its parent,
                             // not in a subfolder of it.
-                            Folder lFolder = ((dynamic)HostFolder.Parent).Folders["Leads"] as Folder;
+                            Folder lFolder = HostFolder.Parent.Folders["Leads"] as Folder;
 
                             ContactItem lEmail = lFolder.Items.Add("IPM.Contact.Lead");
                             lEmail.Display();
@@ -267,7 +267,7 @@ namespace SalesOutlookCRM
                 var factoryInstance = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
 
 
-                dynamic SafePostItem = factoryInstance as dynamic;
+                dynamic SafePostItem = factoryInstance;
                 SafePostItem.Item = lEmail;
                 SafePostItem.Display();
                 factoryInstance = null;

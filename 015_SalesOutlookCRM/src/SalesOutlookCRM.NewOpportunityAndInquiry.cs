@@ -270,7 +270,7 @@ namespace SalesOutlookCRM
                 // connection and HostFolder still work. If that throws, a new Outlook Application
                 // is created and HostFolder is reopened from the FolderID and StoreID fields
                 // rather than from the registry.
-                int itemCount = ((dynamic)HostFolder.Parent).Items.Count;
+                int itemCount = HostFolder.Parent.Items.Count;
             }
             catch
             {

@@ -31,7 +31,7 @@ namespace SalesOutlookCRM
                 // The message goes to the first child control of the notice, so that control must
                 // be the one meant to show the text. The exception message is appended to the
                 // fixed prefix.
-                mess.Controls[0].Text = "Chart1 did not load " + ex.Message.ToString();
+                mess.Controls[0].Text = "Chart1 did not load " + ex.Message;
                 mess.Show();
                 // This forces the notice to paint now. Without it the notice could stay blank,
                 // because the thread sleeps before any queued paint message is handled.

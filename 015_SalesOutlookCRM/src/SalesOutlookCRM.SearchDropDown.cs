@@ -47,7 +47,7 @@ namespace SalesOutlookCRM
                         // as the item's entry ID.
                         itemId = (string)list.slist[0, 7];
                         Outlook.PostItem opportunity = (Outlook.PostItem)olapp.Session.GetItemFromID(itemId, storeId);
-                        ((Outlook._PostItem)opportunity).Display(false);
+                        opportunity.Display(false);
                         break;
                     }
                     case "Lead":
@@ -66,7 +66,7 @@ namespace SalesOutlookCRM
                         }
                         itemId = (string)list.slist[0, 7];
                         Outlook.ContactItem lead = (Outlook.ContactItem)olapp.Session.GetItemFromID(itemId, storeId);
-                        ((Outlook._ContactItem)lead).Display();
+                        lead.Display();
                         break;
                     }
                     case "Contact":
@@ -82,7 +82,7 @@ namespace SalesOutlookCRM
                         }
                         itemId = (string)list.slist[0, 7];
                         Outlook.ContactItem contact = (Outlook.ContactItem)olapp.Session.GetItemFromID(itemId, storeId);
-                        ((Outlook._ContactItem)contact).Display();
+                        contact.Display();
                         break;
                     }
                     case "Account":
@@ -99,7 +99,7 @@ namespace SalesOutlookCRM
                         }
                         itemId = (string)list.slist[0, 7];
                         Outlook.PostItem account = (Outlook.PostItem)olapp.Session.GetItemFromID(itemId, storeId);
-                        ((Outlook._PostItem)account).Display();
+                        account.Display();
                         break;
                     }
                     case "Customer Service":
@@ -115,7 +115,7 @@ namespace SalesOutlookCRM
                         }
                         itemId = (string)list.slist[0, 7];
                         Outlook.PostItem inquiry = (Outlook.PostItem)olapp.Session.GetItemFromID(itemId, storeId);
-                        ((Outlook._PostItem)inquiry).Display(false);
+                        inquiry.Display(false);
                         break;
                     }
                 }

@@ -22,7 +22,7 @@ namespace SalesOutlookCRM
             Microsoft.Win32.RegistryKey reg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
             FolderID = reg.GetValue("AccountProfileFolderID").ToString();
             StoreID = reg.GetValue("SalesOutlookStoreID").ToString();
-            var ns = (NameSpace)(new Application()).Session;
+            var ns = new Application().Session;
             HostFolder = ns.GetFolderFromID(FolderID, StoreID) as Folder;
             var myParentFolder = HostFolder.Folders["Account Contacts"] as Folder;
 

@@ -71,7 +71,7 @@ namespace SalesOutlookCRM
             
             if (Tabs.SelectedIndex == 1)//  Opportunities  ///////////////////////////////////////////////////////////////////////////
             {
-                MAPIFolder opps = HostFolder.Folders["Opportunities"] as MAPIFolder;
+                MAPIFolder opps = HostFolder.Folders["Opportunities"];
 
                 String fid = opps.EntryID;
 
@@ -118,7 +118,7 @@ namespace SalesOutlookCRM
            
             if (Tabs.SelectedIndex == 3) //Contacts - Accounts //////////////////////////////////////////////////////////////////////
             {
-                MAPIFolder contactsFolder = HostFolder.Folders["Account Contacts"] as MAPIFolder;
+                MAPIFolder contactsFolder = HostFolder.Folders["Account Contacts"];
 
                 String fid = contactsFolder.EntryID;
 
@@ -164,7 +164,7 @@ namespace SalesOutlookCRM
                        
             if (Tabs.SelectedIndex == 5) //Notes //////////////////////////////////////////////////////////////////////
             {
-                MAPIFolder notes = HostFolder.Folders["Notes"] as MAPIFolder;
+                MAPIFolder notes = HostFolder.Folders["Notes"];
                 String fid = notes.EntryID;
 
                 searchList.FolderID = fid;
@@ -186,7 +186,7 @@ namespace SalesOutlookCRM
             if (Tabs.SelectedIndex == 6) //Inquiries //////////////////////////////////////////////////////////////////////
             {
                 // Inquiries are kept in the Customer Service subfolder.
-                MAPIFolder notes = HostFolder.Folders["Customer Service"] as MAPIFolder;
+                MAPIFolder notes = HostFolder.Folders["Customer Service"];
                 String fid = notes.EntryID;
 
                 searchList.FolderID = fid;
