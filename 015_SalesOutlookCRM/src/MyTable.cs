@@ -58,14 +58,12 @@ namespace SalesOutlookCRM
 				int index = fromDate.Month - 1;
 				// Months 1 to 3 give index 0 to 2 and quarter 1; August gives index 7, 7 / 3 = 2,
 				// quarter 3.
-				int quartile = Math.Abs(index / 3) + 1;
-				return quartile;
+				return Math.Abs(index / 3) + 1;
 			}
 
 			public static bool RefreshMe()
 			{
-				bool functionReturnValue = true;
-				return functionReturnValue;
+				return true;
 			}
 		}
 	}

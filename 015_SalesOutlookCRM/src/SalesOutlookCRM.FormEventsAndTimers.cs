@@ -392,8 +392,7 @@ namespace SalesOutlookCRM
             // Nothing refreshes while a search is open, so search results are not overwritten.
             if (SearchOpen == false)
             {
-                DateTime today = DateTime.Now;
-                TodaysDate.Text = today.ToLongDateString();
+                TodaysDate.Text = DateTime.Now.ToLongDateString();
                 // The flag is set before the loads run.
                 this.IsRefresh = true;
                 try

@@ -196,8 +196,7 @@ namespace SalesOutlookCRM
             // Runs before anything else, so the loads below use whatever state CheckOutlook
             // leaves.
             CheckOutlook();
-            DateTime Now = DateTime.Now;
-            TodaysDate.Text =Now.ToLongDateString();
+            TodaysDate.Text = DateTime.Now.ToLongDateString();
             // Set to true here and not reset in this method.
             IsRefresh = true;
                masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook");
