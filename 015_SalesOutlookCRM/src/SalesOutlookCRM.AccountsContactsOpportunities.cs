@@ -13,7 +13,7 @@ namespace SalesOutlookCRM
         private void GetAccounts(Outlook.Folder HostFolder, Int16 Days)
         {
             //Declare variables to hold temporary values in.
-            Outlook.Items Blah = null;
+            Outlook.Items folderItems = null;
 
             // This runs before any query, so the grid is cleared even when nothing ends up loaded.
             AccountGrid.Columns.Clear();
@@ -33,18 +33,18 @@ namespace SalesOutlookCRM
             // those of other managers.
             if (Days == 0)
             {
-                try { Blah = HostFolder.Items; } catch { }
+                try { folderItems = HostFolder.Items; } catch { }
             }
             else
             {
-                // Any failure in Items or Restrict is swallowed, leaving Blah null. The grid then
+                // Any failure in Items or Restrict is swallowed, leaving folderItems null. The grid then
                 // stays cleared and no error is shown.
-                try { Blah = HostFolder.Items.Restrict(MyDasl); } catch { }
+                try { folderItems = HostFolder.Items.Restrict(MyDasl); } catch { }
             }
 
-            if (Blah != null && Blah.Count != 0)
+            if (folderItems != null && folderItems.Count != 0)
             {
-                Blah.Sort("[Subject]", true);
+                folderItems.Sort("[Subject]", true);
                 // The SELECT order fixes the grid column indexes used below: Company 0, Phone 1,
                 // City 2, State 3, Type 4, Status 5, EntryID 6, Subject 7. Reordering or adding a
                 // field here shifts every index.
@@ -77,7 +77,7 @@ namespace SalesOutlookCRM
 
                 AccountGrid.RowHeadersVisible = false;
 
-                MyRecordsR = SalesOutlookCRM.MyTable.GetRecords(Blah, SQLStatement);
+                MyRecordsR = SalesOutlookCRM.MyTable.GetRecords(folderItems, SQLStatement);
                 // EOF on the first read means no rows matched. The grid is then left without
                 // columns or new data.
                 if (!MyRecordsR.EOF)
@@ -152,7 +152,7 @@ namespace SalesOutlookCRM
             Outlook.Folder MyFolder = HostFolder.Folders["Account Contacts"] as Outlook.Folder;
 
             //Declare variables to hold temporary values in.
-            Outlook.Items Blah = null;
+            Outlook.Items folderItems = null;
 
             ContactGrid.Columns.Clear();
             _expiryDate = DateTime.Now - TimeSpan.FromDays(Days);
@@ -160,18 +160,18 @@ namespace SalesOutlookCRM
             if (Days > 365) { MyDasl = "@SQL=\"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Manager\" Like '%" + (WhoAmI ?? "").Replace("'", "''") + "%'"; }
             if (Days == 0)
             {
-                Blah = MyFolder.Items;
+                folderItems = MyFolder.Items;
             }
             else
             {
                 // Unlike GetAccounts, exceptions from Items or Restrict are not caught here and
                 // reach the caller.
-                Blah = MyFolder.Items.Restrict(MyDasl);
+                folderItems = MyFolder.Items.Restrict(MyDasl);
             }
 
-            if (Blah.Count != 0)
+            if (folderItems.Count != 0)
             {
-                Blah.Sort("[Subject]", true);
+                folderItems.Sort("[Subject]", true);
 
                 // Column indexes below follow this SELECT order: FullName 0, CompanyName 1, City
                 // 2, State 3, Business phone 4, Mobile 5, EntryID 6, Subject 7. Only Subject is
@@ -179,7 +179,7 @@ namespace SalesOutlookCRM
                 string SQLStatement = "SELECT FullName, CompanyName, BusinessAddressCity, BusinessAddressState, BusinessTelephoneNumber, MobileTelephoneNumber , EntryID, Subject from Folder order by FullName";
                 ADODB.Recordset MyRecordsC = new ADODB.Recordset();
 
-                MyRecordsC = SalesOutlookCRM.MyTable.GetRecords(Blah, SQLStatement);
+                MyRecordsC = SalesOutlookCRM.MyTable.GetRecords(folderItems, SQLStatement);
                 if (!MyRecordsC.EOF)
                 {
                     MyRecordsC.MoveFirst();
@@ -259,7 +259,7 @@ namespace SalesOutlookCRM
             Outlook.Folder MyFolder = (HostFolder.Folders["Opportunities"] as Outlook.Folder);
 
             //Declare variables to hold temporary values in.
-            Outlook.Items Blah = null;
+            Outlook.Items folderItems = null;
 
             OpportunityGrid.Columns.Clear();
             _expiryDate = DateTime.Now - TimeSpan.FromDays(Days);
@@ -267,27 +267,27 @@ namespace SalesOutlookCRM
             if (Days > 365) { MyDasl = "@SQL=\"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Manager\" Like '%" + (WhoAmI ?? "").Replace("'", "''") + "%'"; }
             if (Days == 0)
             {
-                Blah = MyFolder.Items;
+                folderItems = MyFolder.Items;
             }
             else
             {
-                Blah = MyFolder.Items.Restrict(MyDasl);
+                folderItems = MyFolder.Items.Restrict(MyDasl);
             }
 
-            // Blah[1] below relies on this check, since Outlook item collections start at index 1.
-            if (Blah.Count != 0)
+            // folderItems[1] below relies on this check, since Outlook item collections start at index 1.
+            if (folderItems.Count != 0)
             {
-                Blah.Sort("[Subject]", true);
+                folderItems.Sort("[Subject]", true);
 
                 //Determine TotalPurchase Custom Field type
-                Outlook.PostItem me = Blah[1];
+                Outlook.PostItem firstItem = folderItems[1];
                 // The trailing type tag on TotalPurchase has to match how the field is defined, so
                 // the choice rests on the first sorted item only. Items that differ from it are
                 // read with the first item's tag. ExpectedClose carries its own fixed tag.
                 string SQLStatement = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Opportunity%20Name\" As Name, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Opportunity%20Status\" As Status,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Current%20Stage\" As CurrentStage,   \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/TotalPurchase/0x00000006\" As Amount,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Expected Close Date/0x00000040\" As ExpectedClose, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact,\"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/StateAddressInfo\" As State, EntryID,Subject from Folder order by LastModificationTime desc";
 
                 //Select decimal type based on Opportunity custom field
-                if (me.UserProperties["TotalPurchase"].Type.ToString() == "olNumber")
+                if (firstItem.UserProperties["TotalPurchase"].Type.ToString() == "olNumber")
                 {
                     // When the first item's TotalPurchase is a number field, this replaces the
                     // default statement. Only the type tag after TotalPurchase differs, so any
@@ -295,10 +295,10 @@ namespace SalesOutlookCRM
                     SQLStatement = "SELECT \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Opportunity%20Name\" As Name, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Opportunity%20Status\" As Status,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Current%20Stage\" As CurrentStage,   \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/TotalPurchase/0x00000005\" As Amount,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Expected Close Date/0x00000040\" As ExpectedClose, \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name\" As Company,  \"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Contact%20Name\" As Contact,\"http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/StateAddressInfo\" As State, EntryID,Subject from Folder order by LastModificationTime desc";
 
                 }
-                me = null;
+                firstItem = null;
                 ADODB.Recordset MyRecordsO = new ADODB.Recordset();
 
-                MyRecordsO = SalesOutlookCRM.MyTable.GetRecords(Blah, SQLStatement);
+                MyRecordsO = SalesOutlookCRM.MyTable.GetRecords(folderItems, SQLStatement);
                 if (!MyRecordsO.EOF)
                 {
                     MyRecordsO.MoveFirst();

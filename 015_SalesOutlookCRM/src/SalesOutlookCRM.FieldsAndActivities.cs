@@ -48,7 +48,7 @@ namespace SalesOutlookCRM
                 "000000000046}/Account%20Manager\" Like '%" + safeWho + "%'";
 
 
-            Outlook.Folder destfold = HostFolder.Folders["Notes"] as Outlook.Folder;
+            Outlook.Folder notesFolder = HostFolder.Folders["Notes"] as Outlook.Folder;
 
             MyDasl =
                 "@SQL=\"DAV:getlastmodified\" >= '" + _expiryDate +
@@ -67,11 +67,11 @@ namespace SalesOutlookCRM
             // manager.
             if (Days == 0)
             {
-                folderItems = destfold.Items;
+                folderItems = notesFolder.Items;
             }
             else
             {
-                folderItems = destfold.Items.Restrict(MyDasl);
+                folderItems = notesFolder.Items.Restrict(MyDasl);
             }
 
             folderItems.Sort("[Modified]", false);
@@ -106,9 +106,9 @@ namespace SalesOutlookCRM
                 // CreateSubKey opens the key, creating it if absent. A missing Theme value counts
                 // as Light, and any value other than "Light" gives the dark style.
                 masterKey = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
-                var LightTheme = masterKey.GetValue("Theme", "Light").ToString();
+                var theme = masterKey.GetValue("Theme", "Light").ToString();
 
-                if (LightTheme == "Light")
+                if (theme == "Light")
                 {
                     this.ActivityGrid.ColumnHeadersDefaultCellStyle.ForeColor = System.Drawing.Color.Black;
                     this.ActivityGrid.ColumnHeadersDefaultCellStyle.BackColor = System.Drawing.Color.LightSteelBlue;

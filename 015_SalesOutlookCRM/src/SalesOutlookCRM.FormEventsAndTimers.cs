@@ -261,11 +261,11 @@ namespace SalesOutlookCRM
             {
                 // Rewinds to the first record so the adapter fills every row from the recordset.
                 Items.MoveFirst();
-                DataTable myRecord1 = new DataTable("Activities");
+                DataTable activityTable = new DataTable("Activities");
                 OleDbDataAdapter adapter1 = new OleDbDataAdapter();
-                RecordsetFill(myRecord1, Items);
+                RecordsetFill(activityTable, Items);
 
-                ActivityGrid.DataSource = myRecord1;
+                ActivityGrid.DataSource = activityTable;
                 ActivityGrid.Columns[0].HeaderText = "Activity Date";
                 ActivityGrid.Columns[0].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
                 ActivityGrid.Columns[0].DefaultCellStyle.WrapMode = DataGridViewTriState.False;
