@@ -261,12 +261,12 @@ namespace SalesOutlookCRM
                     // also uses this field.
                     StoreID = System.Convert.ToString(masterKey.GetValue("SalesOutlookStoreID"));
 
-                    string openaccount = "";
+                    string opencontact = "";
                     if (ContactGrid.SelectedRows.Count == 1)
                     {
-                        openaccount = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
+                        opencontact = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         Outlook.ContactItem item;
-                        item = (Outlook.ContactItem)olapp.Session.GetItemFromID(openaccount, StoreID);
+                        item = (Outlook.ContactItem)olapp.Session.GetItemFromID(opencontact, StoreID);
                         dynamic ret = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
                         ret.Item = item;
                         ret.Display();
@@ -281,7 +281,7 @@ namespace SalesOutlookCRM
             }
         }
 
-        private void OpportuntiyGrid_CellContentClick(object sender, DataGridViewCellEventArgs e)
+        private void OpportunityGrid_CellContentClick(object sender, DataGridViewCellEventArgs e)
         {
             if (e.RowIndex > -1)
             {

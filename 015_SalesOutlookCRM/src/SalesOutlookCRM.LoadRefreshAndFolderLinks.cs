@@ -41,18 +41,18 @@ namespace SalesOutlookCRM
 
                         // Only the entry ID is passed, so Outlook looks the item up without a
                         // store ID.
-                        Microsoft.Office.Interop.Outlook.TaskItem calitem = olapp.Session.GetItemFromID(EntryID);
+                        Microsoft.Office.Interop.Outlook.TaskItem taskitem = olapp.Session.GetItemFromID(EntryID);
                         // The wrapper is bound late through its ProgID and used as dynamic, so
                         // only the registered COM class has to exist at run time, not a
                         // compile-time reference.
-                        dynamic ExcelObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
-                        ExcelObject.Item = calitem;
-                        ExcelObject.Display();
+                        dynamic safetaskitem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeTaskItem");
+                        safetaskitem.Item = taskitem;
+                        safetaskitem.Display();
 
                         // Clearing the locals only drops the managed references. The COM objects
                         // are freed whenever the runtime releases them.
-                        ExcelObject = null;
-                        calitem = null;
+                        safetaskitem = null;
+                        taskitem = null;
 
                     }
                 }

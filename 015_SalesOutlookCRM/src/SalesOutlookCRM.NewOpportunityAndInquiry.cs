@@ -295,12 +295,12 @@ namespace SalesOutlookCRM
                         Outlook.AppointmentItem Appt = olapp.Session.GetItemFromID(srid, Type.Missing) as Outlook.AppointmentItem;
                         // The wrapper is resolved at run time from its ProgID and called through
                         // dynamic, so there is no compile-time reference to it.
-                        dynamic safAppointmentItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
-                        safAppointmentItem.Item = Appt;
-                        safAppointmentItem.Display();
+                        dynamic safeAppointmentItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeAppointmentItem");
+                        safeAppointmentItem.Item = Appt;
+                        safeAppointmentItem.Display();
                         // Dropping the references lets the COM objects be released once they are
                         // collected.
-                        safAppointmentItem = null;
+                        safeAppointmentItem = null;
                         Appt = null;
                     }
                 }

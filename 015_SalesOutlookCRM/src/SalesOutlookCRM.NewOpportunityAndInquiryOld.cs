@@ -122,14 +122,14 @@ namespace SalesOutlookCRM
             TopMost = false;
             // CreateObject throws if no class is registered under this ProgID. The new post is shown through this wrapper rather than through its own
             // Display method.
-            Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
-            dynamic newContact = contactObject;
+            Object safeObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
+            dynamic safeItem = safeObject;
             // Display opens the item window without saving it. Whether it is kept depends on what
             // the user does in that window.
-            newContact.Item = newItem;
-            newContact.Display();
+            safeItem.Item = newItem;
+            safeItem.Display();
             // clean up
-            contactObject = null;
+            safeObject = null;
             newItem = null;
             myNewSubfolder = null;
 
@@ -227,12 +227,12 @@ namespace SalesOutlookCRM
             TopMost = false;
             // The ProgID must be registered, or CreateObject throws after the new item has
             // already been added.
-            Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
-            dynamic newContact = contactObject;
-            newContact.Item = newItem;
-            newContact.Display();
+            Object safeObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafeContactItem");
+            dynamic safeItem = safeObject;
+            safeItem.Item = newItem;
+            safeItem.Display();
             // clean up
-            contactObject = null;
+            safeObject = null;
             newItem = null;
             myNewSubfolder = null;
 
@@ -267,12 +267,12 @@ namespace SalesOutlookCRM
                         PostItem item = olapp.Session.GetItemFromID(itemid, StoreID);
                         // A service record opens through the SafePostItem ProgID, while the two
                         // new-item links use SafeContactItem.
-                        Object contactObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
-                        dynamic newContact = contactObject;
-                        newContact.Item = item;
-                        newContact.Display();
+                        Object safeObject = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
+                        dynamic safeItem = safeObject;
+                        safeItem.Item = item;
+                        safeItem.Display();
                         // clean up
-                        contactObject = null;
+                        safeObject = null;
                         item = null;
 
                     }

@@ -24,9 +24,9 @@ namespace SalesOutlookCRM
             StoreID = reg.GetValue("SalesOutlookStoreID").ToString();
             var ns = new Application().Session;
             HostFolder = ns.GetFolderFromID(FolderID, StoreID) as Folder;
-            var myParentFolder = HostFolder.Folders["Account Contacts"] as Folder;
+            var contactsFolder = HostFolder.Folders["Account Contacts"] as Folder;
 
-            string myEntryID = myParentFolder.EntryID;
+            string myEntryID = contactsFolder.EntryID;
             dynamic list = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
             list.ContactFolderID = FolderID;
             list.StoreID = StoreID;
@@ -54,11 +54,11 @@ namespace SalesOutlookCRM
                 }
                 // Column 7 of the first result row is taken as the item's entry ID. It is looked
                 // up in the same store that was handed to the dialog.
-                string sAccountItemId = list.slist[0, 7];
-                ContactItem NewAcc = ns.GetItemFromID(sAccountItemId, StoreID);
+                string sContactItemId = list.slist[0, 7];
+                ContactItem contact = ns.GetItemFromID(sContactItemId, StoreID);
                 // false opens the contact without blocking this form.
-                NewAcc.Display(false);
-                NewAcc = null;
+                contact.Display(false);
+                contact = null;
           }
             ns = null;
 
@@ -71,10 +71,10 @@ namespace SalesOutlookCRM
             page.Show();
             page.Refresh();
             HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Folder;
-            var myParentFolder = HostFolder.Folders["Account Contacts"] as Folder;
+            var contactsFolder = HostFolder.Folders["Account Contacts"] as Folder;
             
 
-            Items Items = myParentFolder.Items;
+            Items Items = contactsFolder.Items;
             // The SQL orders the rows by FullName, so the grid does not follow this descending
             // Subject sort.
             Items.Sort("[Subject]", true);

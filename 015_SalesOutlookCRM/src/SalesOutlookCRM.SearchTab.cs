@@ -39,7 +39,7 @@ namespace SalesOutlookCRM
                 // The dialog is a COM object bound late by ProgID. Its members are resolved only
                 // at run time, so a wrong member name throws into the outer catch.
                 dynamic oDlg;
-                string OpenFolderID;
+                string OpenItemID;
 
                 oDlg = Microsoft.VisualBasic.Interaction.CreateObject("ContactList.List");
 
@@ -60,10 +60,10 @@ namespace SalesOutlookCRM
                             {
                                 // Column 7 of the first row holds the entry ID handed to
                                 // GetItemFromID.
-                                OpenFolderID = oDlg.slist[0, 7];
+                                OpenItemID = oDlg.slist[0, 7];
                                 // The as-cast yields null if the item is not a PostItem, and
                                 // Display then throws into the outer catch.
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.PostItem;
+                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 newItem.Display();
                             }
                         }
@@ -77,8 +77,8 @@ namespace SalesOutlookCRM
                             oDlg.searchany("Search Opportunities", "Opportunity List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.PostItem;
+                                OpenItemID = oDlg.slist[0, 7];
+                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 // Display(false) opens the item without blocking this form.
                                 newItem.Display(false);
                             }
@@ -93,24 +93,24 @@ namespace SalesOutlookCRM
                             oDlg.searchany("Search Leads", "Contact List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
+                                OpenItemID = oDlg.slist[0, 7];
                                 // Leads and contacts are opened as ContactItem, not PostItem.
-                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.ContactItem;
+                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
                                 newItem.Display();
                             }
                         }
                         break;
                     case 3:
                         {
-                            Outlook.Folder LeadFolder = HostFolder.Folders["Account Contacts"] as Outlook.Folder;
-                            FullFolderID = LeadFolder.EntryID;
+                            Outlook.Folder ContactFolder = HostFolder.Folders["Account Contacts"] as Outlook.Folder;
+                            FullFolderID = ContactFolder.EntryID;
                             oDlg.FolderID = FullFolderID;
                             oDlg.StoreID = StoreID;
                             oDlg.searchany("Search Contacts", "Contact List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
-                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.ContactItem;
+                                OpenItemID = oDlg.slist[0, 7];
+                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
                                 newItem.Display();
                             }
                         }
@@ -123,23 +123,23 @@ namespace SalesOutlookCRM
                             oDlg.searchany("Search Accounts", "Account List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.PostItem;
+                                OpenItemID = oDlg.slist[0, 7];
+                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 newItem.Display();
                             }
                         }
                         break;
                     case 5:
                         {
-                            Outlook.Folder LeadFolder = HostFolder.Folders["Notes"] as Outlook.Folder;
-                            FullFolderID = LeadFolder.EntryID;
+                            Outlook.Folder NotesFolder = HostFolder.Folders["Notes"] as Outlook.Folder;
+                            FullFolderID = NotesFolder.EntryID;
                             oDlg.FolderID = FullFolderID;
                             oDlg.StoreID = StoreID;
                             oDlg.searchany("Search Activities", "Notes List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.PostItem;
+                                OpenItemID = oDlg.slist[0, 7];
+                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 newItem.Display(false);
                             }
                         }
@@ -153,8 +153,8 @@ namespace SalesOutlookCRM
                             oDlg.searchany("Search Inquiries", "Inquiry List");
                             if (oDlg.DialogCancel == false)
                             {
-                                OpenFolderID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenFolderID, StoreID) as Outlook.PostItem;
+                                OpenItemID = oDlg.slist[0, 7];
+                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 newItem.Display(false);
                             }
                         }

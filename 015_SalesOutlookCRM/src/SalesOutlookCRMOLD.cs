@@ -186,8 +186,8 @@ namespace SalesOutlookCRM
             if (Tabs.SelectedIndex == 6) //Inquiries //////////////////////////////////////////////////////////////////////
             {
                 // Inquiries are kept in the Customer Service subfolder.
-                MAPIFolder notes = HostFolder.Folders["Customer Service"];
-                String fid = notes.EntryID;
+                MAPIFolder serviceFolder = HostFolder.Folders["Customer Service"];
+                String fid = serviceFolder.EntryID;
 
                 searchList.FolderID = fid;
                 searchList.StoreID = hoststoreid;
