@@ -369,8 +369,8 @@ namespace SalesOutlookCRM
         /// </summary>
         private void CheckOutlook()
         {
-            Process[] pArry = Process.GetProcessesByName("Outlook");
-            if (pArry.Length > 0)
+            Process[] outlookProcesses = Process.GetProcessesByName("Outlook");
+            if (outlookProcesses.Length > 0)
             {
                 return;
             }

@@ -103,12 +103,12 @@ namespace SalesOutlookCRM
                 // CreateSubKey opens the key, or creates it if it is missing. On a new, empty key
                 // GetValue returns null and the ToString calls below throw. That exception is not
                 // caught in this handler.
-                Microsoft.Win32.RegistryKey SailsKeySales = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
+                Microsoft.Win32.RegistryKey optionsKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
                 {
                     // FolderID and StoreID are kept in fields. The metroLink handlers read them
                     // later to reach the host folder and its subfolders.
-                    FolderID = SailsKeySales.GetValue("AccountProfileFolderID").ToString();
-                    StoreID = SailsKeySales.GetValue("SalesOutlookStoreID").ToString();
+                    FolderID = optionsKey.GetValue("AccountProfileFolderID").ToString();
+                    StoreID = optionsKey.GetValue("SalesOutlookStoreID").ToString();
                     HostFolder = olapp.Session.GetFolderFromID(FolderID, StoreID) as Microsoft.Office.Interop.Outlook.Folder;
                 }
 
@@ -255,10 +255,10 @@ namespace SalesOutlookCRM
             // Turned off so the modal dialog is not hidden behind this form.
             this.TopMost = false;
 
-            UpdateSQL fClean = new UpdateSQL();
+            UpdateSQL settingsDialog = new UpdateSQL();
             // The dialog shares this form's StyleManager, so it uses the same theme.
-            fClean.StyleManager = this.StyleManager;
-            fClean.ShowDialog();
+            settingsDialog.StyleManager = this.StyleManager;
+            settingsDialog.ShowDialog();
 
         }
 

@@ -213,17 +213,17 @@ namespace SalesOutlookCRM
      
 
 
-                        Folder ContactFolder1 = HostFolder.Parent.Folders["Leads"] as Folder;
+                        Folder LeadsFolder = HostFolder.Parent.Folders["Leads"] as Folder;
 
                         // Leads live in a sibling of the host folder, not in a subfolder, and get
                         // no prefill.
-                        ContactItem NewContact = ContactFolder1.Items.Add("IPM.Contact.Lead");
+                        ContactItem NewLead = LeadsFolder.Items.Add("IPM.Contact.Lead");
 
 
-                        NewContact.Display();
-                        NewContact.Display();
+                        NewLead.Display();
+                        NewLead.Display();
 
-                        ContactFolder1 = null;
+                        LeadsFolder = null;
 
                         break;
                     case "Contact":

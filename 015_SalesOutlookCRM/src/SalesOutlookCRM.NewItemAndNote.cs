@@ -33,9 +33,9 @@ namespace SalesOutlookCRM
                             // Items.Add returns an untyped object, so the assignment is checked at
                             // runtime. If the form's message class gives a different item type, it
                             // throws and the window closes.
-                            PostItem lEmail = lFolder.Items.Add("IPM.Post.Opportunity");
-                            lEmail.Display();
-                            lEmail.Display();
+                            PostItem lItem = lFolder.Items.Add("IPM.Post.Opportunity");
+                            lItem.Display();
+                            lItem.Display();
                             lFolder = null;
                         }
 
@@ -47,9 +47,9 @@ namespace SalesOutlookCRM
                             // not in a subfolder of it.
                             Folder lFolder = HostFolder.Parent.Folders["Leads"] as Folder;
 
-                            ContactItem lEmail = lFolder.Items.Add("IPM.Contact.Lead");
-                            lEmail.Display();
-                            lEmail.Display();
+                            ContactItem lItem = lFolder.Items.Add("IPM.Contact.Lead");
+                            lItem.Display();
+                            lItem.Display();
                             lFolder = null;
                             break;
 
@@ -58,7 +58,7 @@ namespace SalesOutlookCRM
                         {
                             Folder lFolder = HostFolder.Folders["Account Contacts"] as Folder;
 
-                            ContactItem lEmail = lFolder.Items.Add("IPM.Contact.Account Contact");
+                            ContactItem lItem = lFolder.Items.Add("IPM.Contact.Account Contact");
                             // This runs only on the first account-contact creation. After Display,
                             // the window is minimized and then restored to its earlier state. A
                             // maximized window passes through Normal before going back to
@@ -66,12 +66,12 @@ namespace SalesOutlookCRM
                             if (FirstOpen)
                             {
                                 FirstOpen = false;
-                                FormWindowState wasmx = this.WindowState;
+                                FormWindowState winState = this.WindowState;
 
-                                lEmail.Display();
+                                lItem.Display();
 
                                 this.WindowState = FormWindowState.Minimized;
-                                switch (wasmx)
+                                switch (winState)
                                 {
 
                                     case FormWindowState.Maximized:
@@ -87,7 +87,7 @@ namespace SalesOutlookCRM
                             }
                             else
                             {
-                                lEmail.Display();
+                                lItem.Display();
                             }
 
                             break;
@@ -96,9 +96,9 @@ namespace SalesOutlookCRM
                         {
                             // Account posts go straight into the host folder, not into a
                             // subfolder.
-                            PostItem lEmail = HostFolder.Items.Add("IPM.Post.SalesOutlook_2000");
-                            lEmail.Display();
-                            lEmail.Display();
+                            PostItem lItem = HostFolder.Items.Add("IPM.Post.SalesOutlook_2000");
+                            lItem.Display();
+                            lItem.Display();
 
                             break;
                         }
@@ -109,9 +109,9 @@ namespace SalesOutlookCRM
 
                             Folder lFolder = HostFolder.Folders["Notes"] as Folder;
 
-                            PostItem lEmail = lFolder.Items.Add("IPM.Post.Note");
-                            lEmail.Display();
-                            lEmail.Display();
+                            PostItem lItem = lFolder.Items.Add("IPM.Post.Note");
+                            lItem.Display();
+                            lItem.Display();
                             lFolder = null;
                             break;
                         }
@@ -120,9 +120,9 @@ namespace SalesOutlookCRM
                         {
                             Folder lFolder = HostFolder.Folders["Customer Service"] as Folder;
 
-                            PostItem lEmail = lFolder.Items.Add("IPM.Post.CustomerService");
-                            lEmail.Display();
-                            lEmail.Display();
+                            PostItem lItem = lFolder.Items.Add("IPM.Post.CustomerService");
+                            lItem.Display();
+                            lItem.Display();
                             lFolder = null;
                             break;
                         }
@@ -163,7 +163,7 @@ namespace SalesOutlookCRM
 
                 // The note is created before any data is read. If no single row is selected, or
                 // the tab has no case below (2 and 5), a blank note opens.
-                PostItem lEmail = lFolder.Items.Add("IPM.Post.Note");
+                PostItem lItem = lFolder.Items.Add("IPM.Post.Note");
 
                 string entryid = "";
 
@@ -178,19 +178,19 @@ namespace SalesOutlookCRM
                                 // The EntryID cell must hold a value. A null value throws, and the
                                 // window closes.
                                 entryid = OpportunityGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                                PostItem lEmail2 = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
+                                PostItem lRecord = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
                                 // UserProperties.Find returns null for a property the item does
                                 // not define, so each named property must exist on both items or
                                 // the window closes.
-                                lEmail.UserProperties.Find("Account Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Contact Name").Value;
-                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("ContactID").Value;
-                                lEmail.UserProperties.Find("Opportunity Name").Value = lEmail2.UserProperties.Find("Opportunity Name").Value;
-                                lEmail.UserProperties.Find("OppID").Value = lEmail2.UserProperties.Find("OppID").Value;
-                                lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
-                                lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;
-                                lEmail.UserProperties.Find("Alignment").Value = lEmail2.UserProperties.Find("Alignment").Value;
+                                lItem.UserProperties.Find("Account Name").Value = lRecord.UserProperties.Find("Account Name").Value;
+                                lItem.UserProperties.Find("AccountID").Value = lRecord.UserProperties.Find("AccountID").Value;
+                                lItem.UserProperties.Find("Contact Name").Value = lRecord.UserProperties.Find("Contact Name").Value;
+                                lItem.UserProperties.Find("ContactID").Value = lRecord.UserProperties.Find("ContactID").Value;
+                                lItem.UserProperties.Find("Opportunity Name").Value = lRecord.UserProperties.Find("Opportunity Name").Value;
+                                lItem.UserProperties.Find("OppID").Value = lRecord.UserProperties.Find("OppID").Value;
+                                lItem.UserProperties.Find("Account Manager").Value = lRecord.UserProperties.Find("Account Manager").Value;
+                                lItem.UserProperties.Find("Team").Value = lRecord.UserProperties.Find("Team").Value;
+                                lItem.UserProperties.Find("Alignment").Value = lRecord.UserProperties.Find("Alignment").Value;
                             }
 
                             break;
@@ -201,16 +201,16 @@ namespace SalesOutlookCRM
                             {
                                 entryid = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
 
-                                ContactItem lEmail2 = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
+                                ContactItem lRecord = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
                                 // For a contact, the account name comes from CompanyName and the
                                 // contact name from FullName, not from user properties.
-                                lEmail.UserProperties.Find("Account Name").Value = lEmail2.CompanyName;
-                                lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.FullName;
-                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("ContactID").Value;
-                                lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
-                                lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;
-                                lEmail.UserProperties.Find("Alignment").Value = lEmail2.UserProperties.Find("Alignment").Value;
+                                lItem.UserProperties.Find("Account Name").Value = lRecord.CompanyName;
+                                lItem.UserProperties.Find("AccountID").Value = lRecord.UserProperties.Find("AccountID").Value;
+                                lItem.UserProperties.Find("Contact Name").Value = lRecord.FullName;
+                                lItem.UserProperties.Find("ContactID").Value = lRecord.UserProperties.Find("ContactID").Value;
+                                lItem.UserProperties.Find("Account Manager").Value = lRecord.UserProperties.Find("Account Manager").Value;
+                                lItem.UserProperties.Find("Team").Value = lRecord.UserProperties.Find("Team").Value;
+                                lItem.UserProperties.Find("Alignment").Value = lRecord.UserProperties.Find("Alignment").Value;
 
                             }
 
@@ -222,14 +222,14 @@ namespace SalesOutlookCRM
                             if (AccountGrid.SelectedRows.Count == 1)
                             {
                                 entryid = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                                PostItem lEmail2 = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
+                                PostItem lRecord = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
                                 // Only account-level fields are copied from an account, with no
                                 // contact or opportunity fields.
-                                lEmail.UserProperties.Find("Account Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
-                                lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;
-                                lEmail.UserProperties.Find("Alignment").Value = lEmail2.UserProperties.Find("Alignment").Value;
+                                lItem.UserProperties.Find("Account Name").Value = lRecord.UserProperties.Find("Account Name").Value;
+                                lItem.UserProperties.Find("AccountID").Value = lRecord.UserProperties.Find("AccountID").Value;
+                                lItem.UserProperties.Find("Account Manager").Value = lRecord.UserProperties.Find("Account Manager").Value;
+                                lItem.UserProperties.Find("Team").Value = lRecord.UserProperties.Find("Team").Value;
+                                lItem.UserProperties.Find("Alignment").Value = lRecord.UserProperties.Find("Alignment").Value;
 
                             }
                             break;
@@ -239,14 +239,14 @@ namespace SalesOutlookCRM
                             if (CustomerServiceGrid.SelectedRows.Count == 1)
                             {
                                 entryid = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                                PostItem lEmail2 = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
-                                lEmail.UserProperties.Find("Account Name").Value = lEmail2.UserProperties.Find("Account Name").Value;
-                                lEmail.UserProperties.Find("Contact Name").Value = lEmail2.UserProperties.Find("Contact Name").Value;
-                                lEmail.UserProperties.Find("ContactID").Value = lEmail2.UserProperties.Find("ContactID").Value;
-                                lEmail.UserProperties.Find("AccountID").Value = lEmail2.UserProperties.Find("AccountID").Value;
-                                lEmail.UserProperties.Find("Account Manager").Value = lEmail2.UserProperties.Find("Account Manager").Value;
-                                lEmail.UserProperties.Find("Team").Value = lEmail2.UserProperties.Find("Team").Value;
-                                lEmail.UserProperties.Find("Alignment").Value = lEmail2.UserProperties.Find("Alignment").Value;
+                                PostItem lRecord = olapp.Session.GetItemFromID(entryid, SalesOutlookStoreID);
+                                lItem.UserProperties.Find("Account Name").Value = lRecord.UserProperties.Find("Account Name").Value;
+                                lItem.UserProperties.Find("Contact Name").Value = lRecord.UserProperties.Find("Contact Name").Value;
+                                lItem.UserProperties.Find("ContactID").Value = lRecord.UserProperties.Find("ContactID").Value;
+                                lItem.UserProperties.Find("AccountID").Value = lRecord.UserProperties.Find("AccountID").Value;
+                                lItem.UserProperties.Find("Account Manager").Value = lRecord.UserProperties.Find("Account Manager").Value;
+                                lItem.UserProperties.Find("Team").Value = lRecord.UserProperties.Find("Team").Value;
+                                lItem.UserProperties.Find("Alignment").Value = lRecord.UserProperties.Find("Alignment").Value;
 
                             }
                             break;
@@ -262,17 +262,17 @@ namespace SalesOutlookCRM
 
                 // The wrapper class must be registered under this ProgID. If it is not,
                 // CreateObject throws, and the catch closes the
-                // window. The note is shown through the wrapper with lEmail as its item, not by
-                // calling Display on lEmail itself.
+                // window. The note is shown through the wrapper with lItem as its item, not by
+                // calling Display on lItem itself.
                 var factoryInstance = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
 
 
                 dynamic SafePostItem = factoryInstance;
-                SafePostItem.Item = lEmail;
+                SafePostItem.Item = lItem;
                 SafePostItem.Display();
                 factoryInstance = null;
 
-                lEmail = null;
+                lItem = null;
             }
             catch
             {

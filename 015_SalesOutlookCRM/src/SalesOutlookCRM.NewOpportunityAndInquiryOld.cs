@@ -28,9 +28,9 @@ namespace SalesOutlookCRM
             string StoreID;
             // OpenSubKey returns null when the key is missing, and GetValue returns null for a
             // missing value. Either case throws here, before any item is created.
-            RegistryKey masterKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
-            HostFolderID = masterKey.GetValue("AccountProfileFolderID").ToString();
-            StoreID = masterKey.GetValue("SalesOutlookStoreID").ToString();
+            RegistryKey optionsKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
+            HostFolderID = optionsKey.GetValue("AccountProfileFolderID").ToString();
+            StoreID = optionsKey.GetValue("SalesOutlookStoreID").ToString();
             // This assigns the form-level HostFolder field, so other members that read it
             // afterwards see the account profile folder.
             HostFolder = (Folder)olapp.Session.GetFolderFromID(HostFolderID, StoreID);
@@ -144,9 +144,9 @@ namespace SalesOutlookCRM
         {
             string HostFolderID;
             string StoreID;
-            RegistryKey masterKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
-            HostFolderID = masterKey.GetValue("AccountProfileFolderID").ToString();
-            StoreID = masterKey.GetValue("SalesOutlookStoreID").ToString();
+            RegistryKey optionsKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook");
+            HostFolderID = optionsKey.GetValue("AccountProfileFolderID").ToString();
+            StoreID = optionsKey.GetValue("SalesOutlookStoreID").ToString();
             Folder myFolder = (Folder)olapp.Session.GetFolderFromID(HostFolderID, StoreID);
             Folder myNewSubfolder = (Folder)myFolder.Folders["Customer Service"];
             // The Find calls below need every listed user property to be defined for this message

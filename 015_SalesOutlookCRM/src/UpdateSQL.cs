@@ -70,11 +70,11 @@ namespace SalesOutlookCRM
             // The user name is kept under the Outlook options key, the startup flag under the
             // launcher's (JalviLin) options key. The other settings live under SOFTWARE\SalesOutlook.
             RegistryKey rk = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
-            string useR = rk.GetValue("UserName", "").ToString();
+            string userName = rk.GetValue("UserName", "").ToString();
             // Each single quote is doubled, so a name such as O'Neil becomes O''Neil and stays
             // inside the quoted literal that closes the [Account Manager] test in the default
             // queries below.
-            useR = useR.Replace("'", "''");
+            userName = userName.Replace("'", "''");
             // Only the exact string "1" checks the box. A missing value counts as "1", so startup
             // loading is on by default. Any other stored text unchecks it.
             string strauto = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\JalviLin").GetValue("LoadCRMAtStartup", "1").ToString();
@@ -122,7 +122,7 @@ namespace SalesOutlookCRM
                     // The built-in query sums TotalPurchase per Probability for opportunities that
                     // close within the next 30 days, so both columns are numeric, as the Chart 1
                     // tooltip asks.
-                    Chart1SQL.Text = "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities WHERE ([Expected Close Date] >= NOW()) AND ([Expected Close Date] <= NOW() + 30) AND [Account Manager] = '"+ useR +"' GROUP BY Probability";
+                    Chart1SQL.Text = "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities WHERE ([Expected Close Date] >= NOW()) AND ([Expected Close Date] <= NOW() + 30) AND [Account Manager] = '"+ userName +"' GROUP BY Probability";
                 }
                 // An empty Chart2SQL is treated the same way as Chart1, with its own built-in
                 // query.
@@ -135,7 +135,7 @@ namespace SalesOutlookCRM
                     // "Q3,2024 Won", and pairs it with a summed total. This gives text on X and a
                     // number on Y, as the Chart 2 tooltip describes. The doubled backslash in the
                     // C# literal becomes one backslash in the SQL format string.
-                    Chart2SQL.Text = "SELECT  'Q' + Format([Expected Close Date], 'q\\,yyyy') + ' ' + [Opportunity Status] AS ShowMonth, SUM(TotalPurchase) AS ShowTotal FROM  Opportunities WHERE ([Expected Close Date] >= NOW() - 90 AND [Account Manager] = '" + useR +"') GROUP BY Format([Expected Close Date], 'yyyy\\,q'), [Opportunity Status], 'Q' + Format([Expected Close Date], 'q\\,yyyy') + ' ' + [Opportunity Status]";
+                    Chart2SQL.Text = "SELECT  'Q' + Format([Expected Close Date], 'q\\,yyyy') + ' ' + [Opportunity Status] AS ShowMonth, SUM(TotalPurchase) AS ShowTotal FROM  Opportunities WHERE ([Expected Close Date] >= NOW() - 90 AND [Account Manager] = '" + userName +"') GROUP BY Format([Expected Close Date], 'yyyy\\,q'), [Opportunity Status], 'Q' + Format([Expected Close Date], 'q\\,yyyy') + ' ' + [Opportunity Status]";
                 }
                 
                 Chart3Header.Text = rk.GetValue("Chart3Title", "Percent to Close-Next 30 Days").ToString();
@@ -155,7 +155,7 @@ namespace SalesOutlookCRM
                 {
                     // This default is the same query as Chart 1's default, under a different
                     // title.
-                    Chart3SQL.Text = "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities WHERE ([Expected Close Date] >= NOW()) AND ([Expected Close Date] <= NOW() + 30) AND [Account Manager] = '" + useR + "' GROUP BY Probability";
+                    Chart3SQL.Text = "SELECT Probability, SUM(TotalPurchase) AS Expr1001 FROM Opportunities WHERE ([Expected Close Date] >= NOW()) AND ([Expected Close Date] <= NOW() + 30) AND [Account Manager] = '" + userName + "' GROUP BY Probability";
                 }
                 
             }
