@@ -3,7 +3,7 @@ using System.Data;
 using System.Windows.Forms;
 using MetroFramework.Forms;
 using Microsoft.Office;
-using Outlookop = Microsoft.Office.Interop.Outlook;
+using Outlook = Microsoft.Office.Interop.Outlook;
 using Microsoft.Win32;
 using MetroFramework;
 using Excel = Microsoft.Office.Interop.Excel;
@@ -25,12 +25,12 @@ namespace SalesOutlookCRM
                 // This refreshes the shared HostFolder field on every click from the IDs stored
                 // under the SalesOutlook options key. A missing key or value fails here and the new
                 // item is abandoned.
-                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder;
-                Outlookop.Folder myFolder = olapp.Session.GetDefaultFolder(Outlookop.OlDefaultFolders.olFolderCalendar)  as Outlookop.Folder;
+                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlook.Folder;
+                Outlook.Folder myFolder = olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)  as Outlook.Folder;
                 // The item is created with the custom message class before the tab is checked. If
                 // no case matches or the grid does not have exactly one selected row, an unfilled
                 // appointment is still displayed.
-                Outlookop.AppointmentItem appt = myFolder.Items.Add("IPM.Appointment.SalesOutlookAppt") as Outlookop.AppointmentItem;
+                Outlook.AppointmentItem appt = myFolder.Items.Add("IPM.Appointment.SalesOutlookAppt") as Outlook.AppointmentItem;
                 string EntryID = "";
                 // Tab indexes map to 1 opportunity, 3 contact, 4 account and 6 service. There is
                 // no lead case (2) here, so from the lead tab the appointment opens unfilled, as
@@ -46,7 +46,7 @@ namespace SalesOutlookCRM
                             // The record must be in the store named by SalesOutlookStoreID. If the
                             // item is not a PostItem, the "as" cast yields null and the first
                             // property read throws.
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             // UserProperties.Find returns null for a property the form does not
                             // define, so each of these names must exist on both the source item
                             // and the custom appointment form, or the assignment throws.
@@ -65,7 +65,7 @@ namespace SalesOutlookCRM
                         if (ContactGrid.SelectedRows.Count == 1)
                         {
                             EntryID = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlook.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.ContactItem;
                             // Contact items carry the account and contact names in their built-in
                             // CompanyName and FullName fields. Only the IDs and the ownership
                             // fields come from user properties.
@@ -82,7 +82,7 @@ namespace SalesOutlookCRM
                         if (AccountGrid.SelectedRows.Count == 1)
                         {
                             EntryID = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             // Account records fill only the account, manager, team and alignment
                             // fields. Contact and opportunity fields stay empty.
                             appt.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
@@ -96,7 +96,7 @@ namespace SalesOutlookCRM
                         if (CustomerServiceGrid.SelectedRows.Count == 1)
                         {
                             EntryID = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             // Service records copy contact details but no opportunity fields.
                             appt.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             appt.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
@@ -160,11 +160,11 @@ namespace SalesOutlookCRM
                 RegistryKey set_key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook");
                 string AccountProfileID = set_key.GetValue("AccountProfileFolderID").ToString();
                 string myStoreID = set_key.GetValue("SalesOutlookStoreID").ToString();
-                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlookop.Folder; ;
-                Outlookop.Folder myFolder = olapp.Session.GetDefaultFolder(Outlookop.OlDefaultFolders.olFolderTasks) as Outlookop.Folder;
+                HostFolder = olapp.Session.GetFolderFromID(AccountProfileID, myStoreID) as Outlook.Folder; ;
+                Outlook.Folder myFolder = olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks) as Outlook.Folder;
                 // As with the appointment, the task is created and displayed even when nothing is
                 // selected or no tab case matches.
-                Outlookop.TaskItem task = myFolder.Items.Add("IPM.Task.SalesOutlookTask") as Outlookop.TaskItem;
+                Outlook.TaskItem task = myFolder.Items.Add("IPM.Task.SalesOutlookTask") as Outlook.TaskItem;
                 string EntryID = "";
                 switch (Tabs.SelectedIndex)
                 {
@@ -172,7 +172,7 @@ namespace SalesOutlookCRM
                         if (OpportunityGrid.SelectedRows.Count == 1)
                         {
                             EntryID = OpportunityGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("AccountID").Value = p.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
@@ -191,7 +191,7 @@ namespace SalesOutlookCRM
                             // other item type, and the next line then throws and the new task is
                             // abandoned.
                             EntryID = LeadGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlook.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.ContactItem;
                             task.UserProperties.Find("Account Name").Value = contact.CompanyName;
                             task.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = contact.FullName;
@@ -205,7 +205,7 @@ namespace SalesOutlookCRM
                         if (ContactGrid.SelectedRows.Count == 1)
                         {
                             EntryID = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.ContactItem;
+                            Outlook.ContactItem contact = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.ContactItem;
                             task.UserProperties.Find("Account Name").Value = contact.CompanyName;
                             task.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Contact Name").Value = contact.FullName;
@@ -219,7 +219,7 @@ namespace SalesOutlookCRM
                         if (AccountGrid.SelectedRows.Count == 1)
                         {
                             EntryID = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("AccountID").Value = p.UserProperties.Find("AccountID").Value;
                             task.UserProperties.Find("Account Manager").Value = p.UserProperties.Find("Account Manager").Value;
@@ -231,7 +231,7 @@ namespace SalesOutlookCRM
                         if (CustomerServiceGrid.SelectedRows.Count == 1)
                         {
                             EntryID = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                            Outlookop.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlookop.PostItem;
+                            Outlook.PostItem p = olapp.Session.GetItemFromID(EntryID, myStoreID) as Outlook.PostItem;
                             task.UserProperties.Find("Account Name").Value = p.UserProperties.Find("Account Name").Value;
                             task.UserProperties.Find("Contact Name").Value = p.UserProperties.Find("Contact Name").Value;
                             task.UserProperties.Find("ContactID").Value = p.UserProperties.Find("ContactID").Value;
