@@ -420,7 +420,7 @@ Partial Public Class Form1
 
                 For lidx As Integer = 0 To oInvoiceRet.ORInvoiceLineRetList.Count - 1
                     'a single invoice line
-                    If oInvoiceRet.ORInvoiceLineRetList.GetAt(lidx).ortype = 0 Then
+                    If oInvoiceRet.ORInvoiceLineRetList.GetAt(lidx).ortype = ENORInvoiceLineRet.orilrInvoiceLineRet Then
                         ' Lines with no item reference produce no row.
                         If (oInvoiceLineRetList.GetAt(lidx).InvoiceLineRet.ItemRef Is Nothing) = False Then
                             With rsL

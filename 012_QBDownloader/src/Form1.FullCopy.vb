@@ -85,9 +85,9 @@ Partial Public Class Form1
             Label1.Text = "Query All QuickBooks Accounts..."
             CustomerQuery = objReq.AppendCustomerQueryRq
 
-            CustomerQuery.ORCustomerListQuery.CustomerListFilter.ActiveStatus.SetValue(0)
+            CustomerQuery.ORCustomerListQuery.CustomerListFilter.ActiveStatus.SetValue(ENActiveStatus.asActiveOnly)
             CustomerQuery.ORCustomerListQuery.CustomerListFilter.ORNameFilter.NameFilter.Name.SetValue("Northwind Traders")
-            CustomerQuery.ORCustomerListQuery.CustomerListFilter.ORNameFilter.NameFilter.MatchCriterion.SetValue(1)
+            CustomerQuery.ORCustomerListQuery.CustomerListFilter.ORNameFilter.NameFilter.MatchCriterion.SetValue(ENMatchCriterion.mcContains)
 
             ' Only the elements listed here come back. A new customer field must be added to this
             ' list, or the Select Case below never sees it.
@@ -452,7 +452,7 @@ Partial Public Class Form1
                 For l As Integer = 0 To LocalinvoiceRetList.ORInvoiceLineRetList.Count - 1
                     'check to see what the first line in the item is
                     'The Line Type (InvoiceLineRet or InvoiceLineGroupRet) can be determined using the ortype property.
-                    If LocalinvoiceRetList.ORInvoiceLineRetList.GetAt(l).ortype = 0 Then
+                    If LocalinvoiceRetList.ORInvoiceLineRetList.GetAt(l).ortype = ENORInvoiceLineRet.orilrInvoiceLineRet Then
                         ' If InvoiceLine is found
                         If Not invoicelineList.GetAt(l).InvoiceLineRet.ItemRef Is Nothing Then
                             With myCommandLI
