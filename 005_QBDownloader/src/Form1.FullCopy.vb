@@ -192,8 +192,7 @@ Partial Public Class Form1
 
                             End If
                         Case "BillAddress"
-                            Dim BCntr As Integer = 0
-                            For BNode = BCntr To oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).childnodes.count - 1
+                            For BNode = 0 To oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).childnodes.count - 1
                                 xNodeName = ""
                                 If (oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).childnodes(BNode).name Is Nothing) = False Then
                                     xNodeName = oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).childnodes(BNode).name

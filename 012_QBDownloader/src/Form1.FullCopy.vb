@@ -37,7 +37,6 @@ Partial Public Class Form1
         'running tallies
         Dim i, Item, ChildItem As Object
         Dim inv, InvoiceItem As Object
-        Dim x As Integer
 
         Cursor = Cursors.WaitCursor
         Label1.Text = "Attempting to Open a QuickBooks Session..."
@@ -231,10 +230,9 @@ Partial Public Class Form1
                                 website = nodeList1.Item(i).childNodes(Item).childNodes(1).innerText
                             End If
                         Case "BillAddress"
-                            x = 0
                             ' Address parts may come in any order and any subset. Parts that are
                             ' absent stay as the empty strings set above.
-                            For ChildItem = x To nodeList1.Item(i).childNodes(Item).childnodes.count - 1
+                            For ChildItem = 0 To nodeList1.Item(i).childNodes(Item).childnodes.count - 1
                                 temp = ""
                                 If nodeList1.Item(i).childNodes(Item).childnodes(ChildItem).name IsNot Nothing Then
                                     temp = nodeList1.Item(i).childNodes(Item).childnodes(ChildItem).name
