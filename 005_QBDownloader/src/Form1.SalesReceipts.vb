@@ -9,7 +9,7 @@ Partial Public Class Form1
         Dim req As QBFC14Lib.IMsgSetRequest
         Dim resp As QBFC14Lib.IMsgSetResponse
         Dim reqSet As QBFC14Lib.IMsgSetRequest
-        Dim squResp, iccount, clct As Object
+        Dim squResp, receipts, receiptCount As Object
         Dim rsCUST As New Recordset
         ' Every later error is skipped silently, so a failed open, missing field or failed Update
         ' leaves that step undone and processing continues.
@@ -17,25 +17,25 @@ Partial Public Class Form1
         ' Requests target the US edition at qbXML version 13.0.
         reqSet = smgr.CreateMsgSetRequest("US", 13, 0)
         req = smgr.CreateMsgSetRequest("US", 13, 0)
-        Dim xx As New Recordset
+        Dim invoices As New Recordset
         ProgressBar1.Visible = True
         rsCUST.Open("QBAccounts", dbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         rsCUST.MoveFirst()
-        xx.Open("QBInvoices", dbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+        invoices.Open("QBInvoices", dbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         Label1.Text = "Writing All QuickBooks Sales Receipts..."
-        Dim z As QBFC14Lib.ISalesReceiptQuery
-        Dim sdd As Recordset
-        sdd = New Recordset
-        sdd.Open("QBInvoiceLineitems", dbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        Dim xmlTR As XmlDocument, ss As String
+        Dim myReq As QBFC14Lib.ISalesReceiptQuery
+        Dim invoiceitems As Recordset
+        invoiceitems = New Recordset
+        invoiceitems.Open("QBInvoiceLineitems", dbcon, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+        Dim xmlTR As XmlDocument, refNumber As String
         Dim n As Object
         Dim j As Object
         ' An empty QBAccounts table starts at EOF, so no query is sent.
         While rsCUST.EOF = False
             Debug.Print(rsCUST.Fields("FullName").Value)
             req.ClearRequests()
-            z = req.AppendSalesReceiptQueryRq
-            z.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(rsCUST.Fields("FullName").Value)
+            myReq = req.AppendSalesReceiptQueryRq
+            myReq.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(rsCUST.Fields("FullName").Value)
             resp = Nothing
             squResp = ""
             resp = smgr.DoRequests(req)
@@ -43,43 +43,43 @@ Partial Public Class Form1
             xmlTR = New XmlDocument
             xmlTR.LoadXml(squResp)
             ' The // path picks up every SalesReceiptRet anywhere in the response.
-            iccount = xmlTR.SelectNodes("//SalesReceiptRet")
-            clct = iccount.count
-            ss = ""
-            For n = 0 To clct - 1
+            receipts = xmlTR.SelectNodes("//SalesReceiptRet")
+            receiptCount = receipts.count
+            refNumber = ""
+            For n = 0 To receiptCount - 1
                 ProgressBar1.Value = n + 1
                 ' DoEvents lets the form repaint the progress bar during the long loop.
                 System.Windows.Forms.Application.DoEvents()
-                With xx
+                With invoices
                     .AddNew()
-                    For j = 0 To iccount.Item(n).childNodes.count - 1
-                        Debug.Print(iccount.Item(n).childNodes(j).name)
+                    For j = 0 To receipts.Item(n).childNodes.count - 1
+                        Debug.Print(receipts.Item(n).childNodes(j).name)
                         ' Child elements not listed here are ignored.
-                        Select Case iccount.Item(n).childNodes(j).name
+                        Select Case receipts.Item(n).childNodes(j).name
                             Case "CustomerRef"
                                 ' ListID and FullName are read by position, so CustomerRef must
                                 ' list them first and second.
-                                .Fields("CustomerRefListID").Value = iccount.Item(n).childNodes(j).childnodes(0).innertext
-                                .Fields("CustomerRefFullName").Value = iccount.Item(n).childNodes(j).childnodes(1).innertext
+                                .Fields("CustomerRefListID").Value = receipts.Item(n).childNodes(j).childnodes(0).innertext
+                                .Fields("CustomerRefFullName").Value = receipts.Item(n).childNodes(j).childnodes(1).innertext
                             Case "TxnID"
-                                .Fields("TxnID").Value = iccount.Item(n).childNodes(j).innertext
+                                .Fields("TxnID").Value = receipts.Item(n).childNodes(j).innertext
                             Case "TxnDate"
-                                .Fields("TxnDate").Value = iccount.Item(n).childNodes(j).innertext
+                                .Fields("TxnDate").Value = receipts.Item(n).childNodes(j).innertext
                             Case "RefNumber"
-                                .Fields("RefNumber").Value = iccount.Item(n).childNodes(j).innertext
-                                ss = iccount.Item(n).childNodes(j).innertext
+                                .Fields("RefNumber").Value = receipts.Item(n).childNodes(j).innertext
+                                refNumber = receipts.Item(n).childNodes(j).innertext
                             Case "Subtotal"
                                 ' Val reads the leading number and gives 0 for empty or
                                 ' non-numeric text; for example, "12.50" becomes 12.5.
-                                .Fields("SubTotal").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("SubTotal").Value = Val(receipts.Item(n).childNodes(j).innertext) * 1
                             Case "SalesTaxTotal"
-                                .Fields("SalesTaxTotal").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("SalesTaxTotal").Value = Val(receipts.Item(n).childNodes(j).innertext) * 1
                             Case "AppliedAmount"
-                                .Fields("AppliedAmount").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("AppliedAmount").Value = Val(receipts.Item(n).childNodes(j).innertext) * 1
                             Case "BalanceRemaining"
-                                .Fields("BalanceRemaining").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("BalanceRemaining").Value = Val(receipts.Item(n).childNodes(j).innertext) * 1
                             Case "TotalAmount"
-                                .Fields("Invoice Total").Value = Val(iccount.Item(n).childNodes(j).innertext) * 1
+                                .Fields("Invoice Total").Value = Val(receipts.Item(n).childNodes(j).innertext) * 1
                         End Select
                     Next
                     .Fields("TxnType").Value = "Sales Receipt"
@@ -90,14 +90,14 @@ Partial Public Class Form1
                 End With
             Next
             rsCUST.MoveNext()
-            z = Nothing
+            myReq = Nothing
         End While
         rsCUST.Close()
         rsCUST = Nothing
-        z = Nothing
-        xx.Close()
-        xx = Nothing
-        sdd.Close()
-        sdd = Nothing
+        myReq = Nothing
+        invoices.Close()
+        invoices = Nothing
+        invoiceitems.Close()
+        invoiceitems = Nothing
     End Sub
 End Class
