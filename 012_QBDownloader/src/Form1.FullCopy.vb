@@ -155,7 +155,7 @@ Partial Public Class Form1
                 Dim email As String
                 Dim phone As String
                 Dim fax As String
-                Dim accountmanager As String
+                Dim accountNumber As String
                 Dim coname As String
                 Dim companyname As String
                 Dim website As String
@@ -185,7 +185,7 @@ Partial Public Class Form1
                 phone = ""
                 fax = ""
                 companyname = ""
-                accountmanager = ""
+                accountNumber = ""
                 temp = ""
 
                 'read the list of customers element by element
@@ -194,10 +194,8 @@ Partial Public Class Form1
                     ' Elements not named in a Case are ignored.
                     Select Case nodeList1.Item(i).childNodes(Item).name
                         Case "AccountNumber"
-                            ' AccountNumber is held in accountmanager and written to the
-                            ' AccountNumber column. The "Account Manager" column is always written
-                            ' as an empty string.
-                            accountmanager = nodeList1.Item(i).childNodes(Item).innerText
+                            ' The "Account Manager" column is always written as an empty string.
+                            accountNumber = nodeList1.Item(i).childNodes(Item).innerText
                         Case "ListID"
                             accountID = nodeList1.Item(i).childNodes(Item).innerText
                         Case "EditSequence"
@@ -302,7 +300,7 @@ Partial Public Class Form1
                 QBAccount = QBAccount & "Email       :" & email & Chr(13)
                 QBAccount = QBAccount & "Company     :" & companyname & Chr(13)
                 QBAccount = QBAccount & "Website     :" & website & Chr(13)
-                QBAccount = QBAccount & "Account No. :" & accountmanager
+                QBAccount = QBAccount & "Account No. :" & accountNumber
                 Label1.Text = "Writing: " & account & " - (" & accountAddr1 & ")"
                 ' Lets the label and progress bar repaint. It also lets the form process clicks
                 ' while the sync is still running.
@@ -316,7 +314,7 @@ Partial Public Class Form1
                     .AddNew()
                     ' Every value is trimmed before it is stored.
                     .Fields("ListID").Value = Trim(accountID)
-                    .Fields("AccountNumber").Value = Trim(accountmanager)
+                    .Fields("AccountNumber").Value = Trim(accountNumber)
                     .Fields("FullName").Value = Trim(account)
                     .Fields("BillAddressAddr1").Value = Trim(accountAddr1)
                     .Fields("BillAddressAddr2").Value = Trim(accountAddr2)
@@ -428,36 +426,36 @@ Partial Public Class Form1
                 ' invoice is returned (GetAt(0) below) and supplies the line items.
                 LocalInvoiceQuery.ORInvoiceQuery.TxnIDList.Add(CStr(myCommand.Fields("TxnID").Value))
                 LocalobjResp = QBSession.DoRequests(LocalobjReq)
-                Dim LocalresponseList As IResponse
-                Dim LocalinvoiceqResponseList As IInvoiceRetList
-                Dim LocalinvoiceRetList As IInvoiceRet
+                Dim LocalResponse As IResponse
+                Dim LocalInvoiceRetList As IInvoiceRetList
+                Dim LocalInvoiceRet As IInvoiceRet
                 Dim invoicelineList As IORInvoiceLineRetList
 
                 ' One request was sent, so there is one response at index 0.
-                LocalresponseList = LocalobjResp.ResponseList.GetAt(0)
+                LocalResponse = LocalobjResp.ResponseList.GetAt(0)
                 'Get the response list from the response object
-                LocalinvoiceqResponseList = LocalresponseList.Detail
+                LocalInvoiceRetList = LocalResponse.Detail
                 'Since we got this response in a list but only asked for 1 entity it is reasonable to
                 'assume that all the detail that we need is within the first element of the list
-                LocalinvoiceRetList = LocalinvoiceqResponseList.GetAt(0)
-                invoicelineList = LocalinvoiceRetList.ORInvoiceLineRetList
+                LocalInvoiceRet = LocalInvoiceRetList.GetAt(0)
+                invoicelineList = LocalInvoiceRet.ORInvoiceLineRetList
 
                 'this is the useful bit if the line item data is there
                 'two cases to consider
                 'a line item array with just one item in it but contains a group item on its own.
                 'a line item that is a single entry ie that stands alone maybe that structure will predominate but allow for the group item on its own within account sizes
                 'create a line item record for each item in the list
-                For l As Integer = 0 To LocalinvoiceRetList.ORInvoiceLineRetList.Count - 1
+                For l As Integer = 0 To LocalInvoiceRet.ORInvoiceLineRetList.Count - 1
                     'check to see what the first line in the item is
                     'The Line Type (InvoiceLineRet or InvoiceLineGroupRet) can be determined using the ortype property.
-                    If LocalinvoiceRetList.ORInvoiceLineRetList.GetAt(l).ortype = ENORInvoiceLineRet.orilrInvoiceLineRet Then
+                    If LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l).ortype = ENORInvoiceLineRet.orilrInvoiceLineRet Then
                         ' If InvoiceLine is found
                         If Not invoicelineList.GetAt(l).InvoiceLineRet.ItemRef Is Nothing Then
                             With myCommandLI
                                 .AddNew()
                                 'an invoice line is just one thing to hook into our records
                                 Dim InvoiceLine As IORInvoiceLineRet
-                                InvoiceLine = LocalinvoiceRetList.ORInvoiceLineRetList.GetAt(l)
+                                InvoiceLine = LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l)
 
                                 .Fields("CustomerRefListID").Value = myCommand.Fields("CustomerRefListID").Value
                                 .Fields("RefNumber").Value = myCommand.Fields("RefNumber").Value
@@ -508,7 +506,7 @@ Partial Public Class Form1
                         End If
                     Else
                         Dim IL As IORInvoiceLineRet
-                        IL = LocalinvoiceRetList.ORInvoiceLineRetList.GetAt(l)
+                        IL = LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l)
                         With myCommandLI
                             ' Each child line of a group gets its own row. The group itself gets
                             ' no row.

@@ -61,13 +61,13 @@ Partial Public Class Form1
 
             docXML = New Xml.XmlDocument()
             Dim itemCount As Object
-            Dim name As String
+            Dim refNumber As String
 
             docXML.LoadXml(XMLStr)
 
             node = docXML.SelectNodes("//SalesReceiptRet")
             itemCount = node.count
-            name = ""
+            refNumber = ""
             ' An account with no receipts adds no rows.
             For i = 0 To itemCount - 1
                 ' Counts receipts within the current account, so it restarts at 1 for each
@@ -93,7 +93,7 @@ Partial Public Class Form1
 
                             Case "RefNumber"
                                 .Fields("RefNumber").Value = node.Item(i).childNodes(n).innertext
-                                name = node.Item(i).childNodes(n).innertext
+                                refNumber = node.Item(i).childNodes(n).innertext
                             Case "Subtotal"
                                 ' Val takes the leading number, so "12.50" gives 12.5 and
                                 ' non-numeric text gives 0.
