@@ -119,11 +119,10 @@ Public Class Module1
         ' [SchemaA]]B]; a Nothing folder becomes "" through the & "", giving [Schema].
         sSQL = "Select [FieldName] from [Schema" & Replace(FolderName & "", "]", "]]") & "] order by [FieldName]"
         oCon = CreateObject("Adodb.connection")
-        ' Mode 3 is adModeReadWrite and CursorType 3 is adOpenStatic.
-        oCon.Mode = 3
+        oCon.Mode = ADODB.ConnectModeEnum.adModeReadWrite
         oCon.Open("SalesOutlookReports")
         oADORecordset = CreateObject("ADODB.Recordset")
-        oADORecordset.CursorType = 3
+        oADORecordset.CursorType = ADODB.CursorTypeEnum.adOpenStatic
         oADORecordset.Open(sSQL, oCon)
         oADORecordset.Close()
         oCon.Close()
@@ -148,10 +147,10 @@ Public Class Module1
         sSQL = "Select [RecordMemo] from [MapDocument]" & " where [RecordKey] = '" & pKey & "'"
         'Get Doc Link
         oCon = CreateObject("Adodb.connection")
-        oCon.Mode = 3
+        oCon.Mode = ADODB.ConnectModeEnum.adModeReadWrite
         oCon.Open("SalesOutlookDocuments")
         oADORecordset = CreateObject("ADODB.Recordset")
-        oADORecordset.CursorType = 3
+        oADORecordset.CursorType = ADODB.CursorTypeEnum.adOpenStatic
         oADORecordset.Open(sSQL, oCon)
 
         oADORecordset.Close()
@@ -172,11 +171,11 @@ Public Class Module1
         sSQL = "Select * from [MapDocument]" & " where [RecordKey] = '" & pKey & "'"
         'Get Doc Link
         oCon = CreateObject("Adodb.connection")
-        oCon.Mode = 3
+        oCon.Mode = ADODB.ConnectModeEnum.adModeReadWrite
         oCon.Open("SalesOutlookDocuments")
         Try
             oADORecordset = CreateObject("ADODB.Recordset")
-            oADORecordset.CursorType = 3
+            oADORecordset.CursorType = ADODB.CursorTypeEnum.adOpenStatic
             oADORecordset.Open(sSQL, oCon)
             oADORecordset.Close()
         Finally

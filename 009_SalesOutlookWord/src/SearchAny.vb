@@ -799,20 +799,20 @@ Public Class SearchAny
                 ' Type values follow Outlook's OlUserPropertyType: 14 currency and 3 number go to
                 ' float, 20 integer and 12 percent to number, 5 to date, 1 text to string and 6
                 ' yes/no to boolean. Any other type is not copied.
-                Case 14
+                Case Outlook.OlUserPropertyType.olCurrency
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeFloat, msg.userproperties(curidx).value)
                     'it is Currency- 
-                Case 20
+                Case Outlook.OlUserPropertyType.olInteger
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeNumber, msg.userproperties(curidx).value)
-                Case 5
+                Case Outlook.OlUserPropertyType.olDateTime
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeDate, msg.userproperties(curidx).value)
-                Case 3
+                Case Outlook.OlUserPropertyType.olNumber
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeFloat, msg.userproperties(curidx).value)
-                Case 12
+                Case Outlook.OlUserPropertyType.olPercent
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeNumber, msg.userproperties(curidx).value)
-                Case 1
+                Case Outlook.OlUserPropertyType.olText
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, msg.userproperties(curidx).value)
-                Case 6
+                Case Outlook.OlUserPropertyType.olYesNo
                     myCustomProps.Add(msg.userproperties(curidx).name, False, Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, msg.userproperties(curidx).value)
                 Case Else
             End Select 'end case

@@ -105,7 +105,7 @@ Public NotInheritable Class ThisAddIn
                             olItem = olInspector.CurrentItem
                             ' Count + 1 places the new attachment after the existing ones.
                             xx = olItem.Attachments.Count + 1
-                            olOutlookAttach = olItem.Attachments.Add(oDoc.Path & "\" & gFileName, 1, xx)
+                            olOutlookAttach = olItem.Attachments.Add(oDoc.Path & "\" & gFileName, Outlook.OlAttachmentType.olByValue, xx)
                             olOutlookAttach = Nothing
                             olItem = Nothing
                             olInspector = Nothing
@@ -571,8 +571,8 @@ Public NotInheritable Class ThisAddIn
         Post = 0
 
 CleanUp:
-        ' Close(1) discards rather than saves; the item was already saved above.
-        m_msg.close(1)
+        ' olDiscard closes without saving; the item was already saved above.
+        m_msg.close(Outlook.OlInspectorClose.olDiscard)
         m_msg = Nothing
         olFolder = Nothing
         PostDoc = Nothing
