@@ -69,7 +69,7 @@ Public Class Ribbon1
         Dim SalesOutlookStoreID As String = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
 
         ' GetFolderFromID needs both the folder entry ID and the store ID.
-        oItem = CType(CType(oOutlook.GetNamespace("MAPI"), Microsoft.Office.Interop.Outlook._NameSpace).GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
+        oItem = CType(oOutlook.GetNamespace("MAPI").GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
 
         systemfolderid = Convert.ToString(key.GetValue("SystemFolderID"))
         key.Close()
@@ -114,7 +114,7 @@ Public Class Ribbon1
         Dim accountProfileFolderId As String = Convert.ToString(key.GetValue("AccountProfileFolderID"))
         Dim SalesOutlookStoreID As String = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
 
-        oItem = CType(CType(oOutlook.GetNamespace("MAPI"), Microsoft.Office.Interop.Outlook._NameSpace).GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
+        oItem = CType(oOutlook.GetNamespace("MAPI").GetFolderFromID(accountProfileFolderId, SalesOutlookStoreID), Microsoft.Office.Interop.Outlook.Folder)
 
         systemfolderid = Convert.ToString(key.GetValue("SystemFolderID"))
         key.Close()

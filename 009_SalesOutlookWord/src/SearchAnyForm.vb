@@ -74,7 +74,7 @@ Public Class SearchAnyForm
         Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         Dim myOlFolder As Outlook.Folder = Nothing
         Try
-            myOlFolder = DirectCast(DirectCast(outApp.GetNamespace("MAPI"), Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+            myOlFolder = DirectCast(outApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
         Catch ex As Exception
         End Try
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
@@ -183,7 +183,7 @@ Public Class SearchAnyForm
         KeyPreview = True
         Me.SearchDropDown.Enabled = False
         Me.lstItem.MultiSelect = False
-        Dim myOlFolder As Outlook.Folder = DirectCast(DirectCast(oApp.GetNamespace("MAPI"), Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+        Dim myOlFolder As Outlook.Folder = DirectCast(oApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
 
         ' Only Link lets the user choose another search. The insert modes stay on Account Profiles
         ' or Contacts.
@@ -359,8 +359,8 @@ Public Class SearchAnyForm
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
         regKey.Close()
         On Error Resume Next
-        Dim myOlFolder As Outlook.Folder = DirectCast(DirectCast(outApp.Session, Outlook._NameSpace).GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
-        Dim mySystemFolder As Outlook.Folder = DirectCast(DirectCast(outApp.Session, Outlook._NameSpace).GetFolderFromID(SystemFolderID, EntryID), Outlook.Folder)
+        Dim myOlFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+        Dim mySystemFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(SystemFolderID, EntryID), Outlook.Folder)
 
         Dim FindString As String = "@SQL=" & Chr(34)
         FindString = FindString & "urn:schemas:httpmail:subject" & Chr(34)

@@ -240,7 +240,7 @@ Public NotInheritable Class ThisAddIn
                 olTmpFolder = olTmpFolder.Folders(v(x))
             Next
         Else
-            olTmpFolder = olTmpFolder.Folders(CStr(RootPath))
+            olTmpFolder = olTmpFolder.Folders(RootPath)
         End If
 
         olFolder = olTmpFolder
