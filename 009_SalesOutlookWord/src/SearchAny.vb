@@ -19,7 +19,7 @@ Public Class SearchAny
     Public MyCol3Name As New ArrayList
     Public MyCol4Name As New ArrayList
     Public MyCol5Name As New ArrayList
-    Public MyCol6NamE As New ArrayList
+    Public MyCol6Name As New ArrayList
 
     Public MyCol1Field As New ArrayList
     Public MyCol2Field As New ArrayList
@@ -188,7 +188,7 @@ Public Class SearchAny
                 MyCol5Name.Add(strValue.Substring(0, xResult).ToString())
 
                 xResult = GetPrivateProfileString(strKey, "ColumnName6", "", strValue, lngRet, (strAppDataPath & "\sosystemfolder.ini"))
-                MyCol6NamE.Add(strValue.Substring(0, xResult).ToString())
+                MyCol6Name.Add(strValue.Substring(0, xResult).ToString())
 
                 xResult = GetPrivateProfileString(strKey, "FieldName1", "", strValue, lngRet, (strAppDataPath & "\sosystemfolder.ini"))
                 MyCol1Field.Add(strValue.Substring(0, xResult).ToString())
@@ -620,7 +620,7 @@ Public Class SearchAny
             lstItem.Columns(2).HeaderText = MyCol3Name(index).ToString
             lstItem.Columns(3).HeaderText = MyCol4Name(index).ToString
             lstItem.Columns(4).HeaderText = MyCol5Name(index).ToString
-            lstItem.Columns(5).HeaderText = MyCol6NamE(index).ToString
+            lstItem.Columns(5).HeaderText = MyCol6Name(index).ToString
 
         Catch
         Finally

@@ -11,7 +11,7 @@ Public Class SearchAnyForm
     Public MyCol3Name As New ArrayList
     Public MyCol4Name As New ArrayList
     Public MyCol5Name As New ArrayList
-    Public MyCol6NamE As New ArrayList
+    Public MyCol6Name As New ArrayList
     Public MyCol1Field As New ArrayList
     Public MyCol2Field As New ArrayList
     Public MyCol3Field As New ArrayList
@@ -127,7 +127,7 @@ Public Class SearchAnyForm
                 tString = GetPrivateProfileString(MyString, "ColumnName5", "", st, posn, IniPath & "\sosystemfolder.ini")
                 MyCol5Name.Add(st.Substring(0, tString).ToString())
                 tString = GetPrivateProfileString(MyString, "ColumnName6", "", st, posn, IniPath & "\sosystemfolder.ini")
-                MyCol6NamE.Add(st.Substring(0, tString).ToString())
+                MyCol6Name.Add(st.Substring(0, tString).ToString())
                 tString = GetPrivateProfileString(MyString, "FieldName1", "", st, posn, IniPath & "\sosystemfolder.ini")
                 MyCol1Field.Add(st.Substring(0, tString).ToString())
                 tString = GetPrivateProfileString(MyString, "FieldName2", "", st, posn, IniPath & "\sosystemfolder.ini")
@@ -253,7 +253,7 @@ Public Class SearchAnyForm
         Dim csVer As String
         Dim ListValue
         Dim TempListDropdown
-        Dim FormatedListDropDown
+        Dim FormattedListDropDown
         Dim lenstring As Long
         Dim Lenstring2 As Integer
         Dim ListSection2 As String
@@ -297,14 +297,14 @@ Public Class SearchAnyForm
         Next i
         ' Rows were collected into an array sized for all sections. Only the Temp matched rows are
         ' copied into the final array.
-        ReDim FormatedListDropDown(Temp - 1, 2)
+        ReDim FormattedListDropDown(Temp - 1, 2)
         For i = 0 To Temp - 1
-            FormatedListDropDown(i, 0) = TempListDropdown(i, 0)
-            FormatedListDropDown(i, 1) = TempListDropdown(i, 1)
-            FormatedListDropDown(i, 2) = TempListDropdown(i, 2)
+            FormattedListDropDown(i, 0) = TempListDropdown(i, 0)
+            FormattedListDropDown(i, 1) = TempListDropdown(i, 1)
+            FormattedListDropDown(i, 2) = TempListDropdown(i, 2)
         Next i
-        If IsArray(FormatedListDropDown) Then
-            gForms2 = FormatedListDropDown
+        If IsArray(FormattedListDropDown) Then
+            gForms2 = FormattedListDropDown
         Else
             gForms2 = Nothing
         End If
@@ -569,7 +569,7 @@ Public Class SearchAnyForm
             lstItem.Columns.Item(2).HeaderText = MyCol3Name.Item(i).ToString
             lstItem.Columns.Item(3).HeaderText = MyCol4Name.Item(i).ToString
             lstItem.Columns.Item(4).HeaderText = MyCol5Name.Item(i).ToString
-            lstItem.Columns.Item(5).HeaderText = MyCol6NamE.Item(i).ToString
+            lstItem.Columns.Item(5).HeaderText = MyCol6Name.Item(i).ToString
         Catch
         Finally
 
