@@ -711,33 +711,33 @@ Public Class SearchAny
         If e.RowIndex >= 0 Then
             Dim msg
             msg = application.Session.GetItemFromID(lstItem.Rows(e.RowIndex).Cells(6).Value.ToString())
-            Dim Somewhere As String = ""
+            Dim insertText As String = ""
             ' QAccount is used first and AccountNumbertxt second. A value that is "" or 0 counts
             ' as no account number.
-            Somewhere = msg.UserProperties("QAccount").Value           ' See if this is an account or a contact-'
-            If Somewhere = "" OrElse (IsNumeric(Somewhere) AndAlso CDbl(Somewhere) = 0) Then
-                Somewhere = msg.userproperties("AccountNumbertxt").value           ' See if this is an account or a contact-'
-                If Somewhere = "" OrElse (IsNumeric(Somewhere) AndAlso CDbl(Somewhere) = 0) Then
-                    Somewhere = "Account Number: None"
+            insertText = msg.UserProperties("QAccount").Value           ' See if this is an account or a contact-'
+            If insertText = "" OrElse (IsNumeric(insertText) AndAlso CDbl(insertText) = 0) Then
+                insertText = msg.userproperties("AccountNumbertxt").value           ' See if this is an account or a contact-'
+                If insertText = "" OrElse (IsNumeric(insertText) AndAlso CDbl(insertText) = 0) Then
+                    insertText = "Account Number: None"
                 Else
-                    Somewhere = "Account Number: " & msg.userproperties("AccountNumbertxt").value
+                    insertText = "Account Number: " & msg.userproperties("AccountNumbertxt").value
                 End If
             Else
-                Somewhere = "Account Number: " & msg.UserProperties("QAccount").Value & ""
+                insertText = "Account Number: " & msg.UserProperties("QAccount").Value & ""
             End If
 
             Select Case WhatButtonClicked
                 Case "Insert Account"
                     ' Chr(11) is a manual line break in Word, so the address block stays in one
                     ' paragraph.
-                    Somewhere = msg.Subject + Chr(11) + msg.UserProperties("AccountAddress1").Value + Chr(11) + msg.UserProperties("AccountCity").Value + ", " + msg.UserProperties("AccountState").Value + " " + msg.UserProperties("Accountzip").Value + Chr(11) + msg.UserProperties("AccountCountry").Value + Chr(11) + "Phone: " + msg.UserProperties("AccountPhone").Value + Chr(11) + Somewhere
+                    insertText = msg.Subject + Chr(11) + msg.UserProperties("AccountAddress1").Value + Chr(11) + msg.UserProperties("AccountCity").Value + ", " + msg.UserProperties("AccountState").Value + " " + msg.UserProperties("Accountzip").Value + Chr(11) + msg.UserProperties("AccountCountry").Value + Chr(11) + "Phone: " + msg.UserProperties("AccountPhone").Value + Chr(11) + insertText
                 Case "Insert Contact"
-                    Somewhere = msg.FullName + Chr(11) + msg.CompanyName + Chr(11) + msg.BusinessAddressStreet + Chr(11) + msg.BusinessAddressCity + ", " + msg.BusinessAddressState + " " + msg.BusinessAddressPostalCode + Chr(11) + msg.BusinessAddressCountry + Chr(11) + "Phone: " + msg.BusinessTelephoneNumber + Chr(11) + Somewhere
+                    insertText = msg.FullName + Chr(11) + msg.CompanyName + Chr(11) + msg.BusinessAddressStreet + Chr(11) + msg.BusinessAddressCity + ", " + msg.BusinessAddressState + " " + msg.BusinessAddressPostalCode + Chr(11) + msg.BusinessAddressCountry + Chr(11) + "Phone: " + msg.BusinessTelephoneNumber + Chr(11) + insertText
                 Case "Link"
 
             End Select
             If WhatButtonClicked <> "Link" Then
-                doc.Application.Selection.InsertAfter(Somewhere)
+                doc.Application.Selection.InsertAfter(insertText)
                 doc.Application.Selection.MoveDown()
                 doc.Activate()
                 Me.Hide()
@@ -783,13 +783,13 @@ Public Class SearchAny
         Dim doc As Word.Document
         doc = Globals.ThisAddIn.Application.ActiveDocument
         On Error Resume Next
-        Dim prprimg As Microsoft.Office.Core.DocumentProperty
+        Dim docProp As Microsoft.Office.Core.DocumentProperty
         Dim myCustomProps As Microsoft.Office.Core.DocumentProperties
         myCustomProps = Globals.ThisAddIn.Application.ActiveDocument.CustomDocumentProperties
 
-        For Each prprimg In Globals.ThisAddIn.Application.ActiveDocument.CustomDocumentProperties
-            prprimg.Delete() 'Deletes the current Custom Property
-        Next prprimg
+        For Each docProp In Globals.ThisAddIn.Application.ActiveDocument.CustomDocumentProperties
+            docProp.Delete() 'Deletes the current Custom Property
+        Next docProp
 
         ' UserProperties is indexed from 1.
         For curidx = 1 To msg.userproperties.count

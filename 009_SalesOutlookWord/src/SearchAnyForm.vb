@@ -71,10 +71,10 @@ Public Class SearchAnyForm
             "\Outlook\\Options\\SalesOutlook")
 
         Dim AccountProfileFolderID As String = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
-        Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        Dim SalesOutlookStoreID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         Dim myOlFolder As Outlook.Folder = Nothing
         Try
-            myOlFolder = DirectCast(outApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+            myOlFolder = DirectCast(outApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID), Outlook.Folder)
         Catch ex As Exception
         End Try
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
@@ -176,14 +176,14 @@ Public Class SearchAnyForm
             "\Outlook\\Options\\SalesOutlook")
 
         Dim AccountProfileFolderID As String = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
-        Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        Dim SalesOutlookStoreID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         regKey.Close()
         On Error Resume Next
 
         KeyPreview = True
         Me.SearchDropDown.Enabled = False
         Me.lstItem.MultiSelect = False
-        Dim myOlFolder As Outlook.Folder = DirectCast(oApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
+        Dim myOlFolder As Outlook.Folder = DirectCast(oApp.GetNamespace("MAPI").GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID), Outlook.Folder)
 
         ' Only Link lets the user choose another search. The insert modes stay on Account Profiles
         ' or Contacts.
@@ -249,8 +249,8 @@ Public Class SearchAnyForm
         On Error Resume Next
         Dim IniPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
 
-        Dim nVer As Long
-        Dim csVer As String
+        Dim namesLen As Long
+        Dim sectionNames As String
         Dim ListValue
         Dim TempListDropdown
         Dim FormattedListDropDown
@@ -259,19 +259,19 @@ Public Class SearchAnyForm
         Dim ListSection2 As String
         Dim Temp As Long
 
-        nVer = 4096
-        csVer = Space$(CInt(nVer))
+        namesLen = 4096
+        sectionNames = Space$(CInt(namesLen))
         ListSection2 = Space(4096)
-        Dim pVer As IntPtr = Marshal.StringToHGlobalAnsi(csVer)
-        nVer = GetPrivateProfileSectionNames(pVer, CInt(nVer), IniPath & "\sosystemfolder.ini")
-        csVer = Marshal.PtrToStringAnsi(pVer, CInt(nVer))
-        Marshal.FreeHGlobal(pVer)
+        Dim namesPtr As IntPtr = Marshal.StringToHGlobalAnsi(sectionNames)
+        namesLen = GetPrivateProfileSectionNames(namesPtr, CInt(namesLen), IniPath & "\sosystemfolder.ini")
+        sectionNames = Marshal.PtrToStringAnsi(namesPtr, CInt(namesLen))
+        Marshal.FreeHGlobal(namesPtr)
 
         ' Strip out the extra
-        csVer = csVer.Substring(0, nVer - 1)
+        sectionNames = sectionNames.Substring(0, namesLen - 1)
 
         ' Assign it to the array controls.
-        ListValue = Split(csVer, vbNullChar)
+        ListValue = Split(sectionNames, vbNullChar)
         Dim SearchSections As String
         ReDim TempListDropdown(UBound(ListValue), 2)
         Temp = 0
@@ -354,29 +354,29 @@ Public Class SearchAnyForm
             "\Outlook\\Options\\SalesOutlook")
 
         Dim AccountProfileFolderID As String = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
-        Dim EntryID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
+        Dim SalesOutlookStoreID As String = Convert.ToString(regKey.GetValue("SalesOutlookStoreID"))
         Dim EnableDesktopSearch As String = Convert.ToString(regKey.GetValue("EnableDesktopSearch"))
         Dim SystemFolderID As String = Convert.ToString(regKey.GetValue("SystemFolderID"))
         regKey.Close()
         On Error Resume Next
-        Dim myOlFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(AccountProfileFolderID, EntryID), Outlook.Folder)
-        Dim mySystemFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(SystemFolderID, EntryID), Outlook.Folder)
+        Dim myOlFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(AccountProfileFolderID, SalesOutlookStoreID), Outlook.Folder)
+        Dim mySystemFolder As Outlook.Folder = DirectCast(outApp.Session.GetFolderFromID(SystemFolderID, SalesOutlookStoreID), Outlook.Folder)
 
         Dim FindString As String = "@SQL=" & Chr(34)
         FindString = FindString & "urn:schemas:httpmail:subject" & Chr(34)
         FindString = FindString & " = 'IPM.Post.SalesOutlookSetup'"
-        Dim olStore As Outlook.MAPIFolder
+        Dim searchFolder As Outlook.MAPIFolder
         Dim myArray() As String
         ' Folderpath is a backslash-separated path walked from the account profile folder.
         ' Segments named "Account Profiles" are skipped because that folder is the starting point,
         ' e.g. "Account Profiles\Region\East" opens Region, then East beneath it.
         myArray = Split(MyFolderID(i), "\")
         Dim K As Integer = 0
-        olStore = myOlFolder
+        searchFolder = myOlFolder
         For K = 0 To UBound(myArray)
             If myArray(K) = "Account Profiles" Then
             Else
-                olStore = olStore.Folders.Item(myArray(K))
+                searchFolder = searchFolder.Folders.Item(myArray(K))
             End If
         Next
 
@@ -410,7 +410,7 @@ Public Class SearchAnyForm
         If InStr(RestrictClause, "SQL") = 0 Then
             RestrictClause = buildSearch(RestrictClause, "Search", Trim(SearchString.Text))
         End If
-        MyItems = olStore.Items.Restrict(RestrictClause)
+        MyItems = searchFolder.Items.Restrict(RestrictClause)
         FirstEntry = Nothing
         lstItem.ClearSelection()
         Dim dt As New DataSet
@@ -641,11 +641,11 @@ Public Class SearchAnyForm
 
     Private Sub SelectButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim outApp As New Outlook.Application()
-        Dim EntryID As Object
+        Dim item As Object
         Dim n As Integer
         n = lstItem.SelectedRows.Count
-        For Each item In lstItem.SelectedRows
-            EntryID = outApp.Session.GetItemFromID(item.Cells(6).Value.ToString)
+        For Each row In lstItem.SelectedRows
+            item = outApp.Session.GetItemFromID(row.Cells(6).Value.ToString)
         Next
     End Sub
 
