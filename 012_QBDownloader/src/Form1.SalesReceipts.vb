@@ -12,12 +12,12 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub ProcessSalesReceipts(ByVal dbcon As Connection, smgr As QBSessionManager, ByVal myData As Recordset)
         'Create Global Request Message
-        Dim rr As IMsgSetRequest
-        Dim rs As IMsgSetRequest
+        Dim reqSet As IMsgSetRequest
+        Dim req As IMsgSetRequest
 
         Dim response As IMsgSetResponse
         Dim XMLStr As Object
-        Dim node As Object
+        Dim receipts As Object
 
         Dim docXML As Xml.XmlDocument
         Dim i As Object
@@ -28,10 +28,10 @@ Partial Public Class Form1
         ' write does not stop the loop.
         On Error Resume Next
         'Build Global Request Message
-        rr = smgr.CreateMsgSetRequest("US", 13, 0)
+        reqSet = smgr.CreateMsgSetRequest("US", 13, 0)
         ' Arguments are country, then qbXML major and minor version, so requests are built as US
         ' qbXML 13.0.
-        rs = smgr.CreateMsgSetRequest("US", 13, 0)
+        req = smgr.CreateMsgSetRequest("US", 13, 0)
 
         Dim invoices As New Recordset
         ProgressBar1.Visible = True
@@ -48,14 +48,14 @@ Partial Public Class Form1
             Debug.Print(accounts.Fields("FullName").Value)
 
             ' Clearing first means each DoRequests call carries only the current account's query.
-            rs.ClearRequests()
-            myReq = rs.AppendSalesReceiptQueryRq()
+            req.ClearRequests()
+            myReq = req.AppendSalesReceiptQueryRq()
             myReq.ORTxnQuery.TxnFilter.EntityFilter.OREntityFilter.FullNameList.Add(CStr(accounts.Fields("FullName").Value))
 
 
             response = Nothing
             XMLStr = ""
-            response = smgr.DoRequests(rs)
+            response = smgr.DoRequests(req)
 
             XMLStr = response.ToXMLString()
 
@@ -65,8 +65,8 @@ Partial Public Class Form1
 
             docXML.LoadXml(XMLStr)
 
-            node = docXML.SelectNodes("//SalesReceiptRet")
-            itemCount = node.count
+            receipts = docXML.SelectNodes("//SalesReceiptRet")
+            itemCount = receipts.count
             refNumber = ""
             ' An account with no receipts adds no rows.
             For i = 0 To itemCount - 1
@@ -77,35 +77,35 @@ Partial Public Class Form1
 
                 With invoices
                     .AddNew()
-                    For n = 0 To node.Item(i).childNodes.count - 1
-                        Debug.Print(node.Item(i).childNodes(n).name)
-                        Select Case node.Item(i).childNodes(n).name
+                    For n = 0 To receipts.Item(i).childNodes.count - 1
+                        Debug.Print(receipts.Item(i).childNodes(n).name)
+                        Select Case receipts.Item(i).childNodes(n).name
                             Case "CustomerRef"
                                 ' Reads the first child as the ListID and the second as the full
                                 ' name.
-                                .Fields("CustomerRefListID").Value = node.Item(i).childNodes(n).childnodes(0).innertext
-                                .Fields("CustomerRefFullName").Value = node.Item(i).childNodes(n).childnodes(1).innertext
+                                .Fields("CustomerRefListID").Value = receipts.Item(i).childNodes(n).childnodes(0).innertext
+                                .Fields("CustomerRefFullName").Value = receipts.Item(i).childNodes(n).childnodes(1).innertext
                             Case "TxnID"
-                                .Fields("TxnID").Value = node.Item(i).childNodes(n).innertext
+                                .Fields("TxnID").Value = receipts.Item(i).childNodes(n).innertext
 
                             Case "TxnDate"
-                                .Fields("TxnDate").Value = node.Item(i).childNodes(n).innertext
+                                .Fields("TxnDate").Value = receipts.Item(i).childNodes(n).innertext
 
                             Case "RefNumber"
-                                .Fields("RefNumber").Value = node.Item(i).childNodes(n).innertext
-                                refNumber = node.Item(i).childNodes(n).innertext
+                                .Fields("RefNumber").Value = receipts.Item(i).childNodes(n).innertext
+                                refNumber = receipts.Item(i).childNodes(n).innertext
                             Case "Subtotal"
                                 ' Val takes the leading number, so "12.50" gives 12.5 and
                                 ' non-numeric text gives 0.
-                                .Fields("SubTotal").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("SubTotal").Value = Val(receipts.Item(i).childNodes(n).innertext) * 1
                             Case "SalesTaxTotal"
-                                .Fields("SalesTaxTotal").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("SalesTaxTotal").Value = Val(receipts.Item(i).childNodes(n).innertext) * 1
                             Case "AppliedAmount"
-                                .Fields("AppliedAmount").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("AppliedAmount").Value = Val(receipts.Item(i).childNodes(n).innertext) * 1
                             Case "BalanceRemaining"
-                                .Fields("BalanceRemaining").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("BalanceRemaining").Value = Val(receipts.Item(i).childNodes(n).innertext) * 1
                             Case "TotalAmount"
-                                .Fields("Invoice Total").Value = Val(node.Item(i).childNodes(n).innertext) * 1
+                                .Fields("Invoice Total").Value = Val(receipts.Item(i).childNodes(n).innertext) * 1
                         End Select
 
                     Next
