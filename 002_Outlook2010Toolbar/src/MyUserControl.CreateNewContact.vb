@@ -246,18 +246,18 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
                     OneDriveName = Mid(OneDriveName, 1, 200)
                 End If
 
-                rdomail2.SaveAs(myOneDrive & OneDriveName & ".eml", 1024)
+                rdomail2.SaveAs(myOneDrive & OneDriveName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                 ' This stores only the account folder and file name, not the base path from the
                 ' registry.
                 If File.Exists(myOneDrive & OneDriveName & ".eml") Then
                     rdoPost.UserProperties("OneDriveAttachment").Value = AccountName & OneDriveName & ".eml"
                 Else
-                    rdoPost.Attachments.Add(rdoMail, , 1)
+                    rdoPost.Attachments.Add(rdoMail, , Outlook.OlAttachmentType.olByValue)
                 End If
 
-                ' 2 is olFormatHTML, so HTML bodies get <BR> breaks and others get CRLF. This
-                ' replaces the body copied at 143.
-                If rdomail2.BodyFormat = 2 Then
+                ' HTML bodies get <BR> breaks and others get CRLF. This replaces the body copied
+                ' above.
+                If rdomail2.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                     rdoPost.HTMLBody = "Attachments " & rdomail2.Attachments.Count & "<BR>" & "File Size " & rdomail2.Size & "<BR>" & rdomail2.HTMLBody
                 Else
                     rdoPost.Body = "Attachments " & rdomail2.Attachments.Count & vbCrLf & "File Size " & rdomail2.Size & vbCrLf & vbCrLf & rdomail2.Body
@@ -265,7 +265,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
                 rdomail2 = Nothing
             Else
                 ' 1 is olByValue: a copy of the message is embedded in the note.
-                rdoPost.Attachments.Add(rdoMail, , 1)
+                rdoPost.Attachments.Add(rdoMail, , Outlook.OlAttachmentType.olByValue)
             End If
 
         End If

@@ -182,13 +182,13 @@ Partial Public Class MyUserControl
                     If Len(NewFolder) >= 200 Then
                         NewFolder = Mid(NewFolder, 1, 200)
                     End If
-                    MailItemAs.SaveAs(OneDriveFolder & NewFolder & ".eml", 1024)
+                    MailItemAs.SaveAs(OneDriveFolder & NewFolder & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     ' The stored path is relative to the configured directory, for example
                     ' "\Acme\Acme-Sent-...eml".
                     If System.IO.File.Exists(OneDriveFolder & NewFolder & ".eml") Then
                         Note.UserProperties("OneDriveAttachment").Value = FolderName & NewFolder & ".eml"
                     Else
-                        Note.Attachments.Add(Email, , 1)
+                        Note.Attachments.Add(Email, , Outlook.OlAttachmentType.olByValue)
                     End If
                     ' This replaces the HTMLBody copied earlier. Attachment count and size are
                     ' placed ahead of the email text.
@@ -201,10 +201,10 @@ Partial Public Class MyUserControl
                     End If
                     MailItemAs = Nothing
                 Else
-                    Note.Attachments.Add(Email, , 1)
+                    Note.Attachments.Add(Email, , Outlook.OlAttachmentType.olByValue)
                 End If
             Else
-                Note.Attachments.Add(Email, , 1)
+                Note.Attachments.Add(Email, , Outlook.OlAttachmentType.olByValue)
             End If
             Note.Display()
         End If

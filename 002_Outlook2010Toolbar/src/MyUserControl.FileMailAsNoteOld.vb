@@ -194,7 +194,7 @@ Partial Public Class MyUserControl
                         VarFName = Mid(VarFName, 1, 200)
                     End If
 
-                    MyTempItem.SaveAs(fnamePath & VarFName & ".eml", 1024)
+                    MyTempItem.SaveAs(fnamePath & VarFName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     If System.IO.File.Exists(fnamePath & VarFName & ".eml") Then
                     ' The path is stored relative to the sync root, for example "\Acme
                     ' Ltd\<name>.eml".
@@ -207,14 +207,14 @@ Partial Public Class MyUserControl
                         MyNote.Body = "Attachments " & MyTempItem.Attachments.Count & vbCrLf & "File Size " & MyTempItem.Size & vbCrLf & vbCrLf & MyTempItem.Body
                     End If
                     Else
-                        MyNote.Attachments.Add(MySelectedItem, , 1)
+                        MyNote.Attachments.Add(MySelectedItem, , Outlook.OlAttachmentType.olByValue)
                     End If
                     MyTempItem = Nothing
                 Else
-                    MyNote.Attachments.Add(MySelectedItem, , 1)
+                    MyNote.Attachments.Add(MySelectedItem, , Outlook.OlAttachmentType.olByValue)
                 End If
             Else
-                MyNote.Attachments.Add(MySelectedItem, , 1)
+                MyNote.Attachments.Add(MySelectedItem, , Outlook.OlAttachmentType.olByValue)
             End If
             ' The note is opened for the user rather than saved here.
             MyNote.Display()

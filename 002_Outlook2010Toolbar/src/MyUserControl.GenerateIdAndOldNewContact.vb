@@ -192,19 +192,19 @@ Partial Public Class MyUserControl
             If Len(_filename) >= 200 Then
                 _filename = Mid(_filename, 1, 200)
             End If
-            _saferecord.SaveAs(_onedrivepath & "\" & _filename & ".eml", 1024)
+            _saferecord.SaveAs(_onedrivepath & "\" & _filename & ".eml", Redemption.rdoSaveAsType.olRFC822)
             ' Only the file name is stored, so it resolves against whichever folder OneDrivePath
             ' names.
             If System.IO.File.Exists(_onedrivepath & "\" & _filename & ".eml") Then
                 newActivity.UserProperties("OneDriveAttachment").Value = _filename & ".eml"
             Else
-                newActivity.Attachments.Add(myitem, , 1)
+                newActivity.Attachments.Add(myitem, , Outlook.OlAttachmentType.olByValue)
             End If
             _saferecord = Nothing
         Else
             'Add Attachment
             Dim oAttachments As Outlook.Attachments = newActivity.Attachments
-            oAttachments.Add(myitem, , 1)
+            oAttachments.Add(myitem, , Outlook.OlAttachmentType.olByValue)
         End If
 
         newActivity.Display()

@@ -83,7 +83,7 @@ Partial Public Class MyUserControl
             myNewPost.HTMLBody = myActiveMail.HTMLBody
             Dim myAttachments As Outlook.Attachments = myNewPost.Attachments
             ' 1 is olByValue, so a copy of the mail is embedded rather than linked.
-            myAttachments.Add(myActiveMail, , 1)
+            myAttachments.Add(myActiveMail, , Outlook.OlAttachmentType.olByValue)
             myNewPost.Display()
         End If
         myNewPost = Nothing
@@ -143,7 +143,7 @@ Partial Public Class MyUserControl
             myNewPost.Subject = myActiveMail.Subject
             myNewPost.HTMLBody = myActiveMail.HTMLBody
             Dim myAttachments As Outlook.Attachments = myNewPost.Attachments
-            myAttachments.Add(myActiveMail, , 1)
+            myAttachments.Add(myActiveMail, , Outlook.OlAttachmentType.olByValue)
             myNewPost.Display()
         End If
         myNewPost = Nothing
@@ -217,7 +217,7 @@ Partial Public Class MyUserControl
             ' The appointment takes the mail body as RTF, where the posts take HTMLBody.
             myNewPost.RTFBody = myActiveMail.RTFBody
             Dim myAttachments As Outlook.Attachments = myNewPost.Attachments
-            myAttachments.Add(myActiveMail, , 1)
+            myAttachments.Add(myActiveMail, , Outlook.OlAttachmentType.olByValue)
             myNewPost.Display()
             myNewPost.Display()
         End If

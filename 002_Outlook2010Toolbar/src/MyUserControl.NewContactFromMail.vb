@@ -316,18 +316,18 @@ Partial Public Class MyUserControl
                 If Len(filename) >= 200 Then
                     filename = Mid(filename, 1, 200)
                 End If
-                myrdoitem.SaveAs(mysubdirectory + filename + ".eml", 1024)
+                myrdoitem.SaveAs(mysubdirectory + filename + ".eml", Redemption.rdoSaveAsType.olRFC822)
                 ' Only the subfolder and file name are stored, not the OneDrivePath root.
                 If File.Exists(mysubdirectory + filename + ".eml") Then
                     myopportunity.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
                 Else
-                    myopportunity.Attachments.Add(myemail, , 1)
+                    myopportunity.Attachments.Add(myemail, , OlAttachmentType.olByValue)
                 End If
 
-                ' Format 2 takes the HTML branch and anything else takes the plain-text branch.
+                ' HTML format takes the HTML branch and anything else takes the plain-text branch.
                 ' Both replace the body copied earlier with an attachment count, a size header and
                 ' then the original body.
-                If myrdoitem.BodyFormat = 2 Then
+                If myrdoitem.BodyFormat = OlBodyFormat.olFormatHTML Then
                     myopportunity.HTMLBody = "Attachments " & myrdoitem.Attachments.Count & "<BR>" & "File Size " & myrdoitem.Size & "<BR>" & myrdoitem.HTMLBody
                 Else
                     myopportunity.Body = "Attachments " & myrdoitem.Attachments.Count & vbCrLf & "File Size " & myrdoitem.Size & vbCrLf & vbCrLf & myrdoitem.Body
@@ -340,7 +340,7 @@ Partial Public Class MyUserControl
                 Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = myopportunity.Attachments
                 ' This runs when the archive folder is full. The message is attached to the note
                 ' as a copy (1 = by value) instead of being saved to disk.
-                attachments.Add(myemail, , 1)
+                attachments.Add(myemail, , OlAttachmentType.olByValue)
 
             End If
 

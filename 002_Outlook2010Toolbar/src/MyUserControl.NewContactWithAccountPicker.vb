@@ -89,8 +89,7 @@ Partial Public Class MyUserControl
 
         Dim AcctVar As Integer
         AcctVar = MsgBox("Would you like to Search For an Account? ", MsgBoxStyle.YesNo, "JalviLin")
-        ' 6 is the Yes result of MsgBox.
-        If AcctVar = 6 Then
+        If AcctVar = MsgBoxResult.Yes Then
 
             Dim MyLateBindingObjectRestrict As String
             MyLateBindingObjectRestrict = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f""" & " Like '%" & Mid(myemail, loc1, loc2 - loc1) & "%'"
@@ -219,7 +218,7 @@ Partial Public Class MyUserControl
             If Len(mysaveitemname) >= 200 Then
                 mysaveitemname = Mid(mysaveitemname, 1, 200)
             End If
-            myitem.SaveAs(MyData & "\" & mysaveitemname & ".eml", 1024)
+            myitem.SaveAs(MyData & "\" & mysaveitemname & ".eml", Redemption.rdoSaveAsType.olRFC822)
 
             ' The note holds only the file name, which is relative to the configured path.
             If System.IO.File.Exists(MyData & "\" & mysaveitemname & ".eml") Then

@@ -115,7 +115,7 @@ Partial Public Class MyUserControl
                 Dim opAttachments2 As Outlook.Attachments = MyCurrentDefaultItem2.Attachments
                 ' Type 1 is olByValue, so a copy of the message is embedded and stays with the
                 ' note if the original is moved or deleted.
-                opAttachments2.Add(MySelectedObject, , 1)
+                opAttachments2.Add(MySelectedObject, , Outlook.OlAttachmentType.olByValue)
             End If
 
             MyCurrentDefaultItem.Display()
@@ -219,7 +219,7 @@ Partial Public Class MyUserControl
 
             'Add the Attachment and Display
             Dim opAttachments As Outlook.Attachments = MyCurrentDefaultItem.Attachments
-            opAttachments.Add(MySelectedObject, , 1)
+            opAttachments.Add(MySelectedObject, , Outlook.OlAttachmentType.olByValue)
             ' Nothing here saves the post; it stays unsaved until the user saves the open form.
             MyCurrentDefaultItem.Display()
 

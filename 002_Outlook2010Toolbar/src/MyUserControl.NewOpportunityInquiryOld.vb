@@ -112,7 +112,7 @@ Partial Public Class MyUserControl
 
                 Dim attachments As Outlook.Attachments = mynote.Attachments
                 ' 1 is olByValue, so a copy of the message is embedded in the note.
-                attachments.Add(myselection, , 1)
+                attachments.Add(myselection, , Outlook.OlAttachmentType.olByValue)
 
 
             End If
@@ -216,7 +216,7 @@ Partial Public Class MyUserControl
             mysupp.HTMLBody = myselection.HTMLBody
 
             Dim attachments As Outlook.Attachments = mysupp.Attachments
-            attachments.Add(myselection, , 1)
+            attachments.Add(myselection, , Outlook.OlAttachmentType.olByValue)
             mysupp.Display()
         End If
 

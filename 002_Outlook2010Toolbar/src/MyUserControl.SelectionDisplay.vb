@@ -196,7 +196,7 @@ Partial Public Class MyUserControl
                 ThisAddIn.myCustomTaskPane.Visible = True
 
             Case Else
-                If olExplore.CurrentFolder.DefaultItemType = 0 Then
+                If olExplore.CurrentFolder.DefaultItemType = OlItemType.olMailItem Then
                     ThisAddIn.myCustomTaskPane.Visible = True
                     ' the above will restrict only to show the Panel above for e-mail items (as we go forward in this)
                 Else
@@ -206,7 +206,7 @@ Partial Public Class MyUserControl
 
         End Select
 
-        If olExplore.CurrentFolder.DefaultItemType = 0 Then
+        If olExplore.CurrentFolder.DefaultItemType = OlItemType.olMailItem Then
 
             myitem = olExplore.Selection(1)
 

@@ -94,9 +94,9 @@ Partial Public Class MyUserControl
                 displacement = ScreenWidth - (ScreenWidth - ExplorerLeft)
                 rightcoord = displacement + ExplorerWidth - 292
                 formleft = myform.Left
-                ' WindowState 0 is olMaximized. A maximized explorer only gets the form centred,
+                ' A maximized explorer only gets the form centred,
                 ' with no overlap shift and no switch to Manual start position.
-                If olapp.ActiveExplorer.WindowState = 0 Then
+                If olapp.ActiveExplorer.WindowState = Outlook.OlWindowState.olMaximized Then
                     myform.Left = thisScreen.Bounds.Left + (thisScreen.Bounds.Width / 2) - (myform.Width / 2)
                     myform.Top = thisScreen.Bounds.Top + (thisScreen.Bounds.Height / 2) - (myform.Height / 2)
                 Else
@@ -365,7 +365,7 @@ Partial Public Class MyUserControl
             Dim Attach As Outlook.Attachments
             Attach = NewItem.Attachments
             ' Type 1 is olByValue, so a copy of the e-mail is embedded in the note.
-            Attach.Add(myMail, , 1)
+            Attach.Add(myMail, , Outlook.OlAttachmentType.olByValue)
             ' The note is shown unsaved; it is stored only if the user saves it.
             NewItem.Display()
         End If
