@@ -201,9 +201,9 @@ Partial Public Class SalesOutlookFormRegion
                     If Len(SaveAsName) >= 200 Then SaveAsName = Mid(SaveAsName, 1, 200)
 
                     Err.Clear()
-                    objThisMailMessage.SaveAs(OneDrivePath & SaveAsName & ".eml", 1024)
+                    objThisMailMessage.SaveAs(OneDrivePath & SaveAsName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     If Err.Number <> 0 Then
-                        objNote.Attachments.Add(objThisMailItem, , 1)
+                        objNote.Attachments.Add(objThisMailItem, , OlAttachmentType.olByValue)
                     Else
 
                     ' The path is stored relative to OneDrivePath, for example "\Acme
@@ -220,11 +220,11 @@ Partial Public Class SalesOutlookFormRegion
                     End If
                     objThisMailMessage = Nothing
                 Else
-                    ' The value 1 embeds a copy of the mail in the note.
-                    objNote.Attachments.Add(objThisMailItem, , 1)
+                    ' olByValue embeds a copy of the mail in the note.
+                    objNote.Attachments.Add(objThisMailItem, , OlAttachmentType.olByValue)
                 End If
             Else
-                objNote.Attachments.Add(objThisMailItem, , 1)
+                objNote.Attachments.Add(objThisMailItem, , OlAttachmentType.olByValue)
             End If
 
             ' No Save is called here; the note opens for the user to review and save.

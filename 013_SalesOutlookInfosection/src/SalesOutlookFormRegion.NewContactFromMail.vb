@@ -176,18 +176,18 @@ Partial Public Class SalesOutlookFormRegion
                 saveName = Mid(saveName, 1, 200)
             End If
             Err.Clear()
-            safeitem.SaveAs(OneDrivePath & "\" & saveName & ".eml", 1024)
+            safeitem.SaveAs(OneDrivePath & "\" & saveName & ".eml", Redemption.rdoSaveAsType.olRFC822)
             ' The note records the saved file name in place of carrying the email as an
             ' attachment; a failed save embeds the email instead.
             If Err.Number <> 0 Then
-                mynewpost.Attachments.Add(mycurrentitem, , 1)
+                mynewpost.Attachments.Add(mycurrentitem, , Outlook.OlAttachmentType.olByValue)
             Else
                 mynewpost.UserProperties("OneDriveAttachment").Value = saveName & ".eml"
             End If
             safeitem = Nothing
         Else
             Dim myattachments As Outlook.Attachments = mynewpost.Attachments
-            myattachments.Add(mycurrentitem, , 1)
+            myattachments.Add(mycurrentitem, , Outlook.OlAttachmentType.olByValue)
         End If
         mynewpost.Display()
         mycontact.Display()

@@ -77,7 +77,7 @@ Partial Public Class SalesOutlookFormRegion
             myAttachments = Inquiry.Attachments
             ' Type 1 is olByValue, so a copy of the selected email is attached rather than a link
             ' to it.
-            myAttachments.Add(OlItem, , 1)
+            myAttachments.Add(OlItem, , Outlook.OlAttachmentType.olByValue)
             Inquiry.Display
         End If
         ' Clears the reference to the COM item once the form has been shown.
@@ -162,7 +162,7 @@ Partial Public Class SalesOutlookFormRegion
                 Note.Subject = myReport.Subject
                 Note.HTMLBody = myReport.HTMLBody
                 myAttachments = Note.Attachments
-                myAttachments.Add(myReport, , 1)
+                myAttachments.Add(myReport, , Outlook.OlAttachmentType.olByValue)
             End If
             Opp.Display
             If myReport.MessageClass = "IPM.Note" Then

@@ -103,8 +103,8 @@ Partial Public Class SalesOutlookFormRegion
 			NewTask.Display()
 		End If
 
-		' The value 1 closes the record without saving changes made to it.
-		oTarget.close(1)
+		' olDiscard closes the record without saving changes made to it.
+		oTarget.close(OlInspectorClose.olDiscard)
 		oTarget = Nothing
 		NewTask = Nothing
 

@@ -266,8 +266,7 @@ Partial Public Class SalesOutlookFormRegion
 
         Dim test1 As Integer = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
 
-        ' 6 is vbYes.
-        If test1 = 6 Then
+        If test1 = vbYes Then
 
             restrictclause = ("@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Mid(myemail, atlocation, lastdot - atlocation) & "%'")
             Dim lapp As Object
@@ -397,11 +396,11 @@ Partial Public Class SalesOutlookFormRegion
                 myemailfilename = Mid(myemailfilename, 1, 200)
             End If
             Err.Clear()
-            tmpSafeMailItem.SaveAs(onedrivepath + "\" + myemailfilename + ".eml", 1024)
+            tmpSafeMailItem.SaveAs(onedrivepath + "\" + myemailfilename + ".eml", Redemption.rdoSaveAsType.olRFC822)
             ' Only the file name is stored on the note; the folder comes from the registry value.
             ' A failed save embeds the email in the note instead.
             If Err.Number <> 0 Then
-                newnote.Attachments.Add(myemailitem, , 1)
+                newnote.Attachments.Add(myemailitem, , Outlook.OlAttachmentType.olByValue)
             Else
                 newnote.UserProperties("OneDriveAttachment").Value = myemailfilename + ".eml"
             End If
@@ -411,7 +410,7 @@ Partial Public Class SalesOutlookFormRegion
 
             Dim myfileattachment As Outlook.Attachments = newnote.Attachments
             ' Without a configured path, the email is embedded in the note as an attachment.
-            myfileattachment.Add(myemailitem, , 1)
+            myfileattachment.Add(myemailitem, , Outlook.OlAttachmentType.olByValue)
         End If
         newnote.Display()
         newccontact.Display()
