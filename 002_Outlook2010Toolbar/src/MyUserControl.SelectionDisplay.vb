@@ -147,13 +147,13 @@ Partial Public Class MyUserControl
         Dim appdatafolder = Environment.GetEnvironmentVariable("APPDATA") + "\SalesOutlook\"
         Dim AuditFile As String = String.Format(appdatafolder + "SidePanel.log")
 
-        Dim accountid As [String] = ""
+        Dim accountName As [String] = ""
         Dim city As [String] = ""
         Dim st As [String] = ""
-        Dim attn As [String] = ""
-        Dim ziped As [String] = ""
+        Dim street As [String] = ""
+        Dim zip As [String] = ""
         Dim phone As [String] = ""
-        Dim fax As [String] = ""
+        Dim mobile As [String] = ""
         Dim sender As [String] = ""
         Dim first As [String] = ""
         Dim items As Outlook.Items
@@ -289,19 +289,19 @@ Partial Public Class MyUserControl
             If items.Count > 0 And sender <> "" Then
 
                 mycontact = items.Item(1)
-                accountid = mycontact.CompanyName
-                System.IO.File.AppendAllText(AuditFile, "Company " + accountid + vbCrLf)
+                accountName = mycontact.CompanyName
+                System.IO.File.AppendAllText(AuditFile, "Company " + accountName + vbCrLf)
 
                 first = mycontact.FullName
                 phone = mycontact.BusinessTelephoneNumber
-                fax = mycontact.MobileTelephoneNumber
+                mobile = mycontact.MobileTelephoneNumber
 
-                attn = mycontact.BusinessAddressStreet
+                street = mycontact.BusinessAddressStreet
                 city = mycontact.BusinessAddressCity
                 System.IO.File.AppendAllText(AuditFile, "City " + city + vbCrLf)
 
                 st = mycontact.BusinessAddressState
-                ziped = mycontact.BusinessAddressPostalCode
+                zip = mycontact.BusinessAddressPostalCode
                 Dim myCountry As [String] = mycontact.BusinessAddressCountry
 
                 mycurrentitemid = mycontact.EntryID
@@ -338,18 +338,18 @@ Partial Public Class MyUserControl
             If items.Count > 0 Then
 
                 mypost = items.Item(1)
-                accountid = mypost.UserProperties.Item("Account Name").Value
-                System.IO.File.AppendAllText(AuditFile, "Account Folder - Company " & accountid & vbCrLf)
+                accountName = mypost.UserProperties.Item("Account Name").Value
+                System.IO.File.AppendAllText(AuditFile, "Account Folder - Company " & accountName & vbCrLf)
                 phone = mypost.UserProperties.Item("AccountPhone").Value
                 ' Account records have no mobile number, so that line is blanked.
-                fax = ""
+                mobile = ""
 
-                attn = mypost.UserProperties.Item("AccountAddress1").Value
+                street = mypost.UserProperties.Item("AccountAddress1").Value
                 city = mypost.UserProperties.Item("AccountCity").Value
                 System.IO.File.AppendAllText(AuditFile, "Account Folder - City " & city & vbCrLf)
 
                 st = mypost.UserProperties.Item("AccountState").Value
-                ziped = mypost.UserProperties.Item("Accountzip").Value
+                zip = mypost.UserProperties.Item("Accountzip").Value
                 Dim myCountry As [String] = mypost.UserProperties.Item("AccountCountry").Value
 
                 mycurrentitemid = mypost.EntryID
@@ -389,18 +389,18 @@ Partial Public Class MyUserControl
 
                 System.IO.File.AppendAllText(AuditFile, "Account - Found Contact " & items.Item(1).subject & vbCrLf)
                 mycontact = items.Item(1)
-                accountid = mycontact.CompanyName
-                System.IO.File.AppendAllText(AuditFile, "Contact Folder - Company " & accountid & vbCrLf)
+                accountName = mycontact.CompanyName
+                System.IO.File.AppendAllText(AuditFile, "Contact Folder - Company " & accountName & vbCrLf)
                 Dim fullname = mycontact.FullName
                 phone = mycontact.BusinessTelephoneNumber
-                fax = mycontact.MobileTelephoneNumber
+                mobile = mycontact.MobileTelephoneNumber
 
-                attn = mycontact.BusinessAddressStreet
+                street = mycontact.BusinessAddressStreet
                 city = mycontact.BusinessAddressCity
                 System.IO.File.AppendAllText(AuditFile, "Contact Folder - City " & city & vbCrLf)
 
                 st = mycontact.BusinessAddressState
-                ziped = mycontact.BusinessAddressPostalCode
+                zip = mycontact.BusinessAddressPostalCode
                 Dim myCountry As [String] = mycontact.BusinessAddressCountry
 
                 mycurrentitemid = mycontact.EntryID
@@ -437,16 +437,16 @@ Partial Public Class MyUserControl
             If items.Count > 0 Then
 
                 mycontact = items.Item(1)
-                accountid = mycontact.CompanyName
+                accountName = mycontact.CompanyName
                 Dim fullname = mycontact.FullName
                 phone = mycontact.BusinessTelephoneNumber
-                fax = mycontact.MobileTelephoneNumber
+                mobile = mycontact.MobileTelephoneNumber
 
-                attn = mycontact.BusinessAddressStreet
+                street = mycontact.BusinessAddressStreet
                 city = mycontact.BusinessAddressCity
 
                 st = mycontact.BusinessAddressState
-                ziped = mycontact.BusinessAddressPostalCode
+                zip = mycontact.BusinessAddressPostalCode
                 Dim myCountry As [String] = mycontact.BusinessAddressCountry
 
                 mycurrentitemid = mycontact.EntryID
@@ -478,16 +478,16 @@ Partial Public Class MyUserControl
             If items.Count > 0 Then
 
                 mypost = items.Item(1)
-                accountid = mypost.UserProperties.Item("Account Name").Value
+                accountName = mypost.UserProperties.Item("Account Name").Value
                 Dim fullname As [String] = mypost.UserProperties.Item("Contact Name").Value
                 phone = mypost.UserProperties.Item("PhoneAddressInfo").Value
-                fax = mypost.UserProperties.Item("MobileAddressInfo").Value
+                mobile = mypost.UserProperties.Item("MobileAddressInfo").Value
 
-                attn = mypost.UserProperties.Item("StreetAddressInfo").Value
+                street = mypost.UserProperties.Item("StreetAddressInfo").Value
                 city = mypost.UserProperties.Item("CityAddressInfo").Value
 
                 st = mypost.UserProperties.Item("StateAddressInfo").Value
-                ziped = mypost.UserProperties.Item("ZipAddressInfo").Value
+                zip = mypost.UserProperties.Item("ZipAddressInfo").Value
 
 
                 mycurrentitemid = mypost.EntryID
@@ -530,13 +530,13 @@ Partial Public Class MyUserControl
             ' unknown.
             If items.Count > 0 Then
                 ThisAddIn.myCustomTaskPane.Visible = True
-                LinkLabel3.Text = accountid
+                LinkLabel3.Text = accountName
                 Label3.Text = phone
-                Label4.Text = fax
-                Label5.Text = attn
+                Label4.Text = mobile
+                Label5.Text = street
                 ' "Austin", "TX" and "78701" give "Austin, TX 78701". With all three blank this
                 ' line reads ", ".
-                Label6.Text = city + ", " + st + " " + ziped
+                Label6.Text = city + ", " + st + " " + zip
                 ThisAddIn.myCustomTaskPane.Visible = True
             Else
                 Label3.Text = ""

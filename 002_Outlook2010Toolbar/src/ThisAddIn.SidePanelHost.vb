@@ -69,15 +69,14 @@ Partial Public NotInheritable Class ThisAddIn
                 myCustomTaskPane.Visible = False
 
                 'Retrieve all the different values from the register
-                Dim w, h As String
+                Dim panelHeight, panelWidth As String
                 regKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\JalviLin")
-                w = Convert.ToDouble(regKey.GetValue("SidePanelHeight"))
-                ' The pane width is taken from SidePanelWidth, through h.
-                h = Convert.ToDouble(regKey.GetValue("SidePanelWidth"))
+                panelHeight = Convert.ToDouble(regKey.GetValue("SidePanelHeight"))
+                panelWidth = Convert.ToDouble(regKey.GetValue("SidePanelWidth"))
                 regKey.Close()
 
-                If h > 0 Then
-                    myCustomTaskPane.Width = h
+                If panelWidth > 0 Then
+                    myCustomTaskPane.Width = panelWidth
                 Else
                     myCustomTaskPane.Width = 335
                 End If
