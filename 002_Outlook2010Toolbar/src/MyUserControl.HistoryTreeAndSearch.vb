@@ -123,26 +123,26 @@ Partial Public Class MyUserControl
             ' Appointments and tasks come from the default Calendar and Tasks folders, not from
             ' subfolders of hostfolder.
             calendarFolder = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
-            Dim Notes As Outlook.Items
-            Notes = calendarFolder.Items.Restrict(myFilter)
-            Notes.Sort("Start", True)
+            Dim Appointments As Outlook.Items
+            Appointments = calendarFolder.Items.Restrict(myFilter)
+            Appointments.Sort("Start", True)
 
-            If Notes.Count > 0 Then
+            If Appointments.Count > 0 Then
                 Dim myitem As TreeNode = TreeView1.Nodes.Add("Appointments")
                 myitem.ImageIndex = 3
                 Dim mm As Integer
-                mm = Notes.Count
+                mm = Appointments.Count
                 myloop = 1
                 While myloop <= mm
-                    myitem.Nodes.Add(Notes.Item(myloop).Start & "-" & Notes.Item(myloop).Subject)
-                    myitem.Nodes.Item(myloop - 1).Tag = Notes.Item(myloop).EntryID.ToString
+                    myitem.Nodes.Add(Appointments.Item(myloop).Start & "-" & Appointments.Item(myloop).Subject)
+                    myitem.Nodes.Item(myloop - 1).Tag = Appointments.Item(myloop).EntryID.ToString
                     myitem.Nodes.Item(myloop - 1).ImageIndex = 3
                     myloop = myloop + 1
                 End While
                 myitem = Nothing
             End If
             calendarFolder = Nothing
-            Notes = Nothing
+            Appointments = Nothing
 
             Dim tasksFolder As Outlook.MAPIFolder
             tasksFolder = Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
@@ -165,7 +165,7 @@ Partial Public Class MyUserControl
                 myitem = Nothing
             End If
             calendarFolder = Nothing
-            Notes = Nothing
+            Appointments = Nothing
 
 
             Dim opportunitiesFolder As Outlook.MAPIFolder
@@ -317,15 +317,15 @@ Partial Public Class MyUserControl
     End Sub
 
     Private Sub TextBox1_TextChanged(sender As Object, e As EventArgs) Handles TextBox1.TextChanged
-        Dim AD As String = ""
-        Dim MyKW As String = ""
-        Dim Myad As String = ""
-        Dim MySt As String = ""
-        Dim MyCT As String = ""
-        Dim MySa As String = ""
-        Dim Myz As String = ""
-        Dim MyP1 As String = ""
-        Dim MyP2 As String = ""
+        Dim accountName As String = ""
+        Dim fullName As String = ""
+        Dim emailAddress As String = ""
+        Dim phone As String = ""
+        Dim mobile As String = ""
+        Dim street As String = ""
+        Dim city As String = ""
+        Dim state As String = ""
+        Dim zip As String = ""
         ' Marks the tree as stale so the next hover rebuilds it for the new search.
         selectionchanged = True
         Dim myChoice As String = ""
@@ -340,10 +340,10 @@ Partial Public Class MyUserControl
         If olExplore.CurrentFolder.Name <> Globals.ThisAddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Name Then
             If olExplore.CurrentFolder.Name = "Account Profiles" Or olExplore.CurrentFolder.Name = "Account Contacts" Or olExplore.CurrentFolder.Name = "Opportunities" Then
             Else
-                Dim ffff As Double
+                Dim itemType As Double
                 Try
-                    ffff = olExplore.CurrentFolder.DefaultItemType
-                    ffff = CDbl("IPM.Note")
+                    itemType = olExplore.CurrentFolder.DefaultItemType
+                    itemType = CDbl("IPM.Note")
                 Catch
                 End Try
             End If
@@ -389,15 +389,15 @@ Partial Public Class MyUserControl
                     ComboBox1.Visible = False
                     mycontact = myitems.Item(1)
 
-                    AD = mycontact.CompanyName
-                    MyKW = mycontact.FullName
-                    Myad = mycontact.Email1Address
-                    MySt = mycontact.BusinessTelephoneNumber
-                    MyCT = mycontact.MobileTelephoneNumber
-                    MySa = mycontact.BusinessAddressStreet
-                    Myz = mycontact.BusinessAddressCity
-                    MyP1 = mycontact.BusinessAddressState
-                    MyP2 = mycontact.BusinessAddressPostalCode
+                    accountName = mycontact.CompanyName
+                    fullName = mycontact.FullName
+                    emailAddress = mycontact.Email1Address
+                    phone = mycontact.BusinessTelephoneNumber
+                    mobile = mycontact.MobileTelephoneNumber
+                    street = mycontact.BusinessAddressStreet
+                    city = mycontact.BusinessAddressCity
+                    state = mycontact.BusinessAddressState
+                    zip = mycontact.BusinessAddressPostalCode
                     mycurrentitemid = mycontact.EntryID
                     MyCurrentAccountID = mycontact.UserProperties.Item("AccountID").Value
                     MyCurrentContactID = mycontact.UserProperties.Item("ContactID").Value
@@ -417,14 +417,14 @@ Partial Public Class MyUserControl
                 If myitems.Count = 1 Then
                     ComboBox1.Visible = False
                     mypost = myitems.Item(1)
-                    AD = mypost.UserProperties.Item("Account Name").Value
-                    MyKW = ""
-                    MySt = mypost.UserProperties.Item("AccountPhone").Value
-                    MyCT = ""
-                    MySa = mypost.UserProperties.Item("AccountAddress1").Value
-                    Myz = mypost.UserProperties.Item("AccountCity").Value
-                    MyP1 = mypost.UserProperties.Item("AccountState").Value
-                    MyP2 = mypost.UserProperties.Item("Accountzip").Value
+                    accountName = mypost.UserProperties.Item("Account Name").Value
+                    fullName = ""
+                    phone = mypost.UserProperties.Item("AccountPhone").Value
+                    mobile = ""
+                    street = mypost.UserProperties.Item("AccountAddress1").Value
+                    city = mypost.UserProperties.Item("AccountCity").Value
+                    state = mypost.UserProperties.Item("AccountState").Value
+                    zip = mypost.UserProperties.Item("Accountzip").Value
                     mycurrentitemid = mypost.EntryID
                     MyCurrentAccountID = mypost.UserProperties.Item("AccountID").Value
                     ' Clearing Myd makes the tree query by AccountID for this account.
@@ -459,37 +459,37 @@ Partial Public Class MyUserControl
             If myitems.Count = 1 Then
                 ComboBox1.Visible = False
                 Try
-                    LinkLabel1.Text = MyKW
+                    LinkLabel1.Text = fullName
                 Catch
                 End Try
                 Try
-                    LinkLabel3.Text = AD
-                Catch
-
-                End Try
-                Try
-                    Label2.Text = Myad
+                    LinkLabel3.Text = accountName
                 Catch
 
                 End Try
                 Try
-                    Label3.Text = MySt
+                    Label2.Text = emailAddress
                 Catch
 
                 End Try
                 Try
-                    Label4.Text = MyCT
+                    Label3.Text = phone
                 Catch
 
                 End Try
                 Try
-                    Label5.Text = MySa
+                    Label4.Text = mobile
+                Catch
+
+                End Try
+                Try
+                    Label5.Text = street
                 Catch
 
                 End Try
                 Try
                     ' City "Town", state "ST" and zip "12345" give "Town, ST 12345".
-                    Label6.Text = Myz + ", " + MyP1 + " " + MyP2
+                    Label6.Text = city + ", " + state + " " + zip
                 Catch
 
                 End Try
@@ -503,7 +503,7 @@ Partial Public Class MyUserControl
             End If
             myitems = Nothing
             mycontact = Nothing
-            Myad = Nothing
+            emailAddress = Nothing
             myChoice = Nothing
             myFilter = Nothing
             mypost = Nothing
