@@ -27,9 +27,9 @@ Partial Public Class SalesOutlookFormRegion
                 Dim workingarea As Double
                 Dim explorerwidth As Double
                 Dim explorerleft As Double
-                Dim explorerright As Double
-                Dim myformleft As Double
-                Dim myformright As Double
+                Dim displacement As Double
+                Dim rightcoord As Double
+                Dim formleft As Double
 
                 myscreen = Screen.FromPoint(Windows.Forms.Control.MousePosition)
                 myform.StartPosition = FormStartPosition.CenterScreen
@@ -44,12 +44,12 @@ Partial Public Class SalesOutlookFormRegion
                 If explorerleft > Screen.PrimaryScreen.Bounds.Width Then
                     explorerleft = explorerleft - Screen.PrimaryScreen.Bounds.Width
                 End If
-                explorerright = workingarea - (workingarea - explorerleft)
+                displacement = workingarea - (workingarea - explorerleft)
                 ' Example: explorer Left 180 and Width 1200 give 180 + 1200 - 292 = 1088.
-                myformleft = explorerright + explorerwidth - 292
+                rightcoord = displacement + explorerwidth - 292
                 ' Read before the popup is recentred below, so this is the popup's previous
                 ' position.
-                myformright = myform.Left
+                formleft = myform.Left
 
                 Dim screen1 As Screen
                 screen1 = Screen.FromControl(Me)
@@ -60,15 +60,15 @@ Partial Public Class SalesOutlookFormRegion
                 myform.Top = (myscreen.Bounds.Top + (myscreen.Bounds.Height / 2)) - (myform.Height / 2)
 
 
-                If myformright > Screen.PrimaryScreen.Bounds.Width Then
-                    myformright = myformright - Screen.PrimaryScreen.Bounds.Width
+                If formleft > Screen.PrimaryScreen.Bounds.Width Then
+                    formleft = formleft - Screen.PrimaryScreen.Bounds.Width
                 End If
                 ' If the point lies within the popup's previous horizontal span, shift the popup
                 ' by a third of the working area. It goes left when the point is in the left half
                 ' and right otherwise; a 1920 working area gives 640.
-                If myformleft >= myformright And myformleft <= (myformright + myform.Width) Then
+                If rightcoord >= formleft And rightcoord <= (formleft + myform.Width) Then
 
-                    If myformleft < workingarea / 2 Then
+                    If rightcoord < workingarea / 2 Then
                         myform.Left = myform.Left - (workingarea / 3)
                     Else : myform.Left = myform.Left + (workingarea / 3)
                     End If
@@ -95,9 +95,9 @@ Partial Public Class SalesOutlookFormRegion
                 Dim workingarea As Double
                 Dim explorerwidth As Double
                 Dim explorerleft As Double
-                Dim explorerright As Double
-                Dim myformleft As Double
-                Dim myformright As Double
+                Dim displacement As Double
+                Dim rightcoord As Double
+                Dim formleft As Double
 
 
                 myscreen = Screen.FromPoint(Windows.Forms.Control.MousePosition)
@@ -108,9 +108,9 @@ Partial Public Class SalesOutlookFormRegion
                 If explorerleft > Screen.PrimaryScreen.Bounds.Width Then
                     explorerleft = explorerleft - Screen.PrimaryScreen.Bounds.Width
                 End If
-                explorerright = workingarea - (workingarea - explorerleft)
-                myformleft = explorerright + explorerwidth - 292
-                myformright = myform.Left
+                displacement = workingarea - (workingarea - explorerleft)
+                rightcoord = displacement + explorerwidth - 292
+                formleft = myform.Left
 
                 ' A maximized explorer only gets the popup centred, with no sideways shift.
                 If Globals.ThisAddIn.Application.ActiveExplorer.WindowState = Outlook.OlWindowState.olMaximized Then
@@ -120,12 +120,12 @@ Partial Public Class SalesOutlookFormRegion
                     myform.Left = (myscreen.Bounds.Left + (myscreen.Bounds.Width / 2)) - (myform.Width / 2)
                     myform.Top = (myscreen.Bounds.Top + (myscreen.Bounds.Height / 2)) - (myform.Height / 2)
 
-                    If myformright > Screen.PrimaryScreen.Bounds.Width Then
-                        myformright = myformright - Screen.PrimaryScreen.Bounds.Width
+                    If formleft > Screen.PrimaryScreen.Bounds.Width Then
+                        formleft = formleft - Screen.PrimaryScreen.Bounds.Width
                     End If
-                    If myformleft >= myformright And myformleft <= (myformright + myform.Width) Then
+                    If rightcoord >= formleft And rightcoord <= (formleft + myform.Width) Then
 
-                        If myformleft < workingarea / 2 Then
+                        If rightcoord < workingarea / 2 Then
                             myform.Left = myform.Left - (workingarea / 3)
                         Else : myform.Left = myform.Left + (workingarea / 3)
                         End If
