@@ -155,7 +155,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
         ' CreateSubKey opens or creates the key, so both values fall back to "" when missing. An
         ' empty OneDrivePath skips archiving and attaching alike.
         Dim rdoReg As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
-        Dim mysettings As String = rdoReg.GetValue("UserName", "")
+        Dim myusername As String = rdoReg.GetValue("UserName", "")
         Dim myOneDrive As String = ""
         myOneDrive = rdoReg.GetValue("OneDrivePath", "")
         rdoReg.Close()
@@ -212,7 +212,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
             rdomail2.Item = rdoMail
             If myOneDrive <> "" Then
                 Dim OneDriveName As String
-                OneDriveName = Trim(rdoPost.UserProperties("Account Name").Value) & "-Sent-" & rdoPost.UserProperties("Contact Name").Value & "-" & rdoMail.Subject & "-" & mysettings & "-" & rdomail2.SentOn
+                OneDriveName = Trim(rdoPost.UserProperties("Account Name").Value) & "-Sent-" & rdoPost.UserProperties("Contact Name").Value & "-" & rdoMail.Subject & "-" & myusername & "-" & rdomail2.SentOn
                 OneDriveName = Replace(OneDriveName, ":", " ")
                 OneDriveName = Replace(OneDriveName, "\", " ")
                 OneDriveName = Replace(OneDriveName, "/", " ")

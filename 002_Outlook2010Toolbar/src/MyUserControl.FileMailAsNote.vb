@@ -83,12 +83,12 @@ Partial Public Class MyUserControl
             ' "" and the email is attached.
             regkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
             Dim Username As String = CStr(regkey.GetValue("UserName", ""))
-            Dim OneDrivelessDirectory As String = ""
+            Dim OneDriveDirectory As String = ""
             Dim FolderName As String = ""
             Dim OneDriveFolder As String = ""
-            OneDrivelessDirectory = CStr(regkey.GetValue("OneDrivePath", ""))
+            OneDriveDirectory = CStr(regkey.GetValue("OneDrivePath", ""))
             regkey.Close()
-            If OneDrivelessDirectory <> "" Then
+            If OneDriveDirectory <> "" Then
                 ' If the account name is blank, the contact name is used instead. For example,
                 ' "Smith & Sons, Ltd." becomes "Smith   Sons Ltd.". The double-space collapse runs
                 ' before "&" is replaced, so runs of spaces can remain, and the period is kept.
@@ -130,8 +130,8 @@ Partial Public Class MyUserControl
                 ' directly. The same value is the relative prefix stored on the note below.
                 FolderName = "\" & FolderName & "\"
 
-                If OneDrivelessDirectory <> "" Then
-                    OneDriveFolder = OneDrivelessDirectory & FolderName
+                If OneDriveDirectory <> "" Then
+                    OneDriveFolder = OneDriveDirectory & FolderName
                 End If
                 If Not System.IO.Directory.Exists(OneDriveFolder) Then 'if it doesn't exist
                     System.IO.Directory.CreateDirectory(OneDriveFolder) 'Create now.

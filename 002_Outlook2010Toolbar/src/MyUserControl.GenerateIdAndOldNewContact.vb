@@ -217,11 +217,11 @@ Partial Public Class MyUserControl
     ''' Returns the GUID in braces, e.g. "{xxxxxxxx-xxxx-xxxx-xxxx-xxxxxxxxxxxx}", 38 characters.
     ''' </summary>
     Function GenerateID() As String
-        Dim mystring As New Guid
+        Dim myguid As New Guid
 
 
-        mystring = Guid.NewGuid()
-        Return "{" & mystring.ToString & "}"
+        myguid = Guid.NewGuid()
+        Return "{" & myguid.ToString & "}"
 
 
 

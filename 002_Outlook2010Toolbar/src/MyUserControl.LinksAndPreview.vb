@@ -153,8 +153,8 @@ Partial Public Class MyUserControl
         AccountContactSearch = "@SQL=""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AccountID"" = '" & Replace(MyCurrentAccountID, "'", "''") & "'"
 
 
-        Dim MyID As PostItem = hostfolder.Items.Find(AccountContactSearch)
-        If MyID IsNot Nothing Then MyID.Display()
+        Dim MyAccount As PostItem = hostfolder.Items.Find(AccountContactSearch)
+        If MyAccount IsNot Nothing Then MyAccount.Display()
 
 
     End Sub

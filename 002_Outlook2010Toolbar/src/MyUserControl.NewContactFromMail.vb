@@ -46,7 +46,7 @@ Partial Public Class MyUserControl
         ' string field of the same name, which is reached through Me.myemail.
         Dim myemail As Microsoft.Office.Interop.Outlook.MailItem = Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1)
 
-        Dim myopportunity As PostItem = Nothing
+        Dim mynote As PostItem = Nothing
         Dim myaccount As String = ""
 
         Dim myrdo = CreateObject("SalesOutlookOMG.RDOSession")
@@ -80,13 +80,13 @@ Partial Public Class MyUserControl
         "$ (?# end of line or sentence)"
 
         'reg expression to get a phone number from a line of text
-        Dim myphone As String = "((?:\s|^)(?:\+\d{1,3}\s?)?1?\-?\.?\s?\(?\d{3}\)?[\s.-]?\d{3}[\s.-]?\d{4})(?:\b)"
+        Dim phonePattern As String = "((?:\s|^)(?:\+\d{1,3}\s?)?1?\-?\.?\s?\(?\d{3}\)?[\s.-]?\d{3}[\s.-]?\d{4})(?:\b)"
         Dim stringSearch As String = ""
 
         ' IgnorePatternWhitespace drops the literal spaces in both patterns and allows the (?# )
         ' notes inside them.
         Dim addressRegex As New Regex(addressPattern, RegexOptions.IgnorePatternWhitespace)
-        Dim phoneRegex As New Regex(myphone, RegexOptions.IgnorePatternWhitespace)
+        Dim phoneRegex As New Regex(phonePattern, RegexOptions.IgnorePatternWhitespace)
 
         ' Each CRLF-separated line is tested on its own, so the ^ and $ anchors match per line,
         ' and a later matching line overwrites an earlier one.
@@ -196,26 +196,26 @@ Partial Public Class MyUserControl
 
         ' The note takes its account, team and manager values from the contact, so it has to be
         ' built after the inquiry fields are copied.
-        myopportunity = myfolder.Folders("Notes").Items.Add("IPM.Post.Note")
+        mynote = myfolder.Folders("Notes").Items.Add("IPM.Post.Note")
 
-        myopportunity.UserProperties("AccountID").Value = mycontact.UserProperties("AccountID").Value
+        mynote.UserProperties("AccountID").Value = mycontact.UserProperties("AccountID").Value
 
-        myopportunity.UserProperties("ContactID").Value = mycontact.UserProperties("ContactID").Value
+        mynote.UserProperties("ContactID").Value = mycontact.UserProperties("ContactID").Value
 
-        myopportunity.UserProperties("Account Name").Value = mycontact.UserProperties("Account Name").Value
-        myopportunity.UserProperties("Contact Name").Value = mycontact.FullName
-        myopportunity.UserProperties("Account Manager").Value = mycontact.UserProperties("Account Manager").Value
-        myopportunity.UserProperties("Team").Value = mycontact.UserProperties("Team").Value
-        myopportunity.UserProperties("Alignment").Value = mycontact.UserProperties("Alignment").Value
-        myopportunity.UserProperties("Type").Value = "Email (Received)"
-        myopportunity.Subject = myemail.Subject
+        mynote.UserProperties("Account Name").Value = mycontact.UserProperties("Account Name").Value
+        mynote.UserProperties("Contact Name").Value = mycontact.FullName
+        mynote.UserProperties("Account Manager").Value = mycontact.UserProperties("Account Manager").Value
+        mynote.UserProperties("Team").Value = mycontact.UserProperties("Team").Value
+        mynote.UserProperties("Alignment").Value = mycontact.UserProperties("Alignment").Value
+        mynote.UserProperties("Type").Value = "Email (Received)"
+        mynote.Subject = myemail.Subject
 
-        myopportunity.HTMLBody = myemail.HTMLBody
+        mynote.HTMLBody = myemail.HTMLBody
 
         Dim myregistry As Microsoft.Win32.RegistryKey
         myregistry = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Dim myfolder2, mysubdirectory As String
-        myfolder2 = myregistry.GetValue("UserName", "")
+        Dim myusername, mysubdirectory As String
+        myusername = myregistry.GetValue("UserName", "")
         Dim myFilename As String = ""
 
 
@@ -228,9 +228,9 @@ Partial Public Class MyUserControl
 
             'push file to the hard drive location
             'This is a part of filing the email item on the drive
-            myFilename = Trim(myopportunity.UserProperties.Item("Account Name").Value)
+            myFilename = Trim(mynote.UserProperties.Item("Account Name").Value)
             If myFilename = "" Then
-                myFilename = Trim(myopportunity.UserProperties.Item("Contact Name").Value)
+                myFilename = Trim(mynote.UserProperties.Item("Contact Name").Value)
             End If
             myFilename = Replace(myFilename, "'", " ")
             myFilename = Replace(myFilename, ":", " ")
@@ -271,11 +271,11 @@ Partial Public Class MyUserControl
 
             'if need to count the number of files here in the subdirectory
             'this gives us the number of items in our files
-            Dim mycounty As Double = 0
-            mycounty = Directory.GetFiles(mysubdirectory, "*.eml").Count
+            Dim myfilecount As Double = 0
+            myfilecount = Directory.GetFiles(mysubdirectory, "*.eml").Count
             ' Past 49990 .eml files the folder is treated as full. The empty path then sends the
             ' message into the attachment branch below.
-            If mycounty > 49990 Then
+            If myfilecount > 49990 Then
                 mysubdirectory = ""
             End If
 
@@ -285,7 +285,7 @@ Partial Public Class MyUserControl
 
             If mysubdirectory <> "" Then
                 ' Dots are replaced here so that the only dot left is the one in ".eml".
-                Dim filename As String = Trim(myopportunity.UserProperties.Item("Account Name").Value) + "-Sent-" & myopportunity.UserProperties.Item("Contact Name").Value & "-" & myemail.Subject & "-" & myfolder2 & "-" & CStr(myrdoitem.SentOn)
+                Dim filename As String = Trim(mynote.UserProperties.Item("Account Name").Value) + "-Sent-" & mynote.UserProperties.Item("Contact Name").Value & "-" & myemail.Subject & "-" & myusername & "-" & CStr(myrdoitem.SentOn)
                 filename = Replace(filename, ":", " ")
                 filename = Replace(filename, "\", " ")
                 filename = Replace(filename, "/", " ")
@@ -319,25 +319,25 @@ Partial Public Class MyUserControl
                 myrdoitem.SaveAs(mysubdirectory + filename + ".eml", Redemption.rdoSaveAsType.olRFC822)
                 ' Only the subfolder and file name are stored, not the OneDrivePath root.
                 If File.Exists(mysubdirectory + filename + ".eml") Then
-                    myopportunity.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
+                    mynote.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
                 Else
-                    myopportunity.Attachments.Add(myemail, , OlAttachmentType.olByValue)
+                    mynote.Attachments.Add(myemail, , OlAttachmentType.olByValue)
                 End If
 
                 ' HTML format takes the HTML branch and anything else takes the plain-text branch.
                 ' Both replace the body copied earlier with an attachment count, a size header and
                 ' then the original body.
                 If myrdoitem.BodyFormat = OlBodyFormat.olFormatHTML Then
-                    myopportunity.HTMLBody = "Attachments " & myrdoitem.Attachments.Count & "<BR>" & "File Size " & myrdoitem.Size & "<BR>" & myrdoitem.HTMLBody
+                    mynote.HTMLBody = "Attachments " & myrdoitem.Attachments.Count & "<BR>" & "File Size " & myrdoitem.Size & "<BR>" & myrdoitem.HTMLBody
                 Else
-                    myopportunity.Body = "Attachments " & myrdoitem.Attachments.Count & vbCrLf & "File Size " & myrdoitem.Size & vbCrLf & vbCrLf & myrdoitem.Body
+                    mynote.Body = "Attachments " & myrdoitem.Attachments.Count & vbCrLf & "File Size " & myrdoitem.Size & vbCrLf & vbCrLf & myrdoitem.Body
                 End If
 
                 myrdoitem = Nothing
 
             Else
 
-                Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = myopportunity.Attachments
+                Dim attachments As Microsoft.Office.Interop.Outlook.Attachments = mynote.Attachments
                 ' This runs when the archive folder is full. The message is attached to the note
                 ' as a copy (1 = by value) instead of being saved to disk.
                 attachments.Add(myemail, , OlAttachmentType.olByValue)
@@ -347,7 +347,7 @@ Partial Public Class MyUserControl
         End If
 
 
-        myopportunity.Display()
+        mynote.Display()
         mycontact.Display()
 
         mycontact = Nothing

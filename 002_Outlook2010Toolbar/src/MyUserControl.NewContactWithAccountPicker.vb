@@ -54,12 +54,12 @@ Partial Public Class MyUserControl
         ' IgnorePatternWhitespace drops the literal spaces and (?# ) notes in both patterns, so
         ' only \s matches real whitespace.
         Dim street As String = "^ (?# beginning of line or sentence)(?<StreetNumber>\d+(?:\s[a-zA-Z]+\d+)?) (?# digits then optional space, letters and digits)\s+(?<Street>.+?) (?# at least one space followed by any char at least once)\s*(?<Address2>(?:Apt|Ste|Unit).+)? (?# optional spaces, Apt/Ste/etc. and at least one char)$ (?# end of line or sentence)"
-        Dim EmailPattern As String = "((?:\s|^)(?:\+\d{1,3}\s?)?1?\-?\.?\s?\(?\d{3}\)?[\s.-]?\d{3}[\s.-]?\d{4})(?:\b)"
+        Dim PhonePattern As String = "((?:\s|^)(?:\+\d{1,3}\s?)?1?\-?\.?\s?\(?\d{3}\)?[\s.-]?\d{3}[\s.-]?\d{4})(?:\b)"
 
         Dim bodyvar As String = ""
         Dim l As Regex = New Regex(street, RegexOptions.IgnorePatternWhitespace)
 
-        Dim Phone As Regex = New Regex(EmailPattern, RegexOptions.IgnorePatternWhitespace)
+        Dim Phone As Regex = New Regex(PhonePattern, RegexOptions.IgnorePatternWhitespace)
 
 
         ' Each line is tested on its own, so a later matching line overwrites an earlier address
@@ -80,7 +80,7 @@ Partial Public Class MyUserControl
         nullify(bodyvar)
         nullify(weburl)
         nullify(Email)
-        nullify(EmailPattern)
+        nullify(PhonePattern)
         nullify(street)
         nullify(body)
         nullify(l)
@@ -229,10 +229,10 @@ Partial Public Class MyUserControl
             myitem = Nothing
         Else
 
-            Dim ptmarrticles As Outlook.Attachments
-            ptmarrticles = ptmplogNewNoteItem.Attachments
-            ptmarrticles.Add(EnterpriseEmail)
-            ptmarrticles = Nothing
+            Dim noteAttachments As Outlook.Attachments
+            noteAttachments = ptmplogNewNoteItem.Attachments
+            noteAttachments.Add(EnterpriseEmail)
+            noteAttachments = Nothing
         End If
         ptmplogNewNoteItem.Display()
         ptRecontactItem.Display()

@@ -80,14 +80,14 @@ Partial Public Class MyUserControl
 
             'Build the Account Name and Contact from the ContactItem Type. 
             If MyCurrentType = "Account Contacts" Then
-                Dim accountIndex As Outlook.ContactItem = Nothing
+                Dim foundContact As Outlook.ContactItem = Nothing
                 ' TryCast gives Nothing if the matched item is not a contact item, and the three
                 ' reads below then fail and are skipped.
-                accountIndex = TryCast(MyCurrentIDObject, Outlook.ContactItem)
-                MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = accountIndex.CompanyName
-                MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = accountIndex.FullName
-                MyCurrentDefaultItem.UserProperties.Item("Contact1").Value = accountIndex.FullName
-                accountIndex = Nothing
+                foundContact = TryCast(MyCurrentIDObject, Outlook.ContactItem)
+                MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = foundContact.CompanyName
+                MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = foundContact.FullName
+                MyCurrentDefaultItem.UserProperties.Item("Contact1").Value = foundContact.FullName
+                foundContact = Nothing
             Else
                 MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = MyCurrentIDObject.userproperties("Account Name").value
                 MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = MyCurrentIDObject.userproperties("Contact Name").value
@@ -194,13 +194,13 @@ Partial Public Class MyUserControl
             MyCurrentDefaultItem.UserProperties.Item("OppID").Value = MyCurrentOpptID
             'Read Only Properties
             If MyCurrentType = "Account Contacts" Then
-                Dim accountIndex As Outlook.ContactItem = Nothing
-                accountIndex = TryCast(MyCurrentIDObject, Outlook.ContactItem)
+                Dim foundContact As Outlook.ContactItem = Nothing
+                foundContact = TryCast(MyCurrentIDObject, Outlook.ContactItem)
 
-                MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = accountIndex.CompanyName
-                MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = accountIndex.FullName
+                MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = foundContact.CompanyName
+                MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = foundContact.FullName
 
-                accountIndex = Nothing
+                foundContact = Nothing
             Else
                 MyCurrentDefaultItem.UserProperties.Item("Account Name").Value = MyCurrentIDObject.userproperties("Account Name").value
                 MyCurrentDefaultItem.UserProperties.Item("Contact Name").Value = MyCurrentIDObject.userproperties("Contact Name").value
