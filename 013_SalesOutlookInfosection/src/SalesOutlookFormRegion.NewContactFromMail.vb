@@ -14,7 +14,7 @@ Partial Public Class SalesOutlookFormRegion
         Dim mycontactid As String = ""
         Dim TempResults As Object = Nothing
         Dim mycontact As Outlook.ContactItem = Nothing
-        Dim myNewContact As Outlook.ContactItem = Nothing
+        Dim existingContact As Outlook.ContactItem = Nothing
         Dim mynewpost As Outlook.PostItem = Nothing
         Dim myfolder2 As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
         mycontact = myfolder2.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
@@ -60,12 +60,12 @@ Partial Public Class SalesOutlookFormRegion
             Dim restrict As String = ""
             restrict = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Mid(myemail, EmailStart, EmailEnd - EmailStart) & "%'"
 
-            Dim foundcontact As Object = CreateObject("ContactList.List")
-            foundcontact.storeid = StoreID
-            foundcontact.folderid = FolderID
-            myNewContact = myfolder2.Folders("Account Contacts").Items.Find(restrict)
+            Dim accountPicker As Object = CreateObject("ContactList.List")
+            accountPicker.storeid = StoreID
+            accountPicker.folderid = FolderID
+            existingContact = myfolder2.Folders("Account Contacts").Items.Find(restrict)
 
-            If myNewContact Is Nothing Then
+            If existingContact Is Nothing Then
                 ' Here the length is EmailEnd-EmailStart-2, so the account name searched for is
                 ' "acme".
                 mypost = myfolder2.Items.Find("[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 2) & "'")
@@ -73,20 +73,20 @@ Partial Public Class SalesOutlookFormRegion
                 If mypost Is Nothing Then
                     CheckContact(mybody, mycontact)
                 Else
-                    foundcontact.restrictclause = "[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 2) & "'"
+                    accountPicker.restrictclause = "[Account Name] = '" & Mid(myemail, EmailStart + 1, EmailEnd - EmailStart - 2) & "'"
                 End If
                 mypost = Nothing
             Else
-                foundcontact.restrictclause = "[Account Name] = '" & Replace(myNewContact.CompanyName, "'", "''") & "'"
+                accountPicker.restrictclause = "[Account Name] = '" & Replace(existingContact.CompanyName, "'", "''") & "'"
             End If
 
-            foundcontact.searchany("Search Accounts", "Account List")
+            accountPicker.searchany("Search Accounts", "Account List")
 
             Dim mylist(1, 1) As Object
-            If Not foundcontact.DialogCancel Then
+            If Not accountPicker.DialogCancel Then
                 ' slist is read as a 2-D array. Row 0, column 0 holds the name, and column 7 holds
                 ' the entry ID used below.
-                mylist = foundcontact.slist
+                mylist = accountPicker.slist
                 If mylist(0, 0) = "" Then
                     MsgBox("Name cannot be blank, Please try again.", vbExclamation, "SalesOutlook")
                     Exit Sub
@@ -245,10 +245,10 @@ Partial Public Class SalesOutlookFormRegion
                 mypost = Nothing
             Case "Opportunities"
                 myform.Hide()
-                Dim mynotes As Outlook.PostItem
-                mynotes = Globals.ThisAddIn.Application.Session.GetItemFromID(TreeView1.SelectedNode.Tag, StoreID)
-                mynotes.Display()
-                mynotes = Nothing
+                Dim myopportunity As Outlook.PostItem
+                myopportunity = Globals.ThisAddIn.Application.Session.GetItemFromID(TreeView1.SelectedNode.Tag, StoreID)
+                myopportunity.Display()
+                myopportunity = Nothing
             Case "Customer Service"
                 myform.Hide()
                 Dim mypost As Outlook.PostItem

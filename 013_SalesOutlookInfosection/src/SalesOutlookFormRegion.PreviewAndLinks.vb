@@ -264,9 +264,9 @@ Partial Public Class SalesOutlookFormRegion
 
         Next
 
-        Dim test1 As Integer = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
+        Dim answer As Integer = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
 
-        If test1 = vbYes Then
+        If answer = vbYes Then
 
             restrictclause = ("@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Mid(myemail, atlocation, lastdot - atlocation) & "%'")
             Dim lapp As Object
@@ -309,10 +309,10 @@ Partial Public Class SalesOutlookFormRegion
 
 
                 ' Column 7 of the result holds the entry ID of the chosen account post.
-                Dim relatedItems = data1(0, 7)
+                Dim accountEntryID = data1(0, 7)
                 Dim newup As Outlook.PostItem
                 Dim newnote1 As Outlook.PostItem
-                newup = Globals.ThisAddIn.Application.Session.GetItemFromID(relatedItems, myaccountfolder.StoreID)
+                newup = Globals.ThisAddIn.Application.Session.GetItemFromID(accountEntryID, myaccountfolder.StoreID)
                 newccontact.UserProperties.Find("Account Name").Value = newup.UserProperties("Account Name").Value
                 newccontact.UserProperties.Find("AccountID").Value = newup.UserProperties("AccountID").Value
                 newccontact.UserProperties.Find("Inquiry Name").Value = newup.Subject

@@ -253,13 +253,13 @@ Partial Public Class SalesOutlookFormRegion
         myFolder = Nothing
         myItems = Nothing
 
-        Dim mymyfolder As Microsoft.Office.Interop.Outlook.MAPIFolder
+        Dim mycontactfolder As Microsoft.Office.Interop.Outlook.MAPIFolder
 
         ' With no account ID, the filter would match items whose AccountID is empty.
         If MyCurrentAccountID <> "" Then
-            mymyfolder = hostfolder.Folders("Account Contacts")
+            mycontactfolder = hostfolder.Folders("Account Contacts")
             Dim myresultitems As Microsoft.Office.Interop.Outlook.Items
-            myresultitems = mymyfolder.Items.Restrict(myFilter)
+            myresultitems = mycontactfolder.Items.Restrict(myFilter)
             If myresultitems.Count > 0 Then
                 Dim myParent As TreeNode
                 myParent = TreeView1.Nodes.Add("Contacts")
