@@ -196,8 +196,7 @@ Partial Public Class SalesOutlookFormRegion
 
     Public Function GenerateID() As String
         Dim newId As Guid = Guid.NewGuid()
-        Dim newStr = "{" + newId.ToString() + "}"
-        Return newStr
+        Return "{" + newId.ToString() + "}"
     End Function
     ''' <summary>
     ''' Picks a 256-character slice of the text that may hold a signature. If the slice contains a
