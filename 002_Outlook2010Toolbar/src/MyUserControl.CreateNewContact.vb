@@ -192,7 +192,7 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
             AccountName = Replace(AccountName, "%", " ")
             AccountName = Replace(AccountName, "~", " ")
             AccountName = Trim(AccountName)
-            ' The base path gets this appended directly, and the same text is stored at 229 as the
+            ' The base path gets this appended directly, and the same text is stored below as the
             ' relative part.
             AccountName = "\" & AccountName & "\"
             If myOneDrive <> "" Then
