@@ -346,10 +346,10 @@ Partial Module Module1
                         objNote.UserProperties("Original Sent Time").Value = objRDOMail.SentOn
                         Dim UserRegKey As Microsoft.Win32.RegistryKey
                         UserRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-                        Dim taltemexPath As String = ""
-                        taltemexPath = UserRegKey.GetValue("OneDrivePath", "")
+                        Dim OneDrivePath As String = ""
+                        OneDrivePath = UserRegKey.GetValue("OneDrivePath", "")
                         UserRegKey.Close()
-                        If taltemexPath <> "" Then
+                        If OneDrivePath <> "" Then
                             OneDriveAttachmentsPath = Trim(objNote.UserProperties("Account Name").Value)
                             If OneDriveAttachmentsPath = "" Then OneDriveAttachmentsPath = Trim(objNote.UserProperties("Contact Name").Value)
                             OneDriveAttachmentsPath = Replace(OneDriveAttachmentsPath, "'", " ")
@@ -381,53 +381,53 @@ Partial Module Module1
                             OneDriveAttachmentsPath = Trim(OneDriveAttachmentsPath)
                             OneDriveAttachmentsPath = "\" & OneDriveAttachmentsPath & "\"
                         End If
-                        If taltemexPath <> "" Then taltemexPath = taltemexPath & OneDriveAttachmentsPath
-                        If System.IO.Directory.Exists(taltemexPath) = False Then
-                            System.IO.Directory.CreateDirectory(taltemexPath)
+                        If OneDrivePath <> "" Then OneDrivePath = OneDrivePath & OneDriveAttachmentsPath
+                        If System.IO.Directory.Exists(OneDrivePath) = False Then
+                            System.IO.Directory.CreateDirectory(OneDrivePath)
                         End If
 
-                        filesize = System.IO.Directory.GetFiles(taltemexPath, "*.eml").Count
-                        If filesize > 49990 Then taltemexPath = ""
+                        filesize = System.IO.Directory.GetFiles(OneDrivePath, "*.eml").Count
+                        If filesize > 49990 Then OneDrivePath = ""
 
-                        Dim taltemex As String
-                        If taltemexPath <> "" Then
+                        Dim OneDriveAttachment As String
+                        If OneDrivePath <> "" Then
                             ' Unlike the SMTP branch, this name has no "-Received-" part and no
                             ' user name.
-                            taltemex = Trim(objNote.UserProperties("Account Name").Value) & "-" & objNote.UserProperties("Contact Name").Value & "-" & objRDOMail.Subject & "-" & CStr(objRDOMail.SentOn)
-                            taltemex = Replace(taltemex, Chr(58), " ")
-                            taltemex = Replace(taltemex, Chr(92), " ")
-                            taltemex = Replace(taltemex, Chr(47), " ")
-                            taltemex = Replace(taltemex, "'", " ")
-                            taltemex = Replace(taltemex, Chr(44), " ")
-                            taltemex = Replace(taltemex, Chr(46), " ")
-                            taltemex = Replace(taltemex, "  ", " ")
-                            taltemex = Replace(taltemex, "?", " ")
-                            taltemex = Replace(taltemex, "&", " ")
-                            taltemex = Replace(taltemex, Chr(42), " ")
-                            taltemex = Replace(taltemex, Chr(13) & Chr(10), " ")
-                            taltemex = Replace(taltemex, Chr(9), " ")
-                            taltemex = Replace(taltemex, "#", " ")
-                            taltemex = Replace(taltemex, "!", " ")
-                            taltemex = Replace(taltemex, Chr(43), " ")
-                            taltemex = Replace(taltemex, Chr(124), " ")
-                            taltemex = Replace(taltemex, Chr(61), " ")
-                            taltemex = Replace(taltemex, "$", " ")
-                            taltemex = Replace(taltemex, "@", " ")
-                            taltemex = Replace(taltemex, "`", " ")
-                            taltemex = Replace(taltemex, Chr(34), " ")
-                            taltemex = Replace(taltemex, "~", " ")
-                            taltemex = Replace(taltemex, "(", " ")
-                            taltemex = Replace(taltemex, ")", " ")
-                            taltemex = Replace(taltemex, "%", " ")
-                            taltemex = Replace(taltemex, Chr(62), " ")
-                            taltemex = Replace(taltemex, Chr(60), " ")
-                            If Len(taltemexPath & taltemex) >= 250 Then
+                            OneDriveAttachment = Trim(objNote.UserProperties("Account Name").Value) & "-" & objNote.UserProperties("Contact Name").Value & "-" & objRDOMail.Subject & "-" & CStr(objRDOMail.SentOn)
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(58), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(92), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(47), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "'", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(44), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(46), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "  ", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "?", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "&", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(42), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(13) & Chr(10), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(9), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "#", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "!", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(43), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(124), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(61), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "$", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "@", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "`", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(34), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "~", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "(", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, ")", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, "%", " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(62), " ")
+                            OneDriveAttachment = Replace(OneDriveAttachment, Chr(60), " ")
+                            If Len(OneDrivePath & OneDriveAttachment) >= 250 Then
                                 Dim fsize As Int16
-                                fsize = Len(taltemexPath & taltemex) - 250
-                                taltemex = Mid(taltemex, 1, Len(taltemex) - fsize)
+                                fsize = Len(OneDrivePath & OneDriveAttachment) - 250
+                                OneDriveAttachment = Mid(OneDriveAttachment, 1, Len(OneDriveAttachment) - fsize)
                             End If
-                            objRDOMail.SaveAs(taltemexPath & taltemex & ".eml", 1024)
-                            objNote.UserProperties("OneDriveAttachment").Value = OneDriveAttachmentsPath & taltemex & ".eml"
+                            objRDOMail.SaveAs(OneDrivePath & OneDriveAttachment & ".eml", 1024)
+                            objNote.UserProperties("OneDriveAttachment").Value = OneDriveAttachmentsPath & OneDriveAttachment & ".eml"
                         Else
                             objAtch = objNote.Attachments
                             objAtch.Add(objRDOMail, , 1)
