@@ -104,11 +104,11 @@ Partial Module Module1
 
             ' When this field reads "SMTP", the contact is matched by SMTP address. Otherwise the
             ' other branch runs, and only when SaveExchangeEmail is "1".
-            If UCase(objMsg.Fields(&HC1E001E)) = "SMTP" Then
+            If UCase(objMsg.Fields(SCA_PR_SENDER_ADDRTYPE)) = "SMTP" Then
                 ' if the Sender is contacts and not a Customer or Prospect then the library returns the SMTP address being removed
                 ' however if the SMTP email is used, then we can get an addressential match.
                 ' IE: friends and family use Gmail but are entered in Contacts and not in Verticals.
-                EmailAddress = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(&HC1F001E)), "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(&HC1F001E)), "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(&HC1F001E)), "'", "''") & "%'"
+                EmailAddress = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" & Chr(34) & " Like '%" & Replace(CStr(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "'", "''") & "%'"
                 myContactItem = SubFolder.Items.Find(EmailAddress)
                 ' Find returns Nothing when there is no match. TypeName also rejects non-contact
                 ' items in the folder.
@@ -294,20 +294,20 @@ Partial Module Module1
                         LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                     End If
                 Else
-                    LogWriter.WriteLine("Contact NOT Found: " & objMsg.Fields(&HC1F001E) & " - Record: " & i)
+                    LogWriter.WriteLine("Contact NOT Found: " & objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS) & " - Record: " & i)
                 End If
             Else
                 ' Senders that are not SMTP are filed only when SaveExchangeEmail is "1".
                 If SaveExchangeEmail <> "1" Then GoTo NextItemToCheck
                 Sender = objMsg.Sender
                 FullName = Trim(Sender.Fields(&H39FE001E))
-                SenderAddress = Trim(objMsg.Fields(&HC1F001E))
+                SenderAddress = Trim(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS))
                 ' Searches the three address fields by the sender's display name.
                 EmailAddress = buildSearch(FullName, "Email1Address") & " Or " & buildSearch(FullName, "Email2Address") & " Or " & buildSearch(FullName, "Email3Address")
                 ' Address terms are added only when the sender has an address, so an empty value
                 ' cannot match.
                 If SenderAddress <> "" Then
-                    EmailAddress = EmailAddress & " Or " & buildSearch(Trim(objMsg.Fields(&HC1F001E)), "Email1Address") & " Or " & buildSearch(Trim(objMsg.Fields(&HC1F001E)), "Email2Address") & " Or " & buildSearch(Trim(objMsg.Fields(&HC1F001E)), "Email3Address")
+                    EmailAddress = EmailAddress & " Or " & buildSearch(Trim(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email1Address") & " Or " & buildSearch(Trim(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email2Address") & " Or " & buildSearch(Trim(objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email3Address")
                 End If
                 myContactItem = SubFolder.Items.Find(EmailAddress)
                 If TypeName(myContactItem) = "ContactItem" Then
@@ -462,7 +462,7 @@ Partial Module Module1
                     Sender = Nothing
 
                 Else
-                    LogWriter.WriteLine("Contact NOT Found: " & objMsg.Fields(&HC1F001E) & " - Record: " & i)
+                    LogWriter.WriteLine("Contact NOT Found: " & objMsg.Fields(SCA_PR_SENDER_EMAIL_ADDRESS) & " - Record: " & i)
                 End If
             End If
 NextItemToCheck:

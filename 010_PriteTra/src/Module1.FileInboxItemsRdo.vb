@@ -453,7 +453,7 @@ Partial Module Module1
                         objSender = Nothing
                     End If
                 Else
-                    fLog.WriteLine("Contact NOT Found: " & objRDOMail.Fields(203358238) & " - Record: " & Counter)
+                    fLog.WriteLine("Contact NOT Found: " & objRDOMail.Fields(SCA_PR_SENDER_EMAIL_ADDRESS) & " - Record: " & Counter)
                 End If
 
             End If

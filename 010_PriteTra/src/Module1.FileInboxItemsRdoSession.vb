@@ -109,11 +109,11 @@ Partial Module Module1
             If olItems(myRecord).Sensitivity <> 0 Then GoTo ExitThisSub
             item = CreateObject("SalesOutlookOMG.SafeMailItem")
             item.Item = olItems(myRecord)
-            If UCase(item.Fields(203292702)) = "SMTP" Then
+            If UCase(item.Fields(SCA_PR_SENDER_ADDRTYPE)) = "SMTP" Then
                 ' Each term is a Like with wildcards on both sides, so the address matches as a
                 ' substring of any of the three contact properties; Find returns the first contact
                 ' that matches.
-                strSearch = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(item.Fields(203358238), "'", "''") & "%'"
+                strSearch = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS), "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS), "'", "''") & "%'"
                 contactItem = oOlkCFolder.Items.Find(strSearch)
                 ' Find gives Nothing when no contact matches; the message is then left unmarked
                 ' and is looked up again next run.
@@ -297,7 +297,7 @@ Partial Module Module1
                 ' This branch runs only for non-SMTP messages and only when SaveExchangeEmail is
                 ' "1"; otherwise such messages stay unfiled.
                 strSenderEmailAddress = Trim(oSender.Fields(972947486))
-                strEmail1Address = Trim(item.Fields(203358238))
+                strEmail1Address = Trim(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS))
                 ' The sender's field and, when not empty, the message's own field are each tried
                 ' against all three contact address slots, joined with Or.
                 strSearch = buildSearch(strSenderEmailAddress, "Email1Address") & " Or " &
@@ -305,9 +305,9 @@ Partial Module Module1
                     buildSearch(strSenderEmailAddress, "Email3Address")
                 If strEmail1Address <> "" Then
                     strSearch = strSearch & " Or " &
-                             buildSearch(Trim(item.Fields(203358238)), "Email1Address") & " Or " &
-                             buildSearch(Trim(item.Fields(203358238)), "Email2Address") & " Or " &
-                             buildSearch(Trim(item.Fields(203358238)), "Email3Address")
+                             buildSearch(Trim(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email1Address") & " Or " &
+                             buildSearch(Trim(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email2Address") & " Or " &
+                             buildSearch(Trim(item.Fields(SCA_PR_SENDER_EMAIL_ADDRESS)), "Email3Address")
                 End If
                 contactItem = oOlkCFolder.Items.Find(strSearch)
                 If TypeName(contactItem) = "ContactItem" Then

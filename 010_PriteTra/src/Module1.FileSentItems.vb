@@ -597,7 +597,7 @@ Partial Module Module1
                             If strSaveExchangeEmail <> "1" Then GoTo NextLine
                             ' The Exchange address type is accepted from either the recipient
                             ' entry or the message field.
-                            If UCase(olAddress.Fields(&H3002001E)) = "EX" Or UCase(olAux.Fields(&HC1E001E)) = "EX" Then
+                            If UCase(olAddress.Fields(&H3002001E)) = "EX" Or UCase(olAux.Fields(SCA_PR_SENDER_ADDRTYPE)) = "EX" Then
                                 strEmail = Trim(olAddress.Fields(&H39FE001E))
                                 strLastName = Trim(olAddress.Fields(&H3003001E))
                                 ' A recipient with an empty value in this field is skipped before

@@ -525,7 +525,7 @@ Partial Module Module1
                         ' re-reads that value from the registry for each recipient, so the latest
                         ' read applies here.
                         If SaveExchangeEmail <> "1" Then GoTo NextRecipient
-                        If UCase(oRecipient.Fields(&H3002001E)) = "EX" Or UCase(myEmail.Fields(&HC1E001E)) = "EX" Then
+                        If UCase(oRecipient.Fields(&H3002001E)) = "EX" Or UCase(myEmail.Fields(SCA_PR_SENDER_ADDRTYPE)) = "EX" Then
                             sSenderName = Trim(oRecipient.Fields(&H39FE001E))
                             xEmailServer = Trim(oRecipient.Fields(&H3003001E))
                             ' A recipient with a blank name is skipped before the sender is looked
