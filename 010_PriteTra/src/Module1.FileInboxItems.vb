@@ -330,8 +330,8 @@ Partial Module Module1
 						strNewNote.Post()
 						If Err.Number <> 0 Then sw.WriteLine("Error saving record: " & Err.Description & " - Record: " & i) : GoTo NextEMail
 						' An existing flag state other than 0 is left as it is.
-						If objForwarded.FlagStatus = 0 Then
-							objForwarded.FlagStatus = 1
+						If objForwarded.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+							objForwarded.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
 						End If
 						objForwarded.FlagRequest = "SO-Received eMail Auto Filed"
 						objForwarded.BillingInformation = "SO Auto Filed (STARTUP)"
@@ -499,8 +499,8 @@ Partial Module Module1
 						strNewNote.Post()
 						If Err.Number <> 0 Then sw.WriteLine("Error saving record: " & Err.Description & " - Record: " & i) : GoTo NextEMail
 
-						If objForwarded.FlagStatus = 0 Then
-							objForwarded.FlagStatus = 1
+						If objForwarded.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+							objForwarded.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
 						End If
 						objForwarded.FlagRequest = "SO-Received eMail Auto Filed"
 						objForwarded.BillingInformation = "SO Auto Filed (STARTUP)"

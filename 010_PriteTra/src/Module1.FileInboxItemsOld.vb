@@ -282,7 +282,7 @@ Partial Module Module1
 
                     ' Only an unflagged message (0) gets status 1. An existing flag is left as it
                     ' is.
-                    If objMsg.FlagStatus = 0 Then objMsg.FlagStatus = 1
+                    If objMsg.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then objMsg.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                     objMsg.FlagRequest = "SO-Received" & " eMail Auto Filed"
                     objMsg.BillingInformation = "SO" & " Auto Filed " & "(STARTUP)"
                     ' Cleared so the check after Save reports only that call's error.
@@ -449,7 +449,7 @@ Partial Module Module1
                         LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                         GoTo NextItemToCheck
                     End If
-                    If objMsg.FlagStatus = 0 Then objMsg.FlagStatus = 1
+                    If objMsg.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then objMsg.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                     objMsg.FlagRequest = "SO-Received" & " eMail Auto Filed"
                     objMsg.BillingInformation = "SO" & " Auto Filed " & "(STARTUP)"
 

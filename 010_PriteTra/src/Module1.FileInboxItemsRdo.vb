@@ -283,8 +283,8 @@ Partial Module Module1
                         If Err.Number <> 0 Then Call fLog.WriteLine("Error saving record: " & Err.Description & " - Record: " & Counter) : GoTo ThisOneSkip
                         ' The flag is set only on an unflagged mail, so an existing flag status is
                         ' kept.
-                        If objRDOMail.FlagStatus = 0 Then
-                            objRDOMail.FlagStatus = 1
+                        If objRDOMail.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olNoFlag Then
+                            objRDOMail.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olFlagComplete
                         End If
                         objRDOMail.FlagRequest = "SO-Received eMail Auto Filed"
                         ' The Restrict filter only picks items whose BillingInformation is null or
@@ -440,8 +440,8 @@ Partial Module Module1
                             Call fLog.WriteLine("Error saving record: " & Err.Description & " - Record: " & Counter)
                             GoTo ThisOneSkip
                         End If
-                        If objRDOMail.FlagStatus = 0 Then
-                            objRDOMail.FlagStatus = 1
+                        If objRDOMail.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olNoFlag Then
+                            objRDOMail.FlagStatus = Microsoft.Office.Interop.Outlook.OlFlagStatus.olFlagComplete
                         End If
                         objRDOMail.FlagRequest = "SO-Received eMail Auto Filed"
                         objRDOMail.BillingInformation = "SO Auto Filed (STARTUP)"

@@ -407,7 +407,7 @@ Partial Module Module1
 
                                         ' An existing flag status is kept, and only an unflagged
                                         ' message gets flagged.
-                                        If olAux.FlagStatus = 0 Then olAux.FlagStatus = 1
+                                        If olAux.FlagStatus = OlFlagStatus.olNoFlag Then olAux.FlagStatus = OlFlagStatus.olFlagComplete
                                         olAux.FlagRequest = "SO-Sent eMail Auto Filed"
                                         ' This is the mark that takes the message out of the
                                         ' filter above on later runs. Any replacement text must
@@ -583,7 +583,7 @@ Partial Module Module1
                                             GoTo NextLine
                                         End If
 
-                                        If olAux.FlagStatus = 0 Then olAux.FlagStatus = 1
+                                        If olAux.FlagStatus = OlFlagStatus.olNoFlag Then olAux.FlagStatus = OlFlagStatus.olFlagComplete
                                         olAux.FlagRequest = "SO-Sent eMail Auto Filed"
                                         olAux.BillingInformation = "SO Auto Filed (SENT STARTUP)"
                                         olAux.Save()
@@ -759,7 +759,7 @@ Partial Module Module1
                                         GoTo NextLine
                                     End If
 
-                                    If olAux.FlagStatus = 0 Then olAux.FlagStatus = 1
+                                    If olAux.FlagStatus = OlFlagStatus.olNoFlag Then olAux.FlagStatus = OlFlagStatus.olFlagComplete
                                     olAux.FlagRequest = "SO-Sent eMail Auto Filed"
                                     olAux.BillingInformation = "SO Auto Filed (SENT STARTUP)"
                                     olAux.Save()

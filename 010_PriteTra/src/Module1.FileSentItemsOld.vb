@@ -347,8 +347,8 @@ Partial Module Module1
                                 End If
                                 ' In Outlook's FlagStatus, 0 means no flag and 1 means complete. A
                                 ' flag already set is left as it is.
-                                If myEmail.FlagStatus = 0 Then
-                                    myEmail.FlagStatus = 1
+                                If myEmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                    myEmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                                 End If
                                 myEmail.FlagRequest = "SO-Sent eMail Auto Filed"
                                 ' A non-empty BillingInformation is what keeps this mail out of
@@ -509,8 +509,8 @@ Partial Module Module1
                                     objWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & y)
                                     GoTo NextRecipient
                                 End If
-                                If myEmail.FlagStatus = 0 Then
-                                    myEmail.FlagStatus = 1
+                                If myEmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                    myEmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                                 End If
                                 myEmail.FlagRequest = "SO-Sent eMail Auto Filed"
                                 myEmail.BillingInformation = "SO Auto Filed (SENT STARTUP)"
@@ -678,8 +678,8 @@ Partial Module Module1
                                     objWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & y)
                                     GoTo NextRecipient
                                 End If
-                                If myEmail.FlagStatus = 0 Then
-                                    myEmail.FlagStatus = 1
+                                If myEmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                    myEmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                                 End If
                                 myEmail.FlagRequest = "SO-Sent eMail Auto Filed"
                                 myEmail.BillingInformation = "SO Auto Filed (SENT STARTUP)"

@@ -374,8 +374,8 @@ Partial Module Module1
                             End If
                             ' Only a FlagStatus of 0 is changed; any other existing flag status is
                             ' kept.
-                            If oCurmail.FlagStatus = 0 Then
-                                oCurmail.FlagStatus = 1
+                            If oCurmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                oCurmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                             End If
                             oCurmail.FlagRequest = "SO-Sent eMail Auto Filed"
                             ' This is the value the Restrict filter tests. Once Save succeeds, the
@@ -536,8 +536,8 @@ Partial Module Module1
                                 fs.WriteLine("Error saving record: " & Err.Description & " - Record: " & intCounter)
                                 GoTo Next2
                             End If
-                            If oCurmail.FlagStatus = 0 Then
-                                oCurmail.FlagStatus = 1
+                            If oCurmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                oCurmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                             End If
                             oCurmail.FlagRequest = "SO-Sent eMail Auto Filed"
                             oCurmail.BillingInformation = "SO Auto Filed (SENT STARTUP)"
@@ -696,8 +696,8 @@ Partial Module Module1
                                 fs.WriteLine("Error saving record: " & Err.Description & " - Record: " & intCounter)
                                 GoTo Next2
                             End If
-                            If oCurmail.FlagStatus = 0 Then
-                                oCurmail.FlagStatus = 1
+                            If oCurmail.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                                oCurmail.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                             End If
                             oCurmail.FlagRequest = "SO-Sent eMail Auto Filed"
                             oCurmail.BillingInformation = "SO Auto Filed (SENT STARTUP)"
