@@ -562,7 +562,7 @@ Partial Public Class Form1
                     End If
                     ' The original mail is written under the account folder. Its relative path is
                     ' stored in OneDriveAttachment.
-                    aNote.SaveAs(OneDrivePath & cFileName & ".eml", 1024)
+                    aNote.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
                     If aNote.BodyFormat = 2 Then
                         newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
@@ -836,7 +836,7 @@ Partial Public Class Form1
                     cFileName = Mid(cFileName, 1, Len(cFileName) - strTrim)
                 End If
                 Err.Clear()
-                aNote.SaveAs(OneDrivePath & cFileName & ".eml", 1024)
+                aNote.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, False)
                 newNote.UserProperties("OneDriveAttachment").Value = sFolder & cFileName & ".eml"

@@ -460,7 +460,7 @@ Partial Public Class Form1
                             End If
                             ' 1024 is Redemption's RFC822 save type, which matches the .eml
                             ' extension.
-                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", 1024)
+                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", rdoSaveAsType.olRFC822)
                             rdoNote.UserProperties.Add("OneDriveAttachment", rdoUserPropertyType.olText, True)
                             ' Only the file name is stored; readers must join it with
                             ' OneDrivePath.
@@ -724,7 +724,7 @@ Partial Public Class Form1
                                 srcDirectory = Mid(srcDirectory, 1, Len(srcDirectory) - Length0)
                             End If
                             Application.DoEvents()
-                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", 1024)
+                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", rdoSaveAsType.olRFC822)
                             rdoNote.UserProperties.Add("OneDriveAttachment", rdoUserPropertyType.olText, True)
                             rdoNote.UserProperties.Item("OneDriveAttachment").Value = srcDirectory & ".eml"
 

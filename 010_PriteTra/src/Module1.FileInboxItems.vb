@@ -307,7 +307,7 @@ Partial Module Module1
 							End If
 
 							Err.Clear()
-							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", 1024)
+							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
 							If Err.Number <> 0 Then
 								sw.WriteLine("Error saving file: " & Err.Description & " - Record: " & i)
 								AttCollection = strNewNote.Attachments
@@ -482,7 +482,7 @@ Partial Module Module1
 							End If
 
 							Err.Clear()
-							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", 1024)
+							objForwarded.SaveAs(DocumentPath & strFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
 							If Err.Number <> 0 Then
 								sw.WriteLine("Error saving file: " & Err.Description & " - Record: " & i)
 								AttCollection = strNewNote.Attachments

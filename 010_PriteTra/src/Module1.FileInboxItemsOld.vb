@@ -263,7 +263,7 @@ Partial Module Module1
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
                         Err.Clear()
-                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", 1024)
+                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                             GoTo NextItemToCheck
@@ -432,7 +432,7 @@ Partial Module Module1
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
                         Err.Clear()
-                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", 1024)
+                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                             GoTo NextItemToCheck

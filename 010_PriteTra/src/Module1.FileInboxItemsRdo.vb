@@ -267,7 +267,7 @@ Partial Module Module1
                                 fsize = Len(OneDrivePath & OneDriveAttachment) - 250
                                 OneDriveAttachment = Mid(OneDriveAttachment, 1, Len(OneDriveAttachment) - fsize)
                             End If
-                            objRDOMail.SaveAs(OneDrivePath & OneDriveAttachment & ".eml", 1024)
+                            objRDOMail.SaveAs(OneDrivePath & OneDriveAttachment & ".eml", Redemption.rdoSaveAsType.olRFC822)
                             ' Only the account folder and file name are stored, without the
                             ' OneDrivePath root, so a reader must add its own root.
                             objNote.UserProperties("OneDriveAttachment").Value = OneDriveAttachmentsPath & OneDriveAttachment & ".eml"
@@ -426,7 +426,7 @@ Partial Module Module1
                                 fsize = Len(OneDrivePath & OneDriveAttachment) - 250
                                 OneDriveAttachment = Mid(OneDriveAttachment, 1, Len(OneDriveAttachment) - fsize)
                             End If
-                            objRDOMail.SaveAs(OneDrivePath & OneDriveAttachment & ".eml", 1024)
+                            objRDOMail.SaveAs(OneDrivePath & OneDriveAttachment & ".eml", Redemption.rdoSaveAsType.olRFC822)
                             objNote.UserProperties("OneDriveAttachment").Value = OneDriveAttachmentsPath & OneDriveAttachment & ".eml"
                         Else
                             objAtch = objNote.Attachments

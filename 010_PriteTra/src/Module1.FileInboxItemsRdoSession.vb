@@ -259,7 +259,7 @@ Partial Module Module1
                             newSubj = Mid(newSubj, 1, Len(newSubj) - trimLen)
                         End If
                         Err.Clear()
-                        item.SaveAs(OneDrivePath & newSubj & ".eml", 1024)
+                        item.SaveAs(OneDrivePath & newSubj & ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             myAttachments = detailItem.Attachments
                             oAttachment = myAttachments.Add(item, , 1)
@@ -428,7 +428,7 @@ Partial Module Module1
                             newSubj = Mid(newSubj, 1, Len(newSubj) - trimLen)
                         End If
                         Err.Clear()
-                        item.SaveAs(OneDrivePath & newSubj & ".eml", 1024)
+                        item.SaveAs(OneDrivePath & newSubj & ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             myAttachments = detailItem.Attachments
                             oAttachment = myAttachments.Add(item, , 1)

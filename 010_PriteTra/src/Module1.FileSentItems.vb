@@ -376,7 +376,7 @@ Partial Module Module1
                                             End If
 
                                             Err.Clear()
-                                            olAux.SaveAs(strTemp & "\" & strFileName & ".eml", 1024)
+                                            olAux.SaveAs(strTemp & "\" & strFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                             If Err.Number <> 0 Then
                                                 oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
                                                 vAttach = olPost.Attachments
@@ -561,7 +561,7 @@ Partial Module Module1
                                             End If
 
                                             Err.Clear()
-                                            olAux.SaveAs(strTemp & "\" & strFileName & ".eml", 1024)
+                                            olAux.SaveAs(strTemp & "\" & strFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                             If Err.Number <> 0 Then
                                                 oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
                                                 vAttach = olPost.Attachments
@@ -737,7 +737,7 @@ Partial Module Module1
                                         ' No separator is added here because strOneDriveLocation
                                         ' already ends in "\".
                                         Err.Clear()
-                                        olAux.SaveAs(strTemp & strFileName & ".eml", 1024)
+                                        olAux.SaveAs(strTemp & strFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                         If Err.Number <> 0 Then
                                             oWriter.WriteLine("Error saving file: " & Err.Description & " - Record: " & CStr(lngNum))
                                             vAttach = olPost.Attachments

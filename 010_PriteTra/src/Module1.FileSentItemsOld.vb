@@ -318,7 +318,7 @@ Partial Module Module1
                                     End If
 
                                     Err.Clear()
-                                    myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", 1024)
+                                    myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                     If Err.Number <> 0 Then
                                         objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
                                         objAttachments = oNote.Attachments
@@ -488,7 +488,7 @@ Partial Module Module1
                                     End If
 
                                     Err.Clear()
-                                    myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", 1024)
+                                    myEmail.SaveAs(CloudDrive & "\" & FileSave & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                     If Err.Number <> 0 Then
                                         objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
                                         objAttachments = oNote.Attachments
@@ -657,7 +657,7 @@ Partial Module Module1
                                     ' CloudDrive already ends with the backslash added to
                                     ' AcctName, so no separator is inserted here.
                                     Err.Clear()
-                                    myEmail.SaveAs(CloudDrive & FileSave & ".eml", 1024)
+                                    myEmail.SaveAs(CloudDrive & FileSave & ".eml", Redemption.rdoSaveAsType.olRFC822)
                                     If Err.Number <> 0 Then
                                         objWriter.WriteLine("Error saving email file: " & Err.Description & " - Record: " & y)
                                         objAttachments = oNote.Attachments

@@ -354,7 +354,7 @@ Partial Module Module1
                                     SngTooShort = Len(strOneDrivePath & strCurSubject) - 250
                                     strCurSubject = Mid(strCurSubject, 1, Len(strCurSubject) - SngTooShort)
                                 End If
-                                oCurmail.SaveAs(strOneDrivePath & "\" & strCurSubject & ".eml", 1024)
+                                oCurmail.SaveAs(strOneDrivePath & "\" & strCurSubject & ".eml", Redemption.rdoSaveAsType.olRFC822)
 
                                 ' Stores the file path relative to OneDrivePath, starting with the
                                 ' account folder.
@@ -522,7 +522,7 @@ Partial Module Module1
                                     SngTooShort = Len(strOneDrivePath & strCurSubject) - 250
                                     strCurSubject = Mid(strCurSubject, 1, Len(strCurSubject) - SngTooShort)
                                 End If
-                                oCurmail.SaveAs(strOneDrivePath & "\" & strCurSubject & ".eml", 1024)
+                                oCurmail.SaveAs(strOneDrivePath & "\" & strCurSubject & ".eml", Redemption.rdoSaveAsType.olRFC822)
 
                                 oNewItem.UserProperties.Item("OneDriveAttachment").Value = strOneDrivePathSpecial & strCurSubject & ".eml"
                             Else
@@ -682,7 +682,7 @@ Partial Module Module1
                                 End If
                                 ' The path already ends with the account folder's trailing
                                 ' backslash, so no separator is added here.
-                                oCurmail.SaveAs(strOneDrivePath & strCurSubject & ".eml", 1024)
+                                oCurmail.SaveAs(strOneDrivePath & strCurSubject & ".eml", Redemption.rdoSaveAsType.olRFC822)
 
                                 oNewItem.UserProperties.Item("OneDriveAttachment").Value = strOneDrivePathSpecial & strCurSubject & ".eml"
                             Else
