@@ -106,7 +106,7 @@ Partial Module Module1
             If olItems(myRecord).MessageClass <> "IPM.Note" Then GoTo nextIteration
             ' Messages with a sensitivity other than 0 are neither filed nor marked, so they match
             ' the search again on later runs.
-            If olItems(myRecord).Sensitivity <> 0 Then GoTo ExitThisSub
+            If olItems(myRecord).Sensitivity <> Outlook.OlSensitivity.olNormal Then GoTo ExitThisSub
             item = CreateObject("SalesOutlookOMG.SafeMailItem")
             item.Item = olItems(myRecord)
             If UCase(item.Fields(SCA_PR_SENDER_ADDRTYPE)) = "SMTP" Then

@@ -137,7 +137,7 @@ Partial Module Module1
 
                 ' Any sensitivity other than normal skips the whole message without marking it, so
                 ' it stays unfiled.
-                If oFiltered.Item(lngNum).Sensitivity <> 0 Then GoTo NextMail
+                If oFiltered.Item(lngNum).Sensitivity <> OlSensitivity.olNormal Then GoTo NextMail
                 Err.Clear()
                 oMail = oFiltered.Item(lngNum)
                 ' A failed wrap is logged only. Reads on olAux after that fail silently for this

@@ -117,7 +117,7 @@ Partial Module Module1
             If itmItems.Item(y).MessageClass <> "IPM.Note" Then GoTo NextItem
             ' Only Normal sensitivity, value 0, is filed. Personal, private and confidential mail
             ' is left alone.
-            If itmItems.Item(y).Sensitivity <> 0 Then GoTo NextItem
+            If itmItems.Item(y).Sensitivity <> Outlook.OlSensitivity.olNormal Then GoTo NextItem
             ' All later reads of the mail, and the final Save, go through this wrapper. Its Item
             ' must be set first.
             myEmail = CreateObject("SalesOutlookOMG.SafeMailItem")

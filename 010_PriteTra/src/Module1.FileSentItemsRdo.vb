@@ -144,7 +144,7 @@ Partial Module Module1
             If oSentItem.Item(intCounter).MessageClass <> "IPM.Note" Then
                 GoTo Next1
             End If
-            If oSentItem.Item(intCounter).Sensitivity <> 0 Then
+            If oSentItem.Item(intCounter).Sensitivity <> Outlook.OlSensitivity.olNormal Then
                 GoTo Next1
             End If
             ' The Redemption object supplies the recipient address entries and SMTP addresses read
