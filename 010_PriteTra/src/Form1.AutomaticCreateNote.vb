@@ -440,7 +440,7 @@ Partial Public Class Form1
                 newNote.Sender = dNewPerson
                 newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                 newNote.Subject = aNote.Subject
-                If aNote.BodyFormat = 2 Then
+                If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                     newNote.HTMLBody = aNote.HTMLBody
                 Else
                     newNote.Body = vbCrLf & vbCrLf & aNote.Body
@@ -564,7 +564,7 @@ Partial Public Class Form1
                     ' stored in OneDriveAttachment.
                     aNote.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
-                    If aNote.BodyFormat = 2 Then
+                    If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                         newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
                     Else
                         newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body
@@ -728,7 +728,7 @@ Partial Public Class Form1
             newNote.Sender = dNewPerson
             newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
             newNote.Subject = aNote.Subject
-            If aNote.BodyFormat = 2 Then
+            If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                 newNote.HTMLBody = aNote.HTMLBody
             Else
                 newNote.Body = vbCrLf & vbCrLf & aNote.Body
@@ -840,7 +840,7 @@ Partial Public Class Form1
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, False)
                 newNote.UserProperties("OneDriveAttachment").Value = sFolder & cFileName & ".eml"
-                If aNote.BodyFormat = 2 Then
+                If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                     newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
                 Else
                     newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body

@@ -382,13 +382,13 @@ Partial Public Class Form1
                         rdoNote.SentOnBehalfOf = rdoCurrentUser
                         rdoNote.Sender = rdoCurrentUser
                         rdoNote.SenderName = rdoCurrentUser.Name
-                        ' 2 is the HTML body format; a plain-text body is copied with two leading
+                        ' The note body is HTML; a plain-text body is copied with two leading
                         ' line breaks.
-                        rdoNote.BodyFormat = 2
+                        rdoNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                         rdoNote.Subject = safeMailItem.Subject
 
 
-                        If safeMailItem.BodyFormat = 2 Then
+                        If safeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                             rdoNote.HTMLBody = safeMailItem.HTMLBody
                         Else
                             rdoNote.Body = vbCrLf & vbCrLf & safeMailItem.Body
@@ -655,11 +655,11 @@ Partial Public Class Form1
                         rdoNote.SentOnBehalfOf = rdoCurrentUser
                         rdoNote.Sender = rdoCurrentUser
                         rdoNote.SenderName = rdoCurrentUser.Name
-                        rdoNote.BodyFormat = 2
+                        rdoNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                         rdoNote.Subject = safeMailItem.Subject
 
 
-                        If safeMailItem.BodyFormat = 2 Then
+                        If safeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                             rdoNote.HTMLBody = safeMailItem.HTMLBody
                         Else
                             rdoNote.Body = vbCrLf & vbCrLf & safeMailItem.Body

@@ -360,11 +360,11 @@ HaveAccountContact:
                     NewNote.SentOnBehalfOf = MyAddressEntry
                     NewNote.Sender = MyAddressEntry
                     NewNote.SenderName = MyAddressEntry.Name
-                    ' Format 2 is HTML. Plain-text mail bodies are copied after two blank lines.
-                    NewNote.BodyFormat = 2
+                    ' The note body is HTML. Plain-text mail bodies are copied after two blank lines.
+                    NewNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                     NewNote.Subject = MySafeMailItem.Subject
 
-                    If MySafeMailItem.BodyFormat = 2 Then
+                    If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                         NewNote.HTMLBody = MySafeMailItem.HTMLBody
                     Else
 
@@ -513,7 +513,7 @@ HaveAccountContact:
                         MyRDOEmail.SaveAs(OneDrivePath & NewFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                         NewNote.UserProperties.Add("OneDriveAttachment", Redemption.rdoUserPropertyType.olText)
 
-                        If MySafeMailItem.BodyFormat = 2 Then
+                        If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                             NewNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
                         Else
                             NewNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbCrLf & "File Size " & MySafeMailItem.Size & vbCrLf & vbCrLf & MySafeMailItem.Body
@@ -709,9 +709,9 @@ HaveMeContact:
                     NewNote.SentOnBehalfOf = MyAddressEntry
                     NewNote.Sender = MyAddressEntry
                     NewNote.SenderName = MyAddressEntry.Name
-                    NewNote.BodyFormat = 2
+                    NewNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                     NewNote.Subject = MySafeMailItem.Subject
-                    If MySafeMailItem.BodyFormat = 2 Then
+                    If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                         NewNote.HTMLBody = MySafeMailItem.HTMLBody
                     Else
 
@@ -836,7 +836,7 @@ HaveMeContact:
                         NewNote.UserProperties.Add("OneDriveAttachment", Redemption.rdoUserPropertyType.olText)
                         NewNote.UserProperties.Add("OneDriveAttachment", Redemption.rdoUserPropertyType.olText, False)
                         NewNote.UserProperties.Item("OneDriveAttachment").Value = OutlookSubfolder & NewFileName & ".eml"
-                        If MySafeMailItem.BodyFormat = 2 Then
+                        If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                             NewNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
                         Else
 
