@@ -53,7 +53,6 @@ Partial Module Module1
 		Dim fs As FileStream
 		Dim registryKey As Microsoft.Win32.RegistryKey
 		Dim SaveExchangeEMail As String
-		Dim strSearch As String
 		Dim beforeFilter As String
 		Dim afterFilter As String
 		Dim dblFileCount As Double
@@ -99,7 +98,7 @@ Partial Module Module1
 		sw.WriteLine("Date: " & strDocumentFolder)
 		sw.WriteLine("rdo: " & TypeName(rdo))
 
-		strSearch = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", ""))
+		SaveExchangeEMail = CStr(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", ""))
 
 		fldDefaultInbox = appOL.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
 
@@ -346,7 +345,7 @@ Partial Module Module1
 
 				Case Else
 					' Non-SMTP senders are filed only when SaveExchangeEmail is "1".
-					If strSearch <> "1" Then GoTo NextEMail
+					If SaveExchangeEMail <> "1" Then GoTo NextEMail
 					Dim s As String
 					Senders = objForwarded.Sender
 					strSent = Trim(Senders.Fields(&H39FE001E))

@@ -158,13 +158,13 @@ Partial Module Module1
 
                     ' this keeps email to 50,000 files at most
                     Dim objSubKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\" + "Microsoft\\" + "Office\\" + "9.0" + "\\Outlook\\Options\\" + "SalesOutlook" + "")
-                    Dim mySaveExchangeEmail As String = ""
+                    Dim myOneDrivePath As String = ""
                     ' An empty OneDrivePath means every message is attached to its note instead of
                     ' saved as a file.
-                    mySaveExchangeEmail = objSubKey.GetValue("OneDrivePath", "")
+                    myOneDrivePath = objSubKey.GetValue("OneDrivePath", "")
                     objSubKey.Close()
 
-                    If mySaveExchangeEmail <> "" Then
+                    If myOneDrivePath <> "" Then
                         ' need to determine account for external storage
                         AccountPath = Trim(NoteItem.UserProperties("Account Name").Value)
                         If AccountPath = "" Then
@@ -201,24 +201,24 @@ Partial Module Module1
                         AccountPath = Trim(AccountPath)
                         AccountPath = "\" + AccountPath + "\"
                     End If
-                    If mySaveExchangeEmail <> "" Then
+                    If myOneDrivePath <> "" Then
                         ' OneDrivePath is joined directly to "\name\", so it is expected without a
                         ' trailing backslash.
-                        mySaveExchangeEmail = mySaveExchangeEmail + AccountPath
+                        myOneDrivePath = myOneDrivePath + AccountPath
                     End If
 
                     ' With no OneDrivePath these calls fail on the empty path and are skipped.
-                    ' mySaveExchangeEmail stays "" and the message goes to the attachment branch.
-                    If Not System.IO.Directory.Exists(mySaveExchangeEmail) Then System.IO.Directory.CreateDirectory(mySaveExchangeEmail)
+                    ' myOneDrivePath stays "" and the message goes to the attachment branch.
+                    If Not System.IO.Directory.Exists(myOneDrivePath) Then System.IO.Directory.CreateDirectory(myOneDrivePath)
                     ' Counts only .eml files directly in the account folder, not in subfolders.
-                    dFolderSize = System.IO.Directory.GetFiles(mySaveExchangeEmail, "*.eml").Count
+                    dFolderSize = System.IO.Directory.GetFiles(myOneDrivePath, "*.eml").Count
                     ' Above 49,990 files the message is attached to the note instead, which keeps
                     ' the folder under the 50,000 mentioned above.
                     If dFolderSize > 49990 Then
-                        mySaveExchangeEmail = ""
+                        myOneDrivePath = ""
                     End If
 
-                    If mySaveExchangeEmail = "" Then
+                    If myOneDrivePath = "" Then
                         myAttachments = NoteItem.Attachments
                         myAttachments.Add(objMsg, , 1)
                     Else
@@ -257,13 +257,13 @@ Partial Module Module1
                         ' Cuts the name so that folder plus name is exactly 250 characters, 254
                         ' with ".eml". A 60-character path with a 210-character name gives myLen
                         ' 20 and a 190-character name.
-                        If Len(mySaveExchangeEmail & SaveName) >= 250 Then
+                        If Len(myOneDrivePath & SaveName) >= 250 Then
                             Dim myLen As Int16
-                            myLen = Len(mySaveExchangeEmail & SaveName) - 250
+                            myLen = Len(myOneDrivePath & SaveName) - 250
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
                         Err.Clear()
-                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
+                        objMsg.SaveAs(myOneDrivePath + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                             GoTo NextItemToCheck
@@ -345,11 +345,11 @@ Partial Module Module1
 
                     ' this keeps email to 50,000 files at most
                     Dim objSubKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\" + "Microsoft\\" + "Office\\" + "9.0" + "\\Outlook\\Options\\" + "SalesOutlook" + "")
-                    Dim mySaveExchangeEmail As String = ""
-                    mySaveExchangeEmail = objSubKey.GetValue("OneDrivePath", "")
+                    Dim myOneDrivePath As String = ""
+                    myOneDrivePath = objSubKey.GetValue("OneDrivePath", "")
                     objSubKey.Close()
 
-                    If mySaveExchangeEmail <> "" Then
+                    If myOneDrivePath <> "" Then
                         ' need to determine account for external storage
                         AccountPath = Trim(NoteItem.UserProperties("Account Name").Value)
                         If AccountPath = "" Then
@@ -384,17 +384,17 @@ Partial Module Module1
                         AccountPath = Trim(AccountPath)
                         AccountPath = "\" + AccountPath + "\"
                     End If
-                    If mySaveExchangeEmail <> "" Then
-                        mySaveExchangeEmail = mySaveExchangeEmail + AccountPath
+                    If myOneDrivePath <> "" Then
+                        myOneDrivePath = myOneDrivePath + AccountPath
                     End If
 
-                    If Not System.IO.Directory.Exists(mySaveExchangeEmail) Then System.IO.Directory.CreateDirectory(mySaveExchangeEmail)
-                    dFolderSize = System.IO.Directory.GetFiles(mySaveExchangeEmail, "*.eml").Count
+                    If Not System.IO.Directory.Exists(myOneDrivePath) Then System.IO.Directory.CreateDirectory(myOneDrivePath)
+                    dFolderSize = System.IO.Directory.GetFiles(myOneDrivePath, "*.eml").Count
                     If dFolderSize > 49990 Then
-                        mySaveExchangeEmail = ""
+                        myOneDrivePath = ""
                     End If
 
-                    If mySaveExchangeEmail = "" Then
+                    If myOneDrivePath = "" Then
                         myAttachments = NoteItem.Attachments
                         myAttachments.Add(objMsg, , 1)
                     Else
@@ -426,13 +426,13 @@ Partial Module Module1
                         SaveName = Replace(SaveName, "%", " ", 1)
                         SaveName = Replace(SaveName, ">", " ", 1)
                         SaveName = Replace(SaveName, "<", " ", 1)
-                        If Len(mySaveExchangeEmail & SaveName) >= 250 Then
+                        If Len(myOneDrivePath & SaveName) >= 250 Then
                             Dim myLen As Int16
-                            myLen = Len(mySaveExchangeEmail & SaveName) - 250
+                            myLen = Len(myOneDrivePath & SaveName) - 250
                             SaveName = Mid(SaveName, 1, Len(SaveName) - myLen)
                         End If
                         Err.Clear()
-                        objMsg.SaveAs(mySaveExchangeEmail + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
+                        objMsg.SaveAs(myOneDrivePath + SaveName + ".eml", Redemption.rdoSaveAsType.olRFC822)
                         If Err.Number <> 0 Then
                             LogWriter.WriteLine("Error saving record: " & Err.Description & " - Record: " & i)
                             GoTo NextItemToCheck

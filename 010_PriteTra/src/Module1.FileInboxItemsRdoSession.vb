@@ -16,8 +16,8 @@ Partial Module Module1
         Dim logLine As String
         Dim strPath As String
         Dim runDate As String
-        Dim fileInboxItems As Boolean
-        Dim fileInboxItemsWrite As String
+        Dim contactFlag As Boolean
+        Dim saveExchangeEmail As String
         Dim UserName As String
         Dim numatt As Double
         Dim attlist As String
@@ -73,7 +73,7 @@ Partial Module Module1
         ' The stored run date is the text of Now; only the part before the first space, the date,
         ' is kept for the search.
         runDate = Mid(runDate, 1, InStr(runDate, " ") - 1)
-        fileInboxItemsWrite = Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
+        saveExchangeEmail = Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
         fFolder = ns.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox)
         ' The search takes only read messages of class IPM.Note, received on or after midnight of
         ' the last run date, whose billing information is empty. Unread messages wait for a later
@@ -120,15 +120,15 @@ Partial Module Module1
                 If TypeName(contactItem) = "ContactItem" Then
                     ' The flag is reset before each read so that, if reading the property fails, a
                     ' value left from an earlier contact is not used.
-                    fileInboxItems = False
-                    fileInboxItems = contactItem.UserProperties.Item("Do Not Autofile").Value
+                    contactFlag = False
+                    contactFlag = contactItem.UserProperties.Item("Do Not Autofile").Value
                     ' A contact marked Do Not Autofile leaves the message unfiled with empty
                     ' billing information, so it is found and skipped again on every run.
-                    If fileInboxItems = True Then GoTo ExitThisSub
-                    fileInboxItems = False
-                    fileInboxItems = contactItem.UserProperties.Item("Private Folder").Value
+                    If contactFlag = True Then GoTo ExitThisSub
+                    contactFlag = False
+                    contactFlag = contactItem.UserProperties.Item("Private Folder").Value
                     oOlkEFolder = Nothing
-                    If fileInboxItems = True Then
+                    If contactFlag = True Then
                         oOlkEFolder = ns.GetFolderFromID(contactItem.UserProperties.Item("PrivateEntryID").Value, contactItem.UserProperties.Item("PrivateStoreID").Value)
                     Else
                         oOlkEFolder = oOlkPFolder.Folders("Email")
@@ -291,7 +291,7 @@ Partial Module Module1
                     Application.DoEvents()
                 End If
                 Application.DoEvents()
-            ElseIf LCase(fileInboxItemsWrite) = "1" Then
+            ElseIf LCase(saveExchangeEmail) = "1" Then
                 'message NOT in one of my folders, must first check sender...
                 oSender = item.Sender
                 ' This branch runs only for non-SMTP messages and only when SaveExchangeEmail is
@@ -311,13 +311,13 @@ Partial Module Module1
                 End If
                 contactItem = oOlkCFolder.Items.Find(strSearch)
                 If TypeName(contactItem) = "ContactItem" Then
-                    fileInboxItems = False
-                    fileInboxItems = contactItem.UserProperties.Item("Do Not Autofile").Value
-                    If fileInboxItems = True Then GoTo ExitThisSub
-                    fileInboxItems = False
-                    fileInboxItems = contactItem.UserProperties.Item("Private Folder").Value
+                    contactFlag = False
+                    contactFlag = contactItem.UserProperties.Item("Do Not Autofile").Value
+                    If contactFlag = True Then GoTo ExitThisSub
+                    contactFlag = False
+                    contactFlag = contactItem.UserProperties.Item("Private Folder").Value
                     oOlkEFolder = Nothing
-                    If fileInboxItems = True Then
+                    If contactFlag = True Then
                         oOlkEFolder = ns.GetFolderFromID(contactItem.UserProperties.Item("PrivateEntryID").Value, contactItem.UserProperties.Item("PrivateStoreID").Value)
                     Else
                         oOlkEFolder = oOlkPFolder.Folders("Email")

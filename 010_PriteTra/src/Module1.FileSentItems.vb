@@ -52,7 +52,7 @@ Partial Module Module1
         Dim oMail As Outlook.MailItem
         Dim oLeadContact As Outlook.ContactItem
         Dim oSession As Object
-        Dim sFileName As String
+        Dim sRunDate As String
         Dim sSearch As String
         Dim sOD As String
         Dim strOneDriveLocation As String = ""
@@ -88,10 +88,10 @@ Partial Module Module1
         oWriter.WriteLine("Starting Process FileSentItems: " & CStr(Now))
         oWriter.WriteLine("rdo: " & TypeName(Rdo))
         oApp = CreateObject("Outlook.Application")
-        sFileName = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "FileSentRunDate", "")
+        sRunDate = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "FileSentRunDate", "")
         ' Only the text before the first space is kept. A stored "M/D/YYYY h:mm:ss AM" gives
         ' "M/D/YYYY", which is then used as a midnight bound in the filter.
-        sFileName = Mid(sFileName, 1, InStr(sFileName, " ") - 1)
+        sRunDate = Mid(sRunDate, 1, InStr(sRunDate, " ") - 1)
         strSaveExchangeEmail = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
 
 
@@ -106,13 +106,13 @@ Partial Module Module1
         ' filed drop out here.
         strFilter = "@SQL=(" & Chr(34) & "urn:schemas:contacts:billinginformation" & Chr(34)
         strFilter = strFilter & " IS NULL OR " & Chr(34) & "urn:schemas:contacts:billinginformation" & Chr(34) + " = '')"
-        strFilter = strFilter & " AND " & Chr(34) & "urn:schemas:httpmail:datereceived" & Chr(34) + " >= '" & sFileName & " 12:00:00 AM'"
+        strFilter = strFilter & " AND " & Chr(34) & "urn:schemas:httpmail:datereceived" & Chr(34) + " >= '" & sRunDate & " 12:00:00 AM'"
         ' The message-class property is compared with IPM.Note, so posts, meeting items and other
         ' classes are not returned.
         strFilter = strFilter & " AND " & Chr(34) & "http://schemas.microsoft.com/mapi/proptag/0x001a001e" & Chr(34) + " = 'IPM.Note'"
 
         oFiltered = oFolder.Items.Restrict(strFilter)
-        oWriter.WriteLine("Date: " & sFileName & " - Items to Search: " & CStr(oFiltered.Count))
+        oWriter.WriteLine("Date: " & sRunDate & " - Items to Search: " & CStr(oFiltered.Count))
 
         oProf = oApp.Session.GetFolderFromID(GetFolderId("Account Profiles"), GetStoreID())
         oContacts = oProf.Folders("Account Contacts")

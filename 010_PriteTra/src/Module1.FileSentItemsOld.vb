@@ -141,10 +141,10 @@ Partial Module Module1
                         End If
                         If UCase(oRecipient.Fields(&H3002001E)) = "SMTP" Then
                             sSQL = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(sSenderName, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(sSenderName, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f"" Like '%" & Replace(sSenderName, "'", "''") & "%'"
-                            Dim PoolOwner As String = ""
+                            Dim sDomain As String = ""
                             oCurrentUser = CreateObject("SalesOutlookOMG.SafeCurrentUser")
-                            PoolOwner = oCurrentUser.SmtpAddress
-                            PoolOwner = Trim(Mid(PoolOwner, InStr(1, PoolOwner, "@") + 1, 100))
+                            sDomain = oCurrentUser.SmtpAddress
+                            sDomain = Trim(Mid(sDomain, InStr(1, sDomain, "@") + 1, 100))
                             oCurrentUser = Nothing
                             'Written for SalesOutlook
                             SaveExchangeEmail = ""
@@ -155,7 +155,7 @@ Partial Module Module1
                                 ' When internal mail is not to be filed, a recipient is skipped if
                                 ' the user's domain appears anywhere in the search text built
                                 ' above.
-                                If InStr(1, sSQL, PoolOwner) > 0 Then
+                                If InStr(1, sSQL, sDomain) > 0 Then
                                     objWriter.WriteLine("Internal email skip out: " & myEmail.Recipients(z).Address)
                                     GoTo NextRecipient
                                 End If

@@ -44,24 +44,24 @@ Partial Module Module1
         strFirstDate = Mid(strFirstDate, 1, InStr(strFirstDate, " ") - 1)
         Dim dteFirstDate As Date
         dteFirstDate = CDate(strFirstDate)
-        Dim lngYear As String
-        lngYear = Year(dteFirstDate)
-        Dim lngMonth As String
+        Dim strYear As String
+        strYear = Year(dteFirstDate)
+        Dim strMonth As String
         If Month(dteFirstDate) < 10 Then
-            lngMonth = "0" & (Month(dteFirstDate))
+            strMonth = "0" & (Month(dteFirstDate))
         Else
-            lngMonth = Month(dteFirstDate)
+            strMonth = Month(dteFirstDate)
         End If
-        Dim lngDay As String
+        Dim strDay As String
         If DateAndTime.Day(dteFirstDate) < 10 Then
-            lngDay = "0" & DateAndTime.Day(dteFirstDate)
+            strDay = "0" & DateAndTime.Day(dteFirstDate)
         Else
-            lngDay = DateAndTime.Day(dteFirstDate)
+            strDay = DateAndTime.Day(dteFirstDate)
         End If
         ' Rebuilds the date as MM/DD/YYYY with zero padding. A month of 3 and a day of 7 give
         ' "03/07/" followed by the four-digit year, matching the string compared in the DASL
         ' filter.
-        strFirstDate = lngMonth & "/" & lngDay & "/" & lngYear
+        strFirstDate = strMonth & "/" & strDay & "/" & strYear
         Dim strSaveExchangeEmail As String
 
         strSaveExchangeEmail = Registry.GetValue("HKEY_CURRENT_USER\Software\Microsoft\Office\9.0\Outlook\Options\SalesOutlook", "SaveExchangeEmail", "")
@@ -171,14 +171,14 @@ Partial Module Module1
                         ' in the address does not end the DASL string literal.
                         strConditionalSearch = "@SQL=" + """" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" + """" + " Like " + "'%" + Replace(strCurEMail, "'", "''") + "%' OR " + """" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" + """" + " Like " + "'%" + Replace(strCurEMail, "'", "''") + "%' OR " + """" + "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" + """" + " Like " + "'%" + Replace(strCurEMail, "'", "''") + "%'"
 
-                        Dim strSafeSender As String = ""
+                        Dim strDomain As String = ""
                         Dim oCurUser As Object
                         oCurUser = CreateObject("SalesOutlookOMG.SafeCurrentUser")
-                        strSafeSender = oCurUser.SmtpAddress
+                        strDomain = oCurUser.SmtpAddress
                         ' Keeps the part after "@", at most 100 characters, so an address of the
                         ' form name@domain yields domain. Without an "@", InStr gives 0 and the
                         ' whole address is kept.
-                        strSafeSender = Trim(Mid(strSafeSender, InStr(1, strSafeSender, "@") + 1, 100))
+                        strDomain = Trim(Mid(strDomain, InStr(1, strDomain, "@") + 1, 100))
                         oCurUser = Nothing
                         Dim strSaveExchangeEmail1 As String
                         strSaveExchangeEmail1 = ""
@@ -188,7 +188,7 @@ Partial Module Module1
                             ' The search text holds the recipient address three times, so this
                             ' tests whether the recipient shares the current user's domain. Such
                             ' recipients are skipped only when SaveExchangeEmail is "0".
-                            If InStr(1, strConditionalSearch, strSafeSender) > 0 Then
+                            If InStr(1, strConditionalSearch, strDomain) > 0 Then
                                 fs.WriteLine("Internal email skip out: " & oCurmail.Recipients(i).Address)
                                 Continue For
                             End If
