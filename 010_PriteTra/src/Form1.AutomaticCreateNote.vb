@@ -62,11 +62,10 @@ Partial Public Class Form1
         Dim NoteExistsItem As Outlook.PostItem
         Dim DescPane As Object
         Dim OppBox As Object
-        Dim twildcrdsearch As String
         Dim mAFrom As String
         Dim mbFrom As String
         Dim ExchangeSender As String
-        Dim mAFile As String
+        Dim enableDesktopSearch As String
         Dim dNewPerson As Redemption.RDOAddressEntry
         ' CreateSubKey opens the key, creating it if absent. Unset values come back as Nothing,
         ' which Convert.ToString turns into "".
@@ -74,9 +73,9 @@ Partial Public Class Form1
         AccountProfileFolder = Convert.ToString(appReg.GetValue("AccountProfileFolderID"))
         mystoreid = Convert.ToString(appReg.GetValue("SalesOutlookStoreID"))
         SaveAllEmails = Convert.ToString(appReg.GetValue("AutoFileEmails"))
-        twildcrdsearch = Convert.ToString(appReg.GetValue("SaveExchangeEmail"))
+        SaveExchangeEmail = Convert.ToString(appReg.GetValue("SaveExchangeEmail"))
         myemailfolder = Convert.ToString(appReg.GetValue("SavedEmailFolder"))
-        mAFile = Convert.ToString(appReg.GetValue("EnableDesktopSearch"))
+        enableDesktopSearch = Convert.ToString(appReg.GetValue("EnableDesktopSearch"))
         Dim email As Outlook.MailItem = olapp.Session.GetItemFromID(MyEntryID)
         If WhoAmI = "" Then WhoAmI = Convert.ToString(appReg.GetValue("UserName"))
         ' The Redemption session is logged off on every exit path, including each early exit and
@@ -223,7 +222,7 @@ Partial Public Class Form1
                 ExchangeSender = aNote.SenderEmailAddress
             Else
                 If aNote.SenderEmailType = "EX" Then
-                    If twildcrdsearch = "1" Then
+                    If SaveExchangeEmail = "1" Then
                         ExchangeSender = aNote.Sender.GetExchangeUser.PrimarySmtpAddress
                     Else
                         objRDOSession.Logoff()
@@ -282,7 +281,7 @@ Partial Public Class Form1
                 ' With EnableDesktopSearch "1" the search uses ci_phrasematch against the content
                 ' index. Otherwise it uses Like substring matches. In both cases apostrophes are
                 ' doubled so the quoted DASL string stays intact.
-                If mAFile = "1" Then
+                If enableDesktopSearch = "1" Then
                     custFilter = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" ci_phrasematch '" & Replace(ExchangeSender, "'", "''") & "' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" ci_phrasematch '%" & Replace(ExchangeSender, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" ci_phrasematch '%" & Replace(ExchangeSender, "'", "''") & "%'"
                 Else
                     custFilter = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%' OR ""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" Like '%" & Replace(ExchangeSender, "'", "''") & "%'"
@@ -618,7 +617,7 @@ Partial Public Class Form1
             ' Exchange senders are filed only when SaveExchangeEmail is "1", using the primary
             ' SMTP address.
             If aNote.SenderEmailType = "EX" Then
-                If twildcrdsearch = "1" Then
+                If SaveExchangeEmail = "1" Then
                     ExchangeSender = aNote.Sender.GetExchangeUser.PrimarySmtpAddress
                 Else
                     objRDOSession.Logoff()

@@ -37,7 +37,7 @@ Partial Public Class Form1
         'creates a note
         Dim fm As New frmWait
         Dim srcDirectory As String
-        Dim ba As String
+        Dim senderAddress As String
         Dim PrimarySMTPAddress As String
         Dim ESMPrimaryEmail As String
         Dim Success As Boolean
@@ -82,7 +82,7 @@ Partial Public Class Form1
         Dim OppNumber As String
         Dim OppNumberField As Integer
 
-        Dim SaveEmailOpportunity As String
+        Dim SaveEmail As String
         Dim NewEmailSaveOppOnly As String
         Dim FoundOppItem As Outlook.PostItem
         Dim EsmEmailUserName As String
@@ -120,9 +120,9 @@ Partial Public Class Form1
         rdoSession1 = CreateObject("SalesOutlookOMG.RDOSession")
         rdoSession1.Logon()
 
-        SaveEmailOpportunity = ""
+        SaveEmail = ""
 
-        SaveEmailOpportunity = Convert.ToString(regkey.GetValue("AutoFIleEmails"))
+        SaveEmail = Convert.ToString(regkey.GetValue("AutoFIleEmails"))
 
         Dim TrackEmail As String = "0"
         Dim x As Integer
@@ -130,8 +130,8 @@ Partial Public Class Form1
         TrackEmail = Convert.ToDouble(regkey.GetValue("SaveAllEmails"))
 
 
-        Dim Savellemail As String
-        Savellemail = "0"
+        Dim SaveEmailOpportunity As String
+        SaveEmailOpportunity = "0"
         BypassPassword = "" 'Clear variable
         BypassPassword = Convert.ToDouble(regkey.GetValue("SaveExchangeEmail"))
 
@@ -139,11 +139,11 @@ Partial Public Class Form1
         ' HKCU\SOFTWARE\SalesOutlook and not from the Office options key.
         regkey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
 
-        Savellemail = Convert.ToString(regkey.GetValue("SaveEmailOpportunity"))
+        SaveEmailOpportunity = Convert.ToString(regkey.GetValue("SaveEmailOpportunity"))
         'this limit moved to new maint form to support user preference but will not match sales admin preference
         AutoFileEmailsSize = Convert.ToDouble(regkey.GetValue("LargeAttachmentSizeLimit"))
 
-        If SaveEmailOpportunity = "0" Then
+        If SaveEmail = "0" Then
             GoTo exitsub
         End If
 
@@ -205,22 +205,22 @@ Partial Public Class Form1
                 ' Exchange senders are converted to their primary SMTP address only when
                 ' SaveExchangeEmail is "1"; otherwise Exchange mail is not filed.
                 If safeMailItem.SenderEmailType = "SMTP" Then
-                    ba = safeMailItem.SenderEmailAddress
+                    senderAddress = safeMailItem.SenderEmailAddress
                 Else
                     ' From here to the end of this Else, only non-SMTP senders are handled. The
                     ' block acts as a gate: the contact found at 220 is cleared at 237, and the
                     ' contact used for the note is looked up again at 469.
                     If safeMailItem.SenderEmailType = "EX" Then
                         If SaveExchangeEmail = "1" Then
-                            ba = safeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
+                            senderAddress = safeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
                         Else
                             GoTo exitsub
                         End If
                     Else
-                        ba = safeMailItem.SenderEmailAddress
+                        senderAddress = safeMailItem.SenderEmailAddress
                     End If
 
-                    ESMPrimaryEmail = ba
+                    ESMPrimaryEmail = senderAddress
 
                     fm.Label1.Text = " Searching for " & safeMailItem.SenderName
                     fm.Label1.Refresh()
@@ -237,13 +237,13 @@ Partial Public Class Form1
                             ' EnableDesktopSearch is "1". The three ids are a contact's first,
                             ' second and third e-mail address fields. Single quotes are doubled so
                             ' the address stays inside the DASL string literal.
-                            SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " ci_phrasematch '" & Replace(ba, "'", "''") & "' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " ci_phrasematch '%" & Replace(ba, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f" & Chr(34) & " ci_phrasematch '%" & Replace(ba, "'", "''") & "%'"
+                            SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " ci_phrasematch '" & Replace(senderAddress, "'", "''") & "' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " ci_phrasematch '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f" & Chr(34) & " ci_phrasematch '%" & Replace(senderAddress, "'", "''") & "%'"
 
                         Else
 
                             ' Without the index, Like '%...%' does a substring match, so an
                             ' address stored inside a longer entry still matches.
-                            SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%'"
+                            SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%'"
                         End If
                     End If
 
@@ -269,7 +269,7 @@ Partial Public Class Form1
                 Else
                     If SaveEmailFolderName = "" Then
 
-                        SaveEmailOpportunity = "Email"
+                        SaveEmail = "Email"
                     End If
                     PostItem = Nothing
                     ContactItem = Nothing
@@ -325,12 +325,12 @@ Partial Public Class Form1
                         opportunityNumber = Mid(safeMailItem.Subject, (InStr(safeMailItem.Subject, SearchText) + Len(SearchText)), OppNumberField)
 
 
-                        Dim AccountsFolder As Outlook.MAPIFolder = mfSalesOutlook.Folders("Opportunities")
+                        Dim OpportunitiesFolder As Outlook.MAPIFolder = mfSalesOutlook.Folders("Opportunities")
                         Dim Filter0 As String
                         ' With % on both sides, Like matches any opportunity whose number contains
                         ' the extracted text. Only the first match, at 282, is used.
                         Filter0 = "@SQL=(" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppNumber & Chr(34) & " Like '%" & Replace(opportunityNumber, "'", "''") & "%')"
-                        Dim oppItems1 As Outlook.Items = AccountsFolder.Items.Restrict(Filter0)
+                        Dim oppItems1 As Outlook.Items = OpportunitiesFolder.Items.Restrict(Filter0)
 
                         If TypeName(oppItems1) <> "Nothing" AndAlso opportunityNumber <> "" AndAlso oppItems1.Count > 0 Then
                             FoundOpp = True
@@ -339,7 +339,7 @@ Partial Public Class Form1
                         End If
 
                         'clean up
-                        AccountsFolder = Nothing
+                        OpportunitiesFolder = Nothing
                         oppItems1 = Nothing
 
                         'end opp check
@@ -531,17 +531,17 @@ Partial Public Class Form1
                         ' SaveExchangeEmail is "1", and every other type uses the raw address.
                         If safeMailItem.SenderEmailType = "EX" Then
                             If SaveExchangeEmail = "1" Then
-                                ba = safeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
+                                senderAddress = safeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
 
                             Else
 
                                 GoTo exitsub
                             End If
                         Else
-                            ba = safeMailItem.SenderEmailAddress
+                            senderAddress = safeMailItem.SenderEmailAddress
                         End If
 
-                        ESMPrimaryEmail = ba
+                        ESMPrimaryEmail = senderAddress
 
                         If ESMPrimaryEmail = "" Then
                             GoTo exitsub
@@ -550,7 +550,7 @@ Partial Public Class Form1
                         End If
 
                         ' This branch always uses Like, regardless of EnableDesktopSearch.
-                        SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" & Chr(34) & " Like '%" & Replace(ba, "'", "''") & "%'"
+                        SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%'"
 
                         ContactFolders = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
                         If TypeName(ContactFolders) = "Nothing" Then
@@ -599,7 +599,7 @@ Partial Public Class Form1
 
                         ' When SaveEmailOpportunity is "1" in the program key, the note is tied to
                         ' the contact's newest opportunity by ReceivedTime.
-                        If Savellemail = "1" Then
+                        If SaveEmailOpportunity = "1" Then
                             SaveOppID = ""
                             SaveOppName = ""
 

@@ -53,7 +53,7 @@ Partial Public Class Form1
         Dim CustomFolder As String
         Dim SenderName As String
         Dim SortKey As String
-        Dim DefaultAttachments As Double = 1200000
+        Dim LargeAttachmentSizeLimit As Double = 1200000
         Dim rdoAttachments As Redemption.RDOAttachments
         Dim oppsort As Outlook.Items
         Dim myOppFItem As Outlook.PostItem
@@ -105,15 +105,15 @@ Partial Public Class Form1
         ' A missing value converts to 0 and is stored as the string "0". A non-numeric value
         ' throws, the assignment is skipped, and the earlier value stays.
         ImpSalesOutlook = Convert.ToDouble(MyNewRegkey.GetValue("SaveAllEmails"))
-        Dim DropDowns As String = "0"
+        Dim SaveEmailOpportunity As String = "0"
         Dim SaveExchangeEmail As String = ""
         SaveExchangeEmail = Convert.ToDouble(MyNewRegkey.GetValue("SaveExchangeEmail"))
         MyNewRegkey.Close()
         ' The reads below come from SOFTWARE\SalesOutlook, not the Office options key.
         MyNewRegkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
-        DropDowns = Convert.ToString(MyNewRegkey.GetValue("SaveEmailOpportunity"))
+        SaveEmailOpportunity = Convert.ToString(MyNewRegkey.GetValue("SaveEmailOpportunity"))
 
-        DefaultAttachments = Convert.ToDouble(MyNewRegkey.GetValue("LargeAttachmentSizeLimit"))
+        LargeAttachmentSizeLimit = Convert.ToDouble(MyNewRegkey.GetValue("LargeAttachmentSizeLimit"))
         If SaveEmail = "0" Then
             GoTo EXIT_SUB
         End If
@@ -525,10 +525,10 @@ HaveAccountContact:
                         ' Mail under the size limit is embedded in the note. Larger mail is not
                         ' attached; only the names of its attachments above 10,000 bytes (1,000 in
                         ' the contact branch) are prepended to the HTML body.
-                        If DefaultAttachments = 0 Then
-                            DefaultAttachments = 1200000
+                        If LargeAttachmentSizeLimit = 0 Then
+                            LargeAttachmentSizeLimit = 1200000
                         End If
-                        If MySafeMailItem.Size < DefaultAttachments Then
+                        If MySafeMailItem.Size < LargeAttachmentSizeLimit Then
                             NewNote.Attachments.Add(MySafeMailItem, , , MySafeMailItem.Subject)
                         Else
 
@@ -652,7 +652,7 @@ HaveMeContact:
                     ' With SaveEmailOpportunity set to "1", the note is linked to the contact's
                     ' opportunity with the latest ReceivedTime. With no opportunity for the
                     ' contact, OppID and Opportunity Name stay empty.
-                    If DropDowns = "1" Then
+                    If SaveEmailOpportunity = "1" Then
 
                         OppContactID = ""
                         OppName = ""
@@ -843,10 +843,10 @@ HaveMeContact:
                             NewNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbCrLf & "File Size " & MySafeMailItem.Size & vbCrLf & vbCrLf & MySafeMailItem.Body
                         End If
                     Else
-                        If DefaultAttachments = 0 Then
-                            DefaultAttachments = 1200000
+                        If LargeAttachmentSizeLimit = 0 Then
+                            LargeAttachmentSizeLimit = 1200000
                         End If
-                        If MySafeMailItem.Size < DefaultAttachments Then
+                        If MySafeMailItem.Size < LargeAttachmentSizeLimit Then
                             NewNote.Attachments.Add(MySafeMailItem, , , MySafeMailItem.Subject)
                         Else
 

@@ -332,10 +332,10 @@ ErrNet:
     Public Function GetFolderId(FolderOption As String) As String
         On Error Resume Next
         Dim regKey As Microsoft.Win32.RegistryKey
-        Dim SystemFolderID As String
+        Dim AccountProfileFolderID As String
         regKey = CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
 
-        SystemFolderID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
+        AccountProfileFolderID = Convert.ToString(regKey.GetValue("AccountProfileFolderID"))
 
         ' Any other option leaves the result as Nothing.
         Select Case FolderOption
