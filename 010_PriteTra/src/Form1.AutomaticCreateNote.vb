@@ -100,7 +100,7 @@ Partial Public Class Form1
         ' All reads of the received mail go through this wrapper. Its EntryID is what the
         ' duplicate check and NoteID use.
         Dim aNote As Redemption.SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
-        aNote.Item = CType(email, Outlook.MailItem)
+        aNote.Item = email
         ' Only mail of normal sensitivity is filed. Personal, private and confidential mail exits
         ' here.
         If aNote.Sensitivity <> Outlook.OlSensitivity.olNormal Then

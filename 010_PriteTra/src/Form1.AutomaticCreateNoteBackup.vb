@@ -164,7 +164,7 @@ Partial Public Class Form1
 
                 ' The folder and store IDs come from the registry; if they no longer resolve,
                 ' nothing is filed.
-                mfSalesOutlook = CType(olapp.Session.GetFolderFromID(AccountIDFolderID, AccountIDStoreID), Outlook.MAPIFolder)
+                mfSalesOutlook = olapp.Session.GetFolderFromID(AccountIDFolderID, AccountIDStoreID)
                 If mfSalesOutlook Is Nothing Then
                     GoTo exitsub
                 End If

@@ -12,7 +12,7 @@ Partial Module Module1
         Dim mSearch As String = ""
         Dim myNum As String
         Dim temp As String
-        If UCase(ChrW(AscW(Right$(mString, 1)))) = "Z".ToString() Then
+        If UCase(ChrW(AscW(Right$(mString, 1)))) = "Z" Then
             myNum = CStr(ChrW(AscW(Right$(mString, 1)))) & "a"
         Else
             myNum = CStr(ChrW(AscW(Right$(mString, 1)) + 1))
@@ -27,14 +27,14 @@ Partial Module Module1
         If InStr(mString, "'") = Len(Trim(mString)) Then _
            mString = Mid$(mString, 1, Len(Trim(mString)) - 1)
 
-        mString = CStr(Replace(mString, "'", "~")) 'handle special char problem
-        temp = CStr(Replace(temp, "'", "~")) 'handle special char problem
+        mString = Replace(mString, "'", "~") 'handle special char problem
+        temp = Replace(temp, "'", "~") 'handle special char problem
 
         mSearch = "[" & myField & "] = '" & mString & "'"
         ' Apostrophes inside the value were turned into ~ so this swap changes only the outer
         ' quotes. The next line restores them: O'Brien becomes [Name] = "O'Brien".
         mSearch = Replace(mSearch, "'", """") 'handle special char problem
-        mSearch = CStr(Replace(mSearch, "~", "'")) 'handle special char problem
+        mSearch = Replace(mSearch, "~", "'") 'handle special char problem
         buildSearch = mSearch
     End Function
 
@@ -84,7 +84,7 @@ Partial Module Module1
         ' This is the roaming application data folder of the current user.
         pathString = Environment.GetEnvironmentVariable("APPDATA")
         pathString = pathString + "\SalesOutlook"
-        GetSpecialFolderLocation = CStr(pathString)
+        GetSpecialFolderLocation = pathString
     End Function
 
 End Module
