@@ -38,7 +38,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisible(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 34 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olExplorer Then
             MyTab_GetVisible = True
         Else
             MyTab_GetVisible = False
@@ -51,7 +51,7 @@ Partial Public Class Ribbon2
         ' then stays hidden with the default False.
         On Error Resume Next
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             ' This is an exact match, so "IPM.Note.Custom" does not show the tab.
             If ribbonID.Context.currentitem.messageclass = "IPM.Note" Then
                 MyTab_GetVisibleEmail = True
@@ -64,7 +64,7 @@ Partial Public Class Ribbon2
     Public Function MyTab_GetVisiblePost(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
         On Error Resume Next
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             ' This is a prefix match on the first 8 characters, so "IPM.Post.Custom" shows the tab
             ' as well as "IPM.Post".
             If Mid(ribbonID.Context.currentitem.messageclass, 1, 8) = "IPM.Post" Then
@@ -77,7 +77,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleFilter(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 2 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olFolder Then
             ' The folder is matched by its display name, so renaming the folder hides the tab.
             If Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder.Name = "System Folder" Then
                 MyTab_GetVisibleFilter = True
@@ -91,7 +91,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleEmailBlast(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 74 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olSelection Then
             ' Either test is enough. Or evaluates both sides, so ActiveExplorer is read twice.
             If Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder.DefaultMessageClass = "IPM.Contact" Or Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder.Name = "Opportunities" Then
                 MyTab_GetVisibleEmailBlast = True
@@ -104,15 +104,15 @@ Partial Public Class Ribbon2
 
     End Function
     ''' <summary>
-    ''' Only a window of class 35 showing an IPM.Note returns True. Every other path keeps the
+    ''' Only an inspector window showing an IPM.Note returns True. Every other path keeps the
     ''' default False.
     ''' </summary>
     Public Function MyTab_GetVisibleItem(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 34 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olExplorer Then
             MyTab_GetVisibleItem = False
         Else
-            If ribbonID.Context.Class = 35 Then
+            If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
                 If ribbonID.Context.currentitem.messageclass = "IPM.Note" Then
                     MyTab_GetVisibleItem = True
                 Else
@@ -126,7 +126,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleContact(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
         On Error Resume Next
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             If ribbonID.Context.currentitem.messageclass = "IPM.Contact.Account Contact" Or ribbonID.Context.currentitem.messageclass = "IPM.Contact.Lead" Then
                 MyTab_GetVisibleContact = True
             Else
@@ -142,7 +142,7 @@ Partial Public Class Ribbon2
         ' MyContactID is stored before any check, so it holds the latest control even when the
         ' result is False.
         MyContactID = ribbonID
-        If ribbonID.Context.Class = 34 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olExplorer Then
             If Globals.SalesOutlook_AddIn.Application.ActiveExplorer().CurrentFolder.DefaultItemType = Outlook.OlItemType.olContactItem Then
                 MyContactFolder = True
             End If
@@ -153,7 +153,7 @@ Partial Public Class Ribbon2
 
     Public Function MyTab_GetVisibleContactExplorer(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 74 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olSelection Then
             Dim oi As Outlook.ContactItem
 
             ' Only the first selected item (index 1) is checked. TryCast gives Nothing when
@@ -171,7 +171,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisiblePersonalContactExplorer(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 74 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olSelection Then
             Dim oi As Outlook.ContactItem
 
             oi = TryCast(Globals.SalesOutlook_AddIn.Application.ActiveExplorer().Selection.Item(1), Outlook.ContactItem)
@@ -191,7 +191,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleCall(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             If ribbonID.Context.currentitem.messageclass = "IPM.Contact.Account Contact" Then
                 MyTab_GetVisibleCall = True
             Else
@@ -204,7 +204,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleAppt(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             If ribbonID.Context.currentitem.messageclass = "IPM.Appointment" Then
                 MyTab_GetVisibleAppt = True
             Else
@@ -217,7 +217,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisibleTask(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             If ribbonID.Context.currentitem.messageclass = "IPM.Task" Then
                 MyTab_GetVisibleTask = True
             Else
@@ -230,7 +230,7 @@ Partial Public Class Ribbon2
     End Function
     Public Function MyTab_GetVisiblePersonalContact(ByRef ribbonID As Microsoft.Office.Core.IRibbonControl) As Boolean
 
-        If ribbonID.Context.Class = 35 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olInspector Then
             If ribbonID.Context.currentitem.messageclass = "IPM.Contact" Then
                 If ribbonID.Context.currentitem.customerid = "" Then
                     MyTab_GetVisiblePersonalContact = True
@@ -246,7 +246,7 @@ Partial Public Class Ribbon2
         Dim sContext As String
 
         sContext = ""
-        If ribbonID.Context.Class = 34 Then
+        If ribbonID.Context.Class = Outlook.OlObjectClass.olExplorer Then
             MyBackstageTab_GetVisible = True
         Else
             MyBackstageTab_GetVisible = False
