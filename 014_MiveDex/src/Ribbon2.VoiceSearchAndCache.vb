@@ -68,7 +68,7 @@ Partial Public Class Ribbon2
             ' the stored copy carries both when it is moved.
             mynewitem.MessageClass = "IPM.Post.Drop Down"
 
-            myUserProp = mynewitem.UserProperties.Add("RecordType", 1)
+            myUserProp = mynewitem.UserProperties.Add("RecordType", Outlook.OlUserPropertyType.olText)
             mynewitem.UserProperties("RecordType").Value = "Email Blast"
             mynewitem.Save()
 

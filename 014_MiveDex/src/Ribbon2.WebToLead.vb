@@ -125,9 +125,7 @@ Partial Public Class Ribbon2
                             If (propNull > 0) Then
                                 propSub = ""
 
-                                ' BodyFormat 3 is olFormatRichText, the same test written by name
-                                ' in the other branch.
-                                If (evtItem.BodyFormat = 3) Then
+                                If (evtItem.BodyFormat = Outlook.OlBodyFormat.olFormatRichText) Then
                                     propSub = Mid(propValue, propNull + Len(propPos) + 2, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 2)
                                 Else
                                     propSub = Mid(propValue, propNull + Len(propPos) + 1, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 1)

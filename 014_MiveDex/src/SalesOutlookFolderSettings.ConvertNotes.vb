@@ -260,13 +260,13 @@ Partial Public Class SalesOutlookFolderSettings
                                 End If
                             End If
 
-                            buffermail.SaveAs(OneDrivePath & myfullname & ".eml", 1024)
+                            buffermail.SaveAs(OneDrivePath & myfullname & ".eml", Redemption.rdoSaveAsType.olRFC822)
                             ' The stored path is relative to the base drive path: "\Account
                             ' A\<name>.eml".
                             myitem.UserProperties("OneDriveAttachment").Value = strFile & myfullname & ".eml"
                             'Update note
                             'Saves enough text to notes.
-                            If myitem.BodyFormat = 2 Then
+                            If myitem.BodyFormat = Microsoft.Office.Interop.Outlook.OlBodyFormat.olFormatHTML Then
                                 myitem.HTMLBody = "Attachments " & buffermail.Attachments.Count & "<BR>" & "File Size " & buffermail.Size & "<BR>" & myitem.HTMLBody
                             Else
                                 myitem.Body = "Attachments " & buffermail.Attachments.Count & "File Size " & buffermail.Size & vbCrLf & "Attachments " & buffermail.Attachments.Count & vbCrLf & "File Size " & buffermail.Size & vbCrLf & vbCrLf & myitem.Body

@@ -275,13 +275,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 If TempItemsA.Count = 0 Then
 
                     If UseImportance <> "1" Then
-                        If item.Sensitivity = 0 Then
+                        If item.Sensitivity = Outlook.OlSensitivity.olNormal Then
                             MyRibbon.AutomaticCreateNote(item)
                         End If
 
                     Else
 
-                        If item.Sensitivity = 0 And item.Importance = Outlook.OlImportance.olImportanceNormal Then
+                        If item.Sensitivity = Outlook.OlSensitivity.olNormal And item.Importance = Outlook.OlImportance.olImportanceNormal Then
                             MyRibbon.AutomaticCreateNote(item)
                         End If
                     End If

@@ -89,7 +89,7 @@ Partial Public Class dlgSend
                     Dim FromEmail As String = oSafeCurMail.SenderEmailAddress
                     Dim FromName As String = oSafeCurMail.SenderName
                     Response = MsgBox("SalesOutlook Account/Contact " & SearchID & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "SalesOutlook")
-                    If Response = 6 Then
+                    If Response = vbYes Then
                         'Add a new contact
                         Dim tCompany As String
                         Dim InqContactItem As Outlook.ContactItem
@@ -144,7 +144,7 @@ Partial Public Class dlgSend
                         Next
 
                         Response = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
-                        If Response = 6 Then
+                        If Response = vbYes Then
                             Dim ContactList As Object = CreateObject("ContactList.List")
                             ContactList.storeid = SOStore
                             ContactList.folderid = SOFolder
@@ -319,15 +319,14 @@ Partial Public Class dlgSend
                             RDOMail = RDOFile.GetRDOObjectFromOutlookObject(oSafeCurMail)
                             SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
                             SafeMailItem.Item = oSafeCurMail
-                            ' 1024 selects Redemption's RFC 822 (MIME) save format, which matches
-                            ' the .eml extension.
-                            RDOMail.SaveAs(OnDeskPath & NoteFileName & ".eml", 1024)
+                            ' The RFC 822 (MIME) save format matches the .eml extension.
+                            RDOMail.SaveAs(OnDeskPath & NoteFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                             ' The stored path begins with "\" and is relative to the synced root,
                             ' so each user's own root can be put in front of it.
                             NewNote.UserProperties("OneDriveAttachment").Value = AcntSubFolder & NoteFileName & ".eml"
-                            ' BodyFormat 2 is HTML. The note gets the message size and a copy of
-                            ' its body instead of an attachment.
-                            If SafeMailItem.BodyFormat = 2 Then
+                            ' The note gets the message size and a copy of its body instead of an
+                            ' attachment.
+                            If SafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
                                 NewNote.HTMLBody = "File Size " & SafeMailItem.Size & "<BR>" & SafeMailItem.HTMLBody
                             Else
                                 NewNote.Body = "File Size " & SafeMailItem.Size & vbCrLf & vbCrLf & SafeMailItem.Body
@@ -335,9 +334,8 @@ Partial Public Class dlgSend
                             SafeMailItem = Nothing
                         Else
                             ' With no synced folder, the message itself is embedded in the note.
-                            ' Attachment type 1 is by value.
                             oSAttachments = NewNote.Attachments
-                            oSAttachments.Add(oSafeCurMail, , 1)
+                            oSAttachments.Add(oSafeCurMail, , Outlook.OlAttachmentType.olByValue)
                         End If
                         InqContactItem.UserProperties("Last Activity Date").Value = Now
                         InqContactItem.UserProperties("Last Activity Type").Value = "Email- Received"
@@ -379,7 +377,7 @@ Partial Public Class dlgSend
             If TypeName(ListItems) <> "Nothing" Then
                 If ListItems.Count > 0 Then
                     Response = MsgBox("This email was already saved for " & ListItems(1).UserProperties("Opportunity Name").value & Chr(13) & "Would you like to Create it anyway?", vbYesNo, "SalesOutlook")
-                    If Response <> 6 Then
+                    If Response <> vbYes Then
                         Me.Hide()
                         GoTo CLOSE_DIALOG
                     End If
@@ -540,16 +538,16 @@ Partial Public Class dlgSend
                 RDOMail = RDOFile.GetRDOObjectFromOutlookObject(oSafeCurMail)
                 Err.Clear()
                 If OnDeskPath <> "" Then
-                    RDOMail.SaveAs(OnDeskPath & FileName & ".eml", 1024)
+                    RDOMail.SaveAs(OnDeskPath & FileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     InquiryItem.UserProperties("OneDriveAttachment").Value = AcntSubFolder & FileName & ".eml"
                 Else
                     oSAttachments = InquiryItem.Attachments
-                    oSAttachments.Add(oSafeCurMail, , 1)
+                    oSAttachments.Add(oSafeCurMail, , Outlook.OlAttachmentType.olByValue)
                 End If
                 SafeMailItem = Nothing
             Else
                 oSAttachments = InquiryItem.Attachments
-                oSAttachments.Add(oSafeCurMail, , 1)
+                oSAttachments.Add(oSafeCurMail, , Outlook.OlAttachmentType.olByValue)
             End If
             Err.Clear()
             InquiryItem.Save()

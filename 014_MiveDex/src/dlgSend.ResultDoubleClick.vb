@@ -107,9 +107,8 @@ Partial Public Class dlgSend
 
                 Dim SenderEmail = oSafeCurMail.SenderEmailAddress
                 Dim SenderName As String = oSafeCurMail.SenderName
-                ' MsgBox returns 6 (vbYes) when the user answers Yes.
                 cnt = MsgBox("SalesOutlook Account/Contact " & SearchName & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "SalesOutlook")
-                If cnt = 6 Then
+                If cnt = vbYes Then
                     SenderName = Mid(SearchName, 1, InStr(1, SearchName, "@") - 1)
                     Dim url As String = Mid(SearchName, InStr(1, SearchName, "@") + 1, Len(SearchName))
                     If InStr(1, url, ".com") = 0 Then
@@ -173,7 +172,7 @@ Partial Public Class dlgSend
 
                     cnt = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
 
-                    If cnt = 6 Then
+                    If cnt = vbYes Then
                         ' The dialog is hidden while the account picker is shown.
                         Me.Hide()
                         Dim sFromDomain As String
@@ -379,7 +378,7 @@ Partial Public Class dlgSend
                         SafeMail = CreateObject("SalesOutlookOMG.SafeMailItem")
                         SafeMail.Item = oSafeCurMail
 
-                        rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", 1024)
+                        rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", rdoSaveAsType.olRFC822)
                         InsertNote.UserProperties("OneDriveAttachment").Value = lastpath & tempPath & ".eml"
                         SafeMail = Nothing
 
@@ -387,7 +386,7 @@ Partial Public Class dlgSend
 
                         ' Without a cloud path, the mail is attached to the note itself.
                         oAttachments = InsertNote.Attachments
-                            oAttachments.Add(oSafeCurMail, , 1)
+                            oAttachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
                     End If
 
                     NewContact4.UserProperties("Last Activity Date").Value = Now
@@ -436,7 +435,7 @@ Partial Public Class dlgSend
 
                 If items.Count > 0 Then
                     cnt = MsgBox("This email was already saved for " & items.Item(1).UserProperties("Contact Name").value & vbCr & "Would you like to Create it anyway?", vbYesNo, "SalesOutlook")
-                    If cnt = 6 Then
+                    If cnt = vbYes Then
                     Else
                         Me.Hide()
                         GoTo Cleanup
@@ -620,11 +619,11 @@ Partial Public Class dlgSend
                     Err.Clear()
 
                     If OneDrivePath <> "" Then
-                        rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", 1024)
+                        rdoMail.SaveAs(OneDrivePath & tempPath & ".eml", rdoSaveAsType.olRFC822)
                         InsertNote.UserProperties("OneDriveAttachment").Value = lastpath & tempPath & ".eml"
                     Else
                         oAttachments = InsertNote.Attachments
-                        oAttachments.Add(oSafeCurMail, , 1)
+                        oAttachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
                     End If
 
                 SafeMail = Nothing
@@ -632,7 +631,7 @@ Partial Public Class dlgSend
             Else
                 ' Without a cloud path, the mail is attached to the note.
                 oAttachments = InsertNote.Attachments
-                oAttachments.Add(oSafeCurMail, , 1)
+                oAttachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
             End If
 
         Err.Clear()

@@ -92,8 +92,7 @@ Partial Public Class dlgSend
             strFullName = oSafeCurMail.SenderName
             response = MsgBox("SalesOutlook Account/Contact " & strAddress & " NOT FOUND!" + Chr(13) + _
                               "Would you like to Create an Account/Contact", MsgBoxStyle.YesNo, "SalesOutlook")
-            ' 6 is the Yes result of MsgBox.
-            If response = 6 Then
+            If response = MsgBoxResult.Yes Then
 
 
                 strFullName = Mid(strAddress, 1, InStr(1, strAddress, "@") - 1)
@@ -150,7 +149,7 @@ Partial Public Class dlgSend
 
                 response = MsgBox("Would you like to Search For an Account? ", MsgBoxStyle.YesNo, "SalesOutlook")
 
-                If response = 6 Then
+                If response = MsgBoxResult.Yes Then
 
                     Dim FirmList
 
@@ -244,8 +243,7 @@ Partial Public Class dlgSend
                 NewPostItem.UserProperties.Item("Activity Date").Value = oSafeCurMail.SentOn
                 NewPostItem.Body = vbCrLf & vbCrLf & oSafeCurMail.Body
                 Attachments = NewPostItem.Attachments
-                ' Type 1 attaches a copy of the mail by value.
-                Attachments.Add(oSafeCurMail, , 1)
+                Attachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
 
                 objContact.UserProperties.Item("Last Activity Date").Value = Now()
                 objContact.UserProperties.Item("Last Activity Type").Value = "Email- Received"
@@ -300,7 +298,7 @@ CreateNote:
         If TypeName(Items) <> "Nothing" Then
             If Items.Count > 0 Then
                 response = MsgBox("This email was already saved for " & Items.Item(1).UserProperties("Contact Name").value & Chr(13) & "Would you like to Create it anyway?", MsgBoxStyle.YesNo, "SalesOutlook")
-                If response = 6 Then
+                If response = MsgBoxResult.Yes Then
                 Else
                     Me.Hide()
                     GoTo OnlyAdd
@@ -391,7 +389,7 @@ CreateNote:
         ' Two line breaks go ahead of the original HTML body.
         newmail.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
         Attachments = newmail.Attachments
-        Attachments.Add(oSafeCurMail, , 1)
+        Attachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
 
         newmail.Post()
 

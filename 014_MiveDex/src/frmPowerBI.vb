@@ -79,7 +79,7 @@ Public Class frmPowerBI
 
 
                 List3.Items.Add(objmess.EntryID)
-                objmess.close(1)
+                objmess.close(OlInspectorClose.olDiscard)
 
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(objmess)
                 objmess = Nothing

@@ -118,7 +118,7 @@ Public Class frmSpreadsheet
                 Me.List1.Items.Add((ItemDocSubj & ""))
                 Me.List2.Items.Add((ItemDocHead & ""))
                 Me.List3.Items.Add(itm.EntryID)
-                itm.close(1)
+                itm.close(OlInspectorClose.olDiscard)
                 System.Runtime.InteropServices.Marshal.ReleaseComObject(itm)
                 itm = Nothing
                 attachsSubjsDesc = Nothing

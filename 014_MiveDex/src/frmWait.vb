@@ -54,7 +54,7 @@ Public Class frmWait
         rdoItems = rdoSubFolder.Items
         For Each rdoItem In rdoItems
             If rdoItem.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040") < #1/1/3500# Then
-                rdoItem.userproperties.add("CreatedDate", 5)
+                rdoItem.userproperties.add("CreatedDate", rdoUserPropertyType.olDateTime)
                 rdoItem.userproperties("CreatedDate").value = rdoItem.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040")
                 rdoItem.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040") = #1/1/3500#
                 rdoItem.Save()
