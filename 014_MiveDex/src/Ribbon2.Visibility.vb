@@ -275,7 +275,7 @@ Partial Public Class Ribbon2
         ' From here on, failed lookups do not raise. They leave getfolder at its last successful
         ' folder, or Nothing.
         On Error Resume Next
-        Dim oFolder As Outlook.MAPIFolder = CType(Globals.SalesOutlook_AddIn.Application.Session, Outlook.NameSpace).GetFolderFromID(PropNum, PropNam)
+        Dim oFolder As Outlook.MAPIFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(PropNum, PropNam)
         oFolder = oFolder.Parent
         getfolder = oFolder
         For iPosition = 0 To UBound(Sections, 1)

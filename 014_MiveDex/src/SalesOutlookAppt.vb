@@ -134,10 +134,10 @@ Partial Public Class SalesOutlookAppt
             appt.UserProperties("NSOppID").Value = myrecipient.UserProperties("NSOppID").Value
             ' This replaces the generated ApptID with this appointment's EntryID.
             appt.UserProperties("ApptID").Value = appt.EntryID
-            AccountName.Text = CType(myrecipient.CompanyName, String)
+            AccountName.Text = myrecipient.CompanyName
             ' The box shows first and last name, while the stored Contact Name is FullName, so the
             ' two can differ.
-            ContactName.Text = CType(myrecipient.FirstName & " " & myrecipient.LastName, String)
+            ContactName.Text = myrecipient.FirstName & " " & myrecipient.LastName
             ' Users whose address contains this domain get the postal code first in the subject,
             ' with the e-mail address and notes prepended to the body. Others get name and company
             ' in the subject and an unchanged body.
@@ -151,7 +151,7 @@ Partial Public Class SalesOutlookAppt
             End If
             ' Location always becomes the business and home address joined by a space, replacing
             ' any earlier location.
-            Me.OutlookItem.location = CType(myrecipient.BusinessAddress & " " & myrecipient.HomeAddress, String)
+            Me.OutlookItem.location = myrecipient.BusinessAddress & " " & myrecipient.HomeAddress
         End If
     End Sub
 

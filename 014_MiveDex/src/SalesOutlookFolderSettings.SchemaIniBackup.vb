@@ -537,7 +537,7 @@ Partial Class SalesOutlookFolderSettings
                         ' back. It is then released and a collection is forced so that no COM
                         ' reference to it stays alive. Only after that is the helper closed.
                         pContact.Close(OlInspectorClose.olDiscard)
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(CType(pContact, System.Object))
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(pContact)
                         System.GC.Collect()
                         pContact = Nothing
                         oSafeContact.close(1)

@@ -357,7 +357,7 @@ Partial Public Class SalesOutlookTask
 
                 AccountName.Text = CStr(OutlookItem.UserProperties.Find("Account Name").Value)
                 ContactName.Text = CStr(OutlookItem.UserProperties.Find("Contact Name").Value)
-                InquiryName.Text = CStr(OutlookItem.Subject)
+                InquiryName.Text = OutlookItem.Subject
             End If
         End If
     End Sub

@@ -52,8 +52,7 @@ Public Class frmPowerBI
             ' Only messages whose subject ends in .rdl are listed.
             Dim filter As String = "@SQL=(""urn:schemas:httpmail:subject"" Like '%.rdl')"
 
-            Dim oMessages = oProfile.Items.Restrict(filter)
-            oMailItems = (oMessages)
+            oMailItems = oProfile.Items.Restrict(filter)
             oMailItems.Sort("[Subject]")
 
 

@@ -48,7 +48,7 @@ Public Class frmSpreadsheet
         ' the viewer.
         Me.Hide()
         Dim oAttachItem As Object
-        oAttachItem = CType(oOutlook.Session, Outlook._NameSpace).GetFolderFromID(fid, sid)
+        oAttachItem = oOutlook.Session.GetFolderFromID(fid, sid)
         Dim oAttachDocument As Object
         Dim oAttachItemDoc As Object
         Dim sstr As String = System.Environment.GetEnvironmentVariable("ProgramFiles(x86)") & "\SalesOutlook\"
@@ -87,7 +87,7 @@ Public Class frmSpreadsheet
         gFolderPath = Convert.ToString(regKey.GetValue("AccountProfileFolderName"))
         regKey.Close()
         Dim oFolder
-        oFolder = CType(oOutlook.Session, Outlook._NameSpace).GetFolderFromID(fid, sid)
+        oFolder = oOutlook.Session.GetFolderFromID(fid, sid)
 
         Dim Subfolder As Object
 
