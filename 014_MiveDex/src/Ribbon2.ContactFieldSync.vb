@@ -18,8 +18,8 @@ Partial Public Class Ribbon2
         Dim IsChanged As Boolean = False
         Dim NotUpdated As String
         Dim ChangeField As String = ""
-        Dim Newest As Outlook.ContactItem = Nothing
-        Dim Oldest As Outlook.ContactItem = Nothing
+        Dim olderItem As Outlook.ContactItem = Nothing
+        Dim newerItem As Outlook.ContactItem = Nothing
         Dim tempitem As Object
         Dim tempmyitem As Object
         ' A failing property read or assignment is skipped and the next statement runs, so one bad
@@ -30,11 +30,11 @@ Partial Public Class Ribbon2
         If Item.LastModificationTime > MyItem.LastModificationTime Then
             ' Item was modified later, so MyItem is written to and receives Item's values. Either
             ' way the later-modified copy's values win; on a tie, MyItem's values go into Item.
-            Newest = MyItem
-            Oldest = Item
+            olderItem = MyItem
+            newerItem = Item
         Else
-            Newest = Item
-            Oldest = MyItem
+            olderItem = Item
+            newerItem = MyItem
         End If
         ' These checks run after the timestamp comparison; a missing argument returns False
         ' without touching either copy.
@@ -51,13 +51,13 @@ Partial Public Class Ribbon2
 
 
         NotUpdated = 30
-        ' The comparison is always Item against MyItem, but the write direction comes from Newest
-        ' and Oldest above. Only Item's side is tested for Nothing.
+        ' The comparison is always Item against MyItem, but the write direction comes from olderItem
+        ' and newerItem above. Only Item's side is tested for Nothing.
         If TypeName(Item.Email1Address) <> "Nothing" Then
             If Item.Email1Address <> MyItem.Email1Address Then
                 IsChanged = True
                 ChangeField = "Email1 "
-                Newest.Email1Address = Oldest.Email1Address
+                olderItem.Email1Address = newerItem.Email1Address
             End If
         End If
 
@@ -65,27 +65,27 @@ Partial Public Class Ribbon2
             If Item.Email2Address <> MyItem.Email2Address Then
                 IsChanged = True
                 ChangeField = ChangeField & " Email2"
-                Newest.Email2Address = Oldest.Email2Address
+                olderItem.Email2Address = newerItem.Email2Address
             End If
         End If
         If TypeName(Item.Email3Address) <> "Nothing" Then
             If Item.Email3Address <> MyItem.Email3Address Then
                 IsChanged = True
                 ChangeField = ChangeField & " Email 3"
-                Newest.Email3Address = Oldest.Email3Address
+                olderItem.Email3Address = newerItem.Email3Address
             End If
         End If
         If TypeName(Item.Anniversary) <> "Nothing" Then
             If Item.Anniversary <> MyItem.Anniversary Then
                 IsChanged = True
-                Newest.Anniversary = Oldest.Anniversary
+                olderItem.Anniversary = newerItem.Anniversary
             End If
         End If
 
         If TypeName(Item.AssistantName) <> "Nothing" Then
             If Item.AssistantName <> MyItem.AssistantName Then
                 IsChanged = True
-                Newest.AssistantName = Oldest.AssistantName
+                olderItem.AssistantName = newerItem.AssistantName
             End If
         End If
 
@@ -93,194 +93,194 @@ Partial Public Class Ribbon2
         If TypeName(Item.BusinessTelephoneNumber) <> "Nothing" Then
             If Item.BusinessTelephoneNumber <> MyItem.BusinessTelephoneNumber Then
                 IsChanged = True
-                Newest.BusinessTelephoneNumber = Oldest.BusinessTelephoneNumber
+                olderItem.BusinessTelephoneNumber = newerItem.BusinessTelephoneNumber
             End If
         End If
         If TypeName(Item.BusinessAddressCity) <> "Nothing" Then
             If Item.BusinessAddressCity <> MyItem.BusinessAddressCity Then
                 IsChanged = True
-                Newest.BusinessAddressCity = Oldest.BusinessAddressCity
+                olderItem.BusinessAddressCity = newerItem.BusinessAddressCity
             End If
         End If
         If TypeName(Item.BusinessAddressCountry) <> "Nothing" Then
             If Item.BusinessAddressCountry <> MyItem.BusinessAddressCountry Then
                 IsChanged = True
-                Newest.BusinessAddressCountry = Oldest.BusinessAddressCountry
+                olderItem.BusinessAddressCountry = newerItem.BusinessAddressCountry
             End If
         End If
         If TypeName(Item.BusinessAddressPostalCode) <> "Nothing" Then
             If Item.BusinessAddressPostalCode <> MyItem.BusinessAddressPostalCode Then
                 IsChanged = True
-                Newest.BusinessAddressPostalCode = Oldest.BusinessAddressPostalCode
+                olderItem.BusinessAddressPostalCode = newerItem.BusinessAddressPostalCode
             End If
         End If
 
         If TypeName(Item.BusinessAddressPostOfficeBox) <> "Nothing" Then
             If Item.BusinessAddressPostOfficeBox <> MyItem.BusinessAddressPostOfficeBox Then
                 IsChanged = True
-                Newest.BusinessAddressPostOfficeBox = Oldest.BusinessAddressPostOfficeBox
+                olderItem.BusinessAddressPostOfficeBox = newerItem.BusinessAddressPostOfficeBox
             End If
         End If
         If TypeName(Item.BusinessAddressState) <> "Nothing" Then
             If Item.BusinessAddressState <> MyItem.BusinessAddressState Then
                 IsChanged = True
-                Newest.BusinessAddressState = Oldest.BusinessAddressState
+                olderItem.BusinessAddressState = newerItem.BusinessAddressState
             End If
         End If
         If TypeName(Item.BusinessAddressStreet) <> "Nothing" Then
             If Item.BusinessAddressStreet <> MyItem.BusinessAddressStreet Then
                 IsChanged = True
-                Newest.BusinessAddressStreet = Oldest.BusinessAddressStreet
+                olderItem.BusinessAddressStreet = newerItem.BusinessAddressStreet
             End If
         End If
         If TypeName(Item.BusinessFaxNumber) <> "Nothing" Then
             If Item.BusinessFaxNumber <> MyItem.BusinessFaxNumber Then
                 IsChanged = True
-                Newest.BusinessFaxNumber = Oldest.BusinessFaxNumber
+                olderItem.BusinessFaxNumber = newerItem.BusinessFaxNumber
             End If
         End If
         If TypeName(Item.MobileTelephoneNumber) <> "Nothing" Then
             If Item.MobileTelephoneNumber <> MyItem.MobileTelephoneNumber Then
                 IsChanged = True
-                Newest.MobileTelephoneNumber = Oldest.MobileTelephoneNumber
+                olderItem.MobileTelephoneNumber = newerItem.MobileTelephoneNumber
             End If
         End If
         If TypeName(Item.Business2TelephoneNumber) <> "Nothing" Then
             If Item.Business2TelephoneNumber <> MyItem.Business2TelephoneNumber Then
                 IsChanged = True
-                Newest.Business2TelephoneNumber = Oldest.Business2TelephoneNumber
+                olderItem.Business2TelephoneNumber = newerItem.Business2TelephoneNumber
             End If
         End If
         If TypeName(Item.CompanyName) <> "Nothing" Then
             If Item.CompanyName <> MyItem.CompanyName Then
                 IsChanged = True
-                Newest.CompanyName = Oldest.CompanyName
+                olderItem.CompanyName = newerItem.CompanyName
             End If
         End If
         If TypeName(Item.Department) <> "Nothing" Then
             If Item.Department <> MyItem.Department Then
                 IsChanged = True
-                Newest.Department = Oldest.Department
+                olderItem.Department = newerItem.Department
             End If
         End If
         If TypeName(Item.FirstName) <> "Nothing" Then
             If Item.FirstName <> MyItem.FirstName Then
                 IsChanged = True
-                Newest.FirstName = Oldest.FirstName
+                olderItem.FirstName = newerItem.FirstName
             End If
         End If
         If TypeName(Item.HomeAddressStreet) <> "Nothing" Then
             If Item.HomeAddressStreet <> MyItem.HomeAddressStreet Then
                 IsChanged = True
-                Newest.HomeAddressStreet = Oldest.HomeAddressStreet
+                olderItem.HomeAddressStreet = newerItem.HomeAddressStreet
             End If
         End If
         If TypeName(Item.HomeAddressCity) <> "Nothing" Then
             If Item.HomeAddressCity <> MyItem.HomeAddressCity Then
                 IsChanged = True
-                Newest.HomeAddressCity = Oldest.HomeAddressCity
+                olderItem.HomeAddressCity = newerItem.HomeAddressCity
             End If
         End If
         If TypeName(Item.HomeAddressState) <> "Nothing" Then
             If Item.HomeAddressState <> MyItem.HomeAddressState Then
                 IsChanged = True
-                Newest.HomeAddressState = Oldest.HomeAddressState
+                olderItem.HomeAddressState = newerItem.HomeAddressState
             End If
         End If
         If TypeName(Item.HomeAddressPostalCode) <> "Nothing" Then
             If Item.HomeAddressPostalCode <> MyItem.HomeAddressPostalCode Then
                 IsChanged = True
-                Newest.HomeAddressPostalCode = Oldest.HomeAddressPostalCode
+                olderItem.HomeAddressPostalCode = newerItem.HomeAddressPostalCode
             End If
         End If
         If TypeName(Item.HomeAddressCountry) <> "Nothing" Then
             If Item.HomeAddressCountry <> MyItem.HomeAddressCountry Then
                 IsChanged = True
-                Newest.HomeAddressCountry = Oldest.HomeAddressCountry
+                olderItem.HomeAddressCountry = newerItem.HomeAddressCountry
             End If
         End If
         If TypeName(Item.HomeTelephoneNumber) <> "Nothing" Then
             If Item.HomeTelephoneNumber <> MyItem.HomeTelephoneNumber Then
                 IsChanged = True
-                Newest.HomeTelephoneNumber = Oldest.HomeTelephoneNumber
+                olderItem.HomeTelephoneNumber = newerItem.HomeTelephoneNumber
             End If
         End If
         If TypeName(Item.JobTitle) <> "Nothing" Then
             If Item.JobTitle <> MyItem.JobTitle Then
                 IsChanged = True
-                Newest.JobTitle = Oldest.JobTitle
+                olderItem.JobTitle = newerItem.JobTitle
             End If
         End If
         If TypeName(Item.LastName) <> "Nothing" Then
             If Item.LastName <> MyItem.LastName Then
                 IsChanged = True
-                Newest.LastName = Oldest.LastName
+                olderItem.LastName = newerItem.LastName
             End If
         End If
         If TypeName(Item.NickName) <> "Nothing" Then
             If Item.NickName <> MyItem.NickName Then
                 IsChanged = True
-                Newest.NickName = Oldest.NickName
+                olderItem.NickName = newerItem.NickName
             End If
         End If
         If TypeName(Item.OtherAddressStreet) <> "Nothing" Then
             If Item.OtherAddressStreet <> MyItem.OtherAddressStreet Then
                 IsChanged = True
-                Newest.OtherAddressStreet = Oldest.OtherAddressStreet
+                olderItem.OtherAddressStreet = newerItem.OtherAddressStreet
             End If
         End If
         If TypeName(Item.OtherAddressCity) <> "Nothing" Then
             If Item.OtherAddressCity <> MyItem.OtherAddressCity Then
                 IsChanged = True
-                Newest.OtherAddressCity = Oldest.OtherAddressCity
+                olderItem.OtherAddressCity = newerItem.OtherAddressCity
             End If
         End If
         If TypeName(Item.OtherAddressState) <> "Nothing" Then
             If Item.OtherAddressState <> MyItem.OtherAddressState Then
                 IsChanged = True
-                Newest.OtherAddressState = Oldest.OtherAddressState
+                olderItem.OtherAddressState = newerItem.OtherAddressState
             End If
         End If
         If TypeName(Item.OtherAddressPostalCode) <> "Nothing" Then
             If Item.OtherAddressPostalCode <> MyItem.OtherAddressPostalCode Then
                 IsChanged = True
-                Newest.OtherAddressPostalCode = Oldest.OtherAddressPostalCode
+                olderItem.OtherAddressPostalCode = newerItem.OtherAddressPostalCode
             End If
         End If
         If TypeName(Item.OtherAddressCountry) <> "Nothing" Then
             If Item.OtherAddressCountry <> MyItem.OtherAddressCountry Then
                 IsChanged = True
-                Newest.OtherAddressCountry = Oldest.OtherAddressCountry
+                olderItem.OtherAddressCountry = newerItem.OtherAddressCountry
             End If
         End If
         If TypeName(Item.MailingAddressStreet) <> "Nothing" Then
             If Item.MailingAddressStreet <> MyItem.MailingAddressStreet Then
                 IsChanged = True
-                Newest.MailingAddressStreet = Oldest.MailingAddressStreet
+                olderItem.MailingAddressStreet = newerItem.MailingAddressStreet
             End If
         End If
         If TypeName(Item.MailingAddressCity) <> "Nothing" Then
             If Item.MailingAddressCity <> MyItem.MailingAddressCity Then
                 IsChanged = True
-                Newest.MailingAddressCity = Oldest.MailingAddressCity
+                olderItem.MailingAddressCity = newerItem.MailingAddressCity
             End If
         End If
         If TypeName(Item.MailingAddressCity) <> "Nothing" Then
             If Item.MailingAddressState <> MyItem.MailingAddressState Then
                 IsChanged = True
-                Newest.MailingAddressState = Oldest.MailingAddressState
+                olderItem.MailingAddressState = newerItem.MailingAddressState
             End If
         End If
         If TypeName(Item.MailingAddressPostalCode) <> "Nothing" Then
             If Item.MailingAddressPostalCode <> MyItem.MailingAddressPostalCode Then
                 IsChanged = True
-                Newest.MailingAddressPostalCode = Oldest.MailingAddressPostalCode
+                olderItem.MailingAddressPostalCode = newerItem.MailingAddressPostalCode
             End If
         End If
         If TypeName(Item.MailingAddressCountry) <> "Nothing" Then
             If Item.MailingAddressCountry <> MyItem.MailingAddressCountry Then
                 IsChanged = True
-                Newest.MailingAddressCountry = Oldest.MailingAddressCountry
+                olderItem.MailingAddressCountry = newerItem.MailingAddressCountry
             End If
         End If
         If TypeName(Item.Anniversary) <> "Nothing" Then
@@ -292,40 +292,40 @@ Partial Public Class Ribbon2
         If TypeName(Item.OtherTelephoneNumber) <> "Nothing" Then
             If Item.OtherTelephoneNumber <> MyItem.OtherTelephoneNumber Then
                 IsChanged = True
-                Newest.OtherTelephoneNumber = Oldest.OtherTelephoneNumber
+                olderItem.OtherTelephoneNumber = newerItem.OtherTelephoneNumber
             End If
         End If
 
         If TypeName(Item.FileAs) <> "Nothing" Then
             If Item.FileAs <> MyItem.FileAs Then
                 IsChanged = True
-                Newest.FileAs = Oldest.FileAs
+                olderItem.FileAs = newerItem.FileAs
             End If
         End If
         If TypeName(Item.Suffix) <> "Nothing" Then
             If Item.Suffix <> MyItem.Suffix Then
                 IsChanged = True
-                Newest.Suffix = Oldest.Suffix
+                olderItem.Suffix = newerItem.Suffix
             End If
         End If
 
         If TypeName(Item.Categories) <> "Nothing" Then
             If Item.Categories <> MyItem.Categories Then
                 IsChanged = True
-                Newest.Categories = Oldest.Categories
+                olderItem.Categories = newerItem.Categories
             End If
         End If
 
         If TypeName(Item.Spouse) <> "Nothing" Then
             If Item.Spouse <> MyItem.Spouse Then
                 IsChanged = True
-                Newest.Spouse = Oldest.Spouse
+                olderItem.Spouse = newerItem.Spouse
             End If
         End If
         If TypeName(Item.Title) <> "Nothing" Then
             If Item.Title <> MyItem.Title Then
                 IsChanged = True
-                Newest.Title = Oldest.Title
+                olderItem.Title = newerItem.Title
             End If
 
         End If
@@ -333,7 +333,7 @@ Partial Public Class Ribbon2
         If TypeName(Item.WebPage) <> "Nothing" Then
             If Item.WebPage <> MyItem.WebPage Then
                 IsChanged = True
-                Newest.WebPage = Oldest.WebPage
+                olderItem.WebPage = newerItem.WebPage
             End If
         End If
         ' Clearing here means only an error from Save is reported; errors from the field copies
@@ -342,7 +342,7 @@ Partial Public Class Ribbon2
         If IsChanged = True Then
             ' Nothing is saved when no field differed, so an unchanged contact keeps its
             ' modification time.
-            Newest.Save()
+            olderItem.Save()
         End If
         If Err.Number <> 0 Then
             MsgBox("Contact Not Updated " & Err.Description)
