@@ -31,19 +31,19 @@ Partial Public Class Ribbon2
 
         If Resp = vbYes Then
             Dim key As Microsoft.Win32.RegistryKey
-            Dim profileFolderEntryID, soESMNStoreEntryID,
+            Dim profileFolderEntryID, storeEntryID,
             SystemFolderEntryID As String
             Dim SOConnection As Object
             Dim myUserProp As Object
             key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
             profileFolderEntryID = Convert.ToString(key.GetValue("AccountProfileFolderID"))
-            soESMNStoreEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
+            storeEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
             SystemFolderEntryID = Convert.ToString(key.GetValue("SystemFolderID"))
             key.Close()
 
             SOConnection = CreateObject("SalesOutlook.connect")
-            DropDown = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
+            DropDown = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, storeEntryID)
             ' Only "explorer" takes the inline reply in the reading pane; any other value,
             ' including the default empty string, takes the item in the active inspector.
             If Wherefrom = "explorer" Then
@@ -106,7 +106,7 @@ Partial Public Class Ribbon2
 
         If Resp = vbYes Then
             Dim key As Microsoft.Win32.RegistryKey
-            Dim profileFolderEntryID, soESMNStoreEntryID,
+            Dim profileFolderEntryID, storeEntryID,
             userName As String
             Dim VoiceContacts As Outlook.Items
             Dim GramContacts As Redemption.RDOItems
@@ -122,12 +122,12 @@ Partial Public Class Ribbon2
             key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
             profileFolderEntryID = Convert.ToString(key.GetValue("AccountProfileFolderID"))
-            soESMNStoreEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
+            storeEntryID = Convert.ToString(key.GetValue("SalesOutlookStoreID"))
             userName = Convert.ToString(key.GetValue("UserName"))
             key.Close()
 
-            VoiceHostFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
-            RDOVoiceFolder = RDOVoicenameSpace.GetFolderFromID(profileFolderEntryID, soESMNStoreEntryID)
+            VoiceHostFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(profileFolderEntryID, storeEntryID)
+            RDOVoiceFolder = RDOVoicenameSpace.GetFolderFromID(profileFolderEntryID, storeEntryID)
             VoiceContacts = VoiceHostFolder.Items
 
             myform.Label1.Text = "Processing"

@@ -55,15 +55,15 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         Dim accountfolder As Object = Nothing
         Dim calendarfolder As Object = Nothing
         Dim salesoutlookappfolder As String = Environment.GetEnvironmentVariable("APPDATA") + "\SalesOutlook"
-        Dim configFilePath = String.Format(salesoutlookappfolder + "\SalesOutlook-ItemChange.log")
-        Dim storeid As String = Nothing
+        Dim logFilePath = String.Format(salesoutlookappfolder + "\SalesOutlook-ItemChange.log")
+        Dim accountFolderID As String = Nothing
         Dim allowBlankGC As String = Nothing
         Dim foundnote As Outlook.PostItem = Nothing
 
         ' Both log lines are written before any early exit, so every call is logged, even one that
         ' changes nothing.
-        File.AppendAllText(configFilePath, String.Format("Calendar Change Log Started-- {0}{1}", DateTime.Now, Environment.NewLine))
-        File.AppendAllText(configFilePath, item.subject & $" -- {DateTime.Now}{Environment.NewLine}")
+        File.AppendAllText(logFilePath, String.Format("Calendar Change Log Started-- {0}{1}", DateTime.Now, Environment.NewLine))
+        File.AppendAllText(logFilePath, item.subject & $" -- {DateTime.Now}{Environment.NewLine}")
 
         If goCalendar.Parent.UserDefinedProperties.Count = 0 Then Exit Sub
 
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim globalcalendarfolder As String = Convert.ToString(regkey.GetValue("GlobalCalendar"))
-        storeid = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
+        accountFolderID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         salesoutlookstore = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
         allowBlankGC = Convert.ToString(regkey.GetValue("AllowBlankGC"))
         regkey.Close()
@@ -99,7 +99,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         'Open the global calendar
         ' Both IDs come from the registry. If either is missing or stale, accountfolder stays
         ' Nothing and the routine exits.
-        accountfolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(storeid, salesoutlookstore)
+        accountfolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(accountFolderID, salesoutlookstore)
 
         If accountfolder Is Nothing Then
             Exit Sub

@@ -48,7 +48,7 @@ Partial Public Class dlgSend
         oApp = Globals.JalviLin_AddIn.Application
         Dim iPersonalRegKey As Microsoft.Win32.RegistryKey
         iPersonalRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
-        Dim mRecentFolder As String = Convert.ToString(iPersonalRegKey.GetValue("AccountProfileFolderID"))
+        Dim mAccountFolderID As String = Convert.ToString(iPersonalRegKey.GetValue("AccountProfileFolderID"))
         Dim mJalviLinStoreID As String = Convert.ToString(iPersonalRegKey.GetValue("JalviLinStoreID"))
         iPersonalRegKey.Close()
         '------------------------------------------------------------------
@@ -56,7 +56,7 @@ Partial Public Class dlgSend
         '------------------------------------------------------------------
         On Error Resume Next
         Dim oFollowupFolder As Outlook.Folder
-        oFollowupFolder = oApp.GetNamespace("MAPI").GetFolderFromID(mRecentFolder, mJalviLinStoreID)
+        oFollowupFolder = oApp.GetNamespace("MAPI").GetFolderFromID(mAccountFolderID, mJalviLinStoreID)
 
     End Sub
     Public Sub RefreshSearchList()
@@ -82,13 +82,13 @@ Partial Public Class dlgSend
         oApp = Globals.JalviLin_AddIn.Application
         Dim iPersonalRegKey As Microsoft.Win32.RegistryKey
         iPersonalRegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
-        Dim mRecentFolder As String = Convert.ToString(iPersonalRegKey.GetValue("AccountProfileFolderID"))
+        Dim mAccountFolderID As String = Convert.ToString(iPersonalRegKey.GetValue("AccountProfileFolderID"))
         Dim mJalviLinStoreID As String = Convert.ToString(iPersonalRegKey.GetValue("JalviLinStoreID"))
         '------------------------------------------------------------------
         'Get the hotlink for user defined folder
         '------------------------------------------------------------------
         Dim oFollowupFolder As Outlook.Folder
-        oFollowupFolder = oApp.GetNamespace("MAPI").GetFolderFromID(mRecentFolder, mJalviLinStoreID)
+        oFollowupFolder = oApp.GetNamespace("MAPI").GetFolderFromID(mAccountFolderID, mJalviLinStoreID)
         Dim aKeys1 As String
         Dim lLen As Integer
         Dim Str As String

@@ -18,15 +18,15 @@ Public Class frmReports
         On Error Resume Next
         Dim wPos As Integer = 0
         Dim mySalesOutlookKey As RegistryKey
-        Dim sFolderName, sStoreID As String
+        Dim sFolderID, sStoreID As String
         ' CreateSubKey opens the key, or creates it if it is missing; an absent value reads as an
         ' empty string.
         mySalesOutlookKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        sFolderName = Convert.ToString(mySalesOutlookKey.GetValue("AccountProfileFolderID"))
+        sFolderID = Convert.ToString(mySalesOutlookKey.GetValue("AccountProfileFolderID"))
         sStoreID = Convert.ToString(mySalesOutlookKey.GetValue("SalesOutlookStoreID"))
         ' If the stored IDs do not resolve, this and the lines after it fail silently under On
         ' Error Resume Next, and the grid stays empty.
-        Dim oFolder As Outlook.Folder = olapp.GetNamespace("MAPI").GetFolderFromID(sFolderName, sStoreID)
+        Dim oFolder As Outlook.Folder = olapp.GetNamespace("MAPI").GetFolderFromID(sFolderID, sStoreID)
         Dim sSysFolderID As String = Convert.ToString(mySalesOutlookKey.GetValue("SystemFolderID"))
         mySalesOutlookKey.Close()
         ' Reports are read from the parent of the account profile folder, not from that folder

@@ -22,19 +22,19 @@ Public Class frmWait
         Dim rdoItem As Object
         Dim rdoSession As Redemption.RDOSession
         Dim strAccountProfileFolderID As String
-        Dim strGUID As String
+        Dim strStoreID As String
         Dim rdoFolder As Redemption.RDOFolder
         Dim rdoSubFolder As Redemption.RDOFolder
         Dim rdoItems As Redemption.RDOItems
         SalesOutlookRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         strAccountProfileFolderID = Convert.ToString(SalesOutlookRegistry.GetValue("AccountProfileFolderID"))
-        strGUID = Convert.ToString(SalesOutlookRegistry.GetValue("SalesOutlookStoreID"))
+        strStoreID = Convert.ToString(SalesOutlookRegistry.GetValue("SalesOutlookStoreID"))
         SalesOutlookRegistry.Close()
         rdoSession = CreateObject("SalesOutlookOMG.RDOSession")
 
 
         rdoSession.Logon()
-        rdoFolder = rdoSession.GetFolderFromID(strAccountProfileFolderID, strGUID)
+        rdoFolder = rdoSession.GetFolderFromID(strAccountProfileFolderID, strStoreID)
         rdoItems = rdoFolder.Items
         For Each rdoItem In rdoItems
             If rdoItem.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040") < #1/1/3500# Then
