@@ -30,7 +30,7 @@ Partial Public Class Ribbon2
         Dim SalesOutlookFolder As String
         Dim sfn As String
         Dim myfolder
-        Dim vname
+        Dim parentFolder
         Dim objStore
 
         For Each SubFolder In mySubfolders
@@ -75,10 +75,10 @@ Returned:
         ' becomes "\Inbox\Account Profiles", then "\Mailbox\Inbox\Account Profiles".
         Do While Err.Number = 0
 
-            vname = myfolder.Parent
+            parentFolder = myfolder.Parent
             If Err.Number <> 0 Then Exit Do
-            SalesOutlookFolder = "\" & vname.name & SalesOutlookFolder
-            myfolder = vname
+            SalesOutlookFolder = "\" & parentFolder.name & SalesOutlookFolder
+            myfolder = parentFolder
         Loop
 
         ' Adds a leading slash, giving "\\Mailbox\Inbox\Account Profiles".
@@ -118,7 +118,7 @@ Dontknow:
         SubFolder = Nothing
         thisFolder = Nothing
         myfolder = Nothing
-        vname = Nothing
+        parentFolder = Nothing
         objItem = Nothing
         objStore = Nothing
 

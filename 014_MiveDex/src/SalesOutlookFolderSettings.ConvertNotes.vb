@@ -53,10 +53,10 @@ Partial Public Class SalesOutlookFolderSettings
             Dim myRDO As Object
             myRDO = CreateObject("SalesOutlookOMG.RDOSession")
             myRDO.Logon(, , , True, , True)
-            Dim RDOAccountsOutlookFolder As Object
-            RDOAccountsOutlookFolder = myRDO.GetFolderFromID(notesfolder.EntryID, notesfolder.StoreID)
+            Dim RDONotesFolder As Object
+            RDONotesFolder = myRDO.GetFolderFromID(notesfolder.EntryID, notesfolder.StoreID)
             Dim rfiltered As Object
-            rfiltered = RDOAccountsOutlookFolder.Items.Restrict(sFilter)
+            rfiltered = RDONotesFolder.Items.Restrict(sFilter)
             rfiltered.Sort("Received", True)
 
             Me.Hide()

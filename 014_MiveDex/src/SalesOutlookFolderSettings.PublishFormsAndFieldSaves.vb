@@ -17,16 +17,16 @@ Partial Public Class SalesOutlookFolderSettings
         FileCopy(strPSTFilePathInstall + "Forms.pst", strPSTFilePathTemp + "Forms.pst")
         Globals.SalesOutlook_AddIn.Application.Session.AddStore(strPSTFilePathTemp + "Forms.pst")
 
-        Dim namespaceObject As Outlook.MAPIFolder = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Task Folder") 'folder for which form is to be associated
+        Dim formsFolder As Outlook.MAPIFolder = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Task Folder") 'folder for which form is to be associated
 
-        Dim publishParentFolder As Outlook.MAPIFolder = namespaceObject.Parent
-        Dim formTask As Outlook.TaskItem = namespaceObject.Items.Add("IPM.Task.SalesOutlookTask")
+        Dim publishParentFolder As Outlook.MAPIFolder = formsFolder.Parent
+        Dim formTask As Outlook.TaskItem = formsFolder.Items.Add("IPM.Task.SalesOutlookTask")
         Dim formDescriptionTask As Outlook.FormDescription = formTask.FormDescription
         formDescriptionTask.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, taskfolder)
-        namespaceObject = Nothing
+        formsFolder = Nothing
 
-        namespaceObject = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Calendar Folder") 'folder for which form is to be associated
-        Dim formApptItem As Outlook.AppointmentItem = namespaceObject.Items.Add("IPM.Appointment.SalesOutlookAppt")
+        formsFolder = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Calendar Folder") 'folder for which form is to be associated
+        Dim formApptItem As Outlook.AppointmentItem = formsFolder.Items.Add("IPM.Appointment.SalesOutlookAppt")
         Dim formDescriptionAppt As Outlook.FormDescription = formApptItem.FormDescription
         formDescriptionAppt.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, calFolder)
 
@@ -97,7 +97,7 @@ Partial Public Class SalesOutlookFolderSettings
         formApptItem = Nothing
         formTask = Nothing
         formEmail = Nothing
-        namespaceObject = Nothing
+        formsFolder = Nothing
 
     End Sub
 

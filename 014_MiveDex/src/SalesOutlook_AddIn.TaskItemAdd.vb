@@ -24,16 +24,16 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         On Error Resume Next
         Dim regSettings As Microsoft.Win32.RegistryKey
         regSettings = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        Dim ADONotFoundOption As String
-        Dim GlobalTasksPath As Object
-        Dim MapiWk As Object
+        Dim settingValue As String
+        Dim globalTasksFolder As Object
+        Dim accountFolder As Object
         Dim X As Integer
         Dim ItemToRemove As Object
         If Item.MessageClass = "IPM.Task.SalesOutlookTask" Then
-            ADONotFoundOption = Convert.ToString(regSettings.GetValue("ConvertTaskToDefault", ""))
+            settingValue = Convert.ToString(regSettings.GetValue("ConvertTaskToDefault", ""))
             ' Conversion runs only while the ConvertTaskToDefault registry value is missing or
             ' empty.
-            If ADONotFoundOption = "" Then
+            If settingValue = "" Then
                 ' The field values are read here because the original item is deleted once its
                 ' copy is saved.
                 Dim accountName As String = Item.UserProperties("Account Name").Value
@@ -99,44 +99,44 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
 
         'check to see if setting to add any global tasks as notes has been enabled
-        ADONotFoundOption = Convert.ToString(regSettings.GetValue("EnableGlobalTasks"))
+        settingValue = Convert.ToString(regSettings.GetValue("EnableGlobalTasks"))
         ' Only an explicit "0" turns filing off. A missing value lets it run.
-        If ADONotFoundOption = "0" Then regSettings.Close() : Exit Sub
+        If settingValue = "0" Then regSettings.Close() : Exit Sub
         GlobalTask = True
         Dim strAccountFolderID As String = Convert.ToString(regSettings.GetValue("AccountProfileFolderID"))
         Dim strStoreID2 As String = Convert.ToString(regSettings.GetValue("SalesOutlookStoreID"))
-        ADONotFoundOption = Convert.ToString(regSettings.GetValue("GlobalTasks"))
+        settingValue = Convert.ToString(regSettings.GetValue("GlobalTasks"))
         regSettings.Close()
         Dim strAppPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         Dim strGlobalTasksLogPath As String = String.Format(strAppPath & "\SalesOutlook-GlobalTasks.log")
         If strStoreID2 = "" Then Exit Sub
         ' With no folder name set, the shared folder is "Global Tasks".
-        If ADONotFoundOption = "" Then ADONotFoundOption = "Global Tasks"
+        If settingValue = "" Then settingValue = "Global Tasks"
 
 
         Dim accounts As Outlook.MAPIFolder
         Dim objNote As Outlook.PostItem
         If GlobalTask Then
             accounts = Item.Parent
-            Dim TaskID As String = ""
+            Dim acctID As String = ""
             ' The account and contact IDs are joined, so the task is filed when either is set. For
             ' example, "" and "C7" give "C7", and two empty IDs skip filing.
-            TaskID = Trim(Item.UserProperties("AccountID").Value & Item.UserProperties("ContactID").Value)
-            If TaskID <> "" Then
+            acctID = Trim(Item.UserProperties("AccountID").Value & Item.UserProperties("ContactID").Value)
+            If acctID <> "" Then
 
-                MapiWk = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(strAccountFolderID, strStoreID2)
-                If MapiWk Is Nothing Then Exit Sub
+                accountFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(strAccountFolderID, strStoreID2)
+                If accountFolder Is Nothing Then Exit Sub
                 Dim BillingInfoCheck As String = Item.BillingInformation
-                Select Case TypeName(MapiWk.folders("Notes"))
+                Select Case TypeName(accountFolder.folders("Notes"))
                     Case "Nothing"
                         Exit Sub
                 End Select
 
                 ' The note's fields are set by name and never added, so the Notes folder must
                 ' define them.
-                If MapiWk.folders("Notes").UserDefinedProperties.Count = 0 Then Exit Sub
+                If accountFolder.folders("Notes").UserDefinedProperties.Count = 0 Then Exit Sub
 
-                objNote = MapiWk.folders("Notes").items.add("IPM.Post.Note")
+                objNote = accountFolder.folders("Notes").items.add("IPM.Post.Note")
                 objNote.UserProperties("ContactID").Value = Item.UserProperties("ContactID").Value
                 objNote.UserProperties("NSAccountID").Value = Item.UserProperties("NSAccountID").Value
                 objNote.UserProperties("NSContactID").Value = Item.UserProperties("NSContactID").Value
@@ -164,8 +164,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
 
                 ' The shared folder is looked up by name beside the account profile folder, under
                 ' the same parent.
-                GlobalTasksPath = MapiWk.Parent.Folders(ADONotFoundOption)
-                If TypeName(GlobalTasksPath) <> "Nothing" Then
+                globalTasksFolder = accountFolder.Parent.Folders(settingValue)
+                If TypeName(globalTasksFolder) <> "Nothing" Then
                     WaitForm = New frmWait
                     WaitForm.Show()
 
@@ -179,7 +179,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     Session = CreateObject("SalesOutlookOMG.RDOSession")
                     Session.Logon()
 
-                    folderGlobalTasks = Session.GetFolderFromID(GlobalTasksPath.entryid, GlobalTasksPath.storeid)
+                    folderGlobalTasks = Session.GetFolderFromID(globalTasksFolder.entryid, globalTasksFolder.storeid)
                     ' The task is reopened in the RDO session by EntryID and store ID, and copied
                     ' from there.
                     rdoMessage = Session.GetMessageFromID(Item.entryid, Item.parent.storeid)
@@ -208,7 +208,7 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                         End If
                         ItemToRemove = Nothing
                         ' Copies in the shared folder are found by the same TaskID.
-                        ItemToRemove = GlobalTasksPath.Items.Restrict("[TaskID] = '" & Item.UserProperties.Find("TaskID").Value & "'")
+                        ItemToRemove = globalTasksFolder.Items.Restrict("[TaskID] = '" & Item.UserProperties.Find("TaskID").Value & "'")
                         If ItemToRemove.Count > 1 Then
                             For X = ItemToRemove.Count To 2 Step -1
                                 ItemToRemove(X).Delete()
@@ -223,8 +223,8 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
         CurrentTaskMin = Minute(Now)
 
         'release memory
-        MapiWk = Nothing
-        GlobalTasksPath = Nothing
+        accountFolder = Nothing
+        globalTasksFolder = Nothing
         ItemToRemove = Nothing
         objNote = Nothing
 

@@ -275,7 +275,7 @@ reminders:
         Dim strFilter As String
         Dim numresult As Integer
         Dim myResults As Outlook.Items
-        Dim rdocl, NewOjbect
+        Dim rdoSession, rdoObject
         Dim myPostitem As Outlook.PostItem
 
         ' A folder that is not a post folder, or one of the names below, is skipped together with
@@ -295,29 +295,29 @@ reminders:
         If numresult > 10 Then numresult = 3
 
         ' A new RDO session is created only for folders that have matching items.
-        rdocl = CreateObject("JalviLinOMG.RDOSession")
-        rdocl.Logon(, , , , , True)
+        rdoSession = CreateObject("JalviLinOMG.RDOSession")
+        rdoSession.Logon(, , , , , True)
         Dim Counter As Integer = 1
         ' Lets pending window messages run before the per-item loop.
         Application.DoEvents()
         For Counter = numresult To 1 Step -1
             myPostitem = myResults(Counter)
-            NewOjbect = rdocl.GetRDOObjectFromOutlookObject(myPostitem)
+            rdoObject = rdoSession.GetRDOObjectFromOutlookObject(myPostitem)
             ' If the typed post item converts to nothing, it retries with the item straight from
             ' the collection.
-            If TypeName(NewOjbect) = "Nothing" Then
-                NewOjbect = rdocl.GetRDOObjectFromOutlookObject(myResults(Counter))
+            If TypeName(rdoObject) = "Nothing" Then
+                rdoObject = rdoSession.GetRDOObjectFromOutlookObject(myResults(Counter))
             End If
 
             Err.Clear()
-            NewOjbect.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040") = #1/1/4501#
+            rdoObject.Fields("http://schemas.microsoft.com/mapi/proptag/0x0E060040") = #1/1/4501#
             Err.Clear()
-            NewOjbect.Save()
-            NewOjbect = Nothing
+            rdoObject.Save()
+            rdoObject = Nothing
         Next
         myPostitem = Nothing
         myResults = Nothing
-        rdocl = Nothing
+        rdoSession = Nothing
 carryon:
         ' Subfolders are visited even when this folder had no matching items.
         For Each mysubfolder In MyFOlder.Folders

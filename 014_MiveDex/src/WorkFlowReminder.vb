@@ -9,10 +9,10 @@ Public Class WorkFlowReminder
         If msgstate = vbYes Then
             Dim i As Integer = 0
 
-            For Each taskitem In ContactReminders.Rows
+            For Each row In ContactReminders.Rows
                 ' Cells index 5 is the hidden ID column, which holds the Outlook item EntryID.
                 ' Users reordering columns changes only their display order, not this index.
-                Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(taskitem.Cells.Item(5).Value.ToString)
+                Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(row.Cells.Item(5).Value.ToString)
                 Dim MailSent As Boolean = False
                 ' After every 20 successful sends, wait 60 seconds before the next one. With 45
                 ' rows that all send, the pauses fall before the 21st and 41st. Failed sends do
@@ -42,8 +42,8 @@ Public Class WorkFlowReminder
 
     Private Sub SnoozeButton_Click(sender As Object, e As EventArgs) Handles SnoozeButton.Click
         On Error Resume Next
-        For Each taskitem In ContactReminders.SelectedRows
-            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(taskitem.Cells.Item(5).Value.ToString)
+        For Each row In ContactReminders.SelectedRows
+            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(row.Cells.Item(5).Value.ToString)
             ' The text must match a listed item exactly; any other text leaves DueDate as it was.
             Select Case SnoozeTime.Text
                 Case "1 day"
@@ -78,8 +78,8 @@ Public Class WorkFlowReminder
     ''' </summary>
     Private Sub DismIssButton_Click(sender As Object, e As EventArgs) Handles DismIssButton.Click
         On Error Resume Next
-        For Each taskitem In ContactReminders.SelectedRows
-            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(taskitem.Cells.Item(5).Value.ToString)
+        For Each row In ContactReminders.SelectedRows
+            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(row.Cells.Item(5).Value.ToString)
             emailItem.MarkComplete()
             emailItem.Save()
             emailItem = Nothing
@@ -104,8 +104,8 @@ Public Class WorkFlowReminder
 
     Private Sub Run_Click(sender As Object, e As EventArgs) Handles Run.Click
         On Error Resume Next
-        For Each taskitem In ContactReminders.SelectedRows
-            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(taskitem.Cells.Item(5).Value.ToString)
+        For Each row In ContactReminders.SelectedRows
+            Dim emailItem As Outlook.TaskItem = Globals.SalesOutlook_AddIn.Application.Session.GetItemFromID(row.Cells.Item(5).Value.ToString)
             Dim MailSent As Boolean = False
             MailSent = Mapping.SendEmailTemplate(emailItem.Subject, emailItem.UserProperties("ContactID").Value, emailItem.UserProperties("Inquiry ID").Value, emailItem.UserProperties("Inquiry Name").Value, emailItem.ReminderPlaySound)
             If MailSent = True Then

@@ -14,7 +14,7 @@ Partial Public Class dlgSend
         ' TypeName(...) = "Nothing" tests and the Err.Number check after NewNote.Save depend on
         ' this mode instead of on exceptions.
         On Error Resume Next
-        Dim RDOFile As Redemption.RDOSession
+        Dim rdoSession As Redemption.RDOSession
         Dim RDOMail As Redemption.RDOMail
         Dim SafeMailItem As Object
         Dim SearchID As String
@@ -54,10 +54,10 @@ Partial Public Class dlgSend
         'Set up Redemption 
         On Error Resume Next
         ' A Redemption session is needed only to save .eml files into the synced folder. With no
-        ' path configured, RDOFile stays Nothing.
+        ' path configured, rdoSession stays Nothing.
         If Globals.SalesOutlook_AddIn.OneDrivePath <> "" Then
-            RDOFile = CreateObject("SalesOutlookOMG.RDOSession")
-            RDOFile.Logon()
+            rdoSession = CreateObject("SalesOutlookOMG.RDOSession")
+            rdoSession.Logon()
         End If
 
 
@@ -227,7 +227,7 @@ Partial Public Class dlgSend
                         user_key.Close()
                         user_key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                         ' This reads the registry value OneDrivePath. That value is separate from
-                        ' the add-in's OneDrivePath, which decided whether RDOFile was opened.
+                        ' the add-in's OneDrivePath, which decided whether rdoSession was opened.
                         OnDeskPath = user_key.GetValue("OneDrivePath", "")
                         If OnDeskPath <> "" Then
                             AcntSubFolder = Trim(NewNote.UserProperties("Account Name").Value)
@@ -316,7 +316,7 @@ Partial Public Class dlgSend
                                 Dim TrimLen As Short = Len(OnDeskPath & NoteFileName) - 250
                                 NoteFileName = Mid(NoteFileName, 1, Len(NoteFileName) - TrimLen)
                             End If
-                            RDOMail = RDOFile.GetRDOObjectFromOutlookObject(oSafeCurMail)
+                            RDOMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                             SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
                             SafeMailItem.Item = oSafeCurMail
                             ' The RFC 822 (MIME) save format matches the .eml extension.
@@ -535,7 +535,7 @@ Partial Public Class dlgSend
                     Dim CutLen As Short = Len(OnDeskPath & FileName) - 250
                     FileName = Mid(FileName, 1, Len(FileName) - CutLen)
                 End If
-                RDOMail = RDOFile.GetRDOObjectFromOutlookObject(oSafeCurMail)
+                RDOMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                 Err.Clear()
                 If OnDeskPath <> "" Then
                     RDOMail.SaveAs(OnDeskPath & FileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
@@ -572,7 +572,7 @@ Partial Public Class dlgSend
 CLOSE_DIALOG:
         Me.Hide()
         oSafeCurMail = Nothing
-        RDOFile = Nothing
+        rdoSession = Nothing
         user_key.Close()
         Close()
         MyBase.Dispose()

@@ -19,7 +19,7 @@ Partial Public Class dlgSend
         Dim oDefaultAccount As Outlook.PostItem
         Dim oAttachments As Outlook.Attachments
         Dim cnt As Integer
-        Dim db As Redemption.RDOSession
+        Dim rdoSession As Redemption.RDOSession
         Dim SafeMail As Redemption.SafeMailItem
         Dim rdoMail As Redemption.RDOMail
 
@@ -67,8 +67,8 @@ Partial Public Class dlgSend
         ' The RDO session is used only for the .eml export below, so it is opened only when the
         ' add-in has a cloud folder path.
         If Globals.SalesOutlook_AddIn.OneDrivePath <> "" Then
-            db = CreateObject("SalesOutlookOMG.RDOSession")
-            db.Logon()
+            rdoSession = CreateObject("SalesOutlookOMG.RDOSession")
+            rdoSession.Logon()
         End If
 
         ' With no row selected the dialog just closes.
@@ -374,7 +374,7 @@ Partial Public Class dlgSend
                             tempPath = Mid(tempPath, 1, Len(tempPath) - j)
                         End If
 
-                        rdoMail = db.GetRDOObjectFromOutlookObject(oSafeCurMail)
+                        rdoMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                         SafeMail = CreateObject("SalesOutlookOMG.SafeMailItem")
                         SafeMail.Item = oSafeCurMail
 
@@ -615,7 +615,7 @@ Partial Public Class dlgSend
                     tempPath = Mid(tempPath, 1, Len(tempPath) - j)
                 End If
 
-                    rdoMail = db.GetRDOObjectFromOutlookObject(oSafeCurMail)
+                    rdoMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                     Err.Clear()
 
                     If OneDrivePath <> "" Then
@@ -659,7 +659,7 @@ Cleanup:
         Me.Hide()
         rkey.Close()
         oSafeCurMail = Nothing
-        db = Nothing
+        rdoSession = Nothing
         Me.Close()
         Me.Dispose()
     End Sub

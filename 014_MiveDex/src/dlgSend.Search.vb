@@ -60,7 +60,7 @@ Partial Public Class dlgSend
         'alias for our outlook object model.
 
         Dim MyOutlook As Microsoft.Office.Interop.Outlook.Application
-        Dim MyNameSpace As Microsoft.Office.Interop.Outlook.MAPIFolder
+        Dim searchFolder As Microsoft.Office.Interop.Outlook.MAPIFolder
 
         MyOutlook = Globals.SalesOutlook_AddIn.Application
 
@@ -100,9 +100,9 @@ Partial Public Class dlgSend
         ' The walk starts at the account folder's parent, and each segment names a child folder.
         ' "Account Profiles\Customers" resolves to Parent.Folders("Account
         ' Profiles").Folders("Customers").
-        MyNameSpace = AccountFolder.Parent
+        searchFolder = AccountFolder.Parent
         For g = 0 To UBound(strFolder) Step 1
-            MyNameSpace = MyNameSpace.Folders.Item(strFolder(g))
+            searchFolder = searchFolder.Folders.Item(strFolder(g))
         Next
 
         Dim RestrictItemsSearch As Microsoft.Office.Interop.Outlook.Items = Nothing
@@ -142,7 +142,7 @@ Partial Public Class dlgSend
         restrict = restrict & "'"
         ' A single quote is always appended just before this call, so every configured clause must
         ' end inside an open quoted literal.
-        RestrictItemsSearch = MyNameSpace.Items.Restrict(restrict)
+        RestrictItemsSearch = searchFolder.Items.Restrict(restrict)
 
 
         'next, clear the listview control
@@ -328,7 +328,7 @@ Partial Public Class dlgSend
         'alias for our outlook object model.
 
         Dim MyOutlook As Microsoft.Office.Interop.Outlook.Application
-        Dim MyNameSpace As Microsoft.Office.Interop.Outlook.MAPIFolder
+        Dim searchFolder As Microsoft.Office.Interop.Outlook.MAPIFolder
 
         MyOutlook = Globals.SalesOutlook_AddIn.Application
 
@@ -363,11 +363,11 @@ Partial Public Class dlgSend
         Dim g As Integer = 0
         ' The walk skips any segment equal to "Account Profiles", so "Account Profiles\Customers"
         ' resolves to AccountFolder.Folders("Customers").
-        MyNameSpace = AccountFolder
+        searchFolder = AccountFolder
         For g = 0 To UBound(strFolder) Step 1
             If strFolder(g) = "Account Profiles" Then
             Else
-                MyNameSpace = MyNameSpace.Folders.Item(strFolder(g))
+                searchFolder = searchFolder.Folders.Item(strFolder(g))
             End If
         Next
 
@@ -399,7 +399,7 @@ Partial Public Class dlgSend
         'ok, need to make adjustments to the restrict clause to give us the ability to build onto the restrict syntax.
 
         restrict = restrict & "'"
-        RestrictItemsSearch = MyNameSpace.Items.Restrict(restrict)
+        RestrictItemsSearch = searchFolder.Items.Restrict(restrict)
 
 
         'next, clear the listview control
