@@ -24,7 +24,7 @@ Partial Public Class SalesOutlookFolderSettings
         Dim ini As MadMilkman.Ini.IniFile
         Dim iSection As MadMilkman.Ini.IniSection
         Dim iniKey As MadMilkman.Ini.IniKey
-        Dim ujj As Microsoft.Office.Interop.Outlook.UserDefinedProperty
+        Dim userField As Microsoft.Office.Interop.Outlook.UserDefinedProperty
         Dim mColcnt As Integer
         Dim mAdd As String
 
@@ -84,9 +84,9 @@ Partial Public Class SalesOutlookFolderSettings
                     iSection.Keys(9).Value = "BODY Memo Tag 268435486"
             End Select
 
-            Dim ujp As Microsoft.Office.Interop.Outlook.UserDefinedProperties = fldr.UserDefinedProperties
-            System.IO.File.AppendAllText(tf, (TypeName(ujp) & vbCrLf))
-            System.IO.File.AppendAllText(tf, (ujp.Count & vbCrLf))
+            Dim userFields As Microsoft.Office.Interop.Outlook.UserDefinedProperties = fldr.UserDefinedProperties
+            System.IO.File.AppendAllText(tf, (TypeName(userFields) & vbCrLf))
+            System.IO.File.AppendAllText(tf, (userFields.Count & vbCrLf))
 
             ' User-defined fields are numbered on from Col9, after the fixed columns.
             mColcnt = 9
@@ -96,14 +96,14 @@ Partial Public Class SalesOutlookFolderSettings
                 Case Outlook.OlItemType.olNoteItem
             End Select
 
-            For Each ujj In ujp
-                System.IO.File.AppendAllText(tf, (CInt(ujj.Type) & vbCrLf))
-                System.IO.File.AppendAllText(tf, (ujj.Type.ToString & vbCrLf))
+            For Each userField In userFields
+                System.IO.File.AppendAllText(tf, (CInt(userField.Type) & vbCrLf))
+                System.IO.File.AppendAllText(tf, (userField.Type.ToString & vbCrLf))
 
 
                     ' Outlook property types map to text-driver types. Any type not listed is
                     ' stored as Char Width 510.
-                    Select Case ujj.Type.ToString
+                    Select Case userField.Type.ToString
                         Case "olText"
                             mAdd = " Char Width 510 "
                         Case "olYesNo"
@@ -123,16 +123,16 @@ Partial Public Class SalesOutlookFolderSettings
                     End Select
 
                 Dim mTag As String = ""
-                MyMessage.Label1.Text = "Adding  " & fldr.Name & " - " & ujj.Name
+                MyMessage.Label1.Text = "Adding  " & fldr.Name & " - " & userField.Name
                 MyMessage.Label1.Refresh()
-                System.IO.File.AppendAllText(tf, (fldr.Name & "Col" & mColcnt & ujj.Name & mAdd & vbCrLf))
+                System.IO.File.AppendAllText(tf, (fldr.Name & "Col" & mColcnt & userField.Name & mAdd & vbCrLf))
                 ' Col1 to Col20 overwrite keys already in the section, with Col20 at Keys(21).
                 ' From Col21 on, new keys are appended.
                 If mColcnt <= 20 Then
                         iSection.Keys(mColcnt + 1).Name = "Col" & mColcnt
-                        iSection.Keys(mColcnt + 1).Value = """" & ujj.Name & """" & mAdd
+                        iSection.Keys(mColcnt + 1).Value = """" & userField.Name & """" & mAdd
                     Else
-                        iniKey = iSection.Keys.Add("Col" & mColcnt, """" & ujj.Name & """" & mAdd)
+                        iniKey = iSection.Keys.Add("Col" & mColcnt, """" & userField.Name & """" & mAdd)
                     End If
                     mColcnt += 1
                 ' Stops after Col253, so a folder gets at most 253 user-defined columns.

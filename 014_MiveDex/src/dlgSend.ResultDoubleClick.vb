@@ -18,7 +18,7 @@ Partial Public Class dlgSend
         Dim oCurItem, accountEntryID As Object
         Dim oDefaultAccount As Outlook.PostItem
         Dim oAttachments As Outlook.Attachments
-        Dim cnt As Integer
+        Dim answer As Integer
         Dim rdoSession As Redemption.RDOSession
         Dim SafeMail As Redemption.SafeMailItem
         Dim rdoMail As Redemption.RDOMail
@@ -107,8 +107,8 @@ Partial Public Class dlgSend
 
                 Dim SenderEmail = oSafeCurMail.SenderEmailAddress
                 Dim SenderName As String = oSafeCurMail.SenderName
-                cnt = MsgBox("SalesOutlook Account/Contact " & SearchName & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "SalesOutlook")
-                If cnt = vbYes Then
+                answer = MsgBox("SalesOutlook Account/Contact " & SearchName & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "SalesOutlook")
+                If answer = vbYes Then
                     SenderName = Mid(SearchName, 1, InStr(1, SearchName, "@") - 1)
                     Dim url As String = Mid(SearchName, InStr(1, SearchName, "@") + 1, Len(SearchName))
                     If InStr(1, url, ".com") = 0 Then
@@ -170,9 +170,9 @@ Partial Public Class dlgSend
 
                     Next
 
-                    cnt = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
+                    answer = MsgBox("Would you like to Search For an Account? ", vbYesNo, "SalesOutlook")
 
-                    If cnt = vbYes Then
+                    If answer = vbYes Then
                         ' The dialog is hidden while the account picker is shown.
                         Me.Hide()
                         Dim sFromDomain As String
@@ -434,8 +434,8 @@ Partial Public Class dlgSend
             If TypeName(items) <> "Nothing" Then
 
                 If items.Count > 0 Then
-                    cnt = MsgBox("This email was already saved for " & items.Item(1).UserProperties("Contact Name").value & vbCr & "Would you like to Create it anyway?", vbYesNo, "SalesOutlook")
-                    If cnt = vbYes Then
+                    answer = MsgBox("This email was already saved for " & items.Item(1).UserProperties("Contact Name").value & vbCr & "Would you like to Create it anyway?", vbYesNo, "SalesOutlook")
+                    If answer = vbYes Then
                     Else
                         Me.Hide()
                         GoTo Cleanup
