@@ -918,7 +918,7 @@ Oops:
 
             Result = MsgBox("You have selected " & mySelections.Count & " Contacts . Do You want to continue?", MsgBoxStyle.YesNo, "JalviLin")
 
-            If Result <> 6 Then
+            If Result <> vbYes Then
                 GoTo QuitSub
             End If
 
@@ -1849,8 +1849,7 @@ Oops:
             ' Only the first chosen entry is used, and the collection index starts at 1.
             If oRecipients.Count > 0 Then
                 Dim Result As Integer = MsgBox("You must have Send on Behalf of Rights for this user - " & oRecipients(1).Name & vbCr & "Do you want to continue?", MsgBoxStyle.YesNoCancel, "JalviLin")
-                ' 6 is the MsgBox result for Yes.
-                If Result = 6 Then
+                If Result = vbYes Then
 
                     SendAsName = oRecipients(1).Name
                     SendAsEmail = oRecipients(1).Address

@@ -11,8 +11,8 @@ Partial Public Class SalesOutlookFolderSettings
     Private Sub Button8_Click(sender As System.Object, e As System.EventArgs) Handles CopyContacts.Click
         Dim valid As Integer
         valid = MsgBox("Are you sure you want to copy contacts?", MsgBoxStyle.YesNoCancel, "Copy Contacts")
-        ' MsgBox returns 6 for Yes, so both No and Cancel leave without changing anything.
-        If valid <> 6 Then
+        ' Both No and Cancel leave without changing anything.
+        If valid <> vbYes Then
             Exit Sub
         End If
         Me.Hide()
@@ -54,7 +54,7 @@ Partial Public Class SalesOutlookFolderSettings
 
         If Items.Count > 1000 Then
             valid = MsgBox("Are you sure you want to continue? " + whoami + "   " & Items.Count & " Contacts.", MsgBoxStyle.YesNoCancel, "Copy Contacts")
-            If valid <> 6 Then
+            If valid <> vbYes Then
                 Exit Sub
             End If
         End If
@@ -181,7 +181,7 @@ Partial Public Class SalesOutlookFolderSettings
     Private Sub Button8OLD(sender As System.Object, e As System.EventArgs)
         Dim valid As Integer
         valid = MsgBox("Are you sure you want to copy contacts?", MsgBoxStyle.YesNoCancel, "Copy Contacts")
-        If valid <> 6 Then
+        If valid <> vbYes Then
             Exit Sub
         End If
         Me.Hide()
@@ -210,7 +210,7 @@ Partial Public Class SalesOutlookFolderSettings
 
         If Items.Count > 1000 Then
             valid = MsgBox("Are you sure you want to continue? " + whoami + "   " & Items.Count & " Contacts.", MsgBoxStyle.YesNoCancel, "Copy Contacts")
-            If valid <> 6 Then
+            If valid <> vbYes Then
                 Exit Sub
             End If
         End If
