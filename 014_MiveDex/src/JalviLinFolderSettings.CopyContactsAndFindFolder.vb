@@ -139,7 +139,7 @@ Partial Public Class SalesOutlookFolderSettings
                     newcontact.close(0)
                 End If
                 myitemsarray(i - 1) = Items(i).EntryID
-                myitem.Close(1)
+                myitem.Close(Outlook.OlInspectorClose.olDiscard)
             End If
             currentContact = Nothing
             thisItem2 = Nothing

@@ -502,7 +502,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                         Call GC.Collect()
                     End If
 
-                    mySafeItem.close(1)
+                    mySafeItem.close(Outlook.OlInspectorClose.olDiscard)
                     mySafeItem = Nothing
                 Case Outlook.OlItemType.olPostItem
                     ' Post items get only MODIFIED BY before the shared columns.
@@ -548,7 +548,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                         Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
                     End If
                     myitem = Nothing
-                    mySafeItem.close(1)
+                    mySafeItem.close(Outlook.OlInspectorClose.olDiscard)
                     mySafeItem = Nothing
                 Case Outlook.OlItemType.olAppointmentItem
                     Dim myitem As Outlook.AppointmentItem
@@ -573,7 +573,7 @@ Public Shared Sub UpdateSchemaINI(ByRef mFolder As Object, ByVal myprofile As St
                         Call System.Runtime.InteropServices.Marshal.ReleaseComObject(myitem)
                     End If
                     myitem = Nothing
-                    mySafeItem.close(1)
+                    mySafeItem.close(Outlook.OlInspectorClose.olDiscard)
                     mySafeItem = Nothing
                 Case Outlook.OlItemType.olNoteItem
             End Select

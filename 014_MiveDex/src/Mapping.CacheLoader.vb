@@ -207,9 +207,9 @@ Partial Module Mapping
                                 keyvalue = itm.Subject
                                 key = itm.Subject
                                 Results = WritePrivateProfileString(Profile, key, keyvalue, Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook" & "\" & pIniFile)
-                                ' 1 is olDiscard, so the item is closed without saving anything
+                                ' olDiscard closes the item without saving anything
                                 ' changed while it was read.
-                                itm.Close(1)
+                                itm.Close(OlInspectorClose.olDiscard)
                             ' Folder drop downs cache the same keys as folder defaults, plus
                             ' FindDefinition.
                             Case "Folder Drop Down"
@@ -254,7 +254,7 @@ Partial Module Mapping
                                 keyvalue = itm.Subject
                                 key = itm.Subject
                                 Results = WritePrivateProfileString(Profile, key, keyvalue, Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook" & "\" & pIniFile)
-                                itm.Close(1)
+                                itm.Close(OlInspectorClose.olDiscard)
 
                             ' List definitions cache six column names, six field names and six
                             ' field types, numbered 1 to 6. They also cache the key column and key
@@ -377,19 +377,19 @@ Partial Module Mapping
                                 keyvalue = itm.Body
                                 Results = WritePrivateProfileString(Profile, key, keyvalue, Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook" & "\" & pIniFile)
 
-                                itm.Close(1)
+                                itm.Close(OlInspectorClose.olDiscard)
 
                         End Select
                         ' Every item is closed with discard here, whether or not its record type
                         ' matched a Case.
-                        itm.Close(1)
+                        itm.Close(OlInspectorClose.olDiscard)
                         ' Dropping the reference on each pass keeps the loop from holding the
                         ' previous item while the next one is read.
                         itm = Nothing
                     Next
                     SOItems = Nothing
                 End If
-                itm.Close(1)
+                itm.Close(OlInspectorClose.olDiscard)
                 itm = Nothing
 
             ' Setup options come from a single item of the setup message class, looked up by

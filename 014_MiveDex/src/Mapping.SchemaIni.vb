@@ -420,7 +420,7 @@ cNext:
                         GC.Collect()
                     End If
                     oContact = Nothing
-                    oSC.close(1)
+                    oSC.close(OlInspectorClose.olDiscard)
                     oSC = Nothing
                 Case OlItemType.olTaskItem
                     ' The task wrapper is given the folder's first task (or a new unsaved one when
@@ -458,7 +458,7 @@ cNext:
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(otask)
                     End If
                     otask = Nothing
-                    oST.close(1)
+                    oST.close(OlInspectorClose.olDiscard)
                     oST = Nothing
                 Case OlItemType.olAppointmentItem
                     ' The appointment wrapper is given the folder's first appointment (or a new
@@ -487,7 +487,7 @@ cNext:
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(oappt)
                     End If
                     oappt = Nothing
-                    oSA.close(1)
+                    oSA.close(OlInspectorClose.olDiscard)
                     oSA = Nothing
                 Case OlItemType.olPostItem
 

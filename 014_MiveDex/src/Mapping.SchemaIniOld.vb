@@ -334,7 +334,7 @@ Partial Module Mapping
                     Marshal.ReleaseComObject(cItem)
                     GC.Collect()
                     cItem = Nothing
-                    safeContact.close(1)
+                    safeContact.close(Outlook.OlInspectorClose.olDiscard)
                     safeContact = Nothing
 
                 ' Post folders get only the fixed and user-defined columns.
