@@ -77,10 +77,10 @@ Partial Public Class SalesOutlook_AddIn
             MyImportance = Convert.ToString(MyKey.GetValue("UseImportance"))
 
             If MyImportance <> "1" Then
-                If Item.Sensitivity = 0 Then
+                If Item.Sensitivity = Outlook.OlSensitivity.olNormal Then
                     MyRibbon.AutomaticCreateNote(Item)
                 End If
-            ElseIf Item.Sensitivity = 0 And Item.Importance = Outlook.OlImportance.olImportanceNormal Then
+            ElseIf Item.Sensitivity = Outlook.OlSensitivity.olNormal And Item.Importance = Outlook.OlImportance.olImportanceNormal Then
                 MyRibbon.AutomaticCreateNote(Item)
             End If
 

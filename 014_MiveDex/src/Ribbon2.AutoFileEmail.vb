@@ -86,7 +86,7 @@ Partial Public Class Ribbon2
 
         ' Only normal-sensitivity mail is filed; private, personal and confidential mail is
         ' skipped.
-        If pMessage.Sensitivity = 0 Then
+        If pMessage.Sensitivity = OlSensitivity.olNormal Then
             If pMessage.Sensitivity = OlSensitivity.olNormal Then
                 y = Nothing
                 objMAPIFolder = Globals.JalviLin_AddIn.Application.GetNamespace("MAPI").GetFolderFromID(strJalviLinFolderID, strJalviLinStoreID)

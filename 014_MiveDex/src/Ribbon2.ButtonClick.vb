@@ -583,9 +583,9 @@ Partial Public Class Ribbon2
 
                             Dim olAttachments As Outlook.Attachments = newNote.Attachments
 
-                            ' Attachment type 1 is olByValue, so the note carries its own copy of
+                            ' By value, so the note carries its own copy of
                             ' the mail.
-                            olAttachments.Add(mymail, , 1)
+                            olAttachments.Add(mymail, , OlAttachmentType.olByValue)
                             ' Errors swallowed earlier in the branch are cleared, so only a
                             ' failure of this Save produces the message.
                             Err.Clear()
@@ -708,7 +708,7 @@ Partial Public Class Ribbon2
 
                             Dim olAttachments As Outlook.Attachments = newNote.Attachments
 
-                            olAttachments.Add(mymail, , 1)
+                            olAttachments.Add(mymail, , OlAttachmentType.olByValue)
                             Err.Clear()
                             newNote.Save()
                             If Err.Number > 0 Then
