@@ -14,8 +14,8 @@ Public Class Connect
 
     'in order to override the outlook default display folder such as search result
     Public Function BuildDASL(fieldName, MyID, MyCompany, ByRef MyInspector, ByRef MyList, ByVal MyViewName, ByRef myFolder)
-        Dim victoryArray As String
-        Dim filterd As Boolean
+        Dim daslFilter As String
+        Dim desktopSearchEnabled As Boolean
 
         Dim T_regkey As Microsoft.Win32.RegistryKey
         Dim T_FolderIDFilter As String
@@ -34,7 +34,7 @@ Public Class Connect
 
         MFolder = olapp.Session.GetFolderFromID(T_FolderIDFilter, T_RESULTFOLDER)
 
-        filterd = False
+        desktopSearchEnabled = False
 
         Dim T_STRINGFILTER As String
 
@@ -43,7 +43,7 @@ Public Class Connect
         T_STRINGFILTER = Convert.ToString(T_regkey.GetValue("EnableDesktopSearch"))
         T_regkey.Close()
         If T_STRINGFILTER = "1" Then
-            filterd = True
+            desktopSearchEnabled = True
 
         End If
 
@@ -51,16 +51,16 @@ Public Class Connect
         ' O''Neil.
         MyID = Replace(MyID, "'", "''")
 
-        If filterd = True And MyCompany <> "" Then
+        If desktopSearchEnabled = True And MyCompany <> "" Then
             MyCompany = Replace(MyCompany, "'", "''")
             ' An ID starting with "{" is matched alone, without the company clause.
             If Left(MyID, 1) = "{" Then
-                victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'"
+                daslFilter = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'"
             Else
-                victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'" & " AND ""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name"" ci_phrasematch '" & MyCompany & "'"
+                daslFilter = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ ci_phrasematch '" & MyID & "'" & " AND ""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/Account%20Name"" ci_phrasematch '" & MyCompany & "'"
             End If
         Else
-            victoryArray = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ Like '" & MyID & "'"
+            daslFilter = """http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & fieldName & """ Like '" & MyID & "'"
         End If
 
         On Error GoTo 0
@@ -78,17 +78,17 @@ Public Class Connect
 
         If ff <> "" Then
 
-            victoryArray = victoryArray & " AND " & ff
+            daslFilter = daslFilter & " AND " & ff
 
-            MyList.filterappend = (victoryArray)
+            MyList.filterappend = (daslFilter)
 
         Else
 
-            MyList.filter = (victoryArray)
+            MyList.filter = (daslFilter)
 
         End If
 
-        BuildDASL = victoryArray
+        BuildDASL = daslFilter
 
         MFolder = Nothing
 

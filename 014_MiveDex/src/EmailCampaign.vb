@@ -56,8 +56,8 @@ Public Class EmailCampaign
         myAppdataTempFolder = System.Environment.GetEnvironmentVariable("APPDATA") & "\S"
 
 
-        Dim daName As String = ComboBox1.Text
-        If daName = "" Then
+        Dim campaignName As String = ComboBox1.Text
+        If campaignName = "" Then
             MsgBox("An invalid Campaign was selected.  Please select a valid Campaign and try again.", MsgBoxStyle.Information, "JalviLin")
             GoTo done
         End If
@@ -83,7 +83,7 @@ Public Class EmailCampaign
             objTaskLogMessage.UserProperties("Contact Name").Value = objThisContact.FirstName & " " & objThisContact.LastName
             objTaskLogMessage.UserProperties("TaskID").Value = Mapping.GenerateID()
 
-            objTaskLogMessage.Subject = "Follow Up on Campaign - " & daName
+            objTaskLogMessage.Subject = "Follow Up on Campaign - " & campaignName
             objTaskLogMessage.Display()
             objThisContact = Nothing
         End If
@@ -440,8 +440,8 @@ Error_Handler:
         myAccountProfileStore = Convert.ToString(regKey.GetValue("JalviLinStoreID"))
         myUserName = Convert.ToString(regKey.GetValue("UserName"))
         myAppdataSOFolder = System.Environment.GetEnvironmentVariable("APPDATA") & "\JalviLin"
-        Dim daName As String = ComboBox1.Text
-        If daName = "" Then
+        Dim campaignName As String = ComboBox1.Text
+        If campaignName = "" Then
             MsgBox("An invalid Campaign was selected.  Please select a valid Campaign and try again.", MsgBoxStyle.Information, "JalviLin")
             GoTo done
         End If
@@ -477,7 +477,7 @@ Error_Handler:
             objTaskLogMessage.UserProperties("Contact Name").Value = objTaskContact.FirstName & " " & objTaskContact.LastName
             objTaskLogMessage.UserProperties("TaskID").Value = Mapping.GenerateID()
 
-            objTaskLogMessage.Subject = "Follow Up on Campaign - " & daName
+            objTaskLogMessage.Subject = "Follow Up on Campaign - " & campaignName
 
             objTaskContact = Nothing
         End If

@@ -185,11 +185,11 @@ Partial Public Class JalviLinContact
         ' The GUID is the MAPI public-strings property set, where Outlook keeps user-defined
         ' fields such as ContactID. Doubling single quotes keeps the literal closed, so O'Neil
         ' becomes O''Neil.
-        Dim sqlFilterIsHtmlWhite As String = "@SQL=""http://schemas.microsoft.com/mapi/string/" & _
+        Dim contactIDFilter As String = "@SQL=""http://schemas.microsoft.com/mapi/string/" & _
        "{00020329-0000-0000-C000-000000000046}/ContactID"" = '" & ContactID.Replace("'", "''") & "'"
 
         mynotesfolder = myfolder.Folders("Notes")
-        notesItems = mynotesfolder.Items.Restrict(sqlFilterIsHtmlWhite)
+        notesItems = mynotesfolder.Items.Restrict(contactIDFilter)
 
         Dim fields(0) As Object
 

@@ -67,9 +67,9 @@ Public Class JalviLinUpdate
         On Error Resume Next
         Dim keys As RegistryKey
         keys = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
-        Dim nzo1 As String = Convert.ToString(keys.GetValue("SalesOutlook Version"))
+        Dim installedVersion As String = Convert.ToString(keys.GetValue("SalesOutlook Version"))
 
-        CurrentVersion.Text = nzo1
+        CurrentVersion.Text = installedVersion
 
         Dim uFolderPath = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
 

@@ -260,11 +260,11 @@ Partial Public Class SalesOutlook_AddIn
                                 objRDOSession.Logon()
                                 Dim GFolder As Redemption.RDOFolder2
                                 GFolder = objRDOSession.GetFolderFromID(GlobalFolderObj.entryid, GlobalFolderObj.storeid)
-                                Dim RDCommunication As Redemption.RDOTaskItem
+                                Dim redemptionTask As Redemption.RDOTaskItem
 
-                                RDCommunication = objRDOSession.GetMessageFromID(item.EntryID, item.Parent.storeid)
-                                RDCommunication.CopyTo(GFolder)
-                                RDCommunication = Nothing
+                                redemptionTask = objRDOSession.GetMessageFromID(item.EntryID, item.Parent.storeid)
+                                redemptionTask.CopyTo(GFolder)
+                                redemptionTask = Nothing
                                 GFolder = Nothing
                                 objRDOSession.Logoff()
                                 objRDOSession = Nothing
@@ -313,11 +313,11 @@ Partial Public Class SalesOutlook_AddIn
                                 objRDOSession.Logon()
                                 Dim GFolder As Redemption.RDOFolder2
                                 GFolder = objRDOSession.GetFolderFromID(GlobalFolderObj.entryid, GlobalFolderObj.storeid)
-                                Dim RDCommunication As Redemption.RDOTaskItem
+                                Dim redemptionTask As Redemption.RDOTaskItem
 
-                                RDCommunication = objRDOSession.GetMessageFromID(item.EntryID, item.Parent.storeid)
-                                RDCommunication.CopyTo(GFolder)
-                                RDCommunication = Nothing
+                                redemptionTask = objRDOSession.GetMessageFromID(item.EntryID, item.Parent.storeid)
+                                redemptionTask.CopyTo(GFolder)
+                                redemptionTask = Nothing
                                 GFolder = Nothing
                                 objRDOSession.Logoff()
                                 objRDOSession = Nothing

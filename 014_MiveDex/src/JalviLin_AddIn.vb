@@ -80,11 +80,11 @@ Partial Public Class SalesOutlook_AddIn
             Dim ParentFolder As MAPIFolder
             ParentFolder = Item.Parent
 
-            Dim whocares As String = ""
+            Dim accountAndContactIDs As String = ""
 
             ' A note is filed only when AccountID or ContactID is non-blank after trimming.
-            whocares = Trim(Item.UserProperties("AccountID").Value & Item.UserProperties("ContactID").Value)
-            If whocares <> "" Then
+            accountAndContactIDs = Trim(Item.UserProperties("AccountID").Value & Item.UserProperties("ContactID").Value)
+            If accountAndContactIDs <> "" Then
 
                 XFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(exchg_id, exchg_store)
 

@@ -64,11 +64,11 @@ Partial Module Mapping
 
     Public Sub addPST()
         On Error Resume Next
-        Dim sAppPDt As String
+        Dim appDataFolder As String
         Dim sFilename As String
 
-        sAppPDt = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
-        sFilename = Path.Combine(sAppPDt, "SalesOutlook.pst")
+        appDataFolder = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
+        sFilename = Path.Combine(appDataFolder, "SalesOutlook.pst")
         ' Nothing is attached when the data file is absent, and any error is swallowed.
         If File.Exists(sFilename) Then
             Globals.SalesOutlook_AddIn.Application.Session.AddStore(sFilename)
