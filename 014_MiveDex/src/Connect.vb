@@ -18,21 +18,21 @@ Public Class Connect
         Dim desktopSearchEnabled As Boolean
 
         Dim T_regkey As Microsoft.Win32.RegistryKey
-        Dim T_FolderIDFilter As String
-        Dim T_RESULTFOLDER As String
+        Dim accountFolderID As String
+        Dim storeID As String
         Dim MFolder As Outlook.MAPIFolder
 
         ' CreateSubKey creates the key when it is absent, so missing values read back as Nothing
         ' and Convert.ToString turns them into "".
         T_regkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-        T_FolderIDFilter = Convert.ToString(T_regkey.GetValue("AccountProfileFolderID")) 'on stock MAPI folder SearchFolders\Quick Views\To Me
-        T_RESULTFOLDER = Convert.ToString(T_regkey.GetValue("SalesOutlookStoreID"))
+        accountFolderID = Convert.ToString(T_regkey.GetValue("AccountProfileFolderID")) 'on stock MAPI folder SearchFolders\Quick Views\To Me
+        storeID = Convert.ToString(T_regkey.GetValue("SalesOutlookStoreID"))
 
         ' From here until the list is set up, any failing statement, such as GetFolderFromID with
         ' empty IDs, is skipped silently and the next line runs.
         On Error Resume Next
 
-        MFolder = olapp.Session.GetFolderFromID(T_FolderIDFilter, T_RESULTFOLDER)
+        MFolder = olapp.Session.GetFolderFromID(accountFolderID, storeID)
 
         desktopSearchEnabled = False
 

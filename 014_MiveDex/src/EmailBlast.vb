@@ -36,7 +36,7 @@ Public Class EmailBlast
         ' The items must be sorted by subject before the loop, because duplicates are caught only
         ' when they sit next to each other.
         items.sort("Subject")
-        Dim LastName As String = ""
+        Dim lastSubject As String = ""
 
 
         ' A For Each loop is used here instead of a Do Until Loop as the Find Method works most of the time and the Find First, Find Next method stops working after you do a find next by querying the Next record when doing subsequent find method
@@ -44,12 +44,12 @@ Public Class EmailBlast
         For Each item In items
 
             ' Comparing with the previous subject keeps one entry for each run of equal subjects.
-            If LastName <> item.subject Then
+            If lastSubject <> item.subject Then
                 ComboBox1.Items.Add(item.subject)
             End If
 
 
-            LastName = item.subject
+            lastSubject = item.subject
 
         Next
 

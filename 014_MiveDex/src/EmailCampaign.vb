@@ -35,7 +35,7 @@ Public Class EmailCampaign
         Dim bolnewitem As Boolean = True
         Dim wdDoc As New Microsoft.Office.Interop.Word.Document
         Dim i As Integer
-        Dim Description As String
+        Dim currentUserName As String
 
         'find user data
         Dim regKey As RegistryKey
@@ -92,7 +92,7 @@ Public Class EmailCampaign
 
             ' The new entry is put in front of the existing body, so the latest campaign is listed
             ' first.
-            objItem.body = Now & " Email Campaign '" & ComboBox1.SelectedItem & "' was scheduled. " & Description & Chr(13) & objItem.body
+            objItem.body = Now & " Email Campaign '" & ComboBox1.SelectedItem & "' was scheduled. " & currentUserName & Chr(13) & objItem.body
             objItem.save
 
         End If
@@ -174,7 +174,7 @@ Public Class EmailCampaign
 
             End If
 
-            Description = Mapping.GetUserName()
+            currentUserName = Mapping.GetUserName()
 
 
             If objItem.MessageClass = "IPM.Note" Then

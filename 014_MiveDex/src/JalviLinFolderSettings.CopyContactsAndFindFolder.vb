@@ -63,19 +63,19 @@ Partial Public Class SalesOutlookFolderSettings
         Dim frm As New frmWait()
         Dim i As Long = 1
 
-        Dim DefaultContactsEntryID As Outlook.MAPIFolder
+        Dim defaultContactsFolder As Outlook.MAPIFolder
 
         ' A non-empty DefaultContactsEntryID under HKCU\SOFTWARE\SalesOutlook redirects the copy. An
         ' empty one means the default Contacts folder.
         If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", "") = "" Then
 
-            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+            defaultContactsFolder = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
         Else
-            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsStoreID", ""))
+            defaultContactsFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook", "DefaultContactsStoreID", ""))
         End If
 
         ' If the stored IDs did not resolve, the variable stays Nothing and nothing is copied.
-        If TypeName(DefaultContactsEntryID) = "Nothing" Then
+        If TypeName(defaultContactsFolder) = "Nothing" Then
             Exit Sub
         End If
 
@@ -96,7 +96,7 @@ Partial Public Class SalesOutlookFolderSettings
         Dim thisItem2
         Dim flderitem
         Dim inputValue
-        Dim cntFolder As Outlook.ContactItem
+        Dim foundContact As Outlook.ContactItem
 
         For i = Items.Count To 1 Step -1
             myitem = Items(i)
@@ -113,7 +113,7 @@ Partial Public Class SalesOutlookFolderSettings
             End If
             ' Matches on exact first and last name, and Find returns only the first hit.
             findstring = "@SQL=(""urn:schemas:contacts:givenName"" = '" & Replace(myitem.FirstName, "'", "''") & "' AND ""urn:schemas:contacts:sn"" = '" & Replace(myitem.LastName, "'", "''") & "')"
-            mydefaultcontactsfolder = Outlook_RDOSession2.GetFolderFromID(DefaultContactsEntryID.EntryID, DefaultContactsEntryID.StoreID)
+            mydefaultcontactsfolder = Outlook_RDOSession2.GetFolderFromID(defaultContactsFolder.EntryID, defaultContactsFolder.StoreID)
             thisItem = mydefaultcontactsfolder.Items.Find(findstring)
             ' A name match without a CustomerID is linked to the source contact rather than copied
             ' again. When Find found nothing, these lines fail and are skipped.
@@ -149,7 +149,7 @@ Partial Public Class SalesOutlookFolderSettings
         frm.Show()
         ' All queued EntryIDs are copied in one call into the destination folder, opened through
         ' the Redemption session.
-        mysourceFolder3.Items.CopyMultiple(myitemsarray, Outlook_RDOSession2.GetFolderFromID(DefaultContactsEntryID.EntryID, DefaultContactsEntryID.StoreID))
+        mysourceFolder3.Items.CopyMultiple(myitemsarray, Outlook_RDOSession2.GetFolderFromID(defaultContactsFolder.EntryID, defaultContactsFolder.StoreID))
         frm.Hide()
         frm.Close()
 
@@ -160,12 +160,12 @@ Partial Public Class SalesOutlookFolderSettings
         currentContact = Nothing
         Items = Nothing
         myitem = Nothing
-        DefaultContactsEntryID = Nothing
+        defaultContactsFolder = Nothing
         flderitem = Nothing
         thisItem2 = Nothing
         thisItem = Nothing
         inputValue = Nothing
-        cntFolder = Nothing
+        foundContact = Nothing
         frm.Hide()
         frm.Close()
         frm.Dispose()
@@ -218,43 +218,43 @@ Partial Public Class SalesOutlookFolderSettings
         Dim currentContact As Outlook.ContactItem
         Dim frm As New frmWait()
         Dim i As Long = 1
-        Dim DefaultContactsEntryID As Outlook.MAPIFolder
+        Dim defaultContactsFolder As Outlook.MAPIFolder
         Dim oContact As Redemption.SafeContactItem
 
         ' Registry value names are case-insensitive, so this reads the same DefaultContactsEntryID
         ' value as the line below.
         If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultCOntactsEntryID", "") = "" Then
-            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+            defaultContactsFolder = Globals.JalviLin_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
         Else
-            DefaultContactsEntryID = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsStoreID", ""))
+            defaultContactsFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsEntryID", ""), My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SOFTWARE\\JalviLin", "DefaultContactsStoreID", ""))
         End If
 
         Dim MyItem As Outlook.ContactItem
-        Dim cntFolder As Outlook.ContactItem
+        Dim foundContact As Outlook.ContactItem
         Dim inputValue
         Dim flderitem
         Dim copiedContact As Outlook.ContactItem
         For i = Items.Count To 1 Step -1
             MyItem = Items(i)
-            cntFolder = Nothing
+            foundContact = Nothing
             inputValue = Nothing
             Dim holdstring As String
             holdstring = "@SQL=(""urn:schemas:contacts:givenName"" = '" & Replace(MyItem.FirstName, "'", "''") & "' AND ""urn:schemas:contacts:sn"" = '" & Replace(MyItem.LastName, "'", "''") & "')"
-            cntFolder = DefaultContactsEntryID.Items.Find(holdstring)
+            foundContact = defaultContactsFolder.Items.Find(holdstring)
 
-            If cntFolder.CustomerID = "" Then
-                cntFolder.CustomerID = MyItem.UserProperties("ContactID").Value
-                cntFolder.Save()
-                cntFolder.Close(Outlook.OlInspectorClose.olDiscard)
+            If foundContact.CustomerID = "" Then
+                foundContact.CustomerID = MyItem.UserProperties("ContactID").Value
+                foundContact.Save()
+                foundContact.Close(Outlook.OlInspectorClose.olDiscard)
             End If
             ' A name match needs no copy. Only unmatched contacts reach the Else branch.
-            If TypeName(cntFolder) <> "Nothing" Then
+            If TypeName(foundContact) <> "Nothing" Then
 
             Else
                 inputValue.close(1)
                 inputValue = Nothing
                 frm.Label1.Text = "Copying .... " & i & " " & MyItem.Subject
-                Mapping.CopyItem(MyItem.Parent, DefaultContactsEntryID, MyItem)
+                Mapping.CopyItem(MyItem.Parent, defaultContactsFolder, MyItem)
                 frm.Refresh()
                 frm.Show()
                 MyItem.Close(Outlook.OlInspectorClose.olDiscard)
@@ -270,10 +270,10 @@ Partial Public Class SalesOutlookFolderSettings
         Items = Nothing
         MyItem = Nothing
         Runtime.InteropServices.Marshal.ReleaseComObject(MyItem)
-        DefaultContactsEntryID = Nothing
+        defaultContactsFolder = Nothing
         oContact = Nothing
         inputValue = Nothing
-        cntFolder = Nothing
+        foundContact = Nothing
         flderitem = Nothing
         copiedContact = Nothing
         frm.Hide()
@@ -326,7 +326,7 @@ Partial Public Class SalesOutlookFolderSettings
         Dim foldername As String
         Dim shortname As String
         Dim fFolders
-        Dim variable As Integer
+        Dim answer As Integer
         Dim Outlook_Connect
         Outlook_Connect = CreateObject("JalviLin.connect")
         Dim list
@@ -369,10 +369,10 @@ Foundone:
             list = fFolder2
         End While
         foldername = "\" & foldername
-        variable = MsgBox("A JalviLin database was found at " & vbCr & vbCr & foldername & vbCr & vbCr & "Would you like to use this location as the default database?", MsgBoxStyle.YesNoCancel, "Choose JalviLin Database")
+        answer = MsgBox("A JalviLin database was found at " & vbCr & vbCr & foldername & vbCr & vbCr & "Would you like to use this location as the default database?", MsgBoxStyle.YesNoCancel, "Choose JalviLin Database")
         ' Yes saves this folder and stops the outer search. Cancel only stops the search. No
         ' leaves SetDatabase as it was, so the search continues.
-        If variable = vbYes Then
+        If answer = vbYes Then
             SetDatabase = False
             whoami = Globals.JalviLin_AddIn.Application.Session.CurrentUser.Name
             ' An empty profile user name is stored as "New User".
@@ -398,7 +398,7 @@ Foundone:
             Dim frm = New SalesOutlookFolderSettings()
             Mapping.map(True)
         End If
-        If variable = vbCancel Then
+        If answer = vbCancel Then
             SetDatabase = False
         End If
 

@@ -78,14 +78,14 @@ Partial Module Mapping
 
     Public Sub PublishSOForms()
         On Error GoTo PublishFailed
-        Dim SOFolder As Outlook.MAPIFolder
+        Dim calendarFolder As Outlook.MAPIFolder
         Dim AppLocalData As String
-        Dim SOErrFolder As Outlook.MAPIFolder
+        Dim tasksFolder As Outlook.MAPIFolder
         Dim oStore As Outlook.MAPIFolder
         Dim oParent As Outlook.MAPIFolder
 
-        SOFolder = Globals.SalesOutlook_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
-        SOErrFolder = Globals.SalesOutlook_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
+        calendarFolder = Globals.SalesOutlook_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+        tasksFolder = Globals.SalesOutlook_AddIn.Application.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
 
         AppLocalData = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
         Dim appDir As String = Environment.GetEnvironmentVariable("ProgramFiles(x86)")
@@ -106,14 +106,14 @@ Partial Module Mapping
         Dim objItem As Outlook.TaskItem = oStore.Items.Add("IPM.Task.SalesOutlookTask")
         Dim objForm As Outlook.FormDescription = objItem.FormDescription
 
-        objForm.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, SOErrFolder)
+        objForm.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, tasksFolder)
         oStore = Nothing
 
         oStore = Globals.SalesOutlook_AddIn.Application.Session.Folders("Personal Forms").Folders("Calendar Folder")
         Dim objItem2 As Outlook.AppointmentItem = oStore.Items.Add("IPM.Appointment.SalesOutlookAppt")
         Dim objForm2 As Outlook.FormDescription = objItem2.FormDescription
 
-        objForm2.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, SOFolder)
+        objForm2.PublishForm(Outlook.OlFormRegistry.olFolderRegistry, calendarFolder)
         On Error Resume Next
 
         ' These items are never saved. The True argument also registers each field on the folder

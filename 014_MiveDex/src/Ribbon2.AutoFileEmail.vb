@@ -109,7 +109,7 @@ Partial Public Class Ribbon2
 
                 ' Notes are created through Redemption, so the target folder must also be opened
                 ' as an RDO folder.
-                Dim dropDownRDO = RDO.GetFolderFromID(objOpsMAPIFolder.EntryID, objOpsMAPIFolder.StoreID)
+                Dim noteFolderRDO = RDO.GetFolderFromID(objOpsMAPIFolder.EntryID, objOpsMAPIFolder.StoreID)
 
                 'Check for duplicate creation
                 Dim objDupRDO As Outlook.Items
@@ -242,7 +242,7 @@ Partial Public Class Ribbon2
 
                     If MatchFound = True Then
                         On Error GoTo ErrorHandler
-                        objRDOMail = dropDownRDO.Items.Add("IPM.Post.Note")
+                        objRDOMail = noteFolderRDO.Items.Add("IPM.Post.Note")
                         ' Adds the folder form's default properties, so the named UserProperties
                         ' set below exist on the new item.
                         objRDOMail.UserProperties.AddDefaultFormProperties()
@@ -428,11 +428,11 @@ Partial Public Class Ribbon2
 
                         If privateCheck = True Then
                             ' The contact can redirect its notes to its own folder. If that folder
-                            ' can't be opened, Notes is used. dropDownRDO must be reopened because
+                            ' can't be opened, Notes is used. noteFolderRDO must be reopened because
                             ' the note is created through it.
                             objOpsMAPIFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(objContact.UserProperties("PrivateEntryID").Value, objContact.UserProperties("PrivateStoreID").Value)
                             If TypeName(objOpsMAPIFolder) = "Nothing" Then objOpsMAPIFolder = objMAPIFolder.Folders.Item("Notes")
-                            dropDownRDO = RDO.GetFolderFromID(objOpsMAPIFolder.EntryID, objOpsMAPIFolder.StoreID)
+                            noteFolderRDO = RDO.GetFolderFromID(objOpsMAPIFolder.EntryID, objOpsMAPIFolder.StoreID)
                         End If
 
                         'option to automatically file the email under the contact's latest opportunity
@@ -459,7 +459,7 @@ Partial Public Class Ribbon2
                         On Error GoTo ErrorHandler
                         ' As in the opportunity branch, only note creation aborts through
                         ' ErrorHandler.
-                        objRDOMail = dropDownRDO.Items.Add("IPM.Post.Note")
+                        objRDOMail = noteFolderRDO.Items.Add("IPM.Post.Note")
                         objRDOMail.UserProperties.AddDefaultFormProperties()
                         On Error Resume Next
                         objRDOMail.UserProperties("AccountID").Value = objContact.UserProperties("AccountID").Value
