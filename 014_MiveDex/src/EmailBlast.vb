@@ -680,8 +680,8 @@ Oops:
         Dim Days As Integer = 0
         Dim Email As String = ""
         Dim DeliveryDate As Date = DateAdd(DateInterval.Day, Days, Now)
-        Dim datemonth As String
-        Dim dateday As String
+        Dim strDayOf As String
+        Dim strMonthOf As String
 
 
         Dim Year As String = DateAndTime.Year(Now)
@@ -689,113 +689,113 @@ Oops:
 
             If InStr(item.Subject, "July 4th") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "4th of July") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Independence Day") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Thanksgiving") <> 0 Then
 
-                datemonth = "20"
-                dateday = "11"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "20"
+                strMonthOf = "11"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Christmas") <> 0 Then
 
-                datemonth = "20"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "20"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Hanukka") <> 0 Then
 
-                datemonth = "01"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
             If InStr(item.Subject, "Memorial Day") <> 0 Then
 
-                datemonth = "23"
-                dateday = "05"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "23"
+                strMonthOf = "05"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Labor Day") <> 0 Then
 
-                datemonth = "01"
-                dateday = "09"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "09"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "New Year's") <> 0 Then
 
-                datemonth = "27"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "27"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Halloween") <> 0 Then
 
-                datemonth = "25"
-                dateday = "10"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "25"
+                strMonthOf = "10"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Columbus Day") <> 0 Then
 
-                datemonth = "05"
-                dateday = "10"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "05"
+                strMonthOf = "10"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Veterans Day") <> 0 Then
 
-                datemonth = "06"
-                dateday = "11"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "06"
+                strMonthOf = "11"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "President’s Day") <> 0 Then
 
-                datemonth = "18"
-                dateday = "02"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "18"
+                strMonthOf = "02"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Martin Luther King") <> 0 Then
 
-                datemonth = "14"
-                dateday = "01"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "14"
+                strMonthOf = "01"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Juneteenth") <> 0 Then
 
-                datemonth = "14"
-                dateday = "06"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "14"
+                strMonthOf = "06"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
-            If dateday <> "" Then
-                If dateday < Now.Month Or (dateday = Now.Month And datemonth < Now.Day) Then
-                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+            If strMonthOf <> "" Then
+                If strMonthOf < Now.Month Or (strMonthOf = Now.Month And strDayOf < Now.Day) Then
+                    DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
                 Else
-                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                    DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
                 End If
             End If
 
@@ -814,14 +814,14 @@ Oops:
             ' The spacing is added before the row is written, so the first step is already one
             ' interval away. Weekly gives now+7, +14, +21 days. Monthly gives +30, +60. Quarterly
             ' gives +90, +180. The count starts from the current time, not from MyDate.
-            If dateday = "" Then
+            If strMonthOf = "" Then
                 DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
             End If
 
             ' Column order is fixed: subject, date, order, type. Button3_Click_1 reads the subject
             ' from Cells(0), the date from Cells(1) and the type from Cells(3).
             TemplatesView.Rows.Add(item.Subject, DeliveryDate, item.UserProperties("Other").Value, item.UserProperties("RecordType").Value)
-            dateday = ""
+            strMonthOf = ""
         Next
         ' Under Mono the editor (EditOnEnter) reopens on row 0 empty after the refill; it takes the cell's text.
         TemplatesView.RefreshEdit()
@@ -1905,8 +1905,8 @@ Oops:
         Dim Days As Integer = 0
         Dim Email As String = ""
         Dim DeliveryDate As Date = DateAdd(DateInterval.Day, Days, Now)
-        Dim datemonth As String
-        Dim dateday As String
+        Dim strDayOf As String
+        Dim strMonthOf As String
 
 
         Dim Year As String = DateAndTime.Year(Now)
@@ -1914,126 +1914,126 @@ Oops:
 
             If InStr(item.Subject, "July 4th") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "4th of July") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Independence Day") <> 0 Then
 
-                datemonth = "01"
-                dateday = "07"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "07"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Thanksgiving") <> 0 Then
 
-                datemonth = "20"
-                dateday = "11"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "20"
+                strMonthOf = "11"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Christmas") <> 0 Then
 
-                datemonth = "20"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "20"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Hanukka") <> 0 Then
 
-                datemonth = "01"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
             If InStr(item.Subject, "Memorial Day") <> 0 Then
 
-                datemonth = "23"
-                dateday = "05"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "23"
+                strMonthOf = "05"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Labor Day") <> 0 Then
 
-                datemonth = "01"
-                dateday = "09"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "01"
+                strMonthOf = "09"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "New Year's") <> 0 Then
 
-                datemonth = "27"
-                dateday = "12"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "27"
+                strMonthOf = "12"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Halloween") <> 0 Then
 
-                datemonth = "25"
-                dateday = "10"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "25"
+                strMonthOf = "10"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Columbus Day") <> 0 Then
 
-                datemonth = "05"
-                dateday = "10"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "05"
+                strMonthOf = "10"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Veterans Day") <> 0 Then
 
-                datemonth = "06"
-                dateday = "11"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "06"
+                strMonthOf = "11"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "President’s Day") <> 0 Then
 
-                datemonth = "18"
-                dateday = "02"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "18"
+                strMonthOf = "02"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Martin Luther King") <> 0 Then
 
-                datemonth = "14"
-                dateday = "01"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "14"
+                strMonthOf = "01"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
             If InStr(item.Subject, "Juneteenth") <> 0 Then
 
-                datemonth = "14"
-                dateday = "06"
-                DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM")
+                strDayOf = "14"
+                strMonthOf = "06"
+                DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM")
             End If
 
-            If dateday <> "" Then
-                If dateday < Now.Month Or (dateday = Now.Month And datemonth < Now.Day) Then
-                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+            If strMonthOf <> "" Then
+                If strMonthOf < Now.Month Or (strMonthOf = Now.Month And strDayOf < Now.Day) Then
+                    DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year + 1 & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
                 Else
-                    DeliveryDate = Date.Parse(dateday & "/" & datemonth & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
+                    DeliveryDate = Date.Parse(strMonthOf & "/" & strDayOf & "/" & Year & " " & "8:00 AM", System.Globalization.CultureInfo.InvariantCulture)
                 End If
             End If
 
             ProcessCount = ProcessCount + 1
 
-            If dateday = "" Then
+            If strMonthOf = "" Then
                 DeliveryDate = DateAdd(DateInterval.Day, Days, Now)
             End If
 
             ' Because the row is added before Days grows, the first step is due now. With Weekly
             ' the next ones follow at +7 and +14 days.
             TemplatesView.Rows.Add(item.Subject, DeliveryDate, item.UserProperties("Other").Value, item.UserProperties("RecordType").Value)
-            dateday = ""
+            strMonthOf = ""
 
             Select Case cbSpacing.Text
                 Case Is = "Weekly"
