@@ -203,14 +203,12 @@ Partial Public Class SalesOutlook_AddIn
     Private Function GetCompanyName() As String
         'Using the name of the company in INI file, prefix the subject
         Dim st As New System.Text.StringBuilder(300)
-        Dim cname As String
 
         Dim ConfigFilePath = String.Format("{0}\SalesOutlook", System.Environment.GetEnvironmentVariable("APPDATA"))
 
         'Get the company name
         GetPrivateProfileString("SalesOutlookSetup Form", "Account Name", "", st, st.Capacity, ConfigFilePath & "\SOSetup.ini")
-        cname = st.ToString()
-        Return cname
+        Return st.ToString()
 
     End Function
 

@@ -6,9 +6,7 @@ Partial Public Class Ribbon2
 
 	Public Function GetSpecialFolderLocation() As String
 		' An unset APPDATA gives just "\SalesOutlook"; this never creates the folder.
-		Dim sSpecialFolderLocation = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
-
-		Return sSpecialFolderLocation
+		Return System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
 	End Function
 
 End Class

@@ -807,8 +807,7 @@ Partial Public Class Ribbon2
                                 MsgBox("Name cannot be blank, Please try again.", vbExclamation, "JalviLin")
                                 Exit Function
                             Else
-                                Dim temp12 As Object = results(0, 7)
-                                selecteditem1 = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(temp12, saFolderApp.StoreID)
+                                selecteditem1 = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(results(0, 7), saFolderApp.StoreID)
 
                             End If
                         Else
@@ -961,8 +960,7 @@ Partial Public Class Ribbon2
                                 MsgBox("Name cannot be blank, Please try again.", vbExclamation, "JalviLin")
                                 Exit Function
                             Else
-                                Dim temp12 As Object = results(0, 7)
-                                selecteditem1 = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(temp12, saFolderApp.StoreID)
+                                selecteditem1 = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(results(0, 7), saFolderApp.StoreID)
                             End If
                         Else
                         End If
