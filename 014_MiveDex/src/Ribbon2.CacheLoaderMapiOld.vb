@@ -32,8 +32,8 @@ Partial Public Class Ribbon2
         Dim strSystemFolderID As String = Convert.ToString(objSettings.GetValue("SystemFolderID"))
         objSettings.Close()
 
-        Dim objAttachments As Redemption.RDOItems
-        Dim objDroppingDiversion As Redemption.RDOFolder2
+        Dim recItems As Redemption.RDOItems
+        Dim recFolder As Redemption.RDOFolder2
 
         Dim objIniFile As IniFile = New IniFile()
         ' For example, pIniFile "SOSetup.ini" gives a log at
@@ -117,8 +117,8 @@ Partial Public Class Ribbon2
 
                 Runtime.InteropServices.Marshal.ReleaseComObject(objTarget)
                 objTarget = Nothing
-                objDroppingDiversion = Nothing
-                objAttachments = Nothing
+                recFolder = Nothing
+                recItems = Nothing
 
 
 
@@ -138,10 +138,10 @@ Partial Public Class Ribbon2
                         objItems = objSystemParent.Folders("System Folder").Items
                         objSystemParent = Nothing
                     Else
-                        Dim objTargetON7 As Outlook.MAPIFolder
-                        objTargetON7 = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(strSystemFolderID, strSalesOutlookStoreID)
-                        objItems = objTargetON7.Items
-                        objTargetON7 = Nothing
+                        Dim objSystemFolder As Outlook.MAPIFolder
+                        objSystemFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(strSystemFolderID, strSalesOutlookStoreID)
+                        objItems = objSystemFolder.Items
+                        objSystemFolder = Nothing
                     End If
 
                     MyWindow.Label1.Text = "Checking System Folder" & objFolder.Parent.Folders("System Folder").Name
