@@ -568,7 +568,7 @@ Public Class EmailBlast
                     Dim rdoSession2 As Redemption.IRDOSession
                     rdoSession2 = CreateObject("QuanoBexOMG.RDOSession")
                     rdoSession2.Logon()
-                    Dim getstore As Object = rdoSession2.Stores(Mapping.Selectedemaiprofile)
+                    Dim getstore As Object = rdoSession2.Stores(Mapping.SelectedEmailProfile)
                     Dim rdoInbox2 As Redemption.RDOFolder
 
                     rdoInbox2 = getstore.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox)
@@ -2071,7 +2071,7 @@ Oops:
 
         Dim myform As New SelectStore
         myform.ShowDialog()
-        CurrentEmail.Text = Mapping.Selectedemaiprofile
+        CurrentEmail.Text = Mapping.SelectedEmailProfile
         myform.Hide()
         myform.Close()
 

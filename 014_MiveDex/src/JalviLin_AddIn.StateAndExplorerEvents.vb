@@ -11,7 +11,7 @@ Partial Public Class SalesOutlook_AddIn
     Public Event SyncEnd()
     Dim myform As New frmWait
     Public PersonalContactUpdated As Boolean = False
-    Public AccountCOntactUpdated As Boolean = False
+    Public AccountContactUpdated As Boolean = False
     Public formopen As Boolean = False
     Public ContactSyncCopy As Integer = 0
     Public CurrentTaskID As String = ""

@@ -15,7 +15,7 @@ Partial Module Mapping
     'the CRM's data folder, where the custom-field logs go
     Public gAppPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
     'the mail store picked in SelectStore for sending e-mail blasts
-    Public Selectedemaiprofile As String = ""
+    Public SelectedEmailProfile As String = ""
 
     'a downloaded file is unblocked by removing its zone mark (the Zone.Identifier stream)
     Sub FSO_UnblockFile(ByVal fileName As String)

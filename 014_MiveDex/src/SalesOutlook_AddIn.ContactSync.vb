@@ -181,8 +181,8 @@ LABELMyMethodExitPoint:
         On Error Resume Next
         ' A personal-to-account write sets this flag, and the next personal change event is then
         ' skipped and clears it, so one sync pass is not answered by another.
-        If AccountCOntactUpdated Then
-            AccountCOntactUpdated = False
+        If AccountContactUpdated Then
+            AccountContactUpdated = False
         Else
 
             If Item.MessageClass = "IPM.DistList" Then
@@ -246,7 +246,7 @@ LABELMyMethodExitPoint:
                 'This is an existing contact - update the fields
                 ContactUpdated = MyRibbon.CheckContactFields(Item, oContactItem)
                 If ContactUpdated Then
-                    AccountCOntactUpdated = True
+                    AccountContactUpdated = True
 
                 End If
             End If

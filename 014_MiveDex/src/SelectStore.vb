@@ -1,5 +1,5 @@
 ' Picks the mail store an e-mail blast is sent from (EmailBlast, "Send from"): the session's
-' stores by name; OK keeps the choice in Mapping.Selectedemaiprofile.
+' stores by name; OK keeps the choice in Mapping.SelectedEmailProfile.
 Public Class SelectStore
     Inherits System.Windows.Forms.Form
 
@@ -17,7 +17,7 @@ Public Class SelectStore
     End Sub
 
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
-        If StoreList.SelectedItem IsNot Nothing Then Mapping.Selectedemaiprofile = StoreList.SelectedItem.ToString()
+        If StoreList.SelectedItem IsNot Nothing Then Mapping.SelectedEmailProfile = StoreList.SelectedItem.ToString()
         Me.DialogResult = DialogResult.OK
     End Sub
 End Class
