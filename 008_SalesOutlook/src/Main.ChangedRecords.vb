@@ -256,7 +256,7 @@ Partial Public Class Main
 
     '****************************************************************
     'function to update the associated transactions
-    Public Sub SearchOutlookTranactions()
+    Public Sub SearchOutlookTransactions()
         On Error Resume Next
 
         Dim MoreRecords As Boolean = False

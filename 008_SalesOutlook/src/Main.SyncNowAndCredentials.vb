@@ -414,7 +414,7 @@ nextrow:
         Please.Refresh()
         Please.Show()
         Please.Refresh()
-        SearchOutlookTranactions()
+        SearchOutlookTransactions()
         CheckOutlook(Err.Description)
 
         Please.Text = "Checking for changed Tasks"

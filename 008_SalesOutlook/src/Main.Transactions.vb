@@ -249,7 +249,7 @@ Partial Public Class Main
         ProcessText.Text = ("Checking Transactions " & Now())
         ProcessText.Refresh()
         Application.DoEvents()
-        SearchOutlookTranactions()
+        SearchOutlookTransactions()
         CheckOutlook(" Check Accounts " & Err.Description)
 
         Err.Clear()

@@ -309,7 +309,7 @@ Public Class NetSuiteSyncTests
         Item(Folder().Items, "IPM.Post.SalesOutlook_2000", "AccountID=A1", "Account Name=Acme", "NSAccountID=7")
         Item(Folder("NS Transactions").Items, "IPM.Post.NSTransaction", "NSTXID=32", "NSAccountID=7", "TSStatus=Open", "TSAmount=150")
         Start()
-        Run("SearchOutlookTranactions")
+        Run("SearchOutlookTransactions")
         Dim order = Saved("NS Transactions").Items.Find("[NSTXID] = '30'")
         Assert.Equal("Sales Order", Prop(order, "NSTransaction"))
         Assert.Equal("A1", Prop(order, "AccountID"))
