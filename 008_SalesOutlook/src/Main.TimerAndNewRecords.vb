@@ -159,7 +159,7 @@ Partial Public Class Main
         Next
         If IsOpen = True Then
             MyResponse = MsgBox("This will close the JalviLin / NetSuite integration." + vbCr + "Please Restart Outlook to load NetSuite Integration", MsgBoxStyle.OkOnly, "JalviLin")
-            If MyResponse <> 6 Then
+            If MyResponse <> MsgBoxResult.Yes Then
                 Exit Sub
             End If
 
