@@ -100,7 +100,7 @@ Partial Public Class frmDispRpt11
                     myitemoookoo.UserProperties.Item("Type").Value = mRptType
                     myitemoookoo.UserProperties.Item("Activity Date").Value = Now
                     Attachments = myitemoookoo.Attachments
-                    Attachments.Add(mRptType, 1, 1, FilePath & "\" & mRptType & strFName)
+                    Attachments.Add(mRptType, Outlook.OlAttachmentType.olByValue, 1, FilePath & "\" & mRptType & strFName)
 
 
                     ForePay = thisfoldera.Parent.Items.Find("[AccountID] = '" & mAccountID.Text & "'")

@@ -148,10 +148,10 @@ Public Class frmDocType
 
                 objPDFAttachment = postITem.Attachments
 
-                ' Type 1 attaches by value, so the file is copied into the item and can be deleted
+                ' olByValue copies the file into the item, so the file can be deleted
                 ' once the post is saved.
                 Err.Clear()
-                objAttachment = objPDFAttachment.Add(sPDFDocName, 1, 1, MySubject)
+                objAttachment = objPDFAttachment.Add(sPDFDocName, Outlook.OlAttachmentType.olByValue, 1, MySubject)
                 If Err.Number <> 0 Then
                     MsgBox("The report could not be attached: " & Err.Description)
                     Kill(sPDFDocName)
@@ -175,9 +175,9 @@ Public Class frmDocType
                     postITem.UserProperties("Account Manager").Value = objAcctItem.userproperties("Account Manager").Value
                 End If
 
-                ' Close(1) discards changes to the account item, so reading its properties never
+                ' olDiscard drops changes to the account item, so reading its properties never
                 ' writes back to it.
-                objAcctItem.Close(1)
+                objAcctItem.Close(Outlook.OlInspectorClose.olDiscard)
 
                 postITem.Save()
                 Me.Hide()

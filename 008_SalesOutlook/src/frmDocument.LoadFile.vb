@@ -129,9 +129,9 @@ Partial Public Class frmDocument
                                 ' message's value for the same property.
                                 objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
                                 strTomail = objFilteredContacts.userproperties(strSourcefile).Value
-                                ' Close with 1 discards changes, so the default form properties
+                                ' Closing with olDiscard drops changes, so the default form properties
                                 ' added to the item are not saved.
-                                objFilteredContacts.close(1)
+                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
                             Else
                                 objFolderContacts = objFolder.Folders(objProps(0))
@@ -162,7 +162,7 @@ Partial Public Class frmDocument
                                     objProp = Nothing
                                 End If
 
-                                objFilteredContacts.close(1)
+                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
                                 objFolderContacts = Nothing
 
@@ -239,7 +239,7 @@ Partial Public Class frmDocument
                         ' in Subject order keeps its value.
                         objProps.Add(Name:=strWordfield, LinkToContent:=False, Type:=4, Value:=strMsg)
                         objProps = Nothing
-                        objSortMessage.close(1)
+                        objSortMessage.close(Outlook.OlInspectorClose.olDiscard)
                         objSortMessage = Nothing
                     Next
 
@@ -390,7 +390,7 @@ Partial Public Class frmDocument
                             If objProps(0) = "Account Profiles" Then
                                 objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
                                 strTomail = objFilteredContacts.userproperties(strSourcefile).Value
-                                objFilteredContacts.close(1)
+                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
                             Else
                                 objFolderContacts = objFolder.Folders(objProps(0))
@@ -414,7 +414,7 @@ Partial Public Class frmDocument
                                     objProp = objFilteredContacts.PropertyAccessor
                                     strTomail = objProp.GetProperty(strShortcut)
                                 End If
-                                objFilteredContacts.close(1)
+                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
                                 objFolderContacts = Nothing
                             End If
@@ -448,7 +448,7 @@ Partial Public Class frmDocument
 
                         objProps.Add(name:=strWordfield, LinkToContent:=False, Type:=4, Value:=strMsg)
                         objProps = Nothing
-                        objSortMessage.close(1)
+                        objSortMessage.close(Outlook.OlInspectorClose.olDiscard)
                         objSortMessage = Nothing
                     Next
 
@@ -557,8 +557,8 @@ Partial Public Class frmDocument
         strTomail = ""
         objFolder = Nothing
 
-        ' Close with 1 discards changes made to the source message during the lookups.
-        pSourceMessage.close(1)
+        ' Closing with olDiscard drops changes made to the source message during the lookups.
+        pSourceMessage.close(Outlook.OlInspectorClose.olDiscard)
         pSourceMessage = Nothing
         pFolderMessage.close()
         pFolderMessage = Nothing

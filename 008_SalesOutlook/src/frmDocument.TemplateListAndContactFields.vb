@@ -266,8 +266,8 @@ Partial Public Class frmDocument
         Err.Clear()
         getdetails = CStr(mycontact.UserProperties(tname).Value)
         Err.Clear()
-        ' 1 is olDiscard, so the found contact is closed without saving.
-        mycontact.close(1)
+        ' With olDiscard the found contact is closed without saving.
+        mycontact.close(OlInspectorClose.olDiscard)
         mycontact = Nothing
         If Err.Number > 0 Then
             MsgBox(Err.Description)

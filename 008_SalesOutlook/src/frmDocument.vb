@@ -237,12 +237,12 @@ Partial Public Class frmDocument
         Else
             MsgBox("Document Template missing or invalid!", MsgBoxStyle.Critical, "SalesOutlook")
         End If
-        ' Closing with 1 discards changes, so the stored template and the message are left
+        ' Closing with olDiscard drops changes, so the stored template and the message are left
         ' unchanged.
-        objAttachItemDocs.close(1)
+        objAttachItemDocs.close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
         objAttachItemDocs = Nothing
         objAttachFolder = Nothing
-        objMessageItem.close(1)
+        objMessageItem.close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
         oSession.Logoff()
         oSession = Nothing
         objMessageItem = Nothing

@@ -312,7 +312,7 @@ Public Class frmSpreadsheet
 
                                 strFieldName = objFound.UserProperties(strOtherInfo).Value
 
-                                objFound.close(1)
+                                objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
 
                             Else
@@ -349,7 +349,7 @@ Public Class frmSpreadsheet
                                     myprops = Nothing
                                 End If
 
-                                objFound.close(1)
+                                objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
                                 oSubFolder = Nothing
 
@@ -427,9 +427,9 @@ Public Class frmSpreadsheet
                             MsgBox(Err.Description & " Field " & strNewField)
                         End If
 
-                        ' Close(1) is olDiscard, so the properties added by
+                        ' Closing with olDiscard means the properties added by
                         ' AddDefaultFormProperties are never saved back to the item.
-                        objMessage.close(1)
+                        objMessage.close(Outlook.OlInspectorClose.olDiscard)
                         objMessage = Nothing
 
                     Next
@@ -647,7 +647,7 @@ Public Class frmSpreadsheet
 
                                 strFieldName = objFound.UserProperties(strOtherInfo).Value
 
-                                objFound.close(1)
+                                objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
 
                             Else
@@ -677,7 +677,7 @@ Public Class frmSpreadsheet
                                     strFieldName = myprops.GetProperty(strFieldTag)
                                 End If
 
-                                objFound.close(1)
+                                objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
                                 oSubFolder = Nothing
 
@@ -725,7 +725,7 @@ Public Class frmSpreadsheet
                         objFieldProps.Add(name:=myField4, LinkToContent:=False, Type:=4, Value:=strNewValue)
                         objFieldProps = Nothing
 
-                        objMessage.close(1)
+                        objMessage.close(Outlook.OlInspectorClose.olDiscard)
                         objMessage = Nothing
 
                     Next
@@ -1246,8 +1246,8 @@ Public Class frmSpreadsheet
                 List2.Items.Add(myDescription & "")
                 List3.Items.Add(myMessageItem.EntryID)
 
-                ' Close(1) discards any changes, so listing never modifies a template item.
-                myMessageItem.close(1)
+                ' olDiscard drops any changes, so listing never modifies a template item.
+                myMessageItem.close(Outlook.OlInspectorClose.olDiscard)
                 myMessageItem = Nothing
                 myProps = Nothing
 
