@@ -721,8 +721,7 @@ Public Class frmSpreadsheet
 
                         Dim objFieldProps = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                        ' Type 4 is msoPropertyTypeString.
-                        objFieldProps.Add(name:=myField4, LinkToContent:=False, Type:=4, Value:=strNewValue)
+                        objFieldProps.Add(name:=myField4, LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=strNewValue)
                         objFieldProps = Nothing
 
                         objMessage.close(Outlook.OlInspectorClose.olDiscard)
