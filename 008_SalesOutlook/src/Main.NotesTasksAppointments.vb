@@ -60,25 +60,25 @@ Partial Public Class Main
 
 
                     Dim EmailPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook\"
-                    Dim OneDrivePath As String = ""
+                    Dim AttachmentPath As String = ""
 
                     Dim rkApp As Microsoft.Win32.RegistryKey
                     ' CreateSubKey opens the key if it exists and creates it otherwise, so
                     ' GetValue works on a first run and returns "" when no OneDrivePath is set.
                     rkApp = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0\Outlook\Options\SalesOutlook")
-                    Dim strDefault As String = ""
-                    strDefault = rkApp.GetValue("OneDrivePath", "")
+                    Dim OneDriveRoot As String = ""
+                    OneDriveRoot = rkApp.GetValue("OneDrivePath", "")
                     Dim myContact As Outlook.ContactItem
 
-                    If strDefault <> "" Then
+                    If OneDriveRoot <> "" Then
                         ' With a OneDrive root set, the attachment path is that root plus
                         ' OneDriveAttachment. A file that does not exist leaves the path empty.
                         If PostItem.UserProperties("OneDriveAttachment").Value <> "" Then
-                            OneDrivePath = strDefault & PostItem.UserProperties("OneDriveAttachment").Value
-                            If System.IO.File.Exists(OneDrivePath) Then
+                            AttachmentPath = OneDriveRoot & PostItem.UserProperties("OneDriveAttachment").Value
+                            If System.IO.File.Exists(AttachmentPath) Then
 
                             Else
-                                OneDrivePath = ""
+                                AttachmentPath = ""
                             End If
                         End If
 
@@ -90,7 +90,7 @@ Partial Public Class Main
                         ' collections start at 1.
                         source.Item(1).SaveAsFile(EmailPath & "SalesOutlook.eml")
 
-                        OneDrivePath = EmailPath & "SalesOutlook.eml"
+                        AttachmentPath = EmailPath & "SalesOutlook.eml"
                     End If
 
                     ' The contact's first e-mail address is found through its ContactID. The value
@@ -99,7 +99,7 @@ Partial Public Class Main
 
                     NSNoteID = NSClient.NSTrasactions.AddContactEmail(PostItem.UserProperties("NSContactID").Value,
                                                              PostItem.Subject, Body, PostItem.UserProperties("Type").Value,
-                                                             PostItem.UserProperties("Activity Date").Value, OneDrivePath, myContact.Email1Address)
+                                                             PostItem.UserProperties("Activity Date").Value, AttachmentPath, myContact.Email1Address)
 
                     ' Saving the returned ID takes the item out of the "NSNoteID IS NULL" filter,
                     ' so it is not uploaded again on the next run.
@@ -188,13 +188,13 @@ Partial Public Class Main
 
         Dim FilterString As String = "@SQL=(Not (" + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSAccountID" + Chr(34) + " Is NULL) And " + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSTaskID" & Chr(34) & " IS NULL)"
 
-        Dim objNewNotes As Outlook.Items = Olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Restrict(FilterString)
+        Dim objNewTasks As Outlook.Items = Olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks).Items.Restrict(FilterString)
 
-        If TypeName(objNewNotes) = "Nothing" Then Exit Sub
+        If TypeName(objNewTasks) = "Nothing" Then Exit Sub
 
-        If objNewNotes.Count > 0 Then
-            Dim PostItem As Outlook.TaskItem = Nothing
-            For Each PostItem In objNewNotes
+        If objNewTasks.Count > 0 Then
+            Dim objTask As Outlook.TaskItem = Nothing
+            For Each objTask In objNewTasks
 
                 Dim NSAccountID As String = ""
 
@@ -202,19 +202,19 @@ Partial Public Class Main
                 Dim NSTaskID As String = ""
 
                 Body = ""
-                Body = PostItem.Body
+                Body = objTask.Body
                 If Len(Body) > 4000 Then Body = Mid(Body, 1, 3999)
-                If TypeName(PostItem.Body) = "Nothing" Then Body = PostItem.Subject
+                If TypeName(objTask.Body) = "Nothing" Then Body = objTask.Subject
                 If Len(Body) < 2 Then Body = "."
 
-                NSTaskID = NSClient.NSTrasactions.AddTaskContact(PostItem.UserProperties("NSAccountID").Value,
-                                                                     PostItem.Subject, Body, PostItem.StartDate, PostItem.DueDate, PostItem.UserProperties("NSContactID").Value,
-                                                                     PostItem.Status, PostItem.Complete)
+                NSTaskID = NSClient.NSTrasactions.AddTaskContact(objTask.UserProperties("NSAccountID").Value,
+                                                                     objTask.Subject, Body, objTask.StartDate, objTask.DueDate, objTask.UserProperties("NSContactID").Value,
+                                                                     objTask.Status, objTask.Complete)
 
                 ' Storing NSTaskID keeps the task out of this filter on later runs and brings it
                 ' into SearchTasks.
-                PostItem.UserProperties("NSTaskID").Value = NSTaskID
-                PostItem.Save()
+                objTask.UserProperties("NSTaskID").Value = NSTaskID
+                objTask.Save()
             Next
         End If
 
@@ -244,10 +244,10 @@ Partial Public Class Main
         Dim TaskSearchResponse As NSClient.com.netsuite.webservices.SearchResult
         Dim UpdateTask As Boolean = False
         TaskSearchResponse = NSEntity.GetTaskByIdentityID(arrTaskIDs)
-        Dim taskPercent As String = "In Progress"
+        Dim outlookStatus As String = "In Progress"
         ' This gives a table of the remote tasks. Each Outlook task is matched to its row by
         ' NetSuiteID.
-        Dim processTask = NSClient.NSTrasactions.processTaskSearchResponse(TaskSearchResponse, False)
+        Dim NSTasks = NSClient.NSTrasactions.processTaskSearchResponse(TaskSearchResponse, False)
 
         ' This loops a second time over the same restricted items used to build the ID list.
         For Each myOutlookTask As Outlook.TaskItem In objSearchTasks
@@ -262,7 +262,7 @@ Partial Public Class Main
             Dim taskStatus As String = ""
             Dim taskTitle As String = ""
 
-            foundRows = processTask.Select(selectString)
+            foundRows = NSTasks.Select(selectString)
 
             For Each TaskRow As DataRow In foundRows
                 Dim tempdate As Date = CDate(TaskRow("Modified"))
@@ -289,14 +289,14 @@ Partial Public Class Main
 
 
                 If myOutlookTask.Status = Microsoft.Office.Interop.Outlook.OlTaskStatus.olTaskComplete Then
-                    taskPercent = "Completed"
+                    outlookStatus = "Completed"
                 ElseIf myOutlookTask.Status = Microsoft.Office.Interop.Outlook.OlTaskStatus.olTaskNotStarted Then
-                    taskPercent = "Not Started"
+                    outlookStatus = "Not Started"
                 Else
-                    taskPercent = "In Progress"
+                    outlookStatus = "In Progress"
                 End If
 
-                ' Remote status names are mapped to the same labels as taskPercent so the two can
+                ' Remote status names are mapped to the same labels as outlookStatus so the two can
                 ' be compared. Any other value stays unmapped, always differs, and forces an
                 ' update.
                 Dim nsStatus As String = TaskRow("Status")
@@ -304,7 +304,7 @@ Partial Public Class Main
                 If nsStatus = "_completed" Then nsStatus = "Completed"
                 If nsStatus = "_inProgress" Then nsStatus = "In Progress"
 
-                If nsStatus <> taskPercent Then
+                If nsStatus <> outlookStatus Then
                     UpdateTask = True
                 End If
 
@@ -312,7 +312,7 @@ Partial Public Class Main
                     CheckOutlook(Err.Description)
                     ' Every Outlook field is sent, not only the ones that differed.
                     NSEntity.UpdateTaskSingle(myOutlookTask.UserProperties("NSTaskID").Value, myOutlookTask.DueDate, myOutlookTask.StartDate, myOutlookTask.DateCompleted, myOutlookTask.Subject,
-                                                               myOutlookTask.Body, taskPercent, myOutlookTask.SchedulePlusPriority)
+                                                               myOutlookTask.Body, outlookStatus, myOutlookTask.SchedulePlusPriority)
                     ' The flag is cleared so the next row starts unflagged.
                     UpdateTask = False
                 End If
@@ -345,7 +345,7 @@ Partial Public Class Main
         ' All IDs are fetched in one remote search, and each appointment is then matched to its
         ' row by NetSuiteID.
         ApptSearchResponse = NSEntity.GetApptByIdentityID(arrApptIDs)
-        Dim processAppt = NSClient.NSTrasactions.processApptSearchResponse(ApptSearchResponse, False)
+        Dim NSAppts = NSClient.NSTrasactions.processApptSearchResponse(ApptSearchResponse, False)
 
         For Each myOutlookAppt As Outlook.AppointmentItem In objSearchAppts
             CheckOutlook(Err.Description)
@@ -358,7 +358,7 @@ Partial Public Class Main
             Dim ApptStatus As String = ""
             Dim ApptTitle As String = ""
 
-            foundRows = processAppt.Select(selectString)
+            foundRows = NSAppts.Select(selectString)
 
             For Each ApptRow As DataRow In foundRows
                 Dim tempdate As Date = CDate(ApptRow("Modified"))
@@ -396,34 +396,34 @@ Partial Public Class Main
         On Error Resume Next
         Dim FilterString As String = "@SQL=(Not (" + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSAccountID" + Chr(34) + " Is NULL) And " + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSApptID" & Chr(34) & " Is NULL)"
 
-        Dim objNewNotes As Outlook.Items = Olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Restrict(FilterString)
+        Dim objNewAppts As Outlook.Items = Olapp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).Items.Restrict(FilterString)
 
-        If TypeName(objNewNotes) = "Nothing" Then Exit Sub
+        If TypeName(objNewAppts) = "Nothing" Then Exit Sub
 
-        If objNewNotes.Count > 0 Then
-            Dim PostItem As Outlook.AppointmentItem = Nothing
-            For Each PostItem In objNewNotes
+        If objNewAppts.Count > 0 Then
+            Dim objAppt As Outlook.AppointmentItem = Nothing
+            For Each objAppt In objNewAppts
 
                 Dim NSAccountID As String = ""
 
                 Dim Subject As String, Body As String
-                Dim NSApptTaskID As String = ""
+                Dim NSApptID As String = ""
 
                 Body = ""
-                Body = PostItem.Body
+                Body = objAppt.Body
                 If Len(Body) > 4000 Then Body = Mid(Body, 1, 3999)
-                If TypeName(PostItem.Body) = "Nothing" Then Body = PostItem.Subject
+                If TypeName(objAppt.Body) = "Nothing" Then Body = objAppt.Subject
                 If Len(Body) < 2 Then Body = "."
 
 
-                NSApptTaskID = NSClient.NSTrasactions.AddEventContact(PostItem.UserProperties("NSAccountID").Value,
-                                                                     PostItem.Subject, Body, PostItem.Start, PostItem.End, PostItem.UserProperties("NSContactID").Value,
-                                                                     PostItem.AllDayEvent, PostItem.Location, PostItem.AllDayEvent)
+                NSApptID = NSClient.NSTrasactions.AddEventContact(objAppt.UserProperties("NSAccountID").Value,
+                                                                     objAppt.Subject, Body, objAppt.Start, objAppt.End, objAppt.UserProperties("NSContactID").Value,
+                                                                     objAppt.AllDayEvent, objAppt.Location, objAppt.AllDayEvent)
 
                 ' Once NSApptID is stored, the item leaves this filter and is picked up by
                 ' SearchAppts.
-                PostItem.UserProperties("NSApptID").Value = NSApptTaskID
-                PostItem.Save()
+                objAppt.UserProperties("NSApptID").Value = NSApptID
+                objAppt.Save()
 
             Next
         End If
@@ -437,13 +437,13 @@ Partial Public Class Main
     Private Sub CheckTransactions()
         On Error Resume Next
         Dim FilterString As String = "@SQL=(Not (" + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSAccountID" + Chr(34) + " Is NULL) And " + Chr(34) + "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NSTXID" & Chr(34) & " IS NULL)"
-        Dim objNewNotes As Outlook.Items = Hostfolder.Folders("NS Transactions").Items.Restrict(FilterString)
+        Dim objNewTransactions As Outlook.Items = Hostfolder.Folders("NS Transactions").Items.Restrict(FilterString)
 
-        If TypeName(objNewNotes) = "Nothing" Then Exit Sub
+        If TypeName(objNewTransactions) = "Nothing" Then Exit Sub
 
-        If objNewNotes.Count > 0 Then
+        If objNewTransactions.Count > 0 Then
             Dim PostItem As Outlook.PostItem = Nothing
-            For Each PostItem In objNewNotes
+            For Each PostItem In objNewTransactions
                 Dim tempNSTXID As String = ""
                 Dim salesOrderRecord As NSClient.com.netsuite.webservices.SalesOrder
                 ' Sales order IDs already recorded for this account in the same folder are joined

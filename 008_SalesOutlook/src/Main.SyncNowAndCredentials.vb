@@ -263,8 +263,8 @@ nextrow:
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NetSuiteCompanyID", NSCompany.Text)
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NetSuiteUserName", NSLogin.Text)
         ' The value stored is the output of NSEntity.Encrypt, not the typed text.
-        Dim ClearText = NSClient.NSEntity.Encrypt(NSPassword.Text)
-        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NetSuitePassword", ClearText)
+        Dim EncryptedPassword = NSClient.NSEntity.Encrypt(NSPassword.Text)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NetSuitePassword", EncryptedPassword)
 
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NetSuite Subsidiary", MainOffice.Text)
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\\SalesOutlook\\NetSuite", "NSAPPID", ApplicationID.Text)

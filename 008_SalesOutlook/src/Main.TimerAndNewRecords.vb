@@ -394,16 +394,16 @@ Partial Public Class Main
                                                     myhositem.MobileTelephoneNumber)
 
                 If myContactid <> "" Then
-                    Dim myMyItem As Outlook.PostItem
-                    Dim MyID2 As String
+                    Dim myNote As Outlook.PostItem
+                    Dim MyContactName As String
                     ' A response under 15 characters is used directly as the contact ID. A longer
                     ' one triggers a lookup by "FirstName LastName".
                     If Len(myContactid) < 15 Then
                     Else
 
-                        MyID2 = myhositem.FirstName + " " + LastName
+                        MyContactName = myhositem.FirstName + " " + LastName
                         Dim MySearch As com.netsuite.webservices.ReadResponse = Nothing
-                        MySearch = NSEntity.GetContactByName(MyID2)
+                        MySearch = NSEntity.GetContactByName(MyContactName)
                         myhositem.UserProperties("NSAccountID").Value = CType(MySearch.record, com.netsuite.webservices.Contact).internalId
                         myhositem.Save()
                         myContactid = myhositem.UserProperties("NSAccountID").Value
@@ -413,12 +413,12 @@ Partial Public Class Main
 
                     'Now update related Notes to the NetSuite ContactID so they sync 
                     FilteredItems = Hostfolder.Folders("Notes").Items.Restrict("[ContactID]='" & myhositem.UserProperties("ContactID").Value & "'")
-                    myMyItem = Nothing
-                    For Each myMyItem In FilteredItems
+                    myNote = Nothing
+                    For Each myNote In FilteredItems
                         Application.DoEvents()
-                        myMyItem.UserProperties("NSContactID").Value = myContactid
-                        myMyItem.Save()
-                    Next myMyItem
+                        myNote.UserProperties("NSContactID").Value = myContactid
+                        myNote.Save()
+                    Next myNote
                 End If
             Next myhositem
         End If

@@ -119,8 +119,8 @@ Partial Public Class Main
             For Each curItem In fItems
                 If curItem.UserProperties("NSTransaction").Value <> "Cash Sale" Then Continue For
                 Dim TxList As String = ""
-                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Cash Sale'")
-                For Each XItem As Outlook.PostItem In soItems
+                Dim inReceipts As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Cash Sale'")
+                For Each XItem As Outlook.PostItem In inReceipts
                     ' Ids are joined with no separator, so stored ids 12 and 345 give "12345".
                     TxList = TxList & XItem.UserProperties("NSTXID").Value
                 Next
@@ -154,8 +154,8 @@ Partial Public Class Main
             For Each curItem In fItems
                 If curItem.UserProperties("NSTransaction").Value <> "Quote" Then Continue For
                 Dim TxList As String = ""
-                Dim soItems As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Quote'")
-                For Each XItem As Outlook.PostItem In soItems
+                Dim inEstimate As Outlook.Items = Hostfolder.Folders.Item("NS Transactions").Items.Restrict("[AccountID]='" & curItem.UserProperties("AccountID").Value & "' And [NSTransaction] ='Quote'")
+                For Each XItem As Outlook.PostItem In inEstimate
                     TxList = TxList & XItem.UserProperties("NSTXID").Value
                 Next
                 Dim syncme As com.netsuite.webservices.Estimate = Nothing

@@ -531,21 +531,21 @@ Public Class NSImport
 
         ReDim MyArray(MyItems2.Count - 1)
 
-        Dim MyTxnSearchResults As System.Data.DataTable
+        Dim MyNoteSearchResults As System.Data.DataTable
 
         Dim iLen As Short
 
         iLen = 0
 
-        MyTxnSearchResults = NSTrasactions.SearchNotesWithAdvSearch()
-        If TypeName(MyTxnSearchResults) = "Nothing" Then Exit Sub
+        MyNoteSearchResults = NSTrasactions.SearchNotesWithAdvSearch()
+        If TypeName(MyNoteSearchResults) = "Nothing" Then Exit Sub
 
         Dim MyRows() As System.Data.DataRow
 
         If MyItems.Checked = True Then
-            MyRows = MyTxnSearchResults.Select(MyExp)
+            MyRows = MyNoteSearchResults.Select(MyExp)
         Else
-            MyRows = MyTxnSearchResults.Select()
+            MyRows = MyNoteSearchResults.Select()
         End If
 
 
@@ -622,21 +622,21 @@ Public Class NSImport
 
         ReDim MyArray(MyItems2.Count - 1)
 
-        Dim MyTxnSearchResults As System.Data.DataTable
+        Dim MyEmailSearchResults As System.Data.DataTable
 
         Dim iLen As Short
 
         iLen = 0
 
-        MyTxnSearchResults = NSTrasactions.SearchEmailWithAdvSearch()
-        If TypeName(MyTxnSearchResults) = "Nothing" Then Exit Sub
+        MyEmailSearchResults = NSTrasactions.SearchEmailWithAdvSearch()
+        If TypeName(MyEmailSearchResults) = "Nothing" Then Exit Sub
 
         Dim MyRows() As System.Data.DataRow
 
         If MyItems.Checked = True Then
-            MyRows = MyTxnSearchResults.Select(MyExp)
+            MyRows = MyEmailSearchResults.Select(MyExp)
         Else
-            MyRows = MyTxnSearchResults.Select()
+            MyRows = MyEmailSearchResults.Select()
         End If
 
 
