@@ -987,37 +987,37 @@ GoOn2:
     End Function
 #End Region
     Public Function getweather(ByVal strCity As String, ByVal strstate As String, ByVal strcountry As String) As String
-        Dim ClimatiqServices As Object
+        Dim MySession As Object
         Dim MSNWS As Object
         Dim wslocations, wslocation, wsretval
         Dim wsreturn
-        Dim mypostda As Object
+        Dim savedLocation As Object
         Dim MyResult As String
         Dim strLocation As String
         MyResult = ""
         strLocation = ""
-        ClimatiqServices = CreateObject("JalviLinOMG.RDOSession")
-        ClimatiqServices.Logon()
+        MySession = CreateObject("JalviLinOMG.RDOSession")
+        MySession.Logon()
         If strCity <> "" Then
             strLocation = strCity
             If strstate <> "" Then
                 strLocation = strLocation & ", " & strstate
             End If
             If strcountry <> "" Then strLocation = strLocation & ", " & strcountry
-            MSNWS = ClimatiqServices.WeatherServices
+            MSNWS = MySession.WeatherServices
             Err.Clear()
             Try
                 wslocations = MSNWS.ResolveLocation(strLocation)
             Catch
                 If Err.Number > 0 Then
-                    Dim sdasd As String = Err.Description
+                    Dim errorText As String = Err.Description
                 End If
             End Try
             If wslocations IsNot Nothing AndAlso wslocations.Count <> 0 Then
                 wslocation = wslocations(1)
-                mypostda = MSNWS.Locations _
+                savedLocation = MSNWS.Locations _
                 .Item(wslocations(1).Code)
-                If mypostda Is Nothing Then
+                If savedLocation Is Nothing Then
                     MSNWS.Locations.Add(wslocation)
                     MSNWS.Save()
                 End If
@@ -1031,8 +1031,8 @@ GoOn2:
                 Next
             End If
         End If
-        ClimatiqServices.Logoff()
-        ClimatiqServices = Nothing
+        MySession.Logoff()
+        MySession = Nothing
         getweather = MyResult
     End Function
 End Class
