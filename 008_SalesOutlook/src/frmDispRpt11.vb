@@ -27,11 +27,11 @@ Partial Public Class frmDispRpt11
     End Sub
 
     Private Sub PostReport()
-        Dim mdbpath, mRptType, strFName, ProperName As String
+        Dim mdbpath, mRptType, strDocExt, ProperName As String
         Dim oName As Object
-        Dim myitemoookoo As Outlook.PostItem
-        Dim myolookoo, ForePay, reportname As Object
-        Dim thisfoldera As Outlook.Folder
+        Dim reportPost As Outlook.PostItem
+        Dim myolookoo, AcctItem, objReport As Object
+        Dim targetFolder As Outlook.Folder
         Dim FilePath As String
         Dim Attachments As Outlook.Attachments
         Dim myolitem As Outlook.Items
@@ -47,7 +47,7 @@ Partial Public Class frmDispRpt11
             gPostPDFToFolder = oCon.ReturnFolderFromPath("Account Profiles\Notes")
         End If
 
-        thisfoldera = gPostPDFToFolder
+        targetFolder = gPostPDFToFolder
 
         If mAccountID.Text <> "mAccountID" Then
 
@@ -60,26 +60,26 @@ Partial Public Class frmDispRpt11
                 DocType = mydocform.ComboBox1.Text
                 MsgBox(DocType)
                 If DocType <> "" Then
-                    reportname = CrystalReportViewer1.ReportSource
-                    MsgBox(reportname.ToString)
-                    With reportname
+                    objReport = CrystalReportViewer1.ReportSource
+                    MsgBox(objReport.ToString)
+                    With objReport
                         mRptType = mReportName.Text
-                        If reportname.ReportTitle <> "" Then
-                            mRptType = reportname.ReportTitle
+                        If objReport.ReportTitle <> "" Then
+                            mRptType = objReport.ReportTitle
                         Else
                             mRptType = "PDF Report"
                         End If
-                        strFName = ""
+                        strDocExt = ""
 
                         If UCase(DocType) = "WORD" Then
-                            strFName = ".Doc"
+                            strDocExt = ".Doc"
                         End If
                         If DocType = "PDF" Then
-                            strFName = ".Pdf"
+                            strDocExt = ".Pdf"
                         End If
 
 
-                        .ExportOptions.DiskFileName = FilePath & "\" & mRptType & strFName
+                        .ExportOptions.DiskFileName = FilePath & "\" & mRptType & strDocExt
                         .ExportOptions.DestinationType = 1
                         If UCase(DocType) = "WORD" Then
                             .ExportOptions.FormatType = 39
@@ -90,46 +90,46 @@ Partial Public Class frmDispRpt11
                         .Export(False)
                     End With
 
-                    myolitem = thisfoldera.Items
+                    myolitem = targetFolder.Items
                     ProperName = mRptType & " - " & DocType & " - " & Now
 
-                    myitemoookoo = myolitem.Add(mMessageClass.Text)
-                    myitemoookoo.UserProperties.Item("AccountID").Value = mAccountID.Text
-                    myitemoookoo.UserProperties.Item("ContactID").Value = mContactID.Text
-                    myitemoookoo.UserProperties.Item("OppID").Value = mOppID.Text
-                    myitemoookoo.UserProperties.Item("Type").Value = mRptType
-                    myitemoookoo.UserProperties.Item("Activity Date").Value = Now
-                    Attachments = myitemoookoo.Attachments
-                    Attachments.Add(mRptType, Outlook.OlAttachmentType.olByValue, 1, FilePath & "\" & mRptType & strFName)
+                    reportPost = myolitem.Add(mMessageClass.Text)
+                    reportPost.UserProperties.Item("AccountID").Value = mAccountID.Text
+                    reportPost.UserProperties.Item("ContactID").Value = mContactID.Text
+                    reportPost.UserProperties.Item("OppID").Value = mOppID.Text
+                    reportPost.UserProperties.Item("Type").Value = mRptType
+                    reportPost.UserProperties.Item("Activity Date").Value = Now
+                    Attachments = reportPost.Attachments
+                    Attachments.Add(mRptType, Outlook.OlAttachmentType.olByValue, 1, FilePath & "\" & mRptType & strDocExt)
 
 
-                    ForePay = thisfoldera.Parent.Items.Find("[AccountID] = '" & mAccountID.Text & "'")
-                    If Not ForePay Is Nothing Then
+                    AcctItem = targetFolder.Parent.Items.Find("[AccountID] = '" & mAccountID.Text & "'")
+                    If Not AcctItem Is Nothing Then
 
 
-                        oName = golapp.GetMessagefromid(ForePay.EntryID, thisfoldera.StoreID)
+                        oName = golapp.GetMessagefromid(AcctItem.EntryID, targetFolder.StoreID)
                         If Not (oName Is Nothing) Then
-                            myitemoookoo.UserProperties.Item("Account Manager").Value = oName.userproperties("Account Manager").Value
-                            myitemoookoo.UserProperties.Item("Account Name").Value = oName.userproperties("Account Name").Value
-                            myitemoookoo.UserProperties.Item("Team").Value = oName.userproperties("Team").Value
-                            myitemoookoo.UserProperties.Item("Alignment").Value = oName.userproperties("Alignment").Value
-                            myitemoookoo.UserProperties.Item("Account Manager").Value = oName.userproperties("Account Manager").Value
+                            reportPost.UserProperties.Item("Account Manager").Value = oName.userproperties("Account Manager").Value
+                            reportPost.UserProperties.Item("Account Name").Value = oName.userproperties("Account Name").Value
+                            reportPost.UserProperties.Item("Team").Value = oName.userproperties("Team").Value
+                            reportPost.UserProperties.Item("Alignment").Value = oName.userproperties("Alignment").Value
+                            reportPost.UserProperties.Item("Account Manager").Value = oName.userproperties("Account Manager").Value
                         End If
                     End If
 
 
-                    myitemoookoo.Save()
+                    reportPost.Save()
                     Me.Hide()
                     mPosted = True
                     Me.Close()
 
-                    myitemoookoo = Nothing
+                    reportPost = Nothing
                     Attachments = Nothing
                     myolitem = Nothing
                     oName = Nothing
                     myolookoo = Nothing
-                    reportname = Nothing
-                    ForePay = Nothing
+                    objReport = Nothing
+                    AcctItem = Nothing
                 End If
             End If
         End If

@@ -15,13 +15,13 @@ Partial Public Class frmDocument
         Dim wrdDoc As Word.Document
 
         Dim strTargetfile As String
-        Dim strSourcefile As String
+        Dim strOtherInfo As String
         Dim strMsg As String
         Dim strWordfield As String
         Dim strAssign As String
         Dim lngX As Long
         Dim strShortcut As String
-        Dim strTomail As String
+        Dim strFieldValue As String
         Dim objFilteredContacts
         Dim objFolderContacts
         Dim objEstAttachments
@@ -99,23 +99,23 @@ Partial Public Class frmDocument
                         ' Adds the form's default user properties to the item so that "Other",
                         ' "FieldTag" and "Product Group" resolve by name.
                         objSortMessage.UserProperties.AddDefaultFormProperties()
-                        strTomail = ""
+                        strFieldValue = ""
                         strShortcut = ""
-                        strSourcefile = ""
+                        strOtherInfo = ""
                         strMsg = ""
                         objProps = New String() {}
                         ' The UserProperties reads below overwrite these. An assignment that
                         ' raises an error is skipped, so when a user property cannot be read, the
                         ' value read here stays.
-                        strSourcefile = objSortMessage.fields("Other")
+                        strOtherInfo = objSortMessage.fields("Other")
                         strShortcut = objSortMessage.fields("FieldTag")
                         objProps = objSortMessage.fields("Product Group")
 
-                        strSourcefile = objSortMessage.UserProperties("Other").Value
+                        strOtherInfo = objSortMessage.UserProperties("Other").Value
                         strShortcut = objSortMessage.UserProperties("FieldTag").Value
                         objProps = objSortMessage.UserProperties("Product Group").Value
 
-                        System.IO.File.AppendAllText(sFilepath, "tname " & strSourcefile & vbNewLine)
+                        System.IO.File.AppendAllText(sFilepath, "tname " & strOtherInfo & vbNewLine)
                         System.IO.File.AppendAllText(sFilepath, "thex " & strShortcut & vbNewLine)
                         System.IO.File.AppendAllText(sFilepath, "tgroup " & objProps & vbNewLine)
                         ' Two or more entries mean the value lives on another item: entry 0 names
@@ -128,7 +128,7 @@ Partial Public Class frmDocument
                                 ' Find returns the first item whose key property equals the source
                                 ' message's value for the same property.
                                 objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
-                                strTomail = objFilteredContacts.userproperties(strSourcefile).Value
+                                strFieldValue = objFilteredContacts.userproperties(strOtherInfo).Value
                                 ' Closing with olDiscard drops changes, so the default form properties
                                 ' added to the item are not saved.
                                 objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
@@ -152,13 +152,13 @@ Partial Public Class frmDocument
                                 ' With one, FieldTag is passed to PropertyAccessor.GetProperty as
                                 ' a schema name.
                                 If strShortcut = "" Then
-                                    strTomail = objFilteredContacts.UserProperties(strSourcefile).Value
+                                    strFieldValue = objFilteredContacts.UserProperties(strOtherInfo).Value
                                 End If
 
                                 If strShortcut <> "" Then
                                     objProp = Nothing
                                     objProp = objFilteredContacts.PropertyAccessor
-                                    strTomail = objProp.GetProperty(strShortcut)
+                                    strFieldValue = objProp.GetProperty(strShortcut)
                                     objProp = Nothing
                                 End If
 
@@ -169,14 +169,14 @@ Partial Public Class frmDocument
                             End If
                         Else
                             If strShortcut = "" Then
-                                strTomail = pSourceMessage.UserProperties(strSourcefile).Value
+                                strFieldValue = pSourceMessage.UserProperties(strOtherInfo).Value
                             End If
-                            System.IO.File.AppendAllText(sFilepath, "tmpFiled " & strTomail & vbNewLine)
+                            System.IO.File.AppendAllText(sFilepath, "tmpFiled " & strFieldValue & vbNewLine)
                             If strShortcut <> "" Then
 
                                 objProp = Nothing
                                 objProp = pSourceMessage.PropertyAccessor
-                                strTomail = objProp.GetProperty(strShortcut)
+                                strFieldValue = objProp.GetProperty(strShortcut)
 
                                 objProp = Nothing
                             End If
@@ -184,9 +184,9 @@ Partial Public Class frmDocument
 
                         End If
 
-                        If strTomail <> "" Then
+                        If strFieldValue <> "" Then
                             strMsg = ""
-                            strMsg = strTomail
+                            strMsg = strFieldValue
                             ' Line breaks become "~" so a multi-line value fits a single-line form
                             ' field. The replace-all after filling turns every "~" into a
                             ' paragraph mark, including a "~" that was already in the data.
@@ -374,22 +374,22 @@ Partial Public Class frmDocument
                     For Each objSortMessage In objSortMessages
                         objSortMessage.UserProperties.AddDefaultFormProperties()
                         Err.Clear()
-                        strTomail = ""
+                        strFieldValue = ""
                         strShortcut = ""
-                        strSourcefile = ""
+                        strOtherInfo = ""
                         objProps = New String() {}
 
-                        strSourcefile = objSortMessage.fields("Other")
+                        strOtherInfo = objSortMessage.fields("Other")
                         objProps = objSortMessage.fields("Product Group")
                         strShortcut = objSortMessage.fields("FieldTag")
                         objProps = objSortMessage.UserProperties("Product Group").Value
 
-                        strSourcefile = objSortMessage.UserProperties("Other").Value
+                        strOtherInfo = objSortMessage.UserProperties("Other").Value
                         strShortcut = objSortMessage.UserProperties("FieldTag").Value
                         If UBound(objProps) > 0 Then
                             If objProps(0) = "Account Profiles" Then
                                 objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
-                                strTomail = objFilteredContacts.userproperties(strSourcefile).Value
+                                strFieldValue = objFilteredContacts.userproperties(strOtherInfo).Value
                                 objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
                             Else
@@ -404,15 +404,15 @@ Partial Public Class frmDocument
                                 objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
 
                                 Err.Clear()
-                                strTomail = objFilteredContacts.UserProperties(strSourcefile).Value
+                                strFieldValue = objFilteredContacts.UserProperties(strOtherInfo).Value
                                 ' Unlike the Word branch, the named user property is tried first.
                                 ' The MAPI property in FieldTag is read only when that comes back
                                 ' empty.
-                                If strTomail = "" Then
+                                If strFieldValue = "" Then
                                     Err.Clear()
                                     objProp = Nothing
                                     objProp = objFilteredContacts.PropertyAccessor
-                                    strTomail = objProp.GetProperty(strShortcut)
+                                    strFieldValue = objProp.GetProperty(strShortcut)
                                 End If
                                 objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
                                 objFilteredContacts = Nothing
@@ -420,19 +420,19 @@ Partial Public Class frmDocument
                             End If
                         Else
                             Err.Clear()
-                            strTomail = pSourceMessage.UserProperties(strSourcefile).Value
-                            If strTomail = "" Then
+                            strFieldValue = pSourceMessage.UserProperties(strOtherInfo).Value
+                            If strFieldValue = "" Then
 
                                 objProp = Nothing
                                 objProp = pSourceMessage.PropertyAccessor
-                                strTomail = objProp.GetProperty(strShortcut)
+                                strFieldValue = objProp.GetProperty(strShortcut)
 
                                 objProp = Nothing
                             End If
                         End If
 
                         strMsg = ""
-                        strMsg = strTomail
+                        strMsg = strFieldValue
                         ' Cells take a bare line feed as a line break. "A" CRLF "B" becomes "A~B"
                         ' and then "A" LF "B". Any "~" already in the value also becomes a line
                         ' break.
@@ -554,7 +554,7 @@ Partial Public Class frmDocument
         objFilteredContacts = Nothing
         objSortMessages = Nothing
         objSortMessage = Nothing
-        strTomail = ""
+        strFieldValue = ""
         objFolder = Nothing
 
         ' Closing with olDiscard drops changes made to the source message during the lookups.

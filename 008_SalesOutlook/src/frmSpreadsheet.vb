@@ -119,7 +119,7 @@ Public Class frmSpreadsheet
         objRDO.Logon(, , , True, , True)
 
         ' The selected subject's EntryID comes from the hidden List3 at the same index.
-        Dim SourceFolderPath As String = List3.Items(List1.SelectedIndex)
+        Dim TemplateEntryID As String = List3.Items(List1.SelectedIndex)
         Dim sourceFolder = oOutlook.Session.GetFolderFromID(fid, sid)
         ' The Drop Downs subfolder of this folder supplies the field definitions passed to
         ' LoadFile.
@@ -127,7 +127,7 @@ Public Class frmSpreadsheet
 
         ' objMailItm is the template item. myMailItm is the customer record that supplies the
         ' field values.
-        objMailItm = oOutlook.Session.GetItemFromID(SourceFolderPath, sid)
+        objMailItm = oOutlook.Session.GetItemFromID(TemplateEntryID, sid)
         myMailItm = oOutlook.Session.GetItemFromID(goMessageID, sid)
 
         ' This runs after the lookup above, so when goMessageID is empty the record comes from
@@ -210,9 +210,9 @@ Public Class frmSpreadsheet
         ' These are the fixed record ID names copied from the customer record into document
         ' properties. Split gives 11 names, so UBound is 10.
         strFields = Split("AccountID~ContactID~OppID~Alignment~Team~Account Manager~Inquiry ID~OpportunityProductID~NoteID~ApptID~TaskID", "~")
-        Dim strFieldID As Long
+        Dim lngField As Long
 
-        Dim strFieldName As String
+        Dim strFieldValue As String
         Dim strOtherInfo As String
         Dim strFieldTag As String
         Dim strNewValue As String
@@ -286,7 +286,7 @@ Public Class frmSpreadsheet
                         ' Under On Error Resume Next a failing assignment leaves the variable
                         ' unchanged, so these resets keep one field's value from leaking into the
                         ' next field.
-                        strFieldName = ""
+                        strFieldValue = ""
                         strFieldTag = ""
                         strOtherInfo = ""
                         strNewValue = ""
@@ -310,7 +310,7 @@ Public Class frmSpreadsheet
 
                                 objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
-                                strFieldName = objFound.UserProperties(strOtherInfo).Value
+                                strFieldValue = objFound.UserProperties(strOtherInfo).Value
 
                                 objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
@@ -340,12 +340,12 @@ Public Class frmSpreadsheet
                                 ' Otherwise the value is read by MAPI schema name through
                                 ' PropertyAccessor.
                                 If strFieldTag = "" Then
-                                    strFieldName = objFound.UserProperties(strOtherInfo).Value
+                                    strFieldValue = objFound.UserProperties(strOtherInfo).Value
                                 End If
 
                                 If strFieldTag <> "" Then
                                     Dim myprops = objFound.PropertyAccessor
-                                    strFieldName = myprops.GetProperty(strFieldTag)
+                                    strFieldValue = myprops.GetProperty(strFieldTag)
                                     myprops = Nothing
                                 End If
 
@@ -359,14 +359,14 @@ Public Class frmSpreadsheet
                             'No Source Field Needed, just use object and value only
 
                             If strFieldTag = "" Then
-                                strFieldName = pSourceMessage.UserProperties(strOtherInfo).Value
+                                strFieldValue = pSourceMessage.UserProperties(strOtherInfo).Value
                             End If
 
                             'Need to take field from Pick List and copy value of source message tag to Pick list's other.
 
                             If strFieldTag <> "" Then
                                 Dim myprops = pSourceMessage.PropertyAccessor
-                                strFieldName = myprops.GetProperty(strFieldTag)
+                                strFieldValue = myprops.GetProperty(strFieldTag)
                                 myprops = Nothing
                             End If
 
@@ -374,10 +374,10 @@ Public Class frmSpreadsheet
 
                         ' In Word, empty values are not written to fields or bookmarks. The custom
                         ' property below is still added, with an empty string.
-                        If strFieldName <> "" Then
+                        If strFieldValue <> "" Then
 
                             strNewValue = ""
-                            strNewValue = strFieldName
+                            strNewValue = strFieldValue
                             ' Line breaks become "~" here and turn into paragraph marks in the
                             ' replace-all after the loop. Any literal "~" in the data or the
                             ' template also ends up as a paragraph break.
@@ -435,13 +435,13 @@ Public Class frmSpreadsheet
                     Next
 
                     ' In Word, only non-empty record IDs become document properties.
-                    For strFieldID = 0 To UBound(strFields)
+                    For lngField = 0 To UBound(strFields)
 
-                        If pSourceMessage.UserProperties(strFields(strFieldID)).Value <> "" Then
+                        If pSourceMessage.UserProperties(strFields(lngField)).Value <> "" Then
                             Dim objNewField = oDoc.CustomDocumentProperties
-                            objNewField.Add(Name:=strFields(strFieldID), LinkToContent:=False, _
+                            objNewField.Add(Name:=strFields(lngField), LinkToContent:=False, _
                                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                                Value:=pSourceMessage.UserProperties(strFields(strFieldID)).Value & "")
+                                Value:=pSourceMessage.UserProperties(strFields(lngField)).Value & "")
                             objNewField = Nothing
                         End If
 
@@ -629,7 +629,7 @@ Public Class frmSpreadsheet
 
                         Err.Clear()
 
-                        strFieldName = ""
+                        strFieldValue = ""
                         strFieldTag = ""
                         strOtherInfo = ""
 
@@ -645,7 +645,7 @@ Public Class frmSpreadsheet
 
                                 objFound = oFolder.Items.Find("[" & objGroup(1) & "] = '" & Replace(pSourceMessage.UserProperties(objGroup(1)).Value, "'", "''") & "'")
 
-                                strFieldName = objFound.UserProperties(strOtherInfo).Value
+                                strFieldValue = objFound.UserProperties(strOtherInfo).Value
 
                                 objFound.close(Outlook.OlInspectorClose.olDiscard)
                                 objFound = Nothing
@@ -669,12 +669,12 @@ Public Class frmSpreadsheet
                                 Err.Clear()
                                 ' Unlike the Word branch, Excel always tries Other first and uses
                                 ' FieldTag only when that gives an empty value.
-                                strFieldName = objFound.UserProperties(strOtherInfo).Value
+                                strFieldValue = objFound.UserProperties(strOtherInfo).Value
 
-                                If strFieldName = "" Then
+                                If strFieldValue = "" Then
                                     Err.Clear()
                                     Dim myprops = objFound.PropertyAccessor
-                                    strFieldName = myprops.GetProperty(strFieldTag)
+                                    strFieldValue = myprops.GetProperty(strFieldTag)
                                 End If
 
                                 objFound.close(Outlook.OlInspectorClose.olDiscard)
@@ -686,14 +686,14 @@ Public Class frmSpreadsheet
                         Else
 
                             Err.Clear()
-                            strFieldName = pSourceMessage.UserProperties(strOtherInfo).Value
+                            strFieldValue = pSourceMessage.UserProperties(strOtherInfo).Value
 
                             ' The same fallback applies when reading directly from the customer
                             ' record.
-                            If strFieldName = "" Then
+                            If strFieldValue = "" Then
 
                                 Dim myprops = pSourceMessage.PropertyAccessor
-                                strFieldName = myprops.GetProperty(strFieldTag)
+                                strFieldValue = myprops.GetProperty(strFieldTag)
                                 myprops = Nothing
 
                             End If
@@ -702,7 +702,7 @@ Public Class frmSpreadsheet
 
                         strNewValue = ""
 
-                        strNewValue = strFieldName
+                        strNewValue = strFieldValue
 
                         strNewValue = Replace(strNewValue, vbCrLf, "~")
                         ' Both CRLF and any literal "~" end up as Chr(10), Excel's in-cell line
@@ -716,12 +716,12 @@ Public Class frmSpreadsheet
 
                         'Editable Document Properties
 
-                        Dim myField4 As String
-                        myField4 = objMessage.UserProperties("Other").Value
+                        Dim strNewField As String
+                        strNewField = objMessage.UserProperties("Other").Value
 
                         Dim objFieldProps = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                        objFieldProps.Add(name:=myField4, LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=strNewValue)
+                        objFieldProps.Add(name:=strNewField, LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=strNewValue)
                         objFieldProps = Nothing
 
                         objMessage.close(Outlook.OlInspectorClose.olDiscard)
@@ -836,13 +836,13 @@ Public Class frmSpreadsheet
                     objNewField = Nothing
 
                     ' In Excel, all eleven record IDs are added, and empty ones are stored as "".
-                    For strFieldID = 0 To UBound(strFields)
+                    For lngField = 0 To UBound(strFields)
 
                         Dim objNewField1 = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                        objNewField1.Add(name:=strFields(strFieldID), LinkToContent:=False, _
+                        objNewField1.Add(name:=strFields(lngField), LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
-                            Value:=pSourceMessage.UserProperties(strFields(strFieldID)).Value & "")
+                            Value:=pSourceMessage.UserProperties(strFields(lngField)).Value & "")
 
                         objNewField1 = Nothing
 
@@ -886,7 +886,7 @@ Public Class frmSpreadsheet
         objAtt = Nothing
         objMessageCol = Nothing
         objMessage = Nothing
-        strFieldName = ""
+        strFieldValue = ""
         oFolder = Nothing
         objFound = Nothing
 
@@ -1185,7 +1185,7 @@ Public Class frmSpreadsheet
                 "\Outlook\Options\SalesOutlook")
 
         Dim myMessageItem
-        Dim myAcctFolder
+        Dim myTemplateFolder
         Dim myTitle As String
         Dim myDescription As String
         Dim myQryFilter As String
@@ -1199,20 +1199,20 @@ Public Class frmSpreadsheet
         gFolderPath = Convert.ToString(RegKey.GetValue("AccountProfileFolderName"))
         RegKey.Close()
 
-        Dim MyAcctFolderX = oOutlook.Session.GetFolderFromID(fid, sid)
+        Dim myAcctFolder = oOutlook.Session.GetFolderFromID(fid, sid)
 
         Dim myItems
 
         ' Templates are kept in the parent of the account profile folder.
-        myAcctFolder = MyAcctFolderX.Parent
+        myTemplateFolder = myAcctFolder.Parent
 
-        If Not myAcctFolder Is Nothing Then
+        If Not myTemplateFolder Is Nothing Then
 
             ' ".xls" can appear anywhere in the subject, but ".doc" must end it. So "Price.xlsx"
             ' is listed and "Quote.docx" is not.
             myQryFilter = "@SQL=(""urn:schemas:httpmail:subject"" Like '%.xls%' Or ""urn:schemas:httpmail:subject"" Like '%.doc')"
 
-            myItems = myAcctFolder.Items.Restrict(myQryFilter)
+            myItems = myTemplateFolder.Items.Restrict(myQryFilter)
             myItems.Sort("[Subject]")
 
             For Each myMessageItem In myItems
