@@ -81,11 +81,11 @@ Public Class Module1
  ' example, "A]B" becomes [SchemaA]]B].
  cmd = "Select [FieldName] from [Schema" & Replace(Convert.ToString(FolderName), "]", "]]") & "] order by [FieldName]"
  p1 = CreateObject("Adodb.connection")
- p1.Mode = 3 'adModeReadWrite
+ p1.Mode = ADODB.ConnectModeEnum.adModeReadWrite
  p1.Open("SalesOutlookReports")
  r1 = CreateObject("ADODB.Recordset")
- ' Cursor type 3 is a static cursor, a snapshot that can be scrolled both ways.
- r1.CursorType = 3
+ ' A static cursor is a snapshot that can be scrolled both ways.
+ r1.CursorType = ADODB.CursorTypeEnum.adOpenStatic
  r1.Open(cmd, p1)
  r1.Close()
  p1.Close()
@@ -99,10 +99,10 @@ Public Class Module1
  ' compared as text.
  cmd = "Select [RecordMemo] from [MapDocument] where [RecordKey] = '" & pKey & "'"
  p1 = CreateObject("Adodb.connection")
- p1.Mode = 3 'adModeReadWrite
+ p1.Mode = ADODB.ConnectModeEnum.adModeReadWrite
  p1.Open("SalesOutlookDocuments")
  r1 = CreateObject("ADODB.Recordset")
- r1.CursorType = 3
+ r1.CursorType = ADODB.CursorTypeEnum.adOpenStatic
  r1.Open(cmd, p1)
  r1.Close()
  p1.Close()
@@ -113,7 +113,7 @@ Public Class Module1
  Dim cmd As String, p1 As ADODB.Connection, r1 As ADODB.Recordset
  cmd = "Select * from [MapDocument] where [RecordKey] = '" & pKey & "'"
  p1 = CreateObject("Adodb.connection")
- p1.Mode = 3 'adModeReadWrite
+ p1.Mode = ADODB.ConnectModeEnum.adModeReadWrite
  p1.Open("SalesOutlookDocuments")
  Try
  r1 = CreateObject("ADODB.Recordset")
