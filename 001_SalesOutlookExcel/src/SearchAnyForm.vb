@@ -481,22 +481,22 @@ Public Class SearchAnyForm
                 For Each PropName As String In New String() {"DocumentType", "AccountID", "ContactID", "OppID", "Account Name", "Account Manager", "Team", "Alignment", "Contact Name", "Opportunity Name", "TargetFolder", "Posted"}
                     UProp.Item(PropName).Delete()
                 Next
-                UProp.Add(Name:="DocumentType", LinkToContent:=False, Type:=4, Value:="Excel")
-                UProp.Add(Name:="AccountID", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("AccountID").Value)
-                UProp.Add(Name:="ContactID", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("ContactID").Value)
-                UProp.Add(Name:="OppID", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("OppID").Value)
+                UProp.Add(Name:="DocumentType", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:="Excel")
+                UProp.Add(Name:="AccountID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("AccountID").Value)
+                UProp.Add(Name:="ContactID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("ContactID").Value)
+                UProp.Add(Name:="OppID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("OppID").Value)
 
-                UProp.Add(Name:="Account Name", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Account Name").Value)
-                UProp.Add(Name:="Account Manager", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Account Manager").Value)
-                UProp.Add(Name:="Team", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Team").Value)
-                UProp.Add(Name:="Alignment", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Alignment").Value)
+                UProp.Add(Name:="Account Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Account Name").Value)
+                UProp.Add(Name:="Account Manager", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Account Manager").Value)
+                UProp.Add(Name:="Team", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Team").Value)
+                UProp.Add(Name:="Alignment", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Alignment").Value)
 
-                UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Contact Name").Value)
-                UProp.Add(Name:="Opportunity Name", LinkToContent:=False, Type:=4, Value:=activeEmail.UserProperties("Opportunity Name").Value)
-                UProp.Add(name:="TargetFolder", LinkToContent:=False, Type:=4, Value:="Account Profiles\Documents")
-                UProp.Add(Name:="Posted", LinkToContent:=False, Type:=2, Value:=False)
+                UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Contact Name").Value)
+                UProp.Add(Name:="Opportunity Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Opportunity Name").Value)
+                UProp.Add(name:="TargetFolder", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:="Account Profiles\Documents")
+                UProp.Add(Name:="Posted", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, Value:=False)
                 If activeEmail.messageclass = "IPM.Contact.Account Contact" Then
-                    UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=4, Value:=activeEmail.Fullname)
+                    UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.Fullname)
                 End If
             End If
         End If
