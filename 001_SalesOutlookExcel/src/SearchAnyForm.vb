@@ -212,23 +212,23 @@ Public Class SearchAnyForm
     ''' </summary>
     Friend Sub LoadFindToolbarDropdown()
 
-        Dim gerr As Long
-        Dim sProfileName As String
+        Dim sectionNamesLength As Long
+        Dim sectionNames As String
         Dim Result, aHoldSections, TotalHoldSections As Object, thisSection, i As Long
         Dim fieldvalue As String, nSize As Integer, returnvalue As String
         Dim sPath As String = Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         On Error Resume Next
-        gerr = 4096
-        sProfileName = Space(gerr)
+        sectionNamesLength = 4096
+        sectionNames = Space(sectionNamesLength)
         fieldvalue = Space(4096)
-        Dim bufferP As IntPtr = Marshal.AllocHGlobal(CInt(gerr))
-        gerr = GetPrivateProfileSectionNames(bufferP, gerr, sPath & "\sosystemfolder.ini")
-        sProfileName = Marshal.PtrToStringAnsi(bufferP, CInt(gerr))
+        Dim bufferP As IntPtr = Marshal.AllocHGlobal(CInt(sectionNamesLength))
+        sectionNamesLength = GetPrivateProfileSectionNames(bufferP, sectionNamesLength, sPath & "\sosystemfolder.ini")
+        sectionNames = Marshal.PtrToStringAnsi(bufferP, CInt(sectionNamesLength))
         Marshal.FreeHGlobal(bufferP)
         ' The section-name count includes the final null, so one character is dropped before
         ' splitting.
-        sProfileName = sProfileName.Substring(0, gerr - 1)
-        Result = Split(sProfileName, vbNullChar)
+        sectionNames = sectionNames.Substring(0, sectionNamesLength - 1)
+        Result = Split(sectionNames, vbNullChar)
         ReDim aHoldSections(UBound(Result), 2)
         thisSection = 0
         For i = 0 To UBound(Result)
@@ -316,7 +316,7 @@ Public Class SearchAnyForm
         ' empty, and the loop goes on.
         On Error Resume Next
         Dim AcctProfilesFolder As Outlook.Folder = myoutlook.Session.GetFolderFromID(AccountProfilesFolderID, SalesOutlookStoreID)
-        Dim ProfileFolder As Outlook.Folder = myoutlook.Session.GetFolderFromID(systemFolderID, SalesOutlookStoreID)
+        Dim SystemFolder As Outlook.Folder = myoutlook.Session.GetFolderFromID(systemFolderID, SalesOutlookStoreID)
 
         Dim MyFolderArray As String = Me.MyFolderID(ix)
         ' Folderpath is a backslash path under the Account Profiles folder, and the "Account
@@ -423,19 +423,19 @@ Public Class SearchAnyForm
         Col5Field = Trim(Replace(Col5Field, "&H", "0x"))
         ' DoEvents lets the Esc key set CancelLoop during the loop. The check comes after the row
         ' is filled, so the row being loaded when Esc is pressed stays in the grid.
-        For Each Something As Object In MyItems
+        For Each foundItem As Object In MyItems
             System.Windows.Forms.Application.DoEvents()
 
             lstItem.Rows.Add()
-            lstItem.Rows(Rowcount).Cells(0).Value = Something.PropertyAccessor.GetProperty(Field0Type & Col0Field)
-            lstItem.Rows(Rowcount).Cells(1).Value = Something.PropertyAccessor.GetProperty(Field1Type & Col1Field)
-            lstItem.Rows(Rowcount).Cells(2).Value = Something.PropertyAccessor.GetProperty(Field2Type & Col2Field)
-            lstItem.Rows(Rowcount).Cells(3).Value = Something.PropertyAccessor.GetProperty(Field3Type & Col3Field)
-            lstItem.Rows(Rowcount).Cells(4).Value = Something.PropertyAccessor.GetProperty(Field4Type & Col4Field)
-            lstItem.Rows(Rowcount).Cells(5).Value = Something.PropertyAccessor.GetProperty(Field5Type & Col5Field)
+            lstItem.Rows(Rowcount).Cells(0).Value = foundItem.PropertyAccessor.GetProperty(Field0Type & Col0Field)
+            lstItem.Rows(Rowcount).Cells(1).Value = foundItem.PropertyAccessor.GetProperty(Field1Type & Col1Field)
+            lstItem.Rows(Rowcount).Cells(2).Value = foundItem.PropertyAccessor.GetProperty(Field2Type & Col2Field)
+            lstItem.Rows(Rowcount).Cells(3).Value = foundItem.PropertyAccessor.GetProperty(Field3Type & Col3Field)
+            lstItem.Rows(Rowcount).Cells(4).Value = foundItem.PropertyAccessor.GetProperty(Field4Type & Col4Field)
+            lstItem.Rows(Rowcount).Cells(5).Value = foundItem.PropertyAccessor.GetProperty(Field5Type & Col5Field)
             ' The hidden seventh column holds the EntryID. The open and link handlers use it to
             ' fetch the item again.
-            lstItem.Rows(Rowcount).Cells(6).Value = Something.entryid
+            lstItem.Rows(Rowcount).Cells(6).Value = foundItem.entryid
             Me.lstItem.Refresh()
             Me.Activate()
             If CancelLoop = True Then Exit For
@@ -464,7 +464,7 @@ Public Class SearchAnyForm
         Dim myoutlook As New Outlook.Application
         Dim WhichOne As Integer
         If Not e.RowIndex < 0 Then
-            Dim activeEmail As Object = myoutlook.Session.GetItemFromID(lstItem.Rows(e.RowIndex).Cells(6).Value.ToString)
+            Dim clickedItem As Object = myoutlook.Session.GetItemFromID(lstItem.Rows(e.RowIndex).Cells(6).Value.ToString)
             MsgBox(Module1.MySelectedButton)
             If Module1.MySelectedButton = "Link" Then
                 WhichOne = MsgBox("Would you like to enter a Link to this item in the current cell?", vbYesNo, "SalesOutlook")
@@ -473,30 +473,30 @@ Public Class SearchAnyForm
                     clicked = Globals.ExcelAddin.Application.ActiveCell
                     ' The address is "outlook:" followed by the EntryID, and the item's subject is
                     ' the display text.
-                    clicked.Hyperlinks.Add(clicked, "outlook:" & activeEmail.entryid.ToString, , , activeEmail.subject)
+                    clicked.Hyperlinks.Add(clicked, "outlook:" & clickedItem.entryid.ToString, , , clickedItem.subject)
                 End If
-                activeEmail = Nothing
+                clickedItem = Nothing
             Else
                 Dim UProp As Object = Globals.ExcelAddin.Application.ActiveWorkbook.CustomDocumentProperties
                 For Each PropName As String In New String() {"DocumentType", "AccountID", "ContactID", "OppID", "Account Name", "Account Manager", "Team", "Alignment", "Contact Name", "Opportunity Name", "TargetFolder", "Posted"}
                     UProp.Item(PropName).Delete()
                 Next
                 UProp.Add(Name:="DocumentType", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:="Excel")
-                UProp.Add(Name:="AccountID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("AccountID").Value)
-                UProp.Add(Name:="ContactID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("ContactID").Value)
-                UProp.Add(Name:="OppID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("OppID").Value)
+                UProp.Add(Name:="AccountID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("AccountID").Value)
+                UProp.Add(Name:="ContactID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("ContactID").Value)
+                UProp.Add(Name:="OppID", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("OppID").Value)
 
-                UProp.Add(Name:="Account Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Account Name").Value)
-                UProp.Add(Name:="Account Manager", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Account Manager").Value)
-                UProp.Add(Name:="Team", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Team").Value)
-                UProp.Add(Name:="Alignment", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Alignment").Value)
+                UProp.Add(Name:="Account Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Account Name").Value)
+                UProp.Add(Name:="Account Manager", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Account Manager").Value)
+                UProp.Add(Name:="Team", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Team").Value)
+                UProp.Add(Name:="Alignment", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Alignment").Value)
 
-                UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Contact Name").Value)
-                UProp.Add(Name:="Opportunity Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.UserProperties("Opportunity Name").Value)
+                UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Contact Name").Value)
+                UProp.Add(Name:="Opportunity Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.UserProperties("Opportunity Name").Value)
                 UProp.Add(name:="TargetFolder", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:="Account Profiles\Documents")
                 UProp.Add(Name:="Posted", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeBoolean, Value:=False)
-                If activeEmail.messageclass = "IPM.Contact.Account Contact" Then
-                    UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=activeEmail.Fullname)
+                If clickedItem.messageclass = "IPM.Contact.Account Contact" Then
+                    UProp.Add(Name:="Contact Name", LinkToContent:=False, Type:=Microsoft.Office.Core.MsoDocProperties.msoPropertyTypeString, Value:=clickedItem.Fullname)
                 End If
             End If
         End If
