@@ -71,7 +71,7 @@ Public Class EmailBlast
 
     ''' <summary>
     ''' Builds and sends one email per row, stopping at the first row without an email address.
-    ''' Every exit path ends at OorderPlace.
+    ''' Every exit path ends at CleanUp.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         On Error Resume Next
@@ -100,7 +100,7 @@ Public Class EmailBlast
         objFolder3 = objMyAccount.Folders("Drop Downs")
         If ComboBox1.SelectedItem = "" Then
             MsgBox("An invalid template was selected.  Please select a valid template and try again.", MsgBoxStyle.Information, "SalesOutlook")
-            GoTo OorderPlace
+            GoTo CleanUp
         End If
         Dim SelFix As String
         ' Apostrophes are doubled so the subject stays valid inside the quoted Find filter. For
@@ -110,7 +110,7 @@ Public Class EmailBlast
         Dim MEssageForm As New frmWait
         If objCustomFields Is Nothing Then
             MsgBox("The selected template appears to be invalid.  Please check the drop downs folder and make your selection again.", MsgBoxStyle.Critical, "SalesOutlook")
-            GoTo OorderPlace
+            GoTo CleanUp
         End If
         Dim safeItm, objCustomFields2, objMail2, NewAppointment3, myItem3, Item3
         safeItm = CreateObject("SalesOutlookOMG.SafePostItem")
@@ -145,15 +145,15 @@ Public Class EmailBlast
             Dim Counter As Integer = 1
             On Error Resume Next
             MyNewTemplate = myOL.CreateItemFromTemplate(AppF + "\MyEmailTemplate" + ".oft")
-            Dim theimport As Redemption.RDOSession
-            theimport = CreateObject("SalesOutlookOMG.RDOSession")
-            theimport.Logon()
+            Dim rdoSession As Redemption.RDOSession
+            rdoSession = CreateObject("SalesOutlookOMG.RDOSession")
+            rdoSession.Logon()
 
-            Dim SentFolder2 As Redemption.RDOFolder
+            Dim InboxFolder As Redemption.RDOFolder
             Dim Items2 As Redemption.RDOItems, MyMesg
 
-            SentFolder2 = theimport.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox)
-            Items2 = SentFolder2.Items
+            InboxFolder = rdoSession.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox)
+            Items2 = InboxFolder.Items
 
             Dim xlApp As Microsoft.Office.Interop.Excel.Application
             Dim xlWorkBook As Microsoft.Office.Interop.Excel.Workbook
@@ -180,7 +180,7 @@ Public Class EmailBlast
                 End If
                 Dim tEmail As String
                 tEmail = xlWorkSheet.Cells(lCount + 1, iEmail).Value
-                If tEmail = "" Then GoTo Boop
+                If tEmail = "" Then GoTo NextRow
                 MEssageForm.Label1.Text = Counter & " of  Creating email for " & xlWorkSheet.Cells(lCount + 1, iEmail).Value
                 MEssageForm.Show()
                 MEssageForm.Refresh()
@@ -190,84 +190,84 @@ Public Class EmailBlast
                 ' Replace uses binary comparison here, so placeholders match only in upper case
                 ' with the surrounding percent signs.
                 If InStr(MultiEmail.HTMLBody, "%FIRSTNAME%") > 0 Then
-                    Dim iName As String
-                    iName = Replace(MultiEmail.HTMLBody, "%FIRSTNAME%", xlWorkSheet.Cells(lCount + 1, ifname).Value)
-                    MultiEmail.HTMLBody = iName
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%FIRSTNAME%", xlWorkSheet.Cells(lCount + 1, ifname).Value)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%EMAIL%") > 0 Then
-                    Dim iNEmail As String
-                    iNEmail = Replace(MultiEmail.HTMLBody, "%EMAIL%", xlWorkSheet.Cells(lCount + 1, iEmail).Value)
-                    MultiEmail.HTMLBody = iNEmail
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%EMAIL%", xlWorkSheet.Cells(lCount + 1, iEmail).Value)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%LASTNAME%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%LASTNAME%", xlWorkSheet.Cells(lCount + 1, ilname).Value)
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%LASTNAME%", xlWorkSheet.Cells(lCount + 1, ilname).Value)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%ACCOUNTNAME%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%ACCOUNTNAME%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%ACCOUNTNAME%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%COMPANY%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%COMPANY%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%COMPANY%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYPHONE%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYPHONE%", CStr(myRegKey.GetValue("UserPhoneOffice")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYPHONE%", CStr(myRegKey.GetValue("UserPhoneOffice")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYMOBILE%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYMOBILE%", CStr(myRegKey.GetValue("UserPhoneCell")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYMOBILE%", CStr(myRegKey.GetValue("UserPhoneCell")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYEMAIL%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYEMAIL%", CStr(myRegKey.GetValue("UserEmail1")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYEMAIL%", CStr(myRegKey.GetValue("UserEmail1")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYSALUTATION%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYSALUTATION%", CStr(myRegKey.GetValue("UserSalutation")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYSALUTATION%", CStr(myRegKey.GetValue("UserSalutation")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYCLOSING%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYCLOSING%", CStr(myRegKey.GetValue("UserClosing")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYCLOSING%", CStr(myRegKey.GetValue("UserClosing")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.HTMLBody, "%MYCOMPANY%") > 0 Then
-                    Dim iLasst As String
-                    iLasst = Replace(MultiEmail.HTMLBody, "%MYCOMPANY%", CStr(myRegKey.GetValue("UserCompanyName")))
-                    MultiEmail.HTMLBody = iLasst
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%MYCOMPANY%", CStr(myRegKey.GetValue("UserCompanyName")))
+                    MultiEmail.HTMLBody = newBody
                 End If
                 If InStr(MultiEmail.Subject, "%FIRSTNAME%") > 0 Then
-                    Dim iiName As String
-                    iiName = Replace(MultiEmail.Subject, "%FIRSTNAME%", xlWorkSheet.Cells(lCount + 1, ifname).Value)
-                    MultiEmail.Subject = iiName
+                    Dim newSubject As String
+                    newSubject = Replace(MultiEmail.Subject, "%FIRSTNAME%", xlWorkSheet.Cells(lCount + 1, ifname).Value)
+                    MultiEmail.Subject = newSubject
                 End If
                 If InStr(MultiEmail.Subject, "%EMAIL%") > 0 Then
-                    Dim iiNEmail As String
-                    iiNEmail = Replace(MultiEmail.Subject, "%EMAIL%", xlWorkSheet.Cells(lCount + 1, iEmail).Value)
-                    MultiEmail.Subject = iiNEmail
+                    Dim newSubject As String
+                    newSubject = Replace(MultiEmail.Subject, "%EMAIL%", xlWorkSheet.Cells(lCount + 1, iEmail).Value)
+                    MultiEmail.Subject = newSubject
                 End If
                 If InStr(MultiEmail.Subject, "%LASTNAME%") > 0 Then
-                    Dim iilLasst As String
-                    iilLasst = Replace(MultiEmail.Subject, "%LASTNAME%", xlWorkSheet.Cells(lCount + 1, ilname).Value)
-                    MultiEmail.Subject = iilLasst
+                    Dim newSubject As String
+                    newSubject = Replace(MultiEmail.Subject, "%LASTNAME%", xlWorkSheet.Cells(lCount + 1, ilname).Value)
+                    MultiEmail.Subject = newSubject
                 End If
                 If InStr(MultiEmail.Subject, "%ACCOUNTNAME%") > 0 Then
-                    Dim iilLasst As String
-                    iilLasst = Replace(MultiEmail.Subject, "%ACCOUNTNAME%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
-                    MultiEmail.Subject = iilLasst
+                    Dim newSubject As String
+                    newSubject = Replace(MultiEmail.Subject, "%ACCOUNTNAME%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
+                    MultiEmail.Subject = newSubject
                 End If
                 If InStr(MultiEmail.Subject, "%COMPANY%") > 0 Then
-                    Dim iilLasst As String
-                    iilLasst = Replace(MultiEmail.Subject, "%COMPANY%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
-                    MultiEmail.Subject = iilLasst
+                    Dim newSubject As String
+                    newSubject = Replace(MultiEmail.Subject, "%COMPANY%", xlWorkSheet.Cells(lCount + 1, iCompany).Value)
+                    MultiEmail.Subject = newSubject
                 End If
 
                 ' Builds the signature block. The closing is followed by Chr(11), and each later
@@ -292,9 +292,9 @@ Public Class EmailBlast
                     If CStr(myRegKey.GetValue("UserPhoneCell")) <> "" Then myName = myName & "<br>"
                     myName = myName & CStr(myRegKey.GetValue("UserEmail1"))
                     If CStr(myRegKey.GetValue("UserEmail1")) <> "" Then myName = myName & "<br>"
-                    Dim iName As String
-                    iName = Replace(MultiEmail.HTMLBody, "%ME%", myName)
-                    MultiEmail.HTMLBody = iName
+                    Dim newBody As String
+                    newBody = Replace(MultiEmail.HTMLBody, "%ME%", myName)
+                    MultiEmail.HTMLBody = newBody
                 End If
                 ' Each email is held until its own time, 3 seconds after the previous one. With a
                 ' 09:30:00 start, the third email goes at 09:30:06.
@@ -306,19 +306,19 @@ Public Class EmailBlast
                 MultiEmail.Send()
                 CountEmails = CountEmails + 1
                 MultiEmail = Nothing
-Boop:
+NextRow:
                 lCount = lCount + 1
             Loop Until lCount > 32768
 
             Me.Hide()
             MsgBox(CStr(CountEmails) & " Emails Sent out of " & CStr(CountEmails) & "." & vbCr & " Please Note: Contacts with no email address were skipped.", , "SalesOutlook")
-            GoTo OorderPlace
+            GoTo CleanUp
         Else
-            GoTo OorderPlace
+            GoTo CleanUp
         End If
 ' Cleanup shared by every path. It writes AutoFileSentEmails back to the value read at the start,
 ' then closes the wait form and this form.
-OorderPlace:
+CleanUp:
         myRegKey.SetValue("AutoFileSentEmails", AFSE)
         If TypeName(MEssageForm) <> "Nothing" Then MEssageForm.Hide()
         If TypeName(MEssageForm) <> "Nothing" Then MEssageForm.Close()
