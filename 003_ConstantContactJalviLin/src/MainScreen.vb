@@ -492,14 +492,14 @@ Public Class MainScreen
                             'Sets up a variable for the registry
                             Dim objRegKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
                             'Gets the values out of the registry
-                            Dim sn As String = Convert.ToString(objRegKey.GetValue("AccountProfileFolderID"))
+                            Dim myAccountFolderID As String = Convert.ToString(objRegKey.GetValue("AccountProfileFolderID"))
                             Dim MyStore As String = Convert.ToString(objRegKey.GetValue("JalviLinStoreID"))
-                            Dim myAccountInbox As Outlook.Folder = Globals.ThisAddIn.Application.Session.GetFolderFromID(sn, MyStore)
+                            Dim myAccountFolder As Outlook.Folder = Globals.ThisAddIn.Application.Session.GetFolderFromID(myAccountFolderID, MyStore)
                             Dim MySenderEmail As String = Replace(m.SenderEmailAddress, "'", "''")
                             Dim strFilter As String = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" " & "Like '%" & MySenderEmail & "%' OR " & """http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f"" " & "Like '%" & MySenderEmail & "%' OR " & """http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80A4001f"" " & "Like '%" & MySenderEmail & "%'"
                             ' The contacts are looked up in a subfolder named "Account Contacts"
                             ' under the folder whose ids are stored in the registry.
-                            Dim myRestrictItems As Outlook.Items = myAccountInbox.Folders("Account Contacts").Items.Restrict(strFilter)
+                            Dim myRestrictItems As Outlook.Items = myAccountFolder.Folders("Account Contacts").Items.Restrict(strFilter)
 
                             ContactsLoading.Text = i & " of " & myexplorer.Selection.Count & " - " & m.SenderName
                             Dim MyJobTitle As String = ""
