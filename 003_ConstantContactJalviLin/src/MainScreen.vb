@@ -674,18 +674,16 @@ Public Class MainScreen
         Dim listTask As Task(Of IEnumerable(Of List)) = manager.Lists.GetAllAsync(listRequest)
         Dim mailchimpLists As IEnumerable(Of List) = listTask.Result
 
-        Dim Temp As IEnumerable(Of List) = mailchimpLists
-
         Dim row As Integer = 0
         ' ReDim without Preserve drops the previous rows. Row r holds name (column 0) and id
         ' (column 1) of the audience at CTCTLists index r. For example, 3 audiences give a 3 by 2
         ' array.
-        ReDim array(Temp.Count - 1, 1)
+        ReDim array(mailchimpLists.Count - 1, 1)
         CTCTLists.Items.Clear()
-        For row = 0 To Temp.Count - 1
-            array(row, 0) = Temp.ElementAtOrDefault(row).Name
-            array(row, 1) = Temp.ElementAtOrDefault(row).Id
-            CTCTLists.Items.Add(Temp.ElementAtOrDefault(row).Name)
+        For row = 0 To mailchimpLists.Count - 1
+            array(row, 0) = mailchimpLists.ElementAtOrDefault(row).Name
+            array(row, 1) = mailchimpLists.ElementAtOrDefault(row).Id
+            CTCTLists.Items.Add(mailchimpLists.ElementAtOrDefault(row).Name)
         Next
     End Sub
 
