@@ -167,9 +167,9 @@ Public Class SearchAny
             If ListDropDown(i) = SearchList Then
                 SearchName1 = Space(4096)
                 sSize1 = Len(SearchName1)
-                Dim Item20 As Integer
-                Item20 = SearchDropDown.Items.Add(ListDropDown(i))
-                Item20.ToString()
+                Dim itemIndex As Integer
+                itemIndex = SearchDropDown.Items.Add(ListDropDown(i))
+                itemIndex.ToString()
                 ' GetPrivateProfileString returns the number of characters copied. Substring cuts
                 ' the space-filled 4096-character buffer to that length, and longer values are cut
                 ' off.
@@ -402,7 +402,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
-        Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
+        Dim DesktopSearch = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
 
         On Error Resume Next
@@ -450,7 +450,7 @@ Public Class SearchAny
         sString = Trim(sString)
         ' With EnableDesktopSearch set to "1", Like comparisons become ci_phrasematch and the %
         ' next to a quote is stripped, so '%Smith%' becomes 'Smith'.
-        If MyClient = "1" Then
+        If DesktopSearch = "1" Then
             tString = Replace(tString, "Like", "ci_phrasematch")
             tString = Replace(tString, "like", "ci_phrasematch")
             tString = Replace(tString, "LIKE", "ci_phrasematch")
@@ -816,10 +816,10 @@ Public Class SearchAny
     ''' Runs the given restriction as it is, with no placeholder filling, against the list whose
     ''' name matches SearchName.
     ''' </summary>
-    Private Sub AutoSearch(ByVal SearchName As String, ByVal SeachList As String, ByVal Restriction As String)
+    Private Sub AutoSearch(ByVal SearchName As String, ByVal SearchList As String, ByVal Restriction As String)
 
         Dim i As Integer = 0
-        Dim Item20 As Integer
+        Dim itemIndex As Integer
         SearchButton.Text = "Searching..."
         SearchButton.Refresh()
         CancelLoop = False
@@ -846,7 +846,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
-        Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
+        Dim DesktopSearch = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
 
         On Error Resume Next
@@ -1013,7 +1013,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
-        Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
+        Dim DesktopSearch = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
         soRegistry.Close()
 
@@ -1048,7 +1048,7 @@ Public Class SearchAny
         If InStr(tString, "SQL") > 0 Then
             tString = Replace(tString, "<<mString>>", sString)
         End If
-        If MyClient = "1" Then
+        If DesktopSearch = "1" Then
             tString = Replace(tString, "Like", "ci_phrasematch")
             tString = Replace(tString, "like", "ci_phrasematch")
             tString = Replace(tString, "LIKE", "ci_phrasematch")
@@ -1211,7 +1211,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
-        Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
+        Dim DesktopSearch = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
         soRegistry.Close()
         On Error Resume Next
@@ -1220,12 +1220,12 @@ Public Class SearchAny
 
         i = 0
 
-        Dim AppOutlook As Outlook.PostItem
+        Dim openAccount As Outlook.PostItem
 
         Dim MoveToFolder As Outlook.MAPIFolder
         ' List.messageidShared is the entry ID of the account record currently open; its AccountID
         ' and Account Name are written onto each pick.
-        AppOutlook = oApp.Session.GetItemFromID(List.messageidShared, MyStoreID)
+        openAccount = oApp.Session.GetItemFromID(List.messageidShared, MyStoreID)
 
         For i = 0 To UBound(parray)
 
@@ -1235,8 +1235,8 @@ Public Class SearchAny
 
             'get the account record
             oContact = oApp.Session.GetItemFromID(parray(i, 7), MyStoreID)
-            oContact.UserProperties("Account LocationID").Value = AppOutlook.UserProperties("AccountID").Value
-            oContact.UserProperties("Account Parent").Value = AppOutlook.UserProperties("Account Name").Value
+            oContact.UserProperties("Account LocationID").Value = openAccount.UserProperties("AccountID").Value
+            oContact.UserProperties("Account Parent").Value = openAccount.UserProperties("Account Name").Value
             oContact.Save()
 
 
@@ -1261,7 +1261,7 @@ Public Class SearchAny
 
         Dim MyNewFolderID = Convert.ToString(soRegistry.GetValue("AccountProfileFolderID"))
         Dim MyStoreID = Convert.ToString(soRegistry.GetValue("SalesOutlookStoreID"))
-        Dim MyClient = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
+        Dim DesktopSearch = Convert.ToString(soRegistry.GetValue("EnableDesktopSearch"))
         Dim MySystemFolderID = Convert.ToString(soRegistry.GetValue("SystemFolderID"))
         soRegistry.Close()
         On Error Resume Next
@@ -1271,10 +1271,10 @@ Public Class SearchAny
         MyContactsFolder = DirectCast(MyFolder.Folders("Account Contacts"), Outlook.Folder)
         i = 0
 
-        Dim AppOutlook As Outlook.PostItem
+        Dim openAccount As Outlook.PostItem
 
         Dim MoveToFolder As Outlook.MAPIFolder
-        AppOutlook = oApp.Session.GetItemFromID(List.messageidShared, MyStoreID)
+        openAccount = oApp.Session.GetItemFromID(List.messageidShared, MyStoreID)
 
         For i = 0 To UBound(parray)
 
@@ -1284,11 +1284,11 @@ Public Class SearchAny
             'get the contact record
             oContact = oApp.Session.GetItemFromID(parray(i, 7), List.my_FolderID)
             If oContact.MessageClass = "IPM.Contact.Account Contact" Then
-                oContact.UserProperties("AccountID").Value = AppOutlook.UserProperties("AccountID").Value
-                oContact.UserProperties("Account Name").Value = AppOutlook.UserProperties("Account Name").Value
+                oContact.UserProperties("AccountID").Value = openAccount.UserProperties("AccountID").Value
+                oContact.UserProperties("Account Name").Value = openAccount.UserProperties("Account Name").Value
                 ' CompanyName repeats Account Name, so the standard company field shows the
                 ' account too.
-                oContact.CompanyName = AppOutlook.UserProperties("Account Name").Value
+                oContact.CompanyName = openAccount.UserProperties("Account Name").Value
                 oContact.Save()
             Else
 
@@ -1308,9 +1308,9 @@ Public Class SearchAny
 
                 ' The properties go on the item that Move returns, which is the one now living in
                 ' Account Contacts.
-                MoveContact.UserProperties("Account Name").Value = AppOutlook.UserProperties("Account Name").Value
-                MoveContact.UserProperties("AccountID").Value = AppOutlook.UserProperties("AccountID").Value
-                MoveContact.CompanyName = AppOutlook.UserProperties("Account Name").Value
+                MoveContact.UserProperties("Account Name").Value = openAccount.UserProperties("Account Name").Value
+                MoveContact.UserProperties("AccountID").Value = openAccount.UserProperties("AccountID").Value
+                MoveContact.CompanyName = openAccount.UserProperties("Account Name").Value
 
                 MoveContact.UserProperties("ContactID").Value = Guid.NewGuid()
                 MoveContact.Save()
