@@ -33,7 +33,7 @@ Public Class Class1
         Dim regAccntFolder As String
         Dim RegDefStores As String
 
-        Dim starttime As Long
+        Dim moveCount As Long
 
         Dim objNotesfolder
         Dim objExfolder
@@ -229,7 +229,7 @@ StartUp:
                         oProgress.Label1.Text = "Archive is in Process. Please Wait...... Sorting"       'update form label
                         oProgress.Refresh()     'refresh form
                         System.Windows.Forms.Application.DoEvents()
-                        starttime = 1
+                        moveCount = 1
                         Err.Clear()
                         ReDim moveItems(lammount + 1)
                         Dim archfolder As Redemption.RDOFolder2
@@ -270,7 +270,7 @@ StartUp:
                                 oFile.WriteLine(Err.Description & "    " & TypeName(olMail))
                                 GoTo SkipArchive
                             Else
-                                starttime = starttime + 1
+                                moveCount = moveCount + 1
                                 olMail = Nothing
                             End If
                             If TypeName(oOutlook) = "Nothing" Then      'if outlook not working anymore, close
@@ -392,7 +392,7 @@ StartUp:
         Dim regAccntFolder As String
         Dim RegDefStores As String
 
-        Dim starttime As Long
+        Dim moveCount As Long
 
         Dim objNotesfolder As Outlook.Folder
         Dim objExfolder
@@ -572,7 +572,7 @@ StartUp:
                         oProgress.Label1.Text = "Archive is in Process. Please Wait...... Sorting"       'update form label
                         oProgress.Refresh()     'refresh form
                         System.Windows.Forms.Application.DoEvents()
-                        starttime = 1
+                        moveCount = 1
                         Err.Clear()
                         ' Gives lammount slots, 0 to lammount-1, for EntryIDs. The loop below only
                         ' runs to lammount-1. Example: lammount 250 gives slots 0 to 249 and loop
