@@ -36,16 +36,16 @@ Partial Public Class ContactHistory
             Dim Item As Outlook.ContactItem = Me.OutlookItem
             If Not (TypeName(Item.Email1Address) = "Nothing") Then
                 If Not (Item.Email1Address = "") Then
-                    Dim CampaignRests As List(Of IList(Of String))
-                    CampaignRests = Utils.GetHistory(MyToken, Item.Email1Address)
+                    Dim CampaignRows As List(Of IList(Of String))
+                    CampaignRows = Utils.GetHistory(MyToken, Item.Email1Address)
 
-                    If (CampaignRests.Count > 0) Then
+                    If (CampaignRows.Count > 0) Then
                         ' This is the last index: three results loop from 0 to 2.
-                        Dim CurrentCampaign = CampaignRests.Count - 1
-                        For CampaignId = 0 To CurrentCampaign
+                        Dim LastIndex = CampaignRows.Count - 1
+                        For RowIndex = 0 To LastIndex
                             ' Values go in by column position, so each inner list needs at least
                             ' eight entries, in grid column order.
-                            ContactHistoryGrid.Rows.Add(CampaignRests(CampaignId)(0), CampaignRests(CampaignId)(1), CampaignRests(CampaignId)(2), CampaignRests(CampaignId)(3), CampaignRests(CampaignId)(4), CampaignRests(CampaignId)(5), CampaignRests(CampaignId)(6), CampaignRests(CampaignId)(7))
+                            ContactHistoryGrid.Rows.Add(CampaignRows(RowIndex)(0), CampaignRows(RowIndex)(1), CampaignRows(RowIndex)(2), CampaignRows(RowIndex)(3), CampaignRows(RowIndex)(4), CampaignRows(RowIndex)(5), CampaignRows(RowIndex)(6), CampaignRows(RowIndex)(7))
                         Next
                     Else
                         Label1.Text = "Contact was not found in Constant Contact History"
