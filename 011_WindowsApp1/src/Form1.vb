@@ -152,15 +152,13 @@ Public Class Form1
                     ' MyID1 goes first: replacing MyID first would turn it into <id>1.
                     If id1 <> "" Then
                         If InStr(Connect, "MyID1") > 0 Then
-                            Dim newstr As String = Connect.Replace("MyID1", id1)
-                            wb.Connections(i).ODBCConnection.CommandText = newstr
+                            wb.Connections(i).ODBCConnection.CommandText = Connect.Replace("MyID1", id1)
                         End If
                     End If
                     Connect = wb.Connections(i).ODBCConnection.CommandText.ToString
                     If id <> "" Then
                         If InStr(Connect, "MyID") > 0 Then
-                            Dim newstr As String = Connect.Replace("MyID", id)
-                            wb.Connections(i).ODBCConnection.CommandText = newstr
+                            wb.Connections(i).ODBCConnection.CommandText = Connect.Replace("MyID", id)
                         End If
                     End If
                 End If
