@@ -27,7 +27,7 @@ Public Class Class1
         Dim sLogFile As String
 
         Dim rArchiveAmount As Long
-        Dim lammount As Integer
+        Dim archiveQuantity As Integer
         Dim rArchiveLimit As Long
 
         Dim regAccntFolder As String
@@ -128,7 +128,7 @@ StartUp:
         oFile.WriteLine("3. - RDO Folder Notes Created: " & TypeName(objRDOFolder))
         objItems = objRDOFolder.Items       'collect items
         Err.Clear()     'clear errors
-        ' Ascending sort on ReceivedTime puts the oldest note at item 1, so items 1 to lammount
+        ' Ascending sort on ReceivedTime puts the oldest note at item 1, so items 1 to archiveQuantity
         ' are the oldest notes and the newest ones stay in the folder.
         objItems.Sort("ReceivedTime", False)        'sort
         If Err.Number <> 0 Then
@@ -140,20 +140,20 @@ StartUp:
         Else
             If rArchiveAmount > 0 Then
                 oFile.WriteLine("Archive Amount is: " & rArchiveAmount)
-                lammount = objItems.Count - rArchiveAmount
+                archiveQuantity = objItems.Count - rArchiveAmount
             Else
                 oFile.WriteLine("Archive Amount is: " & 10000)
-                lammount = objItems.Count - 10000
+                archiveQuantity = objItems.Count - 10000
             End If
             ' rArchiveLimit caps how many notes move in one run, whatever the surplus over the
             ' keep amount.
-            If lammount > rArchiveLimit Then
-                lammount = rArchiveLimit
+            If archiveQuantity > rArchiveLimit Then
+                archiveQuantity = rArchiveLimit
             End If
-            oFile.WriteLine("Archive Quantity: " & lammount)
+            oFile.WriteLine("Archive Quantity: " & archiveQuantity)
             ' Zero or negative means the folder holds no more than the keep amount, so nothing
             ' moves.
-            If lammount < 1 Then        'if the number of emails to archive is less than 1 then skip
+            If archiveQuantity < 1 Then        'if the number of emails to archive is less than 1 then skip
                 GoTo SkipArchive
             Else
                 oFile.WriteLine("5. - RDO Folder for Notes: " & TypeName(objRDOFolder))
@@ -231,14 +231,14 @@ StartUp:
                         System.Windows.Forms.Application.DoEvents()
                         moveCount = 1
                         Err.Clear()
-                        ReDim moveItems(lammount + 1)
+                        ReDim moveItems(archiveQuantity + 1)
                         Dim archfolder As Redemption.RDOFolder2
                         Dim strYear As String
                         strYear = ""
-                        ' Walks from item lammount down to 1 so that moving item i out of the
+                        ' Walks from item archiveQuantity down to 1 so that moving item i out of the
                         ' sorted collection never shifts items 1 to i-1 that are still to be
                         ' moved.
-                        For i = lammount To 1 Step -1
+                        For i = archiveQuantity To 1 Step -1
                             ' DoEvents on every note keeps the wait window repainting while each
                             ' move blocks.
                             System.Windows.Forms.Application.DoEvents()
@@ -261,8 +261,8 @@ StartUp:
                                 oFile.WriteLine(i & " Archive Folder     " & objMMFolder.Name & " " & olMail.Subject & " " & olMail.ReceivedTime & " " & olMail.Size & " " & Err.Description)
                             End If
                             System.Windows.Forms.Application.DoEvents()
-                            ' The count shown runs down from lammount to 1, because i counts down.
-                            oProgress.Label1.Text = "Archive is in Process. Moving...... " & i & " items out of " & lammount   'update form label
+                            ' The count shown runs down from archiveQuantity to 1, because i counts down.
+                            oProgress.Label1.Text = "Archive is in Process. Moving...... " & i & " items out of " & archiveQuantity   'update form label
                             oProgress.Refresh()     'refresh form
                             ' The first move that raises an error ends the run. Notes already
                             ' moved stay in their archive folders.
@@ -280,7 +280,7 @@ StartUp:
                         Next i
                         oFile.WriteLine("loop finished")
                         System.Windows.Forms.Application.DoEvents()
-                        oProgress.Label1.Text = "Archive is in Process. Moving...... " & lammount & " items "   'update form label
+                        oProgress.Label1.Text = "Archive is in Process. Moving...... " & archiveQuantity & " items "   'update form label
                         oProgress.Refresh()     'refresh form
                         oFile.WriteLine("Folders: " & TypeName(objRDOFolder) & "  " & TypeName(objMMFolder) & " " & Err.Description)
                         Err.Clear()
@@ -329,7 +329,7 @@ SkipArchive:
     ''' </summary>
     Public Sub AutoArchiveTest()
 
-        Dim lammount As Integer
+        Dim archiveQuantity As Integer
 
         Dim i As Integer
         Dim objRDOSession As Redemption.RDOSession
@@ -353,7 +353,7 @@ SkipArchive:
 
         mt.Item = fld.Items
         rst = mt.ExecSQL("SELECT ReceivedTime, EntryID from Folder order by ReceivedTime")
-        lammount = mt.RowCount
+        archiveQuantity = mt.RowCount
 
         ' Index 999 gives 1000 slots. The loop stops early when the recordset runs out.
         Dim myarray(999)
@@ -386,7 +386,7 @@ StartUp:
         Dim sLogFile As String
 
         Dim rArchiveAmount As Long
-        Dim lammount As Integer
+        Dim archiveQuantity As Integer
         Dim rArchiveLimit As Long
 
         Dim regAccntFolder As String
@@ -498,16 +498,16 @@ StartUp:
         Else
             If rArchiveAmount > 0 Then
                 oFile.WriteLine("Archive Amount is: " & rArchiveAmount)
-                lammount = objItems.Count - rArchiveAmount
+                archiveQuantity = objItems.Count - rArchiveAmount
             Else
                 oFile.WriteLine("Archive Amount is: " & 10000)
-                lammount = objItems.Count - 10000
+                archiveQuantity = objItems.Count - 10000
             End If
-            If lammount > rArchiveLimit Then
-                lammount = rArchiveLimit
+            If archiveQuantity > rArchiveLimit Then
+                archiveQuantity = rArchiveLimit
             End If
-            oFile.WriteLine("Archive Quantity: " & lammount)
-            If lammount < 1 Then        'if the number of emails to archive is less than 1 then skip
+            oFile.WriteLine("Archive Quantity: " & archiveQuantity)
+            If archiveQuantity < 1 Then        'if the number of emails to archive is less than 1 then skip
                 GoTo SkipArchive
             Else
                 oFile.WriteLine("5. - RDO Folder for Notes: " & TypeName(objRDOFolder))
@@ -574,10 +574,10 @@ StartUp:
                         System.Windows.Forms.Application.DoEvents()
                         moveCount = 1
                         Err.Clear()
-                        ' Gives lammount slots, 0 to lammount-1, for EntryIDs. The loop below only
-                        ' runs to lammount-1. Example: lammount 250 gives slots 0 to 249 and loop
+                        ' Gives archiveQuantity slots, 0 to archiveQuantity-1, for EntryIDs. The loop below only
+                        ' runs to archiveQuantity-1. Example: archiveQuantity 250 gives slots 0 to 249 and loop
                         ' steps 1 to 249.
-                        ReDim moveItems(lammount - 1)
+                        ReDim moveItems(archiveQuantity - 1)
                         Dim strOutFolder As String
                         strOutFolder = ""
 
@@ -585,8 +585,8 @@ StartUp:
                         ' the MoveNext at the end of each pass.
                         rst.MoveFirst()
                         Dim archfolder As Redemption.RDOFolder = Nothing
-                        oFile.WriteLine("Should be archiving " & lammount - 1)
-                        For i = 1 To lammount - 1
+                        oFile.WriteLine("Should be archiving " & archiveQuantity - 1)
+                        For i = 1 To archiveQuantity - 1
                             System.Windows.Forms.Application.DoEvents()
                             Dim strYear As String
                             strYear = "Notes " & Year(rst.Fields(0).Value)
@@ -607,11 +607,11 @@ StartUp:
 
                                 oFile.WriteLine(i & " Year Archive Folder     " & archfolder.Name & " Archiving records " & UBound(moveItems) & " " & Err.Description)
 
-                                oProgress.Label1.Text = "Archive is in Process. Moving...... " & i + 1 & " items out of " & lammount    'update form label
+                                oProgress.Label1.Text = "Archive is in Process. Moving...... " & i + 1 & " items out of " & archiveQuantity    'update form label
                                 oProgress.Refresh()     'refresh form
                                 objRDOFolder.Items.MoveMultiple(moveItems, archfolder)
                                 ReDim moveItems(0)
-                                ReDim moveItems(lammount - i - 1)
+                                ReDim moveItems(archiveQuantity - i - 1)
 
                             End If
                             strOutFolder = strYear
@@ -621,17 +621,17 @@ StartUp:
                                 Err.Clear()
                             End If
                             System.Windows.Forms.Application.DoEvents()
-                            oProgress.Label1.Text = "Archive is in Process. Gathering...... " & i & " items out of " & lammount   'update form label
+                            oProgress.Label1.Text = "Archive is in Process. Gathering...... " & i & " items out of " & archiveQuantity   'update form label
                             oProgress.Refresh()     'refresh form
                             If Err.Number <> 0 Then
                                 oFile.WriteLine(Err.Description & "    " & i)
                             End If
                             ' On the last step the batch still held in the array is moved, because
                             ' no later change of year will send it.
-                            If i = lammount - 1 And UBound(moveItems) > 0 Then
+                            If i = archiveQuantity - 1 And UBound(moveItems) > 0 Then
                                 oFile.WriteLine(i & " Archive Folder     " & archfolder.Name & " Archiving records " & UBound(moveItems) & " " & Err.Description)
 
-                                oProgress.Label1.Text = "Archive is in Process. Moving...... " & i + 1 & " items out of " & lammount    'update form label
+                                oProgress.Label1.Text = "Archive is in Process. Moving...... " & i + 1 & " items out of " & archiveQuantity    'update form label
                                 oProgress.Refresh()     'refresh form
 
                                 ' It's The last item
@@ -647,7 +647,7 @@ x:
                         oFile.WriteLine(" Archive Folder     " & archfolder.Name & " Archiving records " & UBound(moveItems) & " " & Err.Description)
                         oFile.WriteLine("loop finished")
                         System.Windows.Forms.Application.DoEvents()
-                        oProgress.Label1.Text = "Archive is in Process. Moving...... " & lammount & " items "   'update form label
+                        oProgress.Label1.Text = "Archive is in Process. Moving...... " & archiveQuantity & " items "   'update form label
                         oProgress.Refresh()     'refresh form
                         Err.Clear()
                         If Err.Number <> 0 Then
