@@ -17,7 +17,7 @@ Public Class SearchAny
     Public MyCol3Name As New ArrayList
     Public MyCol4Name As New ArrayList
     Public MyCol5Name As New ArrayList
-    Public MyCol6NamE As New ArrayList
+    Public MyCol6Name As New ArrayList
     Public MyCol1Field As New ArrayList
     Public MyCol2Field As New ArrayList
     Public MyCol3Field As New ArrayList
@@ -172,7 +172,7 @@ Public Class SearchAny
                 Retval = GetPrivateProfileString(MySection, "ColumnName5", "", buff, Bufflen, mpath & Chr(92) & "sosystemfolder.ini")
                 MyCol5Name.Add(buff.Substring(0, Retval).ToString)
                 Retval = GetPrivateProfileString(MySection, "ColumnName6", "", buff, Bufflen, mpath & Chr(92) & "sosystemfolder.ini")
-                MyCol6NamE.Add(buff.Substring(0, Retval).ToString)
+                MyCol6Name.Add(buff.Substring(0, Retval).ToString)
 
                 Retval = GetPrivateProfileString(MySection, "FieldName1", "", buff, Bufflen, mpath & Chr(92) & "sosystemfolder.ini")
                 MyCol1Field.Add(buff.Substring(0, Retval).ToString)
@@ -633,7 +633,7 @@ Public Class SearchAny
             lstItem.Columns(2).HeaderText = MyCol3Name(MyPos).ToString
             lstItem.Columns(3).HeaderText = MyCol4Name(MyPos).ToString
             lstItem.Columns(4).HeaderText = MyCol5Name(MyPos).ToString
-            lstItem.Columns(5).HeaderText = MyCol6NamE(MyPos).ToString
+            lstItem.Columns(5).HeaderText = MyCol6Name(MyPos).ToString
 
         Catch
         Finally

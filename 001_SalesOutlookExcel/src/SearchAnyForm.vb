@@ -29,7 +29,7 @@ Public Class SearchAnyForm
     Public MyCol3Name As New ArrayList
     Public MyCol4Name As New ArrayList
     Public MyCol5Name As New ArrayList
-    Public MyCol6NamE As New ArrayList
+    Public MyCol6Name As New ArrayList
     Public MyCol1Field As New ArrayList
     Public MyCol2Field As New ArrayList
     Public MyCol3Field As New ArrayList
@@ -116,7 +116,7 @@ Public Class SearchAnyForm
                 returnvalue = GetPrivateProfileString(mySection, "ColumnName5", "", fieldvalue, nSize, sPath & "\sosystemfolder.ini")
                 Me.MyCol5Name.Add(fieldvalue.Substring(0, returnvalue).ToString)
                 returnvalue = GetPrivateProfileString(mySection, "ColumnName6", "", fieldvalue, nSize, sPath & "\sosystemfolder.ini")
-                Me.MyCol6NamE.Add(fieldvalue.Substring(0, returnvalue).ToString)
+                Me.MyCol6Name.Add(fieldvalue.Substring(0, returnvalue).ToString)
 
                 returnvalue = GetPrivateProfileString(mySection, "FieldName1", "", fieldvalue, nSize, sPath & "\sosystemfolder.ini")
                 Me.MyCol1Field.Add(fieldvalue.Substring(0, returnvalue).ToString)
@@ -546,7 +546,7 @@ Public Class SearchAnyForm
             lstItem.Columns(2).HeaderText = MyCol3Name(ix).ToString()
             lstItem.Columns(3).HeaderText = MyCol4Name(ix).ToString()
             lstItem.Columns(4).HeaderText = MyCol5Name(ix).ToString()
-            lstItem.Columns(5).HeaderText = MyCol6NamE(ix).ToString()
+            lstItem.Columns(5).HeaderText = MyCol6Name(ix).ToString()
         Catch ex As Exception
         Finally
         End Try

@@ -21,7 +21,7 @@ Public Class SearchAny
     Public MyCol3Name As New ArrayList
     Public MyCol4Name As New ArrayList
     Public MyCol5Name As New ArrayList
-    Public MyCol6NamE As New ArrayList
+    Public MyCol6Name As New ArrayList
     Public MyCol1Field As New ArrayList
     Public MyCol2Field As New ArrayList
     Public MyCol3Field As New ArrayList
@@ -189,7 +189,7 @@ Public Class SearchAny
                 top = GetPrivateProfileString(findString, "ColumnName5", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
                 MyCol5Name.Add(SearchName1.Substring(0, top).ToString)
                 top = GetPrivateProfileString(findString, "ColumnName6", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol6NamE.Add(SearchName1.Substring(0, top).ToString)
+                MyCol6Name.Add(SearchName1.Substring(0, top).ToString)
 
                 top = GetPrivateProfileString(findString, "FieldName1", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
                 MyCol1Field.Add(SearchName1.Substring(0, top).ToString)
@@ -685,7 +685,7 @@ Public Class SearchAny
             lstItem.Columns(2).HeaderText = MyCol3Name(0).ToString()
             lstItem.Columns(3).HeaderText = MyCol4Name(0).ToString()
             lstItem.Columns(4).HeaderText = MyCol5Name(0).ToString()
-            lstItem.Columns(5).HeaderText = MyCol6NamE(0).ToString()
+            lstItem.Columns(5).HeaderText = MyCol6Name(0).ToString()
 
         Catch
 

@@ -592,7 +592,7 @@ Partial Public Class dlgSend
             lstItem.Columns(2).HeaderText = MyCol3Name(m).ToString
             lstItem.Columns(3).HeaderText = MyCol4Name(m).ToString
             lstItem.Columns(4).HeaderText = MyCol5Name(m).ToString
-            lstItem.Columns(5).HeaderText = MyCol6NamE(m).ToString
+            lstItem.Columns(5).HeaderText = MyCol6Name(m).ToString
 
         Catch
             ' Do nothing if a column does not exist. That is what this does.
