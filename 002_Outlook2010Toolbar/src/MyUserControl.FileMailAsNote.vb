@@ -13,7 +13,7 @@ Partial Public Class MyUserControl
         Dim LinkID As String : LinkID = ""
         Dim LinkItem As Object : LinkItem = Nothing
         Dim Note As Outlook.PostItem : Note = Nothing
-        Dim AttachmentName As String : AttachmentName = ""
+        Dim RecordType As String : RecordType = ""
         Dim Email As Outlook.MailItem
         ' FolderID and StoreID must identify the current account's folder. Its Notes,
         ' Opportunities and Account Contacts subfolders are used below.
@@ -24,27 +24,27 @@ Partial Public Class MyUserControl
         NSObjSes = CreateObject("SalesOutlookOMG.RDOSession")
         NSObjSes.logon()
         ' The most specific record wins: opportunity, then contact, then account. If all three IDs
-        ' are empty, AttachmentName stays "" and no note is created.
+        ' are empty, RecordType stays "" and no note is created.
         If MyCurrentOpptID <> "" Then
             LinkID = MyCurrentOpptID
-            AttachmentName = "Opportunities"
+            RecordType = "Opportunities"
         ElseIf MyCurrentContactID <> "" Then
             LinkID = MyCurrentContactID
-            AttachmentName = "Account Contacts"
+            RecordType = "Account Contacts"
         ElseIf MyCurrentAccountID <> "" Then
             LinkID = MyCurrentAccountID
-            AttachmentName = "Account Profiles"
+            RecordType = "Account Profiles"
         End If
-        If AttachmentName = "Account Profiles" Then
+        If RecordType = "Account Profiles" Then
             LinkItem = AccountFolder.Items.Find("[AccountID] = '" & LinkID & "'")
-        ElseIf AttachmentName = "Account Contacts" Then
+        ElseIf RecordType = "Account Contacts" Then
             LinkItem = AccountFolder.Folders.Item("Account Contacts").Items.Find("[ContactID] = '" & LinkID & "'")
             ' A contact missing from Account Contacts is looked up in the Leads folder, which sits
             ' beside the account folder.
             If TypeName(LinkItem) = "Nothing" Then
                 LinkItem = AccountFolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & LinkID & "'")
             End If
-        ElseIf AttachmentName = "Opportunities" Then
+        ElseIf RecordType = "Opportunities" Then
             LinkItem = AccountFolder.Folders.Item("Opportunities").Items.Find("[OppID] = '" & LinkID & "'")
         End If
         ' Find returns Nothing when no item matches, so a missing linked record means no note and
@@ -59,7 +59,7 @@ Partial Public Class MyUserControl
             Note.UserProperties("NSOppID").Value = LinkItem.UserProperties("NSOppID").Value
             ' Contact items supply the names from CompanyName and FullName, not from user
             ' properties.
-            If AttachmentName = "Account Contacts" Then
+            If RecordType = "Account Contacts" Then
                 Dim tempcontact As Outlook.ContactItem : tempcontact = Nothing
                 tempcontact = LinkItem
                 Note.UserProperties("Account Name").Value = tempcontact.CompanyName
@@ -143,50 +143,50 @@ Partial Public Class MyUserControl
                 If FileCount > 49990 Then
                     OneDriveFolder = ""
                 End If
-                Dim NewFolder As String = ""
+                Dim SaveAsName As String = ""
                 Dim MailItemAs As Object
                 MailItemAs = NSObjSes.GetRDOObjectFromOutlookObject(Email)
                 MailItemAs.Item = Email
                 If OneDriveFolder <> "" Then
-                    ' NewFolder is the file name, not a folder. Periods are replaced, so the only
-                    ' dot left is the one in the ".eml" extension.
-                    NewFolder = Trim(Note.UserProperties("Account Name").Value) & "-Sent-" & Note.UserProperties("Contact Name").Value & "-" & Email.Subject & "-" & Username & "-" & MailItemAs.SentOn
-                    NewFolder = Replace(NewFolder, ":", " ")
-                    NewFolder = Replace(NewFolder, "\", " ")
-                    NewFolder = Replace(NewFolder, "/", " ")
-                    NewFolder = Replace(NewFolder, "'", " ")
-                    NewFolder = Replace(NewFolder, ",", " ")
-                    NewFolder = Replace(NewFolder, ".", " ")
-                    NewFolder = Replace(NewFolder, "  ", " ")
-                    NewFolder = Replace(NewFolder, "?", " ")
-                    NewFolder = Replace(NewFolder, "&", " ")
-                    NewFolder = Replace(NewFolder, "*", " ")
-                    NewFolder = Replace(NewFolder, vbCrLf, " ")
-                    NewFolder = Replace(NewFolder, vbTab, " ")
-                    NewFolder = Replace(NewFolder, "#", " ")
-                    NewFolder = Replace(NewFolder, "!", " ")
-                    NewFolder = Replace(NewFolder, "+", " ")
-                    NewFolder = Replace(NewFolder, "|", " ")
-                    NewFolder = Replace(NewFolder, "=", " ")
-                    NewFolder = Replace(NewFolder, "$", " ")
-                    NewFolder = Replace(NewFolder, "@", " ")
-                    NewFolder = Replace(NewFolder, "`", " ")
-                    NewFolder = Replace(NewFolder, """", " ")
-                    NewFolder = Replace(NewFolder, "~", " ")
-                    NewFolder = Replace(NewFolder, "'", " ")
-                    NewFolder = Replace(NewFolder, "%", " ")
-                    NewFolder = Replace(NewFolder, ">", " ")
-                    NewFolder = Replace(NewFolder, "<", " ")
+                    ' Periods are replaced, so the only dot left is the one in the ".eml"
+                    ' extension.
+                    SaveAsName = Trim(Note.UserProperties("Account Name").Value) & "-Sent-" & Note.UserProperties("Contact Name").Value & "-" & Email.Subject & "-" & Username & "-" & MailItemAs.SentOn
+                    SaveAsName = Replace(SaveAsName, ":", " ")
+                    SaveAsName = Replace(SaveAsName, "\", " ")
+                    SaveAsName = Replace(SaveAsName, "/", " ")
+                    SaveAsName = Replace(SaveAsName, "'", " ")
+                    SaveAsName = Replace(SaveAsName, ",", " ")
+                    SaveAsName = Replace(SaveAsName, ".", " ")
+                    SaveAsName = Replace(SaveAsName, "  ", " ")
+                    SaveAsName = Replace(SaveAsName, "?", " ")
+                    SaveAsName = Replace(SaveAsName, "&", " ")
+                    SaveAsName = Replace(SaveAsName, "*", " ")
+                    SaveAsName = Replace(SaveAsName, vbCrLf, " ")
+                    SaveAsName = Replace(SaveAsName, vbTab, " ")
+                    SaveAsName = Replace(SaveAsName, "#", " ")
+                    SaveAsName = Replace(SaveAsName, "!", " ")
+                    SaveAsName = Replace(SaveAsName, "+", " ")
+                    SaveAsName = Replace(SaveAsName, "|", " ")
+                    SaveAsName = Replace(SaveAsName, "=", " ")
+                    SaveAsName = Replace(SaveAsName, "$", " ")
+                    SaveAsName = Replace(SaveAsName, "@", " ")
+                    SaveAsName = Replace(SaveAsName, "`", " ")
+                    SaveAsName = Replace(SaveAsName, """", " ")
+                    SaveAsName = Replace(SaveAsName, "~", " ")
+                    SaveAsName = Replace(SaveAsName, "'", " ")
+                    SaveAsName = Replace(SaveAsName, "%", " ")
+                    SaveAsName = Replace(SaveAsName, ">", " ")
+                    SaveAsName = Replace(SaveAsName, "<", " ")
                     ' Only the base name is cut to 200 characters; ".eml" is appended afterwards,
                     ' so the name can reach 204 characters.
-                    If Len(NewFolder) >= 200 Then
-                        NewFolder = Mid(NewFolder, 1, 200)
+                    If Len(SaveAsName) >= 200 Then
+                        SaveAsName = Mid(SaveAsName, 1, 200)
                     End If
-                    MailItemAs.SaveAs(OneDriveFolder & NewFolder & ".eml", Redemption.rdoSaveAsType.olRFC822)
+                    MailItemAs.SaveAs(OneDriveFolder & SaveAsName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     ' The stored path is relative to the configured directory, for example
                     ' "\Acme\Acme-Sent-...eml".
-                    If System.IO.File.Exists(OneDriveFolder & NewFolder & ".eml") Then
-                        Note.UserProperties("OneDriveAttachment").Value = FolderName & NewFolder & ".eml"
+                    If System.IO.File.Exists(OneDriveFolder & SaveAsName & ".eml") Then
+                        Note.UserProperties("OneDriveAttachment").Value = FolderName & SaveAsName & ".eml"
                     Else
                         Note.Attachments.Add(Email, , Outlook.OlAttachmentType.olByValue)
                     End If

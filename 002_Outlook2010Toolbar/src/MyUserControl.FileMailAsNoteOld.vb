@@ -23,7 +23,7 @@ Partial Public Class MyUserControl
 
         ' FolderID and StoreID must already be set. Accounts sit directly in this folder, and
         ' Notes, Account Contacts and Opportunities are its subfolders.
-        Dim myNSP As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
+        Dim MyAccountFolder As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
         Dim MySelectedItem As Outlook.MailItem = Globals.ThisAddIn.Application.ActiveExplorer.Selection.Item(1)
         If MySelectedItem Is Nothing Then Exit Sub
         Dim rdoSession As Object
@@ -44,20 +44,20 @@ Partial Public Class MyUserControl
         End If
 
         If MyFolderTarget = "Account Profiles" Then
-            MyRecord3 = myNSP.Items.Find("[AccountID] = '" & VarID & "'")
+            MyRecord3 = MyAccountFolder.Items.Find("[AccountID] = '" & VarID & "'")
         ElseIf MyFolderTarget = "Account Contacts" Then
-            MyRecord3 = myNSP.Folders("Account Contacts").Items.Find("[ContactID] = '" & VarID & "'")
+            MyRecord3 = MyAccountFolder.Folders("Account Contacts").Items.Find("[ContactID] = '" & VarID & "'")
             ' A contact not found under Account Contacts is searched for in the Leads folder
             ' beside this one.
             If TypeName(MyRecord3) = "Nothing" Then
-                MyRecord3 = myNSP.Parent.Folders("Leads").Items.Find("[ContactID] = '" & VarID & "'")
+                MyRecord3 = MyAccountFolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & VarID & "'")
             End If
         ElseIf MyFolderTarget = "Opportunities" Then
-            MyRecord3 = myNSP.Folders("Opportunities").Items.Find("[OppID] = '" & VarID & "'")
+            MyRecord3 = MyAccountFolder.Folders("Opportunities").Items.Find("[OppID] = '" & VarID & "'")
         End If
 
         If TypeName(MyRecord3) <> "Nothing" Then
-            MyNote = myNSP.Folders("Notes").Items.Add("IPM.Post.Note")
+            MyNote = MyAccountFolder.Folders("Notes").Items.Add("IPM.Post.Note")
             ' All three current IDs are copied as they are, so a note filed on an opportunity
             ' still carries the account and contact IDs.
             MyNote.UserProperties.Item("AccountID").Value = MyCurrentAccountID
@@ -101,7 +101,7 @@ Partial Public Class MyUserControl
 
             Dim fnamePath As String = ""
             Dim KeyPath As String = ""
-            Dim Subj As String = ""
+            Dim FolderName As String = ""
             fnamePath = CStr(MyOutlookRegistryKey.GetValue("OneDrivePath", ""))
             MyOutlookRegistryKey.Close()
 
@@ -110,42 +110,42 @@ Partial Public Class MyUserControl
             If fnamePath <> "" Then
                 ' Files are grouped in one subfolder per account, or per contact when the account
                 ' name is blank.
-                Subj = Trim(MyNote.UserProperties.Item("Account Name").Value)
-                If Subj = "" Then
-                    Subj = Trim(MyNote.UserProperties.Item("Contact Name").Value)
+                FolderName = Trim(MyNote.UserProperties.Item("Account Name").Value)
+                If FolderName = "" Then
+                    FolderName = Trim(MyNote.UserProperties.Item("Contact Name").Value)
                 End If
-                Subj = Replace(Subj, "'", " ")
-                Subj = Replace(Subj, ":", " ")
-                Subj = Replace(Subj, "\", " ")
-                Subj = Replace(Subj, "/", " ")
-                Subj = Replace(Subj, "'", " ")
-                Subj = Replace(Subj, ",", " ")
-                Subj = Replace(Subj, "  ", " ")
-                Subj = Replace(Subj, "?", " ")
-                Subj = Replace(Subj, "&", " ")
-                Subj = Replace(Subj, "*", " ")
-                Subj = Replace(Subj, vbCrLf, " ")
-                Subj = Replace(Subj, vbTab, " ")
-                Subj = Replace(Subj, "#", " ")
-                Subj = Replace(Subj, "!", " ")
-                Subj = Replace(Subj, "+", " ")
-                Subj = Replace(Subj, "|", " ")
-                Subj = Replace(Subj, "=", " ")
-                Subj = Replace(Subj, "$", " ")
-                Subj = Replace(Subj, "@", " ")
-                Subj = Replace(Subj, ">", " ")
-                Subj = Replace(Subj, "<", " ")
-                Subj = Replace(Subj, "`", " ")
-                Subj = Replace(Subj, """", " ")
-                Subj = Replace(Subj, "%", " ")
-                Subj = Replace(Subj, "~", " ")
-                Subj = Trim(Subj)
+                FolderName = Replace(FolderName, "'", " ")
+                FolderName = Replace(FolderName, ":", " ")
+                FolderName = Replace(FolderName, "\", " ")
+                FolderName = Replace(FolderName, "/", " ")
+                FolderName = Replace(FolderName, "'", " ")
+                FolderName = Replace(FolderName, ",", " ")
+                FolderName = Replace(FolderName, "  ", " ")
+                FolderName = Replace(FolderName, "?", " ")
+                FolderName = Replace(FolderName, "&", " ")
+                FolderName = Replace(FolderName, "*", " ")
+                FolderName = Replace(FolderName, vbCrLf, " ")
+                FolderName = Replace(FolderName, vbTab, " ")
+                FolderName = Replace(FolderName, "#", " ")
+                FolderName = Replace(FolderName, "!", " ")
+                FolderName = Replace(FolderName, "+", " ")
+                FolderName = Replace(FolderName, "|", " ")
+                FolderName = Replace(FolderName, "=", " ")
+                FolderName = Replace(FolderName, "$", " ")
+                FolderName = Replace(FolderName, "@", " ")
+                FolderName = Replace(FolderName, ">", " ")
+                FolderName = Replace(FolderName, "<", " ")
+                FolderName = Replace(FolderName, "`", " ")
+                FolderName = Replace(FolderName, """", " ")
+                FolderName = Replace(FolderName, "%", " ")
+                FolderName = Replace(FolderName, "~", " ")
+                FolderName = Trim(FolderName)
                 ' The backslashes make the name a subfolder with a trailing separator. For
                 ' example, "C:\Sync" becomes "C:\Sync\Acme Ltd\", so the stored path must not end
                 ' in a backslash.
-                Subj = "\" & Subj & "\"
+                FolderName = "\" & FolderName & "\"
 
-                If fnamePath <> "" Then fnamePath = fnamePath & Subj
+                If fnamePath <> "" Then fnamePath = fnamePath & FolderName
                 If Not System.IO.Directory.Exists(fnamePath) Then System.IO.Directory.CreateDirectory(fnamePath)
 
 
@@ -198,7 +198,7 @@ Partial Public Class MyUserControl
                     If System.IO.File.Exists(fnamePath & VarFName & ".eml") Then
                     ' The path is stored relative to the sync root, for example "\Acme
                     ' Ltd\<name>.eml".
-                    MyNote.UserProperties.Item("OneDriveAttachment").Value = Subj & VarFName & ".eml"
+                    MyNote.UserProperties.Item("OneDriveAttachment").Value = FolderName & VarFName & ".eml"
                     ' The note body becomes a header with the attachment count and size, followed
                     ' by the email body in its own format.
                     If MyTempItem.BodyFormat = Microsoft.Office.Interop.Outlook.OlBodyFormat.olFormatHTML Then

@@ -216,7 +216,7 @@ Partial Public Class MyUserControl
         myregistry = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim myusername, mysubdirectory As String
         myusername = myregistry.GetValue("UserName", "")
-        Dim myFilename As String = ""
+        Dim myFolderName As String = ""
 
 
         mysubdirectory = "" ' subdirectory
@@ -228,43 +228,43 @@ Partial Public Class MyUserControl
 
             'push file to the hard drive location
             'This is a part of filing the email item on the drive
-            myFilename = Trim(mynote.UserProperties.Item("Account Name").Value)
-            If myFilename = "" Then
-                myFilename = Trim(mynote.UserProperties.Item("Contact Name").Value)
+            myFolderName = Trim(mynote.UserProperties.Item("Account Name").Value)
+            If myFolderName = "" Then
+                myFolderName = Trim(mynote.UserProperties.Item("Contact Name").Value)
             End If
-            myFilename = Replace(myFilename, "'", " ")
-            myFilename = Replace(myFilename, ":", " ")
-            myFilename = Replace(myFilename, "\", " ")
-            myFilename = Replace(myFilename, "/", " ")
-            myFilename = Replace(myFilename, "'", " ")
-            myFilename = Replace(myFilename, ",", " ")
-            myFilename = Replace(myFilename, "  ", " ")
-            myFilename = Replace(myFilename, "?", " ")
-            myFilename = Replace(myFilename, "&", " ")
-            myFilename = Replace(myFilename, "*", " ")
-            myFilename = Replace(myFilename, vbCrLf, " ")
-            myFilename = Replace(myFilename, vbTab, " ")
-            myFilename = Replace(myFilename, "#", " ")
-            myFilename = Replace(myFilename, "!", " ")
-            myFilename = Replace(myFilename, "+", " ")
-            myFilename = Replace(myFilename, "|", " ")
-            myFilename = Replace(myFilename, "=", " ")
-            myFilename = Replace(myFilename, "$", " ")
-            myFilename = Replace(myFilename, "@", " ")
-            myFilename = Replace(myFilename, ">", " ")
-            myFilename = Replace(myFilename, "<", " ")
-            myFilename = Replace(myFilename, "`", " ")
-            myFilename = Replace(myFilename, """", " ")
-            myFilename = Replace(myFilename, "%", " ")
-            myFilename = Replace(myFilename, "~", " ")
-            myFilename = Trim(myFilename)
+            myFolderName = Replace(myFolderName, "'", " ")
+            myFolderName = Replace(myFolderName, ":", " ")
+            myFolderName = Replace(myFolderName, "\", " ")
+            myFolderName = Replace(myFolderName, "/", " ")
+            myFolderName = Replace(myFolderName, "'", " ")
+            myFolderName = Replace(myFolderName, ",", " ")
+            myFolderName = Replace(myFolderName, "  ", " ")
+            myFolderName = Replace(myFolderName, "?", " ")
+            myFolderName = Replace(myFolderName, "&", " ")
+            myFolderName = Replace(myFolderName, "*", " ")
+            myFolderName = Replace(myFolderName, vbCrLf, " ")
+            myFolderName = Replace(myFolderName, vbTab, " ")
+            myFolderName = Replace(myFolderName, "#", " ")
+            myFolderName = Replace(myFolderName, "!", " ")
+            myFolderName = Replace(myFolderName, "+", " ")
+            myFolderName = Replace(myFolderName, "|", " ")
+            myFolderName = Replace(myFolderName, "=", " ")
+            myFolderName = Replace(myFolderName, "$", " ")
+            myFolderName = Replace(myFolderName, "@", " ")
+            myFolderName = Replace(myFolderName, ">", " ")
+            myFolderName = Replace(myFolderName, "<", " ")
+            myFolderName = Replace(myFolderName, "`", " ")
+            myFolderName = Replace(myFolderName, """", " ")
+            myFolderName = Replace(myFolderName, "%", " ")
+            myFolderName = Replace(myFolderName, "~", " ")
+            myFolderName = Trim(myFolderName)
             ' The backslashes on both ends let the name be appended to the root folder and the
             ' file name be appended right after it.
-            myFilename = "\" + myFilename + "\"
+            myFolderName = "\" + myFolderName + "\"
 
 
             If mysubdirectory <> "" Then
-                mysubdirectory = mysubdirectory + myFilename
+                mysubdirectory = mysubdirectory + myFolderName
             End If
 
             If Not Directory.Exists(mysubdirectory) Then Directory.CreateDirectory(mysubdirectory)
@@ -319,7 +319,7 @@ Partial Public Class MyUserControl
                 myrdoitem.SaveAs(mysubdirectory + filename + ".eml", Redemption.rdoSaveAsType.olRFC822)
                 ' Only the subfolder and file name are stored, not the OneDrivePath root.
                 If File.Exists(mysubdirectory + filename + ".eml") Then
-                    mynote.UserProperties.Item("OneDriveAttachment").Value = myFilename + filename + ".eml"
+                    mynote.UserProperties.Item("OneDriveAttachment").Value = myFolderName + filename + ".eml"
                 Else
                     mynote.Attachments.Add(myemail, , OlAttachmentType.olByValue)
                 End If
