@@ -41,7 +41,7 @@ Partial Public Class MyUserControl
         End If
 
         Dim rdoMail As Outlook.MailItem
-        Dim rdoNote As Outlook.PostItem = Nothing
+        Dim accountPost As Outlook.PostItem = Nothing
         Dim strTime As String = ""
 
         ' Selection is 1-based; only the first selected item is used.
@@ -55,13 +55,13 @@ Partial Public Class MyUserControl
 
         rdoContact.Email1Address = rdoMail.SenderEmailAddress
         rdoContact.FullName = rdoMail.SenderName
-        Dim positioningArr1 As Integer = 0
-        Dim positioningArr2 As Integer = 0
-        positioningArr1 = InStr(myemail, "@")
-        positioningArr2 = InStr(Mid(myemail, positioningArr1, Len(myemail) - positioningArr1), ".") + positioningArr1
+        Dim start As Integer = 0
+        Dim finish As Integer = 0
+        start = InStr(myemail, "@")
+        finish = InStr(Mid(myemail, start, Len(myemail) - start), ".") + start
 
         ' With those numbers this takes 4 characters from position 4, giving "acme".
-        rdoContact.CompanyName = Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 2)
+        rdoContact.CompanyName = Mid(myemail, start + 1, finish - start - 2)
         rdoContact.UserProperties("Account Name").Value = rdoContact.CompanyName
         Dim strArr() As String
         ' IgnorePatternWhitespace drops the literal spaces and (?#...) comments, so a line must
@@ -89,7 +89,7 @@ Partial Public Class MyUserControl
 
         Dim strFind As String
         strFind = "@SQL=""http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f"" Like '%" & _
-Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
+Mid(myemail, start, finish - start) & "%'"
         If contactselection.RadioButton1.Checked = True Then
             rdoContact2 = mapiFolder.Folders("Account Contacts").Items.Find(strFind)
         Else
@@ -101,33 +101,33 @@ Mid(myemail, positioningArr1, positioningArr2 - positioningArr1) & "%'"
         ' With no contact at that domain, the account item is looked up by name; otherwise it
         ' comes from the matching contact's AccountID.
         If rdoContact2 Is Nothing Then
-            rdoNote = mapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, positioningArr1 + 1, positioningArr2 - positioningArr1 - 2) & "'")
-            If rdoNote Is Nothing Then
+            accountPost = mapiFolder.Items.Find("[Account Name] = '" & Mid(myemail, start + 1, finish - start - 2) & "'")
+            If accountPost Is Nothing Then
                 Call CheckContact(mybody, rdoContact)
             End If
         Else
-            rdoNote = mapiFolder.Items.Find("[AccountID]='" & rdoContact2.UserProperties("AccountID").Value & "'")
+            accountPost = mapiFolder.Items.Find("[AccountID]='" & rdoContact2.UserProperties("AccountID").Value & "'")
         End If
 
         ' Account fields are copied onto the new contact only when an account item was found.
-        If rdoNote Is Nothing Then
+        If accountPost Is Nothing Then
         Else
-            rdoContact.UserProperties.Find("Account Name").Value = rdoNote.UserProperties("Account Name").Value
+            rdoContact.UserProperties.Find("Account Name").Value = accountPost.UserProperties("Account Name").Value
 
-            rdoContact.UserProperties.Find("AccountID").Value = rdoNote.UserProperties("AccountID").Value
-            rdoContact.UserProperties.Find("Inquiry Name").Value = rdoNote.Subject
-            rdoContact.UserProperties.Find("Inquiry ID").Value = rdoNote.UserProperties("Inquiry ID").Value
-            rdoContact.UserProperties.Find("Account Manager").Value = rdoNote.UserProperties("Account Manager").Value
-            rdoContact.UserProperties.Find("Team").Value = rdoNote.UserProperties("Team").Value
-            rdoContact.UserProperties.Find("Alignment").Value = rdoNote.UserProperties("Alignment").Value
-            rdoContact.CompanyName = rdoNote.UserProperties("Account Name").Value
-            If rdoContact.BusinessTelephoneNumber = "" Then rdoContact.BusinessTelephoneNumber = rdoNote.UserProperties("AccountPhone").Value
+            rdoContact.UserProperties.Find("AccountID").Value = accountPost.UserProperties("AccountID").Value
+            rdoContact.UserProperties.Find("Inquiry Name").Value = accountPost.Subject
+            rdoContact.UserProperties.Find("Inquiry ID").Value = accountPost.UserProperties("Inquiry ID").Value
+            rdoContact.UserProperties.Find("Account Manager").Value = accountPost.UserProperties("Account Manager").Value
+            rdoContact.UserProperties.Find("Team").Value = accountPost.UserProperties("Team").Value
+            rdoContact.UserProperties.Find("Alignment").Value = accountPost.UserProperties("Alignment").Value
+            rdoContact.CompanyName = accountPost.UserProperties("Account Name").Value
+            If rdoContact.BusinessTelephoneNumber = "" Then rdoContact.BusinessTelephoneNumber = accountPost.UserProperties("AccountPhone").Value
             If rdoContact.BusinessAddress = "" Then
-                rdoContact.BusinessAddressStreet = rdoNote.UserProperties("AccountAddress1").Value
-                rdoContact.BusinessAddressCity = rdoNote.UserProperties("AccountCity").Value
-                rdoContact.BusinessAddressState = rdoNote.UserProperties("AccountState").Value
-                rdoContact.BusinessAddressPostalCode = rdoNote.UserProperties("Accountzip").Value
-                rdoContact.BusinessAddressCountry = rdoNote.UserProperties("AccountCountry").Value
+                rdoContact.BusinessAddressStreet = accountPost.UserProperties("AccountAddress1").Value
+                rdoContact.BusinessAddressCity = accountPost.UserProperties("AccountCity").Value
+                rdoContact.BusinessAddressState = accountPost.UserProperties("AccountState").Value
+                rdoContact.BusinessAddressPostalCode = accountPost.UserProperties("Accountzip").Value
+                rdoContact.BusinessAddressCountry = accountPost.UserProperties("AccountCountry").Value
             End If
         End If
 

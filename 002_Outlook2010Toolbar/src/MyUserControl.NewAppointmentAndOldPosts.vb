@@ -157,7 +157,7 @@ Partial Public Class MyUserControl
         On Error Resume Next
         Dim myID As String = ""
         Dim myItem As Object = Nothing
-        Dim myNewPost As outlook._AppointmentItem = Nothing
+        Dim myNewAppt As outlook._AppointmentItem = Nothing
         Dim mySelectedType As String = ""
 
         Dim myOlFolder As outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(FolderID, StoreID)
@@ -183,45 +183,45 @@ Partial Public Class MyUserControl
 
             ' The appointment goes in the user's default calendar, not in the record store given
             ' by FolderID and StoreID.
-            myNewPost = CType(Globals.ThisAddIn.Application.Session.GetDefaultFolder( _
+            myNewAppt = CType(Globals.ThisAddIn.Application.Session.GetDefaultFolder( _
             Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar).Items.Add("IPM.Appointment.SalesOutlookAppt"),  _
             Microsoft.Office.Interop.Outlook._AppointmentItem)
-            myNewPost.UserProperties.Item("AccountID").Value = MyCurrentAccountID
-            myNewPost.UserProperties.Item("ContactID").Value = MyCurrentContactID
-            myNewPost.UserProperties.Item("OppID").Value = MyCurrentOpptID
+            myNewAppt.UserProperties.Item("AccountID").Value = MyCurrentAccountID
+            myNewAppt.UserProperties.Item("ContactID").Value = MyCurrentContactID
+            myNewAppt.UserProperties.Item("OppID").Value = MyCurrentOpptID
             If mySelectedType = "Account Contacts" Then
                 ' myItem is late-bound here. These members resolve only when the found item is a
                 ' ContactItem.
-                myNewPost.UserProperties.Item("Account Name").Value = myItem.CompanyName
-                myNewPost.UserProperties.Item("Contact Name").Value = myItem.FullName
+                myNewAppt.UserProperties.Item("Account Name").Value = myItem.CompanyName
+                myNewAppt.UserProperties.Item("Contact Name").Value = myItem.FullName
                 ' The subject is company, full name, business phone and city joined by spaces.
                 ' Empty parts leave double spaces.
-                myNewPost.Subject = myItem.CompanyName & " " & myItem.FullName & " " & myItem.BusinessTelephoneNumber & " " & myItem.BusinessAddressCity
+                myNewAppt.Subject = myItem.CompanyName & " " & myItem.FullName & " " & myItem.BusinessTelephoneNumber & " " & myItem.BusinessAddressCity
             End If
             If mySelectedType = "Account Profiles" Then
-                myNewPost.UserProperties.Item("Account Name").Value = myItem.userproperties("Account Name").value
-                myNewPost.UserProperties.Item("Contact Name").Value = myItem.userproperties("Contact Name").value
+                myNewAppt.UserProperties.Item("Account Name").Value = myItem.userproperties("Account Name").value
+                myNewAppt.UserProperties.Item("Contact Name").Value = myItem.userproperties("Contact Name").value
                 ' Subject format: "<Account Name> - <AccountPhone>".
-                myNewPost.Subject = myItem.userproperties("Account Name").value & " - " & myItem.userproperties("AccountPhone").value
+                myNewAppt.Subject = myItem.userproperties("Account Name").value & " - " & myItem.userproperties("AccountPhone").value
             End If
             If mySelectedType = "Opportunities" Then
-                myNewPost.UserProperties.Item("Account Name").Value = myItem.userproperties("Account Name").value
-                myNewPost.UserProperties.Item("Contact Name").Value = myItem.userproperties("Contact Name").value
+                myNewAppt.UserProperties.Item("Account Name").Value = myItem.userproperties("Account Name").value
+                myNewAppt.UserProperties.Item("Contact Name").Value = myItem.userproperties("Contact Name").value
                 ' Subject format: "<Account Name> - <Opportunity Name>".
-                myNewPost.Subject = myItem.userproperties("Account Name").value & " - " & myItem.userproperties("Opportunity Name").value
+                myNewAppt.Subject = myItem.userproperties("Account Name").value & " - " & myItem.userproperties("Opportunity Name").value
             End If
-            myNewPost.UserProperties.Item("Opportunity Name").Value = myItem.userproperties("Opportunity Name").value
-            myNewPost.UserProperties.Item("Account Manager").Value = myItem.userproperties("Account Manager").value
-            myNewPost.UserProperties.Item("Team").Value = myItem.userproperties("Team").value
-            myNewPost.UserProperties.Item("Alignment").Value = myItem.userproperties("Alignment").value
+            myNewAppt.UserProperties.Item("Opportunity Name").Value = myItem.userproperties("Opportunity Name").value
+            myNewAppt.UserProperties.Item("Account Manager").Value = myItem.userproperties("Account Manager").value
+            myNewAppt.UserProperties.Item("Team").Value = myItem.userproperties("Team").value
+            myNewAppt.UserProperties.Item("Alignment").Value = myItem.userproperties("Alignment").value
             ' The appointment takes the mail body as RTF, where the posts take HTMLBody.
-            myNewPost.RTFBody = myActiveMail.RTFBody
-            Dim myAttachments As Outlook.Attachments = myNewPost.Attachments
+            myNewAppt.RTFBody = myActiveMail.RTFBody
+            Dim myAttachments As Outlook.Attachments = myNewAppt.Attachments
             myAttachments.Add(myActiveMail, , Outlook.OlAttachmentType.olByValue)
-            myNewPost.Display()
-            myNewPost.Display()
+            myNewAppt.Display()
+            myNewAppt.Display()
         End If
-        myNewPost = Nothing
+        myNewAppt = Nothing
     End Sub
 
 End Class
