@@ -15,7 +15,7 @@ Partial Public Class SalesOutlookFormRegion
         ' with those fields left blank.
         On Error Resume Next
         Dim MyCurrentID As String = ""
-        Dim mysubfolder As Object = Nothing
+        Dim myrecord As Object = Nothing
         Dim Inquiry As Outlook.PostItem = Nothing
         Dim Disp As String = ""
         ' The panel's own FolderID and StoreID locate the account database. The record folders are
@@ -38,15 +38,15 @@ Partial Public Class SalesOutlookFormRegion
             Disp = "Account Profiles"
         End If
         If Disp = "Account Profiles" Then
-            mysubfolder = AccDb.Items.Find("[AccountID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Items.Find("[AccountID] = '" & MyCurrentID & "'")
         ElseIf Disp = "Account Contacts" Then
-            mysubfolder = AccDb.Folders("Account Contacts").Items.Find("[ContactID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Folders("Account Contacts").Items.Find("[ContactID] = '" & MyCurrentID & "'")
         ElseIf Disp = "Opportunities" Then
-            mysubfolder = AccDb.Folders("Opportunities").Items.Find("[OppID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Folders("Opportunities").Items.Find("[OppID] = '" & MyCurrentID & "'")
         End If
         ' Find returns Nothing when no record matches, and TypeName of Nothing is "Nothing", so a
         ' failed lookup ends the handler here.
-        If TypeName(mysubfolder) <> "Nothing" Then
+        If TypeName(myrecord) <> "Nothing" Then
             ' The message class chooses the custom Customer Service form, so the user properties
             ' set below must exist on that form.
             Inquiry = AccDb.Folders("Customer Service").Items.Add("IPM.Post.CustomerService")
@@ -57,19 +57,19 @@ Partial Public Class SalesOutlookFormRegion
                 Dim mycontact As Outlook.ContactItem = Nothing
                 ' A contact's company and name come from built-in ContactItem fields. Account and
                 ' opportunity records hold them as user properties.
-                mycontact = TryCast(mysubfolder, Outlook.ContactItem)
+                mycontact = TryCast(myrecord, Outlook.ContactItem)
                 Inquiry.UserProperties.Item("Account Name").Value = mycontact.CompanyName
                 Inquiry.UserProperties.Item("Contact Name").Value = mycontact.FullName
                 mycontact = Nothing
             Else
-                Inquiry.UserProperties.Item("Account Name").Value = mysubfolder.userproperties("Account Name").value
-                Inquiry.UserProperties.Item("Contact Name").Value = mysubfolder.userproperties("Contact Name").value
+                Inquiry.UserProperties.Item("Account Name").Value = myrecord.userproperties("Account Name").value
+                Inquiry.UserProperties.Item("Contact Name").Value = myrecord.userproperties("Contact Name").value
             End If
 
-            Inquiry.UserProperties.Item("Opportunity Name").Value = mysubfolder.userproperties("Opportunity Name").value
-            Inquiry.UserProperties.Item("Account Manager").Value = mysubfolder.userproperties("Account Manager").value
-            Inquiry.UserProperties.Item("Team").Value = mysubfolder.userproperties("Team").value
-            Inquiry.UserProperties.Item("Alignment").Value = mysubfolder.userproperties("Alignment").value
+            Inquiry.UserProperties.Item("Opportunity Name").Value = myrecord.userproperties("Opportunity Name").value
+            Inquiry.UserProperties.Item("Account Manager").Value = myrecord.userproperties("Account Manager").value
+            Inquiry.UserProperties.Item("Team").Value = myrecord.userproperties("Team").value
+            Inquiry.UserProperties.Item("Alignment").Value = myrecord.userproperties("Alignment").value
             ' This placeholder makes the user choose an inquiry type before saving.
             Inquiry.UserProperties.Item("Inquiry Type").Value = "---Please Select a Type---"
             Inquiry.Subject = OlItem.Subject
@@ -86,14 +86,14 @@ Partial Public Class SalesOutlookFormRegion
     Private Sub Opp_Click(sender As Object, e As EventArgs) Handles Opp.Click
         On Error Resume Next
         Dim MyCurrentID As String = ""
-        Dim mysubfolder As Object = Nothing
+        Dim myrecord As Object = Nothing
         Dim Opp As Outlook.PostItem = Nothing
         Dim Note As Outlook.PostItem = Nothing
         Dim Disp As String = ""
         Dim AccDb As Outlook.MAPIFolder = Globals.ThisAddIn.Application.Session.GetFolderFromID(Me.FolderID, Me.StoreID)
         ' The selection is kept as Object because a non-mail item may be selected. The
         ' MessageClass checks below decide whether a note is filed.
-        Dim myReport As Object = Globals.ThisAddIn.Application.ActiveExplorer.Selection(1)
+        Dim mySelection As Object = Globals.ThisAddIn.Application.ActiveExplorer.Selection(1)
         
         Dim myAttachments As Outlook.Attachments
         MyCurrentAccountID = CurrentAID.Text
@@ -109,63 +109,63 @@ Partial Public Class SalesOutlookFormRegion
             Disp = "Account Profiles"
         End If
         If Disp = "Account Profiles" Then
-            mysubfolder = AccDb.Items.Find("[AccountID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Items.Find("[AccountID] = '" & MyCurrentID & "'")
         ElseIf Disp = "Account Contacts" Then
-            mysubfolder = AccDb.Folders("Account Contacts").Items.Find("[ContactID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Folders("Account Contacts").Items.Find("[ContactID] = '" & MyCurrentID & "'")
         ElseIf Disp = "Opportunities" Then
-            mysubfolder = AccDb.Folders("Opportunities").Items.Find("[OppID] = '" & MyCurrentID & "'")
+            myrecord = AccDb.Folders("Opportunities").Items.Find("[OppID] = '" & MyCurrentID & "'")
         End If
 
-        If TypeName(mysubfolder) <> "Nothing" Then
+        If TypeName(myrecord) <> "Nothing" Then
             Opp = AccDb.Folders("Opportunities").Items.Add("IPM.Post.Opportunity")
             Opp.UserProperties.Item("AccountID").Value = MyCurrentAccountID
             Opp.UserProperties.Item("ContactID").Value = MyCurrentContactID
             Opp.UserProperties.Item("OppID").Value = MyCurrentOpptID
-            Opp.UserProperties.Item("Opportunity Name").Value = myReport.Subject
-            Opp.UserProperties.Item("Account Manager").Value = mysubfolder.userproperties("Account Manager").value
-            Opp.UserProperties.Item("Team").Value = mysubfolder.userproperties("Team").value
-            Opp.UserProperties.Item("Alignment").Value = mysubfolder.userproperties("Alignment").value
-            Opp.UserProperties.Item("NSAccountID").Value = mysubfolder.UserProperties("NSAccountID").Value
-            Opp.UserProperties.Item("NSContactID").Value = mysubfolder.UserProperties("NSContactID").Value
-            Opp.UserProperties.Item("NSOppID").Value = mysubfolder.UserProperties("NSOppID").Value
+            Opp.UserProperties.Item("Opportunity Name").Value = mySelection.Subject
+            Opp.UserProperties.Item("Account Manager").Value = myrecord.userproperties("Account Manager").value
+            Opp.UserProperties.Item("Team").Value = myrecord.userproperties("Team").value
+            Opp.UserProperties.Item("Alignment").Value = myrecord.userproperties("Alignment").value
+            Opp.UserProperties.Item("NSAccountID").Value = myrecord.UserProperties("NSAccountID").Value
+            Opp.UserProperties.Item("NSContactID").Value = myrecord.UserProperties("NSContactID").Value
+            Opp.UserProperties.Item("NSOppID").Value = myrecord.UserProperties("NSOppID").Value
             If Disp = "Account Contacts" Then
                 Dim mycontact As Outlook.ContactItem = Nothing
-                mycontact = TryCast(mysubfolder, Outlook.ContactItem)
+                mycontact = TryCast(myrecord, Outlook.ContactItem)
                 Opp.UserProperties.Item("Account Name").Value = mycontact.CompanyName
                 Opp.UserProperties.Item("Contact Name").Value = mycontact.FullName
                 Opp.UserProperties.Item("Contact1").Value = mycontact.FullName
                 mycontact = Nothing
             Else
-                Opp.UserProperties.Item("Account Name").Value = mysubfolder.userproperties("Account Name").value
-                Opp.UserProperties.Item("Contact Name").Value = mysubfolder.userproperties("Contact Name").value
+                Opp.UserProperties.Item("Account Name").Value = myrecord.userproperties("Account Name").value
+                Opp.UserProperties.Item("Contact Name").Value = myrecord.userproperties("Contact Name").value
             End If
 
             ' Only a plain email ("IPM.Note") is filed as a note. Other item types still get the
             ' opportunity but no note.
-            If myReport.MessageClass = "IPM.Note" Then
+            If mySelection.MessageClass = "IPM.Note" Then
                 Note = AccDb.Folders("Notes").Items.Add("IPM.Post.Note")
-                Note.UserProperties.Item("Account Name").Value = mysubfolder.userproperties("Account Name").value
+                Note.UserProperties.Item("Account Name").Value = myrecord.userproperties("Account Name").value
                 ' FullName is a ContactItem field. For account or opportunity records this
                 ' statement fails and is skipped, leaving Contact Name empty.
-                Note.UserProperties.Item("Contact Name").Value = mysubfolder.FullName
+                Note.UserProperties.Item("Contact Name").Value = myrecord.FullName
                 Note.UserProperties.Item("AccountID").Value = MyCurrentAccountID
                 Note.UserProperties.Item("ContactID").Value = MyCurrentContactID
-                Note.UserProperties.Item("NSAccountID").Value = mysubfolder.UserProperties("NSAccountID").Value
-                Note.UserProperties.Item("NSContactID").Value = mysubfolder.UserProperties("NSContactID").Value
-                Note.UserProperties.Item("NSOppID").Value = mysubfolder.UserProperties("NSOppID").Value
-                Note.UserProperties.Item("Opportunity Name").Value = myReport.Subject
-                Note.UserProperties.Item("Account Manager").Value = mysubfolder.userproperties("Account Manager").value
-                Note.UserProperties.Item("Team").Value = mysubfolder.userproperties("Team").value
-                Note.UserProperties.Item("Alignment").Value = mysubfolder.userproperties("Alignment").value
+                Note.UserProperties.Item("NSAccountID").Value = myrecord.UserProperties("NSAccountID").Value
+                Note.UserProperties.Item("NSContactID").Value = myrecord.UserProperties("NSContactID").Value
+                Note.UserProperties.Item("NSOppID").Value = myrecord.UserProperties("NSOppID").Value
+                Note.UserProperties.Item("Opportunity Name").Value = mySelection.Subject
+                Note.UserProperties.Item("Account Manager").Value = myrecord.userproperties("Account Manager").value
+                Note.UserProperties.Item("Team").Value = myrecord.userproperties("Team").value
+                Note.UserProperties.Item("Alignment").Value = myrecord.userproperties("Alignment").value
                 Note.UserProperties.Item("Activity Date").Value = Now()
                 Note.UserProperties.Item("Type").Value = "Email (Received)"
-                Note.Subject = myReport.Subject
-                Note.HTMLBody = myReport.HTMLBody
+                Note.Subject = mySelection.Subject
+                Note.HTMLBody = mySelection.HTMLBody
                 myAttachments = Note.Attachments
-                myAttachments.Add(myReport, , Outlook.OlAttachmentType.olByValue)
+                myAttachments.Add(mySelection, , Outlook.OlAttachmentType.olByValue)
             End If
             Opp.Display
-            If myReport.MessageClass = "IPM.Note" Then
+            If mySelection.MessageClass = "IPM.Note" Then
                 ' The note's OppID is copied only after the opportunity form has been displayed.
                 Note.UserProperties.Item("OppID").Value = Opp.UserProperties.Item("OppID").Value
                 Note.Display
@@ -175,6 +175,6 @@ Partial Public Class SalesOutlookFormRegion
         End If
         Opp = Nothing
         Note = Nothing
-        myReport = Nothing
+        mySelection = Nothing
     End Sub
 End Class
