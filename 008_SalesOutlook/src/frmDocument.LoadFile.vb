@@ -20,11 +20,11 @@ Partial Public Class frmDocument
         Dim strWordfield As String
         Dim strAssign As String
         Dim lngX As Long
-        Dim strShortcut As String
+        Dim strFieldTagName As String
         Dim strFieldValue As String
-        Dim objFilteredContacts
-        Dim objFolderContacts
-        Dim objEstAttachments
+        Dim objFoundItem
+        Dim objSubFolder
+        Dim objAttachment
         Dim varSourceArray() As String
         Dim objProps, objProp
         Dim objFolder
@@ -59,18 +59,18 @@ Partial Public Class frmDocument
 
         ' Only the first attachment is used as the template; the Attachments collection starts at
         ' 1.
-        objEstAttachments = pFolderMessage.Attachments(1)
+        objAttachment = pFolderMessage.Attachments(1)
 
-        strTargetfile = strAppDataTemp & "\" & objEstAttachments.FileName
+        strTargetfile = strAppDataTemp & "\" & objAttachment.FileName
         ' A locked file gets a random prefix from 0 to 99, e.g. "Quote.docx" becomes
         ' "37Quote.docx".
         If FileInUse(strTargetfile) Then
             Dim lngZ As String
             lngZ = Int(Rnd(2) * 100)
-            strTargetfile = strAppDataTemp & "\" & lngZ & objEstAttachments.FileName
+            strTargetfile = strAppDataTemp & "\" & lngZ & objAttachment.FileName
         End If
         Kill(strTargetfile)
-        objEstAttachments.SaveAsFile(strTargetfile)
+        objAttachment.SaveAsFile(strTargetfile)
         System.IO.File.AppendAllText(sFilepath, strTargetfile & vbNewLine)
         System.IO.File.AppendAllText(sFilepath, pApplication & vbNewLine)
 
@@ -100,7 +100,7 @@ Partial Public Class frmDocument
                         ' "FieldTag" and "Product Group" resolve by name.
                         objSortMessage.UserProperties.AddDefaultFormProperties()
                         strFieldValue = ""
-                        strShortcut = ""
+                        strFieldTagName = ""
                         strOtherInfo = ""
                         strMsg = ""
                         objProps = New String() {}
@@ -108,15 +108,15 @@ Partial Public Class frmDocument
                         ' raises an error is skipped, so when a user property cannot be read, the
                         ' value read here stays.
                         strOtherInfo = objSortMessage.fields("Other")
-                        strShortcut = objSortMessage.fields("FieldTag")
+                        strFieldTagName = objSortMessage.fields("FieldTag")
                         objProps = objSortMessage.fields("Product Group")
 
                         strOtherInfo = objSortMessage.UserProperties("Other").Value
-                        strShortcut = objSortMessage.UserProperties("FieldTag").Value
+                        strFieldTagName = objSortMessage.UserProperties("FieldTag").Value
                         objProps = objSortMessage.UserProperties("Product Group").Value
 
                         System.IO.File.AppendAllText(sFilepath, "tname " & strOtherInfo & vbNewLine)
-                        System.IO.File.AppendAllText(sFilepath, "thex " & strShortcut & vbNewLine)
+                        System.IO.File.AppendAllText(sFilepath, "thex " & strFieldTagName & vbNewLine)
                         System.IO.File.AppendAllText(sFilepath, "tgroup " & objProps & vbNewLine)
                         ' Two or more entries mean the value lives on another item: entry 0 names
                         ' where to look, and entry 1 names the key property matched against the
@@ -127,56 +127,56 @@ Partial Public Class frmDocument
                             If objProps(0) = "Account Profiles" Then
                                 ' Find returns the first item whose key property equals the source
                                 ' message's value for the same property.
-                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
-                                strFieldValue = objFilteredContacts.userproperties(strOtherInfo).Value
+                                objFoundItem = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
+                                strFieldValue = objFoundItem.userproperties(strOtherInfo).Value
                                 ' Closing with olDiscard drops changes, so the default form properties
                                 ' added to the item are not saved.
-                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
-                                objFilteredContacts = Nothing
+                                objFoundItem.close(Outlook.OlInspectorClose.olDiscard)
+                                objFoundItem = Nothing
                             Else
-                                objFolderContacts = objFolder.Folders(objProps(0))
-                                If objFolderContacts Is Nothing Then
+                                objSubFolder = objFolder.Folders(objProps(0))
+                                If objSubFolder Is Nothing Then
                                     Dim strName As String
                                     strName = ""
                                     ' Retry without the first two characters of the folder name,
                                     ' e.g. "xxOrders" becomes "Orders". At most 99 characters are
                                     ' kept.
                                     strName = Mid(objProps(0), 3, 99)
-                                    objFolderContacts = objFolder.Folders(strName)
-                                    System.IO.File.AppendAllText(sFilepath, "myfolder " & objFolderContacts & vbNewLine)
+                                    objSubFolder = objFolder.Folders(strName)
+                                    System.IO.File.AppendAllText(sFilepath, "myfolder " & objSubFolder & vbNewLine)
                                 End If
                                 Err.Clear()
-                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
+                                objFoundItem = objSubFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
 
                                 ' With no FieldTag the value comes from the named user property.
                                 ' With one, FieldTag is passed to PropertyAccessor.GetProperty as
                                 ' a schema name.
-                                If strShortcut = "" Then
-                                    strFieldValue = objFilteredContacts.UserProperties(strOtherInfo).Value
+                                If strFieldTagName = "" Then
+                                    strFieldValue = objFoundItem.UserProperties(strOtherInfo).Value
                                 End If
 
-                                If strShortcut <> "" Then
+                                If strFieldTagName <> "" Then
                                     objProp = Nothing
-                                    objProp = objFilteredContacts.PropertyAccessor
-                                    strFieldValue = objProp.GetProperty(strShortcut)
+                                    objProp = objFoundItem.PropertyAccessor
+                                    strFieldValue = objProp.GetProperty(strFieldTagName)
                                     objProp = Nothing
                                 End If
 
-                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
-                                objFilteredContacts = Nothing
-                                objFolderContacts = Nothing
+                                objFoundItem.close(Outlook.OlInspectorClose.olDiscard)
+                                objFoundItem = Nothing
+                                objSubFolder = Nothing
 
                             End If
                         Else
-                            If strShortcut = "" Then
+                            If strFieldTagName = "" Then
                                 strFieldValue = pSourceMessage.UserProperties(strOtherInfo).Value
                             End If
                             System.IO.File.AppendAllText(sFilepath, "tmpFiled " & strFieldValue & vbNewLine)
-                            If strShortcut <> "" Then
+                            If strFieldTagName <> "" Then
 
                                 objProp = Nothing
                                 objProp = pSourceMessage.PropertyAccessor
-                                strFieldValue = objProp.GetProperty(strShortcut)
+                                strFieldValue = objProp.GetProperty(strFieldTagName)
 
                                 objProp = Nothing
                             End If
@@ -257,8 +257,8 @@ Partial Public Class frmDocument
 
                     ' Just incase something went wrong with the Message Loop to release system
                     ' resources back to the os.
-                    objFolderContacts = Nothing
-                    objFilteredContacts = Nothing
+                    objSubFolder = Nothing
+                    objFoundItem = Nothing
 
 
                     Dim oRoot As RegistryKey
@@ -375,48 +375,48 @@ Partial Public Class frmDocument
                         objSortMessage.UserProperties.AddDefaultFormProperties()
                         Err.Clear()
                         strFieldValue = ""
-                        strShortcut = ""
+                        strFieldTagName = ""
                         strOtherInfo = ""
                         objProps = New String() {}
 
                         strOtherInfo = objSortMessage.fields("Other")
                         objProps = objSortMessage.fields("Product Group")
-                        strShortcut = objSortMessage.fields("FieldTag")
+                        strFieldTagName = objSortMessage.fields("FieldTag")
                         objProps = objSortMessage.UserProperties("Product Group").Value
 
                         strOtherInfo = objSortMessage.UserProperties("Other").Value
-                        strShortcut = objSortMessage.UserProperties("FieldTag").Value
+                        strFieldTagName = objSortMessage.UserProperties("FieldTag").Value
                         If UBound(objProps) > 0 Then
                             If objProps(0) = "Account Profiles" Then
-                                objFilteredContacts = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
-                                strFieldValue = objFilteredContacts.userproperties(strOtherInfo).Value
-                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
-                                objFilteredContacts = Nothing
+                                objFoundItem = objFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
+                                strFieldValue = objFoundItem.userproperties(strOtherInfo).Value
+                                objFoundItem.close(Outlook.OlInspectorClose.olDiscard)
+                                objFoundItem = Nothing
                             Else
-                                objFolderContacts = objFolder.Folders(objProps(0))
-                                If objFolderContacts Is Nothing Then
+                                objSubFolder = objFolder.Folders(objProps(0))
+                                If objSubFolder Is Nothing Then
                                     Dim strName As String
                                     strName = ""
                                     strName = Mid(objProps(0), 3, 99)
-                                    objFolderContacts = objFolder.Folders(strName)
+                                    objSubFolder = objFolder.Folders(strName)
                                 End If
                                 Err.Clear()
-                                objFilteredContacts = objFolderContacts.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
+                                objFoundItem = objSubFolder.Items.Find("[" & objProps(1) & "] = '" & Replace(pSourceMessage.UserProperties(objProps(1)).Value, "'", "''") & "'")
 
                                 Err.Clear()
-                                strFieldValue = objFilteredContacts.UserProperties(strOtherInfo).Value
+                                strFieldValue = objFoundItem.UserProperties(strOtherInfo).Value
                                 ' Unlike the Word branch, the named user property is tried first.
                                 ' The MAPI property in FieldTag is read only when that comes back
                                 ' empty.
                                 If strFieldValue = "" Then
                                     Err.Clear()
                                     objProp = Nothing
-                                    objProp = objFilteredContacts.PropertyAccessor
-                                    strFieldValue = objProp.GetProperty(strShortcut)
+                                    objProp = objFoundItem.PropertyAccessor
+                                    strFieldValue = objProp.GetProperty(strFieldTagName)
                                 End If
-                                objFilteredContacts.close(Outlook.OlInspectorClose.olDiscard)
-                                objFilteredContacts = Nothing
-                                objFolderContacts = Nothing
+                                objFoundItem.close(Outlook.OlInspectorClose.olDiscard)
+                                objFoundItem = Nothing
+                                objSubFolder = Nothing
                             End If
                         Else
                             Err.Clear()
@@ -425,7 +425,7 @@ Partial Public Class frmDocument
 
                                 objProp = Nothing
                                 objProp = pSourceMessage.PropertyAccessor
-                                strFieldValue = objProp.GetProperty(strShortcut)
+                                strFieldValue = objProp.GetProperty(strFieldTagName)
 
                                 objProp = Nothing
                             End If
@@ -538,7 +538,7 @@ Partial Public Class frmDocument
         Else
             MsgBox("Invalid Source Message Encountered!" & vbCr & "Please verify your SalesOutlook Folder Settings under Tools|Options.", MsgBoxStyle.Critical, "SalesOutlook")
         End If
-        objEstAttachments = Nothing
+        objAttachment = Nothing
         If TypeName(objApp) <> "Nothing" Then
             System.Runtime.InteropServices.Marshal.ReleaseComObject(objApp)
         End If
@@ -551,7 +551,7 @@ Partial Public Class frmDocument
         GC.Collect()
         GC.WaitForPendingFinalizers()
 
-        objFilteredContacts = Nothing
+        objFoundItem = Nothing
         objSortMessages = Nothing
         objSortMessage = Nothing
         strFieldValue = ""
