@@ -416,12 +416,12 @@ Public Class frmSpreadsheet
                         Err.Clear()
                         Dim strNewField As String = objMessage.UserProperties("Other").Value
                         Err.Clear()
-                        Dim objNewField = oDoc.CustomDocumentProperties
+                        Dim objDocProps = oDoc.CustomDocumentProperties
 
                         ' The custom property is named after the "Other" value, so two Drop Downs
                         ' items with the same Other compete for one property name.
-                        objNewField.Add(Name:=strNewField, LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=strNewValue)
-                        objNewField = Nothing
+                        objDocProps.Add(Name:=strNewField, LinkToContent:=False, Type:=MsoDocProperties.msoPropertyTypeString, Value:=strNewValue)
+                        objDocProps = Nothing
 
                         If Err.Number > 0 Then
                             MsgBox(Err.Description & " Field " & strNewField)
@@ -438,11 +438,11 @@ Public Class frmSpreadsheet
                     For lngField = 0 To UBound(strFields)
 
                         If pSourceMessage.UserProperties(strFields(lngField)).Value <> "" Then
-                            Dim objNewField = oDoc.CustomDocumentProperties
-                            objNewField.Add(Name:=strFields(lngField), LinkToContent:=False, _
+                            Dim objDocProps = oDoc.CustomDocumentProperties
+                            objDocProps.Add(Name:=strFields(lngField), LinkToContent:=False, _
                                 Type:=MsoDocProperties.msoPropertyTypeString, _
                                 Value:=pSourceMessage.UserProperties(strFields(lngField)).Value & "")
-                            objNewField = Nothing
+                            objDocProps = Nothing
                         End If
 
                     Next
@@ -457,9 +457,9 @@ Public Class frmSpreadsheet
                     RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & _
                                                      "\Outlook\Options\SalesOutlook")
 
-                    Dim objNewField2 = oDoc.CustomDocumentProperties
+                    Dim objDocProps2 = oDoc.CustomDocumentProperties
 
-                    objNewField2.Add(Name:="UserName", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserName")))
 
@@ -467,125 +467,125 @@ Public Class frmSpreadsheet
                     ' form field of the same name.
                     objApp.ActiveDocument.FormFields("UserName").Result = Convert.ToString(RegKey.GetValue("UserName") & "")
 
-                    objNewField2.Add(Name:="UserFirstName", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserFirstName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserFirstName")))
 
                     objApp.ActiveDocument.FormFields("UserFirstName").Result = Convert.ToString(RegKey.GetValue("UserFirstName") & "")
 
-                    objNewField2.Add(Name:="UserLastName", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserLastName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserLastName")))
 
                     objApp.ActiveDocument.FormFields("UserLastName").Result = Convert.ToString(RegKey.GetValue("UserLastName") & "")
 
-                    objNewField2.Add(Name:="UserJobTitle", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserJobTitle", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserJobTitle")))
 
                     objApp.ActiveDocument.FormFields("UserJobTitle").Result = Convert.ToString(RegKey.GetValue("UserJobTitle") & "")
 
-                    objNewField2.Add(Name:="UserDepartment", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserDepartment", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserDepartment")))
 
                     objApp.ActiveDocument.FormFields("UserDepartment").Result = Convert.ToString(RegKey.GetValue("UserDepartment") & "")
 
-                    objNewField2.Add(Name:="UserCompanyName", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserCompanyName", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserCompanyName") & ""))
 
                     objApp.ActiveDocument.FormFields("UserCompanyName").Result = Convert.ToString(RegKey.GetValue("UserCompanyName") & "")
 
-                    objNewField2.Add(Name:="UserCompanyAddress", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserCompanyAddress", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress")))
 
                     objApp.ActiveDocument.FormFields("UserCompanyAddress").Result = Convert.ToString(RegKey.GetValue("UserCompanyAddress") & "")
 
-                    objNewField2.Add(Name:="UserCompanyAddress2", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserCompanyAddress2", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress2")))
 
                     objApp.ActiveDocument.FormFields("UserCompanyAddress2").Result = Convert.ToString(RegKey.GetValue("UserCompanyAddress2") & "")
 
-                    objNewField2.Add(Name:="UserCompanyAddress3", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserCompanyAddress3", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress3")))
 
                     objApp.ActiveDocument.FormFields("UserCompanyAddress3").Result = Convert.ToString(RegKey.GetValue("UserCompanyAddress3") & "")
 
-                    objNewField2.Add(Name:="UserPhoneOffice", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserPhoneOffice", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserPhoneOffice")))
 
                     objApp.ActiveDocument.FormFields("UserPhoneOffice").Result = Convert.ToString(RegKey.GetValue("UserPhoneOffice") & "")
 
-                    objNewField2.Add(Name:="UserPhoneCell", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserPhoneCell", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserPhoneCell")))
 
                     objApp.ActiveDocument.FormFields("UserPhoneCell").Result = Convert.ToString(RegKey.GetValue("UserPhoneCell") & "")
 
-                    objNewField2.Add(Name:="UserFax", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserFax", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserFax")))
 
                     objApp.ActiveDocument.FormFields("UserFax").Result = Convert.ToString(RegKey.GetValue("UserFax") & "")
 
-                    objNewField2.Add(Name:="UserEmail1", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserEmail1", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserEmail1")))
 
                     objApp.ActiveDocument.FormFields("UserEmail1").Result = Convert.ToString(RegKey.GetValue("UserEmail1") & "")
 
-                    objNewField2.Add(Name:="UserEmail2", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserEmail2", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserEmail2")))
 
                     objApp.ActiveDocument.FormFields("UserEmail2").Result = Convert.ToString(RegKey.GetValue("UserEmail2") & "")
 
-                    objNewField2.Add(Name:="UserSalutation", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserSalutation", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserSalutation")))
 
                     objApp.ActiveDocument.FormFields("UserSalutation").Result = Convert.ToString(RegKey.GetValue("UserSalutation") & "")
 
-                    objNewField2.Add(Name:="UserClosing", LinkToContent:=False, _
+                    objDocProps2.Add(Name:="UserClosing", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserClosing")))
 
                     objApp.ActiveDocument.FormFields("UserClosing").Result = Convert.ToString(RegKey.GetValue("UserClosing") & "")
                     RegKey.Close()
 
-                    objNewField2 = Nothing
+                    objDocProps2 = Nothing
 
                     'TargetFolder
 
-                    Dim objNewField3 = oDoc.CustomDocumentProperties
+                    Dim objDocProps3 = oDoc.CustomDocumentProperties
 
                     ' TargetFolder, DocumentType and Posted = False are written for both Word and
                     ' Excel; DocumentType tells the two kinds apart.
-                    objNewField3.Add(Name:="TargetFolder", LinkToContent:=False, _
+                    objDocProps3.Add(Name:="TargetFolder", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeString, _
                         Value:=gTargetFolderPath)
-                    objNewField3 = Nothing
+                    objDocProps3 = Nothing
 
-                    Dim objNewField4 = oDoc.CustomDocumentProperties
+                    Dim objDocProps4 = oDoc.CustomDocumentProperties
 
-                    objNewField4.Add(Name:="DocumentType", LinkToContent:=False, _
+                    objDocProps4.Add(Name:="DocumentType", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeString, _
                         Value:="Word")
 
-                    objNewField4 = Nothing
+                    objDocProps4 = Nothing
 
-                    Dim objNewField5 = oDoc.CustomDocumentProperties
+                    Dim objDocProps5 = oDoc.CustomDocumentProperties
 
-                    objNewField5.Add(Name:="Posted", LinkToContent:=False, _
+                    objDocProps5.Add(Name:="Posted", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeBoolean, _
                         Value:=False)
 
-                    objNewField5 = Nothing
+                    objDocProps5 = Nothing
 
                     ' Replace:=2 is wdReplaceAll, and "^p" is Word's paragraph mark. This must run
                     ' after every field and bookmark has been written, or values written later
@@ -734,143 +734,143 @@ Public Class frmSpreadsheet
                     RegKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\9.0" & _
                                                     "\Outlook\Options\SalesOutlook")
 
-                    Dim objNewField = objApp.ActiveWorkbook.CustomDocumentProperties
-                    objNewField.Add(Name:="UserName", LinkToContent:=False, _
+                    Dim objDocProps = objApp.ActiveWorkbook.CustomDocumentProperties
+                    objDocProps.Add(Name:="UserName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserName")))
 
                     ' Each user detail needs a named range of the same name on the active sheet.
                     objApp.ActiveSheet.Range("UserName").value = Convert.ToString(RegKey.GetValue("UserName"))
 
-                    objNewField.Add(Name:="UserFirstName", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserFirstName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserFirstName")))
 
                     objApp.ActiveSheet.Range("UserFirstName").Value = Convert.ToString(RegKey.GetValue("UserFirstName") & "")
 
-                    objNewField.Add(Name:="UserLastName", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserLastName", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserLastName")))
 
                     objApp.ActiveSheet.Range("UserLastName").Value = Convert.ToString(RegKey.GetValue("UserLastName") & "")
 
-                    objNewField.Add(Name:="UserJobTitle", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserJobTitle", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserJobTitle")))
 
                     objApp.ActiveSheet.Range("UserJobTitle").Value = Convert.ToString(RegKey.GetValue("UserJobTitle") & "")
 
-                    objNewField.Add(Name:="UserDepartment", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserDepartment", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserDepartment")))
 
                     objApp.ActiveSheet.Range("UserDepartment").Value = Convert.ToString(RegKey.GetValue("UserDepartment") & "")
 
-                    objNewField.Add(Name:="UserCompanyName", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserCompanyName", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserCompanyName") & ""))
 
                     objApp.ActiveSheet.Range("UserCompanyName").Value = Convert.ToString(RegKey.GetValue("UserCompanyName") & "")
 
-                    objNewField.Add(Name:="UserCompanyAddress", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserCompanyAddress", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress")))
 
                     objApp.ActiveSheet.Range("UserCompanyAddress").Value = Convert.ToString(RegKey.GetValue("UserCompanyAddress") & "")
 
-                    objNewField.Add(Name:="UserCompanyAddress2", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserCompanyAddress2", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress2")))
 
                     objApp.ActiveSheet.Range("UserCompanyAddress2").Value = Convert.ToString(RegKey.GetValue("UserCompanyAddress2") & "")
 
-                    objNewField.Add(Name:="UserCompanyAddress3", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserCompanyAddress3", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserCompanyAddress3")))
 
                     objApp.ActiveSheet.Range("UserCompanyAddress3").Value = Convert.ToString(RegKey.GetValue("UserCompanyAddress3") & "")
 
-                    objNewField.Add(Name:="UserPhoneOffice", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserPhoneOffice", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserPhoneOffice")))
 
                     objApp.ActiveSheet.Range("UserPhoneOffice").Value = Convert.ToString(RegKey.GetValue("UserPhoneOffice") & "")
 
-                    objNewField.Add(Name:="UserPhoneCell", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserPhoneCell", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserPhoneCell")))
 
                     objApp.ActiveSheet.Range("UserPhoneCell").Value = Convert.ToString(RegKey.GetValue("UserPhoneCell") & "")
 
-                    objNewField.Add(Name:="UserFax", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserFax", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserFax")))
 
                     objApp.ActiveSheet.Range("UserFax").Value = Convert.ToString(RegKey.GetValue("UserFax") & "")
 
-                    objNewField.Add(Name:="UserEmail1", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserEmail1", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserEmail1")))
 
                     objApp.ActiveSheet.Range("UserEmail1").Value = Convert.ToString(RegKey.GetValue("UserEmail1") & "")
 
-                    objNewField.Add(Name:="UserEmail2", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserEmail2", LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=Convert.ToString(RegKey.GetValue("UserEmail2")))
 
                     objApp.ActiveSheet.Range("UserEmail2").Value = Convert.ToString(RegKey.GetValue("UserEmail2") & "")
 
-                    objNewField.Add(Name:="UserSalutation", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserSalutation", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserSalutation")))
 
                     objApp.ActiveSheet.Range("UserSalutation").Value = Convert.ToString(RegKey.GetValue("UserSalutation") & "")
 
-                    objNewField.Add(Name:="UserClosing", LinkToContent:=False, _
+                    objDocProps.Add(Name:="UserClosing", LinkToContent:=False, _
                            Type:=MsoDocProperties.msoPropertyTypeString, _
                            Value:=Convert.ToString(RegKey.GetValue("UserClosing")))
 
                     objApp.ActiveSheet.Range("UserClosing").Value = Convert.ToString(RegKey.GetValue("UserClosing") & "")
                     RegKey.Close()
 
-                    objNewField = Nothing
+                    objDocProps = Nothing
 
                     ' In Excel, all eleven record IDs are added, and empty ones are stored as "".
                     For lngField = 0 To UBound(strFields)
 
-                        Dim objNewField1 = objApp.ActiveWorkbook.CustomDocumentProperties
+                        Dim objDocProps1 = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                        objNewField1.Add(name:=strFields(lngField), LinkToContent:=False, _
+                        objDocProps1.Add(name:=strFields(lngField), LinkToContent:=False, _
                             Type:=MsoDocProperties.msoPropertyTypeString, _
                             Value:=pSourceMessage.UserProperties(strFields(lngField)).Value & "")
 
-                        objNewField1 = Nothing
+                        objDocProps1 = Nothing
 
                     Next
 
                     'TargetFolder
-                    Dim objNewField2 = objApp.ActiveWorkbook.CustomDocumentProperties
+                    Dim objDocProps2 = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                    objNewField2.Add(name:="TargetFolder", LinkToContent:=False, _
+                    objDocProps2.Add(name:="TargetFolder", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeString, _
                         Value:=gTargetFolderPath)
-                    objNewField2 = Nothing
+                    objDocProps2 = Nothing
 
-                    Dim objNewField3 = objApp.ActiveWorkbook.CustomDocumentProperties
+                    Dim objDocProps3 = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                    objNewField3.Add(name:="DocumentType", LinkToContent:=False, _
+                    objDocProps3.Add(name:="DocumentType", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeString, _
                         Value:="Excel")
 
-                    objNewField3 = Nothing
+                    objDocProps3 = Nothing
 
-                    Dim objNewField4 = objApp.ActiveWorkbook.CustomDocumentProperties
+                    Dim objDocProps4 = objApp.ActiveWorkbook.CustomDocumentProperties
 
-                    objNewField4.Add(name:="Posted", LinkToContent:=False, _
+                    objDocProps4.Add(name:="Posted", LinkToContent:=False, _
                         Type:=MsoDocProperties.msoPropertyTypeBoolean, _
                         Value:=False)
 
-                    objNewField4 = Nothing
+                    objDocProps4 = Nothing
 
             End Select
 
