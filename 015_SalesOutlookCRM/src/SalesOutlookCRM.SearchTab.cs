@@ -63,8 +63,8 @@ namespace SalesOutlookCRM
                                 OpenItemID = oDlg.slist[0, 7];
                                 // The as-cast yields null if the item is not a PostItem, and
                                 // Display then throws into the outer catch.
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
-                                newItem.Display();
+                                Outlook.PostItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
+                                FoundItem.Display();
                             }
                         }
                         break;
@@ -78,9 +78,9 @@ namespace SalesOutlookCRM
                             if (oDlg.DialogCancel == false)
                             {
                                 OpenItemID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
+                                Outlook.PostItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
                                 // Display(false) opens the item without blocking this form.
-                                newItem.Display(false);
+                                FoundItem.Display(false);
                             }
                         }
                         break;
@@ -95,8 +95,8 @@ namespace SalesOutlookCRM
                             {
                                 OpenItemID = oDlg.slist[0, 7];
                                 // Leads and contacts are opened as ContactItem, not PostItem.
-                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
-                                newItem.Display();
+                                Outlook.ContactItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
+                                FoundItem.Display();
                             }
                         }
                         break;
@@ -110,8 +110,8 @@ namespace SalesOutlookCRM
                             if (oDlg.DialogCancel == false)
                             {
                                 OpenItemID = oDlg.slist[0, 7];
-                                Outlook.ContactItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
-                                newItem.Display();
+                                Outlook.ContactItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.ContactItem;
+                                FoundItem.Display();
                             }
                         }
                         break;
@@ -124,8 +124,8 @@ namespace SalesOutlookCRM
                             if (oDlg.DialogCancel == false)
                             {
                                 OpenItemID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
-                                newItem.Display();
+                                Outlook.PostItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
+                                FoundItem.Display();
                             }
                         }
                         break;
@@ -139,8 +139,8 @@ namespace SalesOutlookCRM
                             if (oDlg.DialogCancel == false)
                             {
                                 OpenItemID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
-                                newItem.Display(false);
+                                Outlook.PostItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
+                                FoundItem.Display(false);
                             }
                         }
                         break;
@@ -154,8 +154,8 @@ namespace SalesOutlookCRM
                             if (oDlg.DialogCancel == false)
                             {
                                 OpenItemID = oDlg.slist[0, 7];
-                                Outlook.PostItem newItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
-                                newItem.Display(false);
+                                Outlook.PostItem FoundItem = olapp.Session.GetItemFromID(OpenItemID, StoreID) as Outlook.PostItem;
+                                FoundItem.Display(false);
                             }
                         }
 

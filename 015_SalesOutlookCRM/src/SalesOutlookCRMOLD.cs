@@ -60,9 +60,9 @@ namespace SalesOutlookCRM
                     string eid = searchList.slist[0, 7];
                     // Leads and Account Contacts hold contact items. The other tabs hold post
                     // items, and a cast to the wrong type throws.
-                    ContactItem newitem2 = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    ContactItem foundItem = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     // Display(false) opens the record without blocking this form.
-                    newitem2.Display(false);
+                    foundItem.Display(false);
                 }
             }// Leads //////////////////////////////////////////////////////////////////////////////////////////////////////////////////// Leads
             #endregion
@@ -82,8 +82,8 @@ namespace SalesOutlookCRM
                 if (searchList.DialogCancel != true)
                 {
                     string eid = searchList.slist[0, 7];
-                    PostItem newitem1 = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
-                    newitem1.Display(false);
+                    PostItem foundItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    foundItem.Display(false);
                 }
             }// Opportunity Data ///////////////////////////////////////////////////////////////////////////////////////////////////////////   Opportunities
             #endregion
@@ -105,8 +105,8 @@ namespace SalesOutlookCRM
                 {
 
                     string eid = searchList.slist[0, 7];
-                    PostItem newitem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
-                    newitem.Display(false);
+                    PostItem foundItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    foundItem.Display(false);
                 }
 
             }// Account Profile ///////////////////////////////////////////////////////////////////////////////////  Account Profile
@@ -131,8 +131,8 @@ namespace SalesOutlookCRM
                 {
 
                     string eid = searchList.slist[0, 7];
-                    ContactItem newitem3 = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
-                    newitem3.Display(false);
+                    ContactItem foundItem = (ContactItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    foundItem.Display(false);
                 }
             }// Contact Accounts ///////////////////////////////////////////////////////////////////////////////////  Contacts - Accounts
             #endregion
@@ -154,8 +154,8 @@ namespace SalesOutlookCRM
                 {
 
                     string eid = searchList.slist[0, 7];
-                    PostItem newitem4 = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
-                    newitem4.Display(false);
+                    PostItem foundItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    foundItem.Display(false);
                 }
             }// Accounts ///////////////////////////////////////////////////////////////////////////////////  Accounts
 
@@ -175,8 +175,8 @@ namespace SalesOutlookCRM
                 if (searchList.DialogCancel != true)
                 {
                     string eid = searchList.slist[0, 7];
-                    PostItem newNoteitem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
-                    newNoteitem.Display(false);
+                    PostItem foundItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    foundItem.Display(false);
                 }
             }// Notes ///////////////////////////////////////////////////////////////////////////////////  Notes
             #endregion
@@ -197,10 +197,10 @@ namespace SalesOutlookCRM
                 if (searchList.DialogCancel != true)
                 {
                     string eid = searchList.slist[0, 7];
-                    PostItem newItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
+                    PostItem foundItem = (PostItem)oApp.Session.GetItemFromID(eid, hoststoreid);
                     // The record opens before the name check, so the warning shows after the
                     // inquiry window is already up.
-                    newItem.Display(false);
+                    foundItem.Display(false);
 
                     // Column 0 of row 0 holds the inquiry name. A blank value and a row without
                     // that column both give the same warning.
