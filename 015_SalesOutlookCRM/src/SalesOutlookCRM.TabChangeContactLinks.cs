@@ -236,11 +236,11 @@ namespace SalesOutlookCRM
                     TopMost = false;
 
 
-                    dynamic SalesOutlookSafeCI = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
-                    SalesOutlookSafeCI.Item = NewActPost;
-                    SalesOutlookSafeCI.Display();
+                    dynamic SafePostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
+                    SafePostItem.Item = NewActPost;
+                    SafePostItem.Display();
 
-                    SalesOutlookSafeCI = null;
+                    SafePostItem = null;
                     NewActPost = null;
                 }
                 else
@@ -276,11 +276,11 @@ namespace SalesOutlookCRM
 
 
                     // The mail item is shown through the same SafePostItem wrapper used for posts.
-                    dynamic SalesOutlookSafeCI = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
-                    SalesOutlookSafeCI.Item = Email;
-                    SalesOutlookSafeCI.Display();
+                    dynamic SafePostItem = Microsoft.VisualBasic.Interaction.CreateObject("SalesOutlookOMG.SafePostItem");
+                    SafePostItem.Item = Email;
+                    SafePostItem.Display();
 
-                    SalesOutlookSafeCI = null;
+                    SafePostItem = null;
                     Email = null;
                 }
                 else
