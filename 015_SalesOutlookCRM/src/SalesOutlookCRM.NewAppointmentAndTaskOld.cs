@@ -6,7 +6,7 @@ using System.Data;
 using System.Windows.Forms;
 using MetroFramework.Components;
 using System.Security.Permissions;
-using Office = Microsoft.Office.Interop.Outlook;
+using Outlook = Microsoft.Office.Interop.Outlook;
 
 
 namespace SalesOutlookCRM
@@ -34,10 +34,10 @@ namespace SalesOutlookCRM
             // GetFolderFromID throws if the entry ID and store ID do not resolve to a folder in
             // the current session.
             HostFolder = olapp.Session.GetFolderFromID(profileFolderId, StoreId) as Microsoft.Office.Interop.Outlook.Folder;
-            Office.Folder calendarFolder = olapp.Session.GetDefaultFolder(OlDefaultFolders.olFolderCalendar) as Office.Folder;
+            Outlook.Folder calendarFolder = olapp.Session.GetDefaultFolder(OlDefaultFolders.olFolderCalendar) as Outlook.Folder;
             // The custom message class has to define every user property that is looked up below.
             // Find returns null for an undefined name, so setting Value on it throws.
-            Office.AppointmentItem appointment = calendarFolder.Items.Add("IPM.Appointment.SalesOutlookAppt");
+            Outlook.AppointmentItem appointment = calendarFolder.Items.Add("IPM.Appointment.SalesOutlookAppt");
             string entryId = "";
 
             // Index 1 is opportunities, 3 contacts, 4 accounts and 6 customer service. On any
@@ -52,7 +52,7 @@ namespace SalesOutlookCRM
                         // resolved against the store ID read from the registry, so it must live in
                         // that store.
                         entryId = OpportunityGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                        Office.PostItem opportunity = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem opportunity = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         appointment.UserProperties.Find("Account Name").Value = opportunity.UserProperties.Find("Account Name").Value;
                         appointment.UserProperties.Find("AccountID").Value = opportunity.UserProperties.Find("AccountID").Value;
@@ -73,7 +73,7 @@ namespace SalesOutlookCRM
                         entryId = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         // Contact records supply the account and contact names from the built-in
                         // CompanyName and FullName, and the IDs from user properties.
-                        Office.ContactItem contact = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.ContactItem contact = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         appointment.UserProperties.Find("Account Name").Value = contact.CompanyName;
                         appointment.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
@@ -90,7 +90,7 @@ namespace SalesOutlookCRM
                     if (AccountGrid.SelectedRows.Count == 1)
                     {
                         entryId = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                        Office.PostItem account = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem account = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         // Account records carry no contact or opportunity, so those fields stay
                         // empty on the new item.
@@ -107,7 +107,7 @@ namespace SalesOutlookCRM
                     {
                         entryId = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
 
-                        Office.PostItem inquiry = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem inquiry = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         appointment.UserProperties.Find("Account Name").Value = inquiry.UserProperties.Find("Account Name").Value;
                         appointment.UserProperties.Find("Contact Name").Value = inquiry.UserProperties.Find("Contact Name").Value;
@@ -157,10 +157,10 @@ namespace SalesOutlookCRM
             StoreId = key.GetValue("SalesOutlookStoreID").ToString();
             HostFolder = olapp.Session.GetFolderFromID(profileFolderId, StoreId) as Microsoft.Office.Interop.Outlook.Folder;
 
-            Office.Folder tasksFolder = olapp.Session.GetDefaultFolder(OlDefaultFolders.olFolderTasks) as Office.Folder;
+            Outlook.Folder tasksFolder = olapp.Session.GetDefaultFolder(OlDefaultFolders.olFolderTasks) as Outlook.Folder;
             // The custom task message class must define every user property looked up below, or
             // Find returns null and the assignment throws.
-            Office.TaskItem task = tasksFolder.Items.Add("IPM.Task.SalesOutlookTask");
+            Outlook.TaskItem task = tasksFolder.Items.Add("IPM.Task.SalesOutlookTask");
             string entryId = "";
             // Unlike the appointment handler, this one also fills the item from the lead tab,
             // index 2.
@@ -171,7 +171,7 @@ namespace SalesOutlookCRM
                     if (OpportunityGrid.SelectedRows.Count == 1)
                     {
                         entryId = OpportunityGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                        Office.PostItem opportunity = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem opportunity = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         task.UserProperties.Find("Account Name").Value = opportunity.UserProperties.Find("Account Name").Value;
                         task.UserProperties.Find("AccountID").Value = opportunity.UserProperties.Find("AccountID").Value;
@@ -193,7 +193,7 @@ namespace SalesOutlookCRM
                         entryId = LeadGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
                         // Lead rows resolve to contact items, so the names come from CompanyName
                         // and FullName.
-                        Office.ContactItem lead = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.ContactItem lead = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         task.UserProperties.Find("Account Name").Value = lead.CompanyName;
                         task.UserProperties.Find("AccountID").Value = lead.UserProperties.Find("AccountID").Value;
@@ -210,7 +210,7 @@ namespace SalesOutlookCRM
                     if (ContactGrid.SelectedRows.Count == 1)
                     {
                         entryId = ContactGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                        Office.ContactItem contact = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.ContactItem contact = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         task.UserProperties.Find("Account Name").Value = contact.CompanyName;
                         task.UserProperties.Find("AccountID").Value = contact.UserProperties.Find("AccountID").Value;
@@ -226,7 +226,7 @@ namespace SalesOutlookCRM
                     if (AccountGrid.SelectedRows.Count == 1)
                     {
                         entryId = AccountGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
-                        Office.PostItem account = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem account = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         task.UserProperties.Find("Account Name").Value = account.UserProperties.Find("Account Name").Value;
                         task.UserProperties.Find("AccountID").Value = account.UserProperties.Find("AccountID").Value;
@@ -241,7 +241,7 @@ namespace SalesOutlookCRM
                     {
                         entryId = CustomerServiceGrid.SelectedRows[0].Cells["EntryID"].Value.ToString();
 
-                        Office.PostItem inquiry = olapp.Session.GetItemFromID(entryId, StoreId);
+                        Outlook.PostItem inquiry = olapp.Session.GetItemFromID(entryId, StoreId);
 
                         task.UserProperties.Find("Account Name").Value = inquiry.UserProperties.Find("Account Name").Value;
                         // Contact fields are copied from the customer service record's own Contact
