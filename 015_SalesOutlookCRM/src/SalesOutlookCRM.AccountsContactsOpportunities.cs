@@ -84,7 +84,7 @@ namespace SalesOutlookCRM
                 {
                     MyRecordsR.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Accounts");
-                    System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
+                    System.Data.OleDb.OleDbDataAdapter dbAdapter = new System.Data.OleDb.OleDbDataAdapter();
                     RecordsetFill(MyTable, MyRecordsR);
                     AccountGrid.DataSource = MyTable;
 
@@ -184,7 +184,7 @@ namespace SalesOutlookCRM
                 {
                     MyRecordsC.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Contacts");
-                    System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
+                    System.Data.OleDb.OleDbDataAdapter dbAdapter = new System.Data.OleDb.OleDbDataAdapter();
                     RecordsetFill(MyTable, MyRecordsC);
 
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
@@ -303,7 +303,7 @@ namespace SalesOutlookCRM
                 {
                     MyRecordsO.MoveFirst();
                     System.Data.DataTable MyTable = new System.Data.DataTable("Opportunities");
-                    System.Data.OleDb.OleDbDataAdapter NorthWindDataAdapter = new System.Data.OleDb.OleDbDataAdapter();
+                    System.Data.OleDb.OleDbDataAdapter dbAdapter = new System.Data.OleDb.OleDbDataAdapter();
                     RecordsetFill(MyTable, MyRecordsO);
                     masterKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"SOFTWARE\SalesOutlook");
                     var Theme = masterKey.GetValue("Theme", "Light").ToString();
