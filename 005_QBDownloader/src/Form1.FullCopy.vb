@@ -23,7 +23,7 @@ Partial Public Class Form1
 
         Dim treeresult As String
         Dim xListID, xEditSequence, xTimeCreated, xTimeModified, xFullName, xCUSTNAME, xFirstName, xLastName, xEmail, XWebsite As String
-        Dim xBillAddressAddr1, xBillAddressAddr2, xBillAddressAddr3, xBillAddressAddrCity, xBillAddressState, xBillAddressPostalCode, xAcctCountry, xAcctNote, xPhone, XFax, xNodeName, xAccountNumber, xAddNameValue As String
+        Dim xBillAddressAddr1, xBillAddressAddr2, xBillAddressAddr3, xBillAddressAddrCity, xBillAddressState, xBillAddressPostalCode, xAcctCountry, xAcctNote, xPhone, XFax, xNodeName, xAccountNumber, xCompanyName As String
         Dim sw As New Stopwatch
         sw.Reset()
         sw.Start()
@@ -146,7 +146,7 @@ Partial Public Class Form1
                 xAcctNote = ""
                 xPhone = ""
                 XFax = ""
-                xAddNameValue = ""
+                xCompanyName = ""
                 xAccountNumber = ""
                 xNodeName = ""
 
@@ -169,7 +169,7 @@ Partial Public Class Form1
                         Case "Name"
                             xCUSTNAME = oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).innerText
                         Case "CompanyName"
-                            xAddNameValue = oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).innerText
+                            xCompanyName = oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).innerText
 
                         Case "FirstName"
                             xFirstName = oCustomerNodeList.Item(xcntr1).childNodes(NodeProperty).innerText
@@ -269,7 +269,7 @@ Partial Public Class Form1
                 "FirstName   :" + xFirstName & vbCr &
                 "LastName    :" + xLastName & vbCr &
                 "Email       :" + xEmail & vbCr &
-                "Company     :" + xAddNameValue & vbCr &
+                "Company     :" + xCompanyName & vbCr &
                 "Website     :" + XWebsite & vbCr &
                 "Account No. :" + xAccountNumber
 
@@ -298,7 +298,7 @@ Partial Public Class Form1
 
                     ' The company name is stored in the "Account Name" column. "Account Manager"
                     ' always starts empty.
-                    .Fields("Account Name").Value = Trim(xAddNameValue)
+                    .Fields("Account Name").Value = Trim(xCompanyName)
 
 
                     .Fields("FirstName").Value = Trim(xFirstName)
