@@ -24,7 +24,7 @@ Partial Public Class dlgSend
         Dim FolderName As String
         Dim FinalFolderName As String
         Dim Subject As String
-        Dim OnDeskPath As String = ""
+        Dim OneDrivePath As String = ""
         Dim AcntSubFolder As String = ""
         Dim FileCount As Double = 0
 
@@ -40,9 +40,9 @@ Partial Public Class dlgSend
         Dim Username As String = Convert.ToString(user_key.GetValue("UserName"))
 
         Dim SOFileFolder As Outlook.Folder = oApp.Session.GetFolderFromID(SOFolder, SOStore)
-        Dim InquiryItem As Outlook.PostItem = Nothing
+        Dim InsertNote As Outlook.PostItem = Nothing
         Dim ListItems As Outlook.Items = Nothing
-        Dim parentID As Object
+        Dim parentItem As Object
 
         Dim oSAttachments As Outlook.Attachments
         Dim SearchFilter As String
@@ -68,7 +68,7 @@ Partial Public Class dlgSend
             ' record whose entry ID is in column 6. Otherwise column 0 is a sender address to look
             ' up in Account Contacts.
             If InStr(lstItem.SelectedRows(0).Cells(0).Value.ToString, "@") = 0 Or SearchClicked = True Then
-                parentID = oApp.Session.GetItemFromID(lstItem.SelectedRows(0).Cells(6).Value.ToString)
+                parentItem = oApp.Session.GetItemFromID(lstItem.SelectedRows(0).Cells(6).Value.ToString)
             Else
                 'Check to see if an Inquiry record has been created.
                 SearchID = lstItem.SelectedRows(0).Cells(0).Value.ToString
@@ -84,7 +84,7 @@ Partial Public Class dlgSend
                 If ResultCnt > 0 Then
                     ' Outlook collections are 1-based. When several contacts match, only the first
                     ' is used.
-                    parentID = InqList(1)
+                    parentItem = InqList(1)
                 Else
                     Dim FromEmail As String = oSafeCurMail.SenderEmailAddress
                     Dim FromName As String = oSafeCurMail.SenderName
@@ -109,9 +109,9 @@ Partial Public Class dlgSend
                         FullDomain = "www." & Mid(SearchID, InStr(1, SearchID, "@") + 1, Len(SearchID))
                         ' The generated ID is the new contact's ContactID unless a picked account
                         ' supplies one.
-                        Dim SoInquiry As String = Mapping.GenerateID()
+                        Dim NewContactID As String = Mapping.GenerateID()
                         InqContactItem = SOFileFolder.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
-                        InqContactItem.UserProperties("ContactID").Value = SoInquiry
+                        InqContactItem.UserProperties("ContactID").Value = NewContactID
                         ' The body is read from the active inspector's item, not from
                         ' oSafeCurMail. With no inspector open, this step fails and no address or
                         ' phone is filled.
@@ -188,7 +188,7 @@ Partial Public Class dlgSend
                                     InqContactItem.BusinessAddressCountry = AccountItem.UserProperties("AccountCountry").Value
                                 End If
                             Else
-                                InqContactItem.UserProperties("ContactID").Value = SoInquiry
+                                InqContactItem.UserProperties("ContactID").Value = NewContactID
                                 InqContactItem.UserProperties("Account Manager").Value = Mapping.GetUserName()
                                 InqContactItem.UserProperties("Team").Value = Mapping.GetUserName()
                                 InqContactItem.UserProperties("Alignment").Value = Alignment
@@ -228,8 +228,8 @@ Partial Public Class dlgSend
                         user_key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
                         ' This reads the registry value OneDrivePath. That value is separate from
                         ' the add-in's OneDrivePath, which decided whether rdoSession was opened.
-                        OnDeskPath = user_key.GetValue("OneDrivePath", "")
-                        If OnDeskPath <> "" Then
+                        OneDrivePath = user_key.GetValue("OneDrivePath", "")
+                        If OneDrivePath <> "" Then
                             AcntSubFolder = Trim(NewNote.UserProperties("Account Name").Value)
                             If AcntSubFolder = "" Then
                                 AcntSubFolder = Trim(NewNote.UserProperties("Contact Name").Value)
@@ -269,15 +269,15 @@ Partial Public Class dlgSend
                             ' without extra separators. The configured root is assumed to have no
                             ' trailing backslash.
                             AcntSubFolder = "\" & AcntSubFolder & "\"
-                            If OnDeskPath <> "" Then
-                                OnDeskPath &= AcntSubFolder
+                            If OneDrivePath <> "" Then
+                                OneDrivePath &= AcntSubFolder
                             End If
-                            If Not Directory.Exists(OnDeskPath) Then
-                                Directory.CreateDirectory(OnDeskPath)
+                            If Not Directory.Exists(OneDrivePath) Then
+                                Directory.CreateDirectory(OneDrivePath)
                             End If
                             ' FileCount is computed here, but the 49,990 limit is applied only in
                             ' the main filing path.
-                            FileCount = Directory.GetFiles(OnDeskPath, "*.eml").Count()
+                            FileCount = Directory.GetFiles(OneDrivePath, "*.eml").Count()
                             ' ReceivedTime is converted with the current culture. Its separators
                             ' are among the characters replaced below.
                             Dim NoteFileName As String = Trim(NewNote.UserProperties("Account Name").Value) & "-Received--" & oSafeCurMail.Subject & "-" & Username & "-" & oSafeCurMail.ReceivedTime
@@ -312,15 +312,15 @@ Partial Public Class dlgSend
                             ' before ".eml" is added. Example: a 120-character path and a
                             ' 150-character name total 270, so TrimLen is 20 and the name is cut
                             ' to 130.
-                            If Not (Len(OnDeskPath & NoteFileName) < 250) Then
-                                Dim TrimLen As Short = Len(OnDeskPath & NoteFileName) - 250
+                            If Not (Len(OneDrivePath & NoteFileName) < 250) Then
+                                Dim TrimLen As Short = Len(OneDrivePath & NoteFileName) - 250
                                 NoteFileName = Mid(NoteFileName, 1, Len(NoteFileName) - TrimLen)
                             End If
                             RDOMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                             SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
                             SafeMailItem.Item = oSafeCurMail
                             ' The RFC 822 (MIME) save format matches the .eml extension.
-                            RDOMail.SaveAs(OnDeskPath & NoteFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
+                            RDOMail.SaveAs(OneDrivePath & NoteFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                             ' The stored path begins with "\" and is relative to the synced root,
                             ' so each user's own root can be put in front of it.
                             NewNote.UserProperties("OneDriveAttachment").Value = AcntSubFolder & NoteFileName & ".eml"
@@ -390,7 +390,7 @@ Partial Public Class dlgSend
             ' "OPP-1234 - " plus the original subject.
             DropDownItem = SOFileFolder.Folders("Drop Downs").Items.Find("[RecordType]='Opportunity Email'")
             If TypeName(DropDownItem) <> "Nothing" Then
-                Subject = parentID.UserProperties(DropDownItem.UserProperties("Other").Value).Value
+                Subject = parentItem.UserProperties(DropDownItem.UserProperties("Other").Value).Value
                 If Subject <> "" Then
                     ' The original message is renamed and saved before filing, so the new subject
                     ' also feeds the file name below.
@@ -400,67 +400,67 @@ Partial Public Class dlgSend
                 DropDownItem = Nothing
             End If
 
-            InquiryItem = oFolder.Items.Add("IPM.Post.Note")
-            InquiryItem.UserProperties("AccountID").Value = parentID.UserProperties("AccountID").value
-            InquiryItem.UserProperties("ContactID").Value = parentID.UserProperties("ContactID").value
-            InquiryItem.UserProperties("OppID").Value = parentID.UserProperties("OppID").value
-            InquiryItem.UserProperties("Inquiry ID").Value = parentID.UserProperties("Inquiry ID").value
-            InquiryItem.UserProperties("Account Manager").Value = parentID.UserProperties("Account Manager").value
-            InquiryItem.UserProperties("Team").Value = parentID.UserProperties("Team").value
-            InquiryItem.UserProperties("Alignment").Value = parentID.UserProperties("Alignment").value
-            InquiryItem.UserProperties("NoteID").Value = parentID.UserProperties("NoteID").value
-            InquiryItem.UserProperties("ApptID").Value = parentID.UserProperties("ApptID").value
-            InquiryItem.UserProperties("TaskID").Value = parentID.UserProperties("TaskID").value
-            InquiryItem.UserProperties("Opportunity Name").Value = parentID.UserProperties("Opportunity Name").value
-            InquiryItem.UserProperties("Activity Date").Value = Now
-            InquiryItem.UserProperties("NSAccountID").Value = parentID.UserProperties("NSAccountID").value
-            InquiryItem.UserProperties("NSContactID").Value = parentID.UserProperties("NSContactID").value
+            InsertNote = oFolder.Items.Add("IPM.Post.Note")
+            InsertNote.UserProperties("AccountID").Value = parentItem.UserProperties("AccountID").value
+            InsertNote.UserProperties("ContactID").Value = parentItem.UserProperties("ContactID").value
+            InsertNote.UserProperties("OppID").Value = parentItem.UserProperties("OppID").value
+            InsertNote.UserProperties("Inquiry ID").Value = parentItem.UserProperties("Inquiry ID").value
+            InsertNote.UserProperties("Account Manager").Value = parentItem.UserProperties("Account Manager").value
+            InsertNote.UserProperties("Team").Value = parentItem.UserProperties("Team").value
+            InsertNote.UserProperties("Alignment").Value = parentItem.UserProperties("Alignment").value
+            InsertNote.UserProperties("NoteID").Value = parentItem.UserProperties("NoteID").value
+            InsertNote.UserProperties("ApptID").Value = parentItem.UserProperties("ApptID").value
+            InsertNote.UserProperties("TaskID").Value = parentItem.UserProperties("TaskID").value
+            InsertNote.UserProperties("Opportunity Name").Value = parentItem.UserProperties("Opportunity Name").value
+            InsertNote.UserProperties("Activity Date").Value = Now
+            InsertNote.UserProperties("NSAccountID").Value = parentItem.UserProperties("NSAccountID").value
+            InsertNote.UserProperties("NSContactID").Value = parentItem.UserProperties("NSContactID").value
             ' Outlook stores an unset date as a far-future placeholder, so a year past 2040 means
             ' the message has no send time. In that case the current user and time are recorded
             ' instead.
             If Year(oSafeCurMail.SentOn) > 2040 Then
-                InquiryItem.UserProperties("Activity Date").Value = Now
-                InquiryItem.UserProperties("Original Sender").Value = Username
-                InquiryItem.UserProperties("Original Sent Time").Value = Now
+                InsertNote.UserProperties("Activity Date").Value = Now
+                InsertNote.UserProperties("Original Sender").Value = Username
+                InsertNote.UserProperties("Original Sent Time").Value = Now
             Else
-                InquiryItem.UserProperties("Activity Date").Value = oSafeCurMail.SentOn
-                InquiryItem.UserProperties("Original Sender").Value = oSafeCurMail.SenderName
-                InquiryItem.UserProperties("Original Sent Time").Value = oSafeCurMail.SentOn
+                InsertNote.UserProperties("Activity Date").Value = oSafeCurMail.SentOn
+                InsertNote.UserProperties("Original Sender").Value = oSafeCurMail.SenderName
+                InsertNote.UserProperties("Original Sent Time").Value = oSafeCurMail.SentOn
             End If
             ' This overwrites the NoteID copied from the parent a few lines up. The duplicate
             ' search keys on this message's EntryID.
-            InquiryItem.UserProperties("NoteID").Value = oSafeCurMail.EntryID
+            InsertNote.UserProperties("NoteID").Value = oSafeCurMail.EntryID
             ' Contacts carry company and full name as built-in fields. Post records carry them as
             ' user properties, and opportunities use "Name" and "Contact1".
-            If TypeName(parentID) = "ContactItem" Then
-                InquiryItem.UserProperties("Account Name").Value = parentID.CompanyName
-                InquiryItem.UserProperties("Contact Name").Value = parentID.FullName
+            If TypeName(parentItem) = "ContactItem" Then
+                InsertNote.UserProperties("Account Name").Value = parentItem.CompanyName
+                InsertNote.UserProperties("Contact Name").Value = parentItem.FullName
             Else
-                Select Case parentID.MessageClass
+                Select Case parentItem.MessageClass
                     Case "IPM.Post.CustomerService"
-                        InquiryItem.UserProperties("Account Name").Value = parentID.UserProperties("Account Name").value
-                        InquiryItem.UserProperties("Contact Name").Value = parentID.UserProperties("Contact Name").value
+                        InsertNote.UserProperties("Account Name").Value = parentItem.UserProperties("Account Name").value
+                        InsertNote.UserProperties("Contact Name").Value = parentItem.UserProperties("Contact Name").value
                     Case "IPM.Post.Opportunity"
-                        InquiryItem.UserProperties("Account Name").Value = parentID.UserProperties("Account Name").value
-                        InquiryItem.UserProperties("Opportunity Name").Value = parentID.UserProperties("Name").value
-                        InquiryItem.UserProperties("Contact Name").Value = parentID.UserProperties("Contact1").value
+                        InsertNote.UserProperties("Account Name").Value = parentItem.UserProperties("Account Name").value
+                        InsertNote.UserProperties("Opportunity Name").Value = parentItem.UserProperties("Name").value
+                        InsertNote.UserProperties("Contact Name").Value = parentItem.UserProperties("Contact1").value
                     Case "IPM.Post.SalesOutlook_2000"
-                        InquiryItem.UserProperties("Account Name").Value = parentID.UserProperties("Account Name").value
+                        InsertNote.UserProperties("Account Name").Value = parentItem.UserProperties("Account Name").value
                     Case Else
-                        InquiryItem.UserProperties("Account Name").Value = parentID.UserProperties("Account Name").value
-                        InquiryItem.UserProperties("Contact Name").Value = parentID.UserProperties("Contact Name").value
+                        InsertNote.UserProperties("Account Name").Value = parentItem.UserProperties("Account Name").value
+                        InsertNote.UserProperties("Contact Name").Value = parentItem.UserProperties("Contact Name").value
                 End Select
             End If
-            InquiryItem.UserProperties("Type").Value = cbEmailType.Text
-            InquiryItem.Subject = txtSubject.Text
-            InquiryItem.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
+            InsertNote.UserProperties("Type").Value = cbEmailType.Text
+            InsertNote.Subject = txtSubject.Text
+            InsertNote.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
             user_key.Close()
             user_key = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
-            OnDeskPath = user_key.GetValue("OneDrivePath", "")
-            If OnDeskPath <> "" Then
-                AcntSubFolder = Trim(InquiryItem.UserProperties("Account Name").Value)
+            OneDrivePath = user_key.GetValue("OneDrivePath", "")
+            If OneDrivePath <> "" Then
+                AcntSubFolder = Trim(InsertNote.UserProperties("Account Name").Value)
                 If AcntSubFolder = "" Then
-                    AcntSubFolder = Trim(InquiryItem.UserProperties("Contact Name").Value)
+                    AcntSubFolder = Trim(InsertNote.UserProperties("Contact Name").Value)
                 End If
                 AcntSubFolder = Replace(AcntSubFolder, "'", " ")
                 AcntSubFolder = Replace(AcntSubFolder, ":", " ")
@@ -491,19 +491,19 @@ Partial Public Class dlgSend
                 AcntSubFolder = Replace(AcntSubFolder, ")", " ")
                 AcntSubFolder = Trim(AcntSubFolder)
                 AcntSubFolder = "\" & AcntSubFolder & "\"
-                If OnDeskPath <> "" Then
-                    OnDeskPath &= AcntSubFolder
+                If OneDrivePath <> "" Then
+                    OneDrivePath &= AcntSubFolder
                 End If
-                If Not Directory.Exists(OnDeskPath) Then
-                    Directory.CreateDirectory(OnDeskPath)
+                If Not Directory.Exists(OneDrivePath) Then
+                    Directory.CreateDirectory(OneDrivePath)
                 End If
-                FileCount = Directory.GetFiles(OnDeskPath, "*.eml").Count()
+                FileCount = Directory.GetFiles(OneDrivePath, "*.eml").Count()
                 ' An account folder holding more than 49,990 .eml files has its path cleared. The
                 ' mail is then attached to the note instead of saved.
                 If FileCount > 49990 Then
-                    OnDeskPath = ""
+                    OneDrivePath = ""
                 End If
-                Dim FileName As String = Trim(InquiryItem.UserProperties("Account Name").Value) & "-Received-" & InquiryItem.UserProperties("Contact Name").Value & "-" & oSafeCurMail.Subject & "-" & oSafeCurMail.SenderName & "-" & oSafeCurMail.ReceivedTime
+                Dim FileName As String = Trim(InsertNote.UserProperties("Account Name").Value) & "-Received-" & InsertNote.UserProperties("Contact Name").Value & "-" & oSafeCurMail.Subject & "-" & oSafeCurMail.SenderName & "-" & oSafeCurMail.ReceivedTime
                 FileName = Replace(FileName, ":", " ")
                 FileName = Replace(FileName, "\", " ")
                 FileName = Replace(FileName, "/", " ")
@@ -529,28 +529,28 @@ Partial Public Class dlgSend
                 FileName = Replace(FileName, "%", " ")
                 FileName = Replace(FileName, ">", " ")
                 FileName = Replace(FileName, "<", " ")
-                ' Same cap as the new-contact path. If FileCount cleared OnDeskPath, the cap
+                ' Same cap as the new-contact path. If FileCount cleared OneDrivePath, the cap
                 ' measures the file name alone.
-                If Not (Len(OnDeskPath & FileName) < 250) Then
-                    Dim CutLen As Short = Len(OnDeskPath & FileName) - 250
+                If Not (Len(OneDrivePath & FileName) < 250) Then
+                    Dim CutLen As Short = Len(OneDrivePath & FileName) - 250
                     FileName = Mid(FileName, 1, Len(FileName) - CutLen)
                 End If
                 RDOMail = rdoSession.GetRDOObjectFromOutlookObject(oSafeCurMail)
                 Err.Clear()
-                If OnDeskPath <> "" Then
-                    RDOMail.SaveAs(OnDeskPath & FileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
-                    InquiryItem.UserProperties("OneDriveAttachment").Value = AcntSubFolder & FileName & ".eml"
+                If OneDrivePath <> "" Then
+                    RDOMail.SaveAs(OneDrivePath & FileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
+                    InsertNote.UserProperties("OneDriveAttachment").Value = AcntSubFolder & FileName & ".eml"
                 Else
-                    oSAttachments = InquiryItem.Attachments
+                    oSAttachments = InsertNote.Attachments
                     oSAttachments.Add(oSafeCurMail, , Outlook.OlAttachmentType.olByValue)
                 End If
                 SafeMailItem = Nothing
             Else
-                oSAttachments = InquiryItem.Attachments
+                oSAttachments = InsertNote.Attachments
                 oSAttachments.Add(oSafeCurMail, , Outlook.OlAttachmentType.olByValue)
             End If
             Err.Clear()
-            InquiryItem.Save()
+            InsertNote.Save()
             If Err.Number <> 0 Then
                 MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
                 GoTo CLOSE_DIALOG
