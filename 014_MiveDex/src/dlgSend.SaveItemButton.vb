@@ -16,7 +16,7 @@ Partial Public Class dlgSend
         Dim olapp As Outlook.Application = Globals.SalesOutlook_AddIn.Application
         Dim ns As [Outlook]._NameSpace
         Dim td As Folder
-        Dim newmail As PostItem
+        Dim InsertNote As PostItem
         Dim Items As Outlook.Items = Nothing
         Dim AcctPost As Object
         Dim Attachments As Outlook.Attachments
@@ -109,8 +109,8 @@ Partial Public Class dlgSend
                 End If
 
                 Website = "www." & Mid(strAddress, InStr(1, strAddress, "@") + 1, Len(strAddress))
-                Dim strAcctID As String
-                strAcctID = GenerateID()
+                Dim NewContactID As String
+                NewContactID = GenerateID()
 
                 Dim objContact As ContactItem
                 objContact = CType(td.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact"), ContactItem)
@@ -209,7 +209,7 @@ Partial Public Class dlgSend
                 ' ContactID, Account Manager, Team, Alignment, Account Name and CompanyName always
                 ' end up from the sender's domain and the current user. Only the other copied
                 ' fields and the phone and address fallbacks survive from the account.
-                objContact.UserProperties.Item("ContactID").Value = strAcctID
+                objContact.UserProperties.Item("ContactID").Value = NewContactID
                 objContact.UserProperties.Item("Account Manager").Value = GetUserName()
                 objContact.UserProperties.Item("Team").Value = GetUserName()
                 objContact.UserProperties.Item("Alignment").Value = salesAlignment
@@ -308,38 +308,38 @@ CreateNote:
 
         Dim strEmailType As String
 
-        Dim OutlookSetupFolder As MAPIFolder
-        Dim CreateEmail As PostItem
+        Dim DropDownsFolder As MAPIFolder
+        Dim DropDownItem As PostItem
 
-        OutlookSetupFolder = td.Folders("Drop Downs")
+        DropDownsFolder = td.Folders("Drop Downs")
         ' The "Other" property of this Drop Downs record names the AcctPost property to prefix.
         ' Example: Subject "Opp: ", value "Renewal" and mail subject "Quote" give "Opp: Renewal -
         ' Quote". The source mail itself is saved with the new subject.
-        CreateEmail = OutlookSetupFolder.Items.Find("[RecordType]='Opportunity Email'")
+        DropDownItem = DropDownsFolder.Items.Find("[RecordType]='Opportunity Email'")
 
-        If TypeName(CreateEmail) <> "Nothing" Then
+        If TypeName(DropDownItem) <> "Nothing" Then
             ' AcctPost is late-bound here, so it can be a ContactItem or any post class.
-            strEmailType = AcctPost.UserProperties(CreateEmail.UserProperties("Other").Value).Value
+            strEmailType = AcctPost.UserProperties(DropDownItem.UserProperties("Other").Value).Value
             If strEmailType <> "" Then
-                oSafeCurMail.Subject = CreateEmail.Subject & strEmailType & " - " & oSafeCurMail.Subject
+                oSafeCurMail.Subject = DropDownItem.Subject & strEmailType & " - " & oSafeCurMail.Subject
                 oSafeCurMail.Save()
             End If
-            CreateEmail = Nothing
+            DropDownItem = Nothing
         End If
 
-        newmail = CType(myFolder.Items.Add("IPM.Post.Note"), PostItem)
-        newmail.UserProperties("AccountID").Value = AcctPost.UserProperties("AccountID").value
-        newmail.UserProperties("ContactID").Value = AcctPost.UserProperties("ContactID").value
-        newmail.UserProperties("OppID").Value = AcctPost.UserProperties("OppID").value
-        newmail.UserProperties("Inquiry ID").Value = AcctPost.UserProperties("Inquiry ID").value
-        newmail.UserProperties("Account Manager").Value = AcctPost.UserProperties("Account Manager").value
-        newmail.UserProperties("Team").Value = AcctPost.UserProperties("Team").value
-        newmail.UserProperties("Alignment").Value = AcctPost.UserProperties("Alignment").value
-        newmail.UserProperties("NoteID").Value = AcctPost.UserProperties("NoteID").value
-        newmail.UserProperties("ApptID").Value = AcctPost.UserProperties("ApptID").value
-        newmail.UserProperties("TaskID").Value = AcctPost.UserProperties("TaskID").value
-        newmail.UserProperties("Opportunity Name").Value = AcctPost.UserProperties("Opportunity Name").value
-        newmail.UserProperties("Activity Date").Value = Now()
+        InsertNote = CType(myFolder.Items.Add("IPM.Post.Note"), PostItem)
+        InsertNote.UserProperties("AccountID").Value = AcctPost.UserProperties("AccountID").value
+        InsertNote.UserProperties("ContactID").Value = AcctPost.UserProperties("ContactID").value
+        InsertNote.UserProperties("OppID").Value = AcctPost.UserProperties("OppID").value
+        InsertNote.UserProperties("Inquiry ID").Value = AcctPost.UserProperties("Inquiry ID").value
+        InsertNote.UserProperties("Account Manager").Value = AcctPost.UserProperties("Account Manager").value
+        InsertNote.UserProperties("Team").Value = AcctPost.UserProperties("Team").value
+        InsertNote.UserProperties("Alignment").Value = AcctPost.UserProperties("Alignment").value
+        InsertNote.UserProperties("NoteID").Value = AcctPost.UserProperties("NoteID").value
+        InsertNote.UserProperties("ApptID").Value = AcctPost.UserProperties("ApptID").value
+        InsertNote.UserProperties("TaskID").Value = AcctPost.UserProperties("TaskID").value
+        InsertNote.UserProperties("Opportunity Name").Value = AcctPost.UserProperties("Opportunity Name").value
+        InsertNote.UserProperties("Activity Date").Value = Now()
 
 
         Dim UserName As String
@@ -347,51 +347,51 @@ CreateNote:
         ' A sent year past 2040 is taken as no real send time. The note then uses the current time
         ' and the registry UserName rather than the mail's values.
         If DateAndTime.Year(oSafeCurMail.SentOn) > 2040 Then
-            newmail.UserProperties.Item("Activity Date").Value = Now()
-            newmail.UserProperties.Item("Original Sender").Value = UserName
-            newmail.UserProperties.Item("Original Sent Time").Value = Now()
+            InsertNote.UserProperties.Item("Activity Date").Value = Now()
+            InsertNote.UserProperties.Item("Original Sender").Value = UserName
+            InsertNote.UserProperties.Item("Original Sent Time").Value = Now()
         Else
-            newmail.UserProperties.Item("Activity Date").Value = oSafeCurMail.SentOn
-            newmail.UserProperties.Item("Original Sender").Value = oSafeCurMail.SenderName
-            newmail.UserProperties.Item("Original Sent Time").Value = oSafeCurMail.SentOn
+            InsertNote.UserProperties.Item("Activity Date").Value = oSafeCurMail.SentOn
+            InsertNote.UserProperties.Item("Original Sender").Value = oSafeCurMail.SenderName
+            InsertNote.UserProperties.Item("Original Sent Time").Value = oSafeCurMail.SentOn
         End If
 
         ' This overwrites the NoteID copied from AcctPost above. The duplicate check depends on
         ' NoteID holding the mail's EntryID.
-        newmail.UserProperties.Item("NoteID").Value = oSafeCurMail.EntryID
+        InsertNote.UserProperties.Item("NoteID").Value = oSafeCurMail.EntryID
 
         If TypeName(AcctPost) = "ContactItem" Then
-            newmail.UserProperties.Item("Account Name").Value = AcctPost.CompanyName
-            newmail.UserProperties.Item("Contact Name").Value = AcctPost.FullName
+            InsertNote.UserProperties.Item("Account Name").Value = AcctPost.CompanyName
+            InsertNote.UserProperties.Item("Contact Name").Value = AcctPost.FullName
         Else
             ' SalesOutlook_2000 posts carry no Contact Name, so none is copied for them.
             Select Case (AcctPost.MessageClass)
                 Case "IPM.Post.CustomerService"
-                    newmail.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
-                    newmail.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact Name").Value
+                    InsertNote.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
+                    InsertNote.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact Name").Value
 
                 Case "IPM.Post.Opportunity"
-                    newmail.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
-                    newmail.UserProperties.Item("Opportunity Name").Value = AcctPost.UserProperties.Item("Name").Value
-                    newmail.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact1").Value
+                    InsertNote.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
+                    InsertNote.UserProperties.Item("Opportunity Name").Value = AcctPost.UserProperties.Item("Name").Value
+                    InsertNote.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact1").Value
 
                 Case "IPM.Post.SalesOutlook_2000"
-                    newmail.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
+                    InsertNote.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
 
                 Case Else
-                    newmail.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
-                    newmail.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact Name").Value
+                    InsertNote.UserProperties.Item("Account Name").Value = AcctPost.UserProperties.Item("Account Name").Value
+                    InsertNote.UserProperties.Item("Contact Name").Value = AcctPost.UserProperties.Item("Contact Name").Value
             End Select
         End If
 
-        newmail.UserProperties("Type").Value = cbEmailType.Text
-        newmail.Subject = txtSubject.Text
+        InsertNote.UserProperties("Type").Value = cbEmailType.Text
+        InsertNote.Subject = txtSubject.Text
         ' Two line breaks go ahead of the original HTML body.
-        newmail.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
-        Attachments = newmail.Attachments
+        InsertNote.HTMLBody = vbCrLf & vbCrLf & oSafeCurMail.HTMLBody
+        Attachments = InsertNote.Attachments
         Attachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
 
-        newmail.Post()
+        InsertNote.Post()
 
         ' Only sent mail is marked as filed. An existing flag is left unchanged.
         If oSafeCurMail.Sent = True Then
