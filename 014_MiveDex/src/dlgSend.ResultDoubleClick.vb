@@ -54,7 +54,7 @@ Partial Public Class dlgSend
         ' property leaves variables as Nothing, and later calls on them are skipped as well.
         On Error Resume Next
 
-        Dim salesOutlookStore As Outlook.Folder = outlookApp.Session.GetFolderFromID(AccountFolderID, StoreID)
+        Dim AccountFolder As Outlook.Folder = outlookApp.Session.GetFolderFromID(AccountFolderID, StoreID)
 
         Dim InsertNote As Outlook.PostItem
         Dim items As Outlook.Items
@@ -93,7 +93,7 @@ Partial Public Class dlgSend
 
 
             Dim items5 As Outlook.Items
-            items5 = salesOutlookStore.Folders("Account Contacts").Items.Restrict(Searchstring)
+            items5 = AccountFolder.Folders("Account Contacts").Items.Restrict(Searchstring)
 
             Dim contactCount As Integer = 0
             contactCount = items5.Count
@@ -125,7 +125,7 @@ Partial Public Class dlgSend
                     Dim NewContact4 As Outlook.ContactItem
                     ' The custom message class makes the new item open in the account contact
                     ' form.
-                    NewContact4 = salesOutlookStore.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
+                    NewContact4 = AccountFolder.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
                     Dim mail As Outlook.MailItem
                     ' The phone and address are parsed from the mail in the active inspector, not
                     ' from oSafeCurMail.
@@ -208,7 +208,7 @@ Partial Public Class dlgSend
                             ' Column 7 of the picker result is used as the account's entry ID.
                             accountEntryID = slist5(0, 7)
 
-                            oDefaultAccount = outlookApp.Session.GetItemFromID(accountEntryID, salesOutlookStore.StoreID)
+                            oDefaultAccount = outlookApp.Session.GetItemFromID(accountEntryID, AccountFolder.StoreID)
 
                             NewContact4.UserProperties("Account Name").Value = oDefaultAccount.UserProperties("Account Name").Value
                             NewContact4.UserProperties("AccountID").Value = oDefaultAccount.UserProperties("AccountID").Value
@@ -259,7 +259,7 @@ Partial Public Class dlgSend
 
                     lastpath = ""
 
-                    subfolder = salesOutlookStore.Folders("Notes")
+                    subfolder = AccountFolder.Folders("Notes")
 
                     InsertNote = subfolder.Items.Add("IPM.Post.Note")
                     ' The note copies its keys from the new contact. NoteID is set to the mail's
@@ -413,11 +413,11 @@ Partial Public Class dlgSend
             Dim targetFolder As String
             targetFolder = value
             If targetFolder = "" Then targetFolder = "Email"
-            subfolder = salesOutlookStore.Folders(targetFolder)
+            subfolder = AccountFolder.Folders(targetFolder)
             ' When the configured folder is missing, subfolder stays Nothing and the note goes to
             ' Notes instead.
             If TypeName(subfolder) = "Nothing" Then
-                subfolder = salesOutlookStore.Folders("Notes")
+                subfolder = AccountFolder.Folders("Notes")
         End If
             ' An unsaved mail has no EntryID. Saving it gives it one to search for and to store as
             ' NoteID.
@@ -444,21 +444,21 @@ Partial Public Class dlgSend
                 End If
             End If
 
-            Dim TemplateNoteId As Outlook.PostItem
+            Dim DropDownItem As Outlook.PostItem
             ' The "Other" property of the template names a property on the selected item. A
             ' non-empty value of that property is put in front of the mail subject as template
             ' subject, value, " - ", then the old subject.
-            TemplateNoteId = salesOutlookStore.Folders("Drop Downs").Items.Find("[RecordType]='Opportunity Email'")
+            DropDownItem = AccountFolder.Folders("Drop Downs").Items.Find("[RecordType]='Opportunity Email'")
 
 
-        If TypeName(TemplateNoteId) <> "Nothing" Then
-            myString = oCurItem.UserProperties(TemplateNoteId.UserProperties("Other").Value).Value
+        If TypeName(DropDownItem) <> "Nothing" Then
+            myString = oCurItem.UserProperties(DropDownItem.UserProperties("Other").Value).Value
             If myString <> "" Then
-                oSafeCurMail.Subject = TemplateNoteId.Subject & myString & " - " & oSafeCurMail.Subject
+                oSafeCurMail.Subject = DropDownItem.Subject & myString & " - " & oSafeCurMail.Subject
                 oSafeCurMail.Save()
             End If
 
-            TemplateNoteId = Nothing
+            DropDownItem = Nothing
 
         End If
 
