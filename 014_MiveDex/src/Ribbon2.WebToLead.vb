@@ -14,7 +14,7 @@ Partial Public Class Ribbon2
         ' window is still closed and the lead still displayed.
         On Error Resume Next
         Dim evt As Outlook.MailItem
-        Dim oldId As Object, myFolder As Object, o As Object, evtItem As Object
+        Dim lookupRecord As Object, myFolder As Object, o As Object, evtItem As Object
         Dim recordExists As Boolean, done As Boolean
         Dim evtBody As String, lstring As String
         Dim leadSourceHolder, leadSourceEnd As Integer
@@ -66,7 +66,7 @@ Partial Public Class Ribbon2
         End If
 
         If (recordExists) Then
-            Dim i As Integer, p As Object, propSub As Object, propValue As String, propPos As String, propNull As Object
+            Dim i As Integer, p As Object, propSub As Object, propValue As String, propLabel As String, labelPos As Object
             Dim n As Integer
             Dim bodyOffset As Object
 
@@ -74,12 +74,12 @@ Partial Public Class Ribbon2
             ' same field, the later record's value wins.
             n = o.Count
             For i = 1 To n
-                oldId = o(i)
+                lookupRecord = o(i)
                 evtItem = evt
 
                 If (recordExists) Then
                     p = o(i).Subject 'for web2leads
-                    evtBody = oldId.Body 'for web2leads
+                    evtBody = lookupRecord.Body 'for web2leads
                     propValue = evtItem.Body
                     ' Each configured label gets "%%" in front, every CRLF then becomes a space,
                     ' and every "%%" becomes a CRLF. This puts each label at the start of its own
@@ -88,11 +88,11 @@ Partial Public Class Ribbon2
                     ' in the body, or a label that also appears inside other text, starts a new
                     ' line too.
                     For idx As Integer = 1 To 14
-                        propPos = ""
+                        propLabel = ""
 
-                        propPos = o(i).UserProperties("Web2Lead" & idx).Value
-                        If (propPos <> "") Then
-                            propValue = Replace(propValue, propPos, "%%" & propPos)
+                        propLabel = o(i).UserProperties("Web2Lead" & idx).Value
+                        If (propLabel <> "") Then
+                            propValue = Replace(propValue, propLabel, "%%" & propLabel)
                         End If
 
                     Next
@@ -102,7 +102,7 @@ Partial Public Class Ribbon2
                     done = False
                     bodyOffset = 1
                     For i2 As Integer = 1 To 14
-                        propPos = o(i).UserProperties("Web2Lead" & i2).Value
+                        propLabel = o(i).UserProperties("Web2Lead" & i2).Value
 
 
                         ' InStr with an empty search string returns 1, so an empty "Other" value
@@ -112,7 +112,7 @@ Partial Public Class Ribbon2
                         End If
 
                         'ignore blank fields
-                        If ((propPos <> "")) Then
+                        If ((propLabel <> "")) Then
 
 
                             ' The value starts after the label and one separator character (two
@@ -121,14 +121,14 @@ Partial Public Class Ribbon2
                             ' 3+5+1=9, the next Chr(13) is at 13, and the length is 13-5-3-1=4,
                             ' which gives "Ann ". When no Chr(13) follows, the length is negative,
                             ' Mid raises an error, and propSub stays "", so that field is not set.
-                            propNull = InStr(1, propValue, propPos)
-                            If (propNull > 0) Then
+                            labelPos = InStr(1, propValue, propLabel)
+                            If (labelPos > 0) Then
                                 propSub = ""
 
                                 If (evtItem.BodyFormat = Outlook.OlBodyFormat.olFormatRichText) Then
-                                    propSub = Mid(propValue, propNull + Len(propPos) + 2, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 2)
+                                    propSub = Mid(propValue, labelPos + Len(propLabel) + 2, InStr(labelPos + Len(propLabel) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propLabel) - labelPos - 2)
                                 Else
-                                    propSub = Mid(propValue, propNull + Len(propPos) + 1, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 1)
+                                    propSub = Mid(propValue, labelPos + Len(propLabel) + 1, InStr(labelPos + Len(propLabel) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propLabel) - labelPos - 1)
                                 End If
 
                                 ' Tabs are removed so that labels aligned with tabs in the mail do
@@ -187,7 +187,7 @@ Partial Public Class Ribbon2
                 Else
                     'for all others besides web leads
                     p = o(i).Subject
-                    evtBody = oldId.Body 'for web2leads
+                    evtBody = lookupRecord.Body 'for web2leads
                     propValue = evtItem.body
                     Dim htmlbody As String
                     Dim rtfbody As String
@@ -208,34 +208,34 @@ Partial Public Class Ribbon2
 
 
                     For i2 As Integer = 1 To 14
-                        propPos = o(i).UserProperties("Web2Lead" & i2).Value
+                        propLabel = o(i).UserProperties("Web2Lead" & i2).Value
 
-                        If (propPos <> "") Then
+                        If (propLabel <> "") Then
 
-                            propNull = InStr(1, propValue, propPos)
-                            propValue = propValue.Replace(propPos, "[" & propPos & "]")
+                            labelPos = InStr(1, propValue, propLabel)
+                            propValue = propValue.Replace(propLabel, "[" & propLabel & "]")
 
                         End If
                     Next
 
                     For i2 As Integer = 1 To 14
-                        propPos = o(i).UserProperties("Web2Lead" & i2).Value
+                        propLabel = o(i).UserProperties("Web2Lead" & i2).Value
 
 
                         'ignore blank fields
-                        If ((propPos <> "")) Then
+                        If ((propLabel <> "")) Then
 
 
-                            propNull = InStr(1, propValue, propPos)
-                            If (propNull > 0) Then
+                            labelPos = InStr(1, propValue, propLabel)
+                            If (labelPos > 0) Then
                                 propSub = ""
                                 If (evtItem.BodyFormat = Outlook.OlBodyFormat.olFormatRichText) Then
-                                    propSub = Mid(propValue, propNull + Len(propPos) + 2, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 2)
+                                    propSub = Mid(propValue, labelPos + Len(propLabel) + 2, InStr(labelPos + Len(propLabel) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propLabel) - labelPos - 2)
                                 Else
-                                    propSub = Mid(propValue, propNull + Len(propPos) + 1, InStr(propNull + Len(propPos) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propPos) - propNull - 1)
+                                    propSub = Mid(propValue, labelPos + Len(propLabel) + 1, InStr(labelPos + Len(propLabel) + 1, propValue, Chr(13), vbBinaryCompare) - Len(propLabel) - labelPos - 1)
                                 End If
                                 Dim PropMyValue As String
-                                PropMyValue = Mid(propValue, propNull + Len(propPos) + 2)
+                                PropMyValue = Mid(propValue, labelPos + Len(propLabel) + 2)
                                 Dim tmp As Integer
                                 tmp = InStr(PropMyValue, "[", vbBinaryCompare)
 
