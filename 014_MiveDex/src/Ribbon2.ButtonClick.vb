@@ -510,14 +510,14 @@ Partial Public Class Ribbon2
                         Dim intResult As Integer = MsgBox("JalviLin Account/Contact " & sEmail & " NOT FOUND!" & Chr(13) & "Would you like to Create an Account/Contact", vbYesNo, "JalviLin")
                         If intResult = vbYes Then
                             Dim FirstName As String = Mid(sEmail, 1, (InStr(1, sEmail, "@") - 1))
-                            Dim LastName As String = Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
+                            Dim Website As String = Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
                             Dim CompanyName As String
-                            If InStr(1, LastName, ".com") = 0 Then
-                                CompanyName = LastName
+                            If InStr(1, Website, ".com") = 0 Then
+                                CompanyName = Website
                             Else
-                                CompanyName = Mid(LastName, 1, (InStr(1, LastName, ".com") - 1))
+                                CompanyName = Mid(Website, 1, (InStr(1, Website, ".com") - 1))
                             End If
-                            LastName = "www." & Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
+                            Website = "www." & Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
                             Dim contactID As String = GenerateID()
 
                             Dim Conf As Outlook.ContactItem = CType(saFolderApp.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact"), Outlook.ContactItem)
@@ -544,7 +544,7 @@ Partial Public Class Ribbon2
                             End If
                             Conf.UserProperties.Item("Account Name").Value = CompanyName
                             Conf.CompanyName = CompanyName
-                            Conf.WebPage = LastName
+                            Conf.WebPage = Website
                             Conf.FullName = FirstName
                             Conf.Subject = FirstName
                             Conf.Email1Address = sEmail
@@ -554,8 +554,8 @@ Partial Public Class Ribbon2
                             Conf.Display()
 
 
-                            Dim noteFile As Outlook.MAPIFolder = saFolderApp.Folders.Item("Notes")
-                            Dim newNote As Outlook.PostItem = noteFile.Items.Add("IPM.Post.Note")
+                            Dim noteFolder As Outlook.MAPIFolder = saFolderApp.Folders.Item("Notes")
+                            Dim newNote As Outlook.PostItem = noteFolder.Items.Add("IPM.Post.Note")
                             ' The note takes AccountID and ContactID from the new contact, so it
                             ' belongs to both.
                             newNote.UserProperties.Item("AccountID").Value = AccountID
@@ -645,14 +645,14 @@ Partial Public Class Ribbon2
                         If intResult = vbYes Then
 
                             Dim FirstName As String = Mid(sEmail, 1, (InStr(1, sEmail, "@") - 1))
-                            Dim LastName As String = Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
+                            Dim Website As String = Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
                             Dim CompanyName As String
-                            If InStr(1, LastName, ".com") = 0 Then
-                                CompanyName = LastName
+                            If InStr(1, Website, ".com") = 0 Then
+                                CompanyName = Website
                             Else
-                                CompanyName = Mid(LastName, 1, (InStr(1, LastName, ".com") - 1))
+                                CompanyName = Mid(Website, 1, (InStr(1, Website, ".com") - 1))
                             End If
-                            LastName = "www." & Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
+                            Website = "www." & Mid(sEmail, InStr(1, sEmail, "@") + 1, Len(sEmail))
                             Dim contactID As String = GenerateID()
 
                             Dim Conf As Outlook.ContactItem = CType(saFolderApp.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact"), Outlook.ContactItem)
@@ -676,7 +676,7 @@ Partial Public Class Ribbon2
                             End If
                             Conf.UserProperties.Item("Account Name").Value = CompanyName
                             Conf.CompanyName = CompanyName
-                            Conf.WebPage = LastName
+                            Conf.WebPage = Website
                             Conf.FullName = FirstName
                             Conf.Subject = FirstName
                             Conf.Email1Address = sEmail
@@ -685,8 +685,8 @@ Partial Public Class Ribbon2
                             Conf.Save()
                             Conf.Display()
 
-                            Dim noteFile As Outlook.MAPIFolder = saFolderApp.Folders.Item("Notes")
-                            Dim newNote As Outlook.PostItem = noteFile.Items.Add("IPM.Post.Note")
+                            Dim noteFolder As Outlook.MAPIFolder = saFolderApp.Folders.Item("Notes")
+                            Dim newNote As Outlook.PostItem = noteFolder.Items.Add("IPM.Post.Note")
                             newNote.UserProperties.Item("AccountID").Value = AccountID
                             newNote.UserProperties.Item("ContactID").Value = contactID
                             newNote.UserProperties.Item("Account Manager").Value = Conf.UserProperties.Item("Account Manager").Value
