@@ -28,7 +28,7 @@ Public Class EmailCampaign
         Dim myStoreID
         Dim objOlok As Object
         Dim objSafeMailItem As Object
-        Dim myUnsafeMailItem
+        Dim mySafeMailItem
         Dim myMailItem As PostItem
         Dim newemailplaceholder As String = ""
         Dim msgObj As Object
@@ -136,13 +136,13 @@ Public Class EmailCampaign
 
             myMailItem = Globals.JalviLin_AddIn.Application.Session.GetItemFromID(myEntryID)
 
-            myUnsafeMailItem = CreateObject("JalviLinOMG.SafeMailItem")
-            myUnsafeMailItem.Item = myMailItem
+            mySafeMailItem = CreateObject("JalviLinOMG.SafeMailItem")
+            mySafeMailItem.Item = myMailItem
             ' The message class is changed before saving as a template, so the template creates a
             ' mail item, which is the type NewItem2 is declared as.
-            myUnsafeMailItem.MessageClass = "IPM.Note"
-            myUnsafeMailItem.Save()
-            myUnsafeMailItem.SaveAs(myAppdataSOFolder & "\MyEmailTemplate.oft", Outlook.OlSaveAsType.olTemplate)
+            mySafeMailItem.MessageClass = "IPM.Note"
+            mySafeMailItem.Save()
+            mySafeMailItem.SaveAs(myAppdataSOFolder & "\MyEmailTemplate.oft", Outlook.OlSaveAsType.olTemplate)
             myMailItem.Delete()
             Dim NewItem As MailItem
             Dim NewItem2 As MailItem
@@ -385,7 +385,7 @@ done:
         objFolder = Nothing
         objPost = Nothing
         objItem = Nothing
-        myUnsafeMailItem = Nothing
+        mySafeMailItem = Nothing
         myMailItem = Nothing
         msgObj = Nothing
         Me.Close()
