@@ -112,21 +112,21 @@ Partial Public Class Ribbon2
                 Dim noteFolderRDO = RDO.GetFolderFromID(objOpsMAPIFolder.EntryID, objOpsMAPIFolder.StoreID)
 
                 'Check for duplicate creation
-                Dim objDupRDO As Outlook.Items
-                objDupRDO = Nothing
+                Dim objDupItems As Outlook.Items
+                objDupItems = Nothing
                 ' Any note in the target folder whose NoteID equals this message's EntryID means
                 ' the mail was already filed, so the routine stops. This check, not the
                 ' BillingInformation test above, is what stops refiling of mail marked "SO Auto
                 ' Filed".
-                objDupRDO = objOpsMAPIFolder.Items.Restrict("@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NoteID" & Chr(34) & " = '" & pMessage.EntryID & "'")
+                objDupItems = objOpsMAPIFolder.Items.Restrict("@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NoteID" & Chr(34) & " = '" & pMessage.EntryID & "'")
 
-                If TypeName(objDupRDO) <> "Nothing" Then
-                    If objDupRDO.Count > 0 Then
-                        objDupRDO = Nothing
+                If TypeName(objDupItems) <> "Nothing" Then
+                    If objDupItems.Count > 0 Then
+                        objDupItems = Nothing
                         GoTo OutOfHere
                     End If
                 End If
-                objDupRDO = Nothing
+                objDupItems = Nothing
 
                 'check for sender email address
                 y = pMessage
