@@ -342,15 +342,15 @@ Partial Public Class SalesOutlookAppt
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
         Dim myrecipient As Outlook.PostItem
-        Dim fldOppList As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldOppList = objApp.Session.GetFolderFromID(foldEntryID, storeID)
+        acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
         ' The account is looked up by AccountID in the profile folder; Find returns the first
         ' match.
-        myrecipient = fldOppList.Items.Find("[AccountID] = '" & OutlookItem.userproperties("AccountID").value & "'")
+        myrecipient = acctProfileFolder.Items.Find("[AccountID] = '" & OutlookItem.userproperties("AccountID").value & "'")
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing
@@ -361,20 +361,20 @@ Partial Public Class SalesOutlookAppt
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
         Dim myrecipient As Outlook.ContactItem
-        Dim fldContactList As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldContactList = objApp.Session.GetFolderFromID(foldEntryID, storeID)
+        acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
 
         If OutlookItem.userproperties("ContactID").Value <> "" Then
-            myrecipient = fldContactList.Folders("Account Contacts").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
+            myrecipient = acctProfileFolder.Folders("Account Contacts").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
 
             If TypeName(myrecipient) = "Nothing" Then
                 ' A contact not found in Account Contacts is looked up in the Leads folder beside
                 ' the profile folder.
-                myrecipient = fldContactList.Parent.Folders("Leads").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
+                myrecipient = acctProfileFolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
             End If
 
             myrecipient.Display()
@@ -393,13 +393,13 @@ Partial Public Class SalesOutlookAppt
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
         Dim myrecipient As Outlook.PostItem
-        Dim fldopp As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldopp = objApp.Session.GetFolderFromID(foldEntryID, storeID)
-        myrecipient = fldopp.Folders("Opportunities").Items.Find("[OppID] = '" & OutlookItem.userproperties("OppID").value & "'")
+        acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
+        myrecipient = acctProfileFolder.Folders("Opportunities").Items.Find("[OppID] = '" & OutlookItem.userproperties("OppID").value & "'")
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing
@@ -410,13 +410,13 @@ Partial Public Class SalesOutlookAppt
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
         Dim myrecipient As Outlook.PostItem
-        Dim fldInq As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldInq = objApp.Session.GetFolderFromID(foldEntryID, storeID)
-        myrecipient = fldInq.Folders("Customer Service").Items.Find("[Inquiry ID] = '" & OutlookItem.userproperties("Inquiry ID").value & "'")
+        acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
+        myrecipient = acctProfileFolder.Folders("Customer Service").Items.Find("[Inquiry ID] = '" & OutlookItem.userproperties("Inquiry ID").value & "'")
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing
@@ -463,14 +463,14 @@ Partial Public Class SalesOutlookAppt
         On Error Resume Next
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
-        Dim fldContactList As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim myrecipient As Outlook.ContactItem
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldContactList = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(foldEntryID, storeID)
-        myrecipient = fldContactList.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
+        acctProfileFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(foldEntryID, storeID)
+        myrecipient = acctProfileFolder.Folders("Account Contacts").Items.Add("IPM.Contact.Account Contact")
         myrecipient.UserProperties("ContactID").Value = Mapping.GenerateID()
         ' The ContactID is written to the appointment before the form is displayed, because
         ' Timer1_Tick finds the saved contact through this appointment value.
@@ -487,16 +487,16 @@ Partial Public Class SalesOutlookAppt
         On Error Resume Next
         Dim regkey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
         Dim foldEntryID As String, storeID As String
-        Dim fldContactList As Outlook.Folder
+        Dim acctProfileFolder As Outlook.Folder
         Dim mycontact As Outlook.ContactItem
         Dim myFolder As Outlook.MAPIFolder
 
         foldEntryID = Convert.ToString(regkey.GetValue("AccountProfileFolderID"))
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
-        fldContactList = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(foldEntryID, storeID)
+        acctProfileFolder = Globals.SalesOutlook_AddIn.Application.Session.GetFolderFromID(foldEntryID, storeID)
         ' Only Account Contacts is searched here, not Leads, because createContact always adds the
         ' new contact there.
-        mycontact = fldContactList.Folders("Account Contacts").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
+        mycontact = acctProfileFolder.Folders("Account Contacts").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
 
         If TypeName(mycontact) = "Nothing" Then
             Exit Sub
