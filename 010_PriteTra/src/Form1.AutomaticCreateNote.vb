@@ -99,14 +99,14 @@ Partial Public Class Form1
         End If
         ' All reads of the received mail go through this wrapper. Its EntryID is what the
         ' duplicate check and NoteID use.
-        Dim aNote As Redemption.SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
-        aNote.Item = email
+        Dim MySafeMailItem As Redemption.SafeMailItem = CreateObject("SalesOutlookOMG.SafeMailItem")
+        MySafeMailItem.Item = email
         ' Only mail of normal sensitivity is filed. Personal, private and confidential mail exits
         ' here.
-        If aNote.Sensitivity <> Outlook.OlSensitivity.olNormal Then
+        If MySafeMailItem.Sensitivity <> Outlook.OlSensitivity.olNormal Then
             objRDOSession.Logoff()
             objRDOSession = Nothing
-            aNote = Nothing
+            MySafeMailItem = Nothing
             objView = Nothing
             newNote = Nothing
             att = Nothing
@@ -125,12 +125,12 @@ Partial Public Class Form1
             f.Dispose()
             Exit Sub
         End If
-        If aNote.Sensitivity = Outlook.OlSensitivity.olNormal Then
+        If MySafeMailItem.Sensitivity = Outlook.OlSensitivity.olNormal Then
             Dim tFolder As Outlook.MAPIFolder = olapp.Session.GetFolderFromID(AccountProfileFolder, mystoreid)
             If tFolder Is Nothing Then
                 objRDOSession.Logoff()
                 objRDOSession = Nothing
-                aNote = Nothing
+                MySafeMailItem = Nothing
                 objView = Nothing
                 newNote = Nothing
                 att = Nothing
@@ -162,7 +162,7 @@ Partial Public Class Form1
             If saveFolder.UserDefinedProperties.Count = 0 Then
                 objRDOSession.Logoff()
                 objRDOSession = Nothing
-                aNote = Nothing
+                MySafeMailItem = Nothing
                 objView = Nothing
                 newNote = Nothing
                 att = Nothing
@@ -187,14 +187,14 @@ Partial Public Class Form1
             Dim SearchItems As Outlook.Items = Nothing
             ' This is the duplicate guard. A note whose NoteID equals this mail's entry ID means
             ' the mail was filed before, so the run stops. NoteID is written further down from
-            ' aNote.EntryID, and both places must use the same value.
-            SearchItems = saveFolder.Items().Restrict("@SQL=""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NoteID"" = '" & aNote.EntryID & "'")
+            ' MySafeMailItem.EntryID, and both places must use the same value.
+            SearchItems = saveFolder.Items().Restrict("@SQL=""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/NoteID"" = '" & MySafeMailItem.EntryID & "'")
             If TypeName(SearchItems) <> "Nothing" Then
                 If SearchItems.Count > 0 Then
                     SearchItems = Nothing
                     objRDOSession.Logoff()
                     objRDOSession = Nothing
-                    aNote = Nothing
+                    MySafeMailItem = Nothing
                     objView = Nothing
                     newNote = Nothing
                     att = Nothing
@@ -218,16 +218,16 @@ Partial Public Class Form1
             ' An Exchange sender of type "EX" does not carry an SMTP address in
             ' SenderEmailAddress. With SaveExchangeEmail "1" the user's primary SMTP address is
             ' used. Otherwise such mail is not filed.
-            If aNote.SenderEmailType = "SMTP" Then
-                ExchangeSender = aNote.SenderEmailAddress
+            If MySafeMailItem.SenderEmailType = "SMTP" Then
+                ExchangeSender = MySafeMailItem.SenderEmailAddress
             Else
-                If aNote.SenderEmailType = "EX" Then
+                If MySafeMailItem.SenderEmailType = "EX" Then
                     If SaveExchangeEmail = "1" Then
-                        ExchangeSender = aNote.Sender.GetExchangeUser.PrimarySmtpAddress
+                        ExchangeSender = MySafeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
                     Else
                         objRDOSession.Logoff()
                         objRDOSession = Nothing
-                        aNote = Nothing
+                        MySafeMailItem = Nothing
                         objView = Nothing
                         newNote = Nothing
                         att = Nothing
@@ -248,18 +248,18 @@ Partial Public Class Form1
                     End If
                 Else
                     'this is my work around for the other email types.
-                    ExchangeSender = aNote.SenderEmailAddress
+                    ExchangeSender = MySafeMailItem.SenderEmailAddress
                 End If
                 ' This sender check runs only for non-SMTP senders. A sender with no matching
                 ' account contact ends the run before the subject is examined.
                 mAFrom = ExchangeSender
-                f.Label1.Text = " Searching for " & aNote.SenderName
+                f.Label1.Text = " Searching for " & MySafeMailItem.SenderName
                 f.Label1.Refresh()
                 f.Show()
                 If mAFrom = "" Then
                     objRDOSession.Logoff()
                     objRDOSession = Nothing
-                    aNote = Nothing
+                    MySafeMailItem = Nothing
                     objView = Nothing
                     newNote = Nothing
                     att = Nothing
@@ -290,7 +290,7 @@ Partial Public Class Form1
                 If TypeName(MyItems) = "Nothing" Then
                     objRDOSession.Logoff()
                     objRDOSession = Nothing
-                    aNote = Nothing
+                    MySafeMailItem = Nothing
                     objView = Nothing
                     newNote = Nothing
                     att = Nothing
@@ -314,7 +314,7 @@ Partial Public Class Form1
                 Else
                     objRDOSession.Logoff()
                     objRDOSession = Nothing
-                    aNote = Nothing
+                    MySafeMailItem = Nothing
                     objView = Nothing
                     newNote = Nothing
                     att = Nothing
@@ -335,10 +335,10 @@ Partial Public Class Form1
                 End If
             End If
             ' Mail with an empty To line is not filed.
-            If aNote.To = "" Then
+            If MySafeMailItem.To = "" Then
                 objRDOSession.Logoff()
                 objRDOSession = Nothing
-                aNote = Nothing
+                MySafeMailItem = Nothing
                 objView = Nothing
                 newNote = Nothing
                 att = Nothing
@@ -387,12 +387,12 @@ Partial Public Class Form1
                 SourceBox = Nothing
             End If
             Dim strSubject As String
-            If InStr(aNote.Subject, OppEmailSubject) > 0 Then
+            If InStr(MySafeMailItem.Subject, OppEmailSubject) > 0 Then
                 ' The reference is the fixed-length run right after the marker. With subject "Re:
                 ' Quote#12345-AB9 pricing", marker "Quote#" and length 9, InStr gives 5, the start
                 ' is 5 + 6 = 11, and the result is "12345-AB9". A shorter remainder yields fewer
                 ' characters.
-                strSubject = Mid(aNote.Subject, InStr(aNote.Subject, OppEmailSubject) + Len(OppEmailSubject), OppDescBoxValue)
+                strSubject = Mid(MySafeMailItem.Subject, InStr(MySafeMailItem.Subject, OppEmailSubject) + Len(OppEmailSubject), OppDescBoxValue)
                 Dim OppSearch As Outlook.MAPIFolder = tFolder.Folders.Item("Opportunities")
                 ' The match is a Like with wildcards on both sides, and only the first hit is
                 ' used. A property name read from the Drop Downs item has had its spaces turned
@@ -431,18 +431,18 @@ Partial Public Class Form1
                 newNote.UserProperties("Account Manager").Value = NoteExistsItem.UserProperties("Account Manager").Value
                 newNote.UserProperties("Alignment").Value = NoteExistsItem.UserProperties("Alignment").Value
                 newNote.UserProperties("Type").Value = "Email (Received)"
-                newNote.UserProperties("NoteID").Value = aNote.EntryID
+                newNote.UserProperties("NoteID").Value = MySafeMailItem.EntryID
                 newNote.UserProperties("Creator").Value = GetUserName()
                 newNote.UserProperties("Last Changed By").Value = GetUserName()
                 dNewPerson = objRDOSession.AddressBook.GetAddressEntryFromID(olapp.Application.Session.CurrentUser.EntryID)
                 newNote.SentOnBehalfOf = dNewPerson
                 newNote.Sender = dNewPerson
                 newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
-                newNote.Subject = aNote.Subject
-                If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
-                    newNote.HTMLBody = aNote.HTMLBody
+                newNote.Subject = MySafeMailItem.Subject
+                If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
+                    newNote.HTMLBody = MySafeMailItem.HTMLBody
                 Else
-                    newNote.Body = vbCrLf & vbCrLf & aNote.Body
+                    newNote.Body = vbCrLf & vbCrLf & MySafeMailItem.Body
                 End If
                 newNote.UserProperties("Account Manager").Value = NoteExistsItem.UserProperties("Account Manager").Value
                 newNote.UserProperties("Team").Value = NoteExistsItem.UserProperties("Team").Value
@@ -456,9 +456,9 @@ Partial Public Class Form1
                 ' remains only if SentOn cannot be read, because the failing assignment is then
                 ' skipped.
                 newNote.UserProperties("Activity Date").Value = Now
-                newNote.UserProperties("Activity Date").Value = aNote.SentOn
-                newNote.UserProperties("Original Sender").Value = aNote.SenderName
-                newNote.UserProperties("Original Sent Time").Value = aNote.SentOn
+                newNote.UserProperties("Activity Date").Value = MySafeMailItem.SentOn
+                newNote.UserProperties("Original Sender").Value = MySafeMailItem.SenderName
+                newNote.UserProperties("Original Sent Time").Value = MySafeMailItem.SentOn
                 Err.Clear()
                 ' This save happens only when an opportunity ID was copied. The note is saved
                 ' again below once ContactID is set, after the body and attachment changes.
@@ -522,7 +522,7 @@ Partial Public Class Form1
                 If OneDrivePath <> "" Then
                     ' The name is account-Received-opportunity-subject-user-sent time. Periods are
                     ' replaced as well, so the only dot is the ".eml" appended at save.
-                    cFileName = Trim(newNote.UserProperties("Account Name").Value) & "-Received-" & newNote.UserProperties("Opportunity Name").Value & "-" & newNote.Subject & "-" & WhoAmI & "-" & CStr(aNote.SentOn)
+                    cFileName = Trim(newNote.UserProperties("Account Name").Value) & "-Received-" & newNote.UserProperties("Opportunity Name").Value & "-" & newNote.Subject & "-" & WhoAmI & "-" & CStr(MySafeMailItem.SentOn)
                     cFileName = Replace(cFileName, ":", " ")
                     cFileName = Replace(cFileName, "\", " ")
                     cFileName = Replace(cFileName, "/", " ")
@@ -561,12 +561,12 @@ Partial Public Class Form1
                     End If
                     ' The original mail is written under the account folder. Its relative path is
                     ' stored in OneDriveAttachment.
-                    aNote.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
+                    MySafeMailItem.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                     newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
-                    If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
-                        newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
+                    If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
+                        newNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>" & "File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
                     Else
-                        newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body
+                        newNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbNewLine & "File Size " & MySafeMailItem.Size & vbNewLine & vbNewLine & MySafeMailItem.Body
                     End If
                     ' The stored path is relative to the OneDrivepath base: the wrapped folder
                     ' name plus the file name.
@@ -578,10 +578,10 @@ Partial Public Class Form1
                     ' Mail under the limit is embedded whole. Larger mail is not attached.
                     ' Instead, the name of each attachment over 10,000 bytes is put in front of
                     ' the body, newest name first.
-                    If aNote.Size < LargeAttachmentSizeLimit Then
-                        newNote.Attachments.Add(aNote, , , aNote.Subject)
+                    If MySafeMailItem.Size < LargeAttachmentSizeLimit Then
+                        newNote.Attachments.Add(MySafeMailItem, , , MySafeMailItem.Subject)
                     Else
-                        att = aNote.Attachments
+                        att = MySafeMailItem.Attachments
                         For Each oAttchmnt In att
                             If oAttchmnt.Size > 10000 Then
                                 newNote.HTMLBody = oAttchmnt.FileName & "<BR>" & newNote.HTMLBody
@@ -599,12 +599,12 @@ Partial Public Class Form1
                 End If
                 ' An existing flag is kept, and only unflagged mail is marked complete.
                 ' FlagRequest and BillingInformation both record "SO Auto Filed".
-                If aNote.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
-                    aNote.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
+                If MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                    MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
                 End If
-                aNote.FlagRequest = "SO Auto Filed"
-                aNote.BillingInformation = "SO Auto Filed"
-                aNote.Save()
+                MySafeMailItem.FlagRequest = "SO Auto Filed"
+                MySafeMailItem.BillingInformation = "SO Auto Filed"
+                MySafeMailItem.Save()
                 If Err.Number <> 0 Then
                     MsgBox("Note was not saved " & Err.Description)
                     GoTo NoteExists
@@ -616,13 +616,13 @@ Partial Public Class Form1
             If TypeName(nFolder) = "Nothing" Then GoTo NoteExists
             ' Exchange senders are filed only when SaveExchangeEmail is "1", using the primary
             ' SMTP address.
-            If aNote.SenderEmailType = "EX" Then
+            If MySafeMailItem.SenderEmailType = "EX" Then
                 If SaveExchangeEmail = "1" Then
-                    ExchangeSender = aNote.Sender.GetExchangeUser.PrimarySmtpAddress
+                    ExchangeSender = MySafeMailItem.Sender.GetExchangeUser.PrimarySmtpAddress
                 Else
                     objRDOSession.Logoff()
                     objRDOSession = Nothing
-                    aNote = Nothing
+                    MySafeMailItem = Nothing
                     objView = Nothing
                     newNote = Nothing
                     att = Nothing
@@ -642,7 +642,7 @@ Partial Public Class Form1
                     Exit Sub
                 End If
             Else
-                ExchangeSender = aNote.SenderEmailAddress
+                ExchangeSender = MySafeMailItem.SenderEmailAddress
             End If
 
             mAFrom = ExchangeSender
@@ -713,7 +713,7 @@ Partial Public Class Form1
             newNote.UserProperties("Account Name").Value = s.CompanyName
             newNote.UserProperties("Contact Name").Value = s.FullName
             newNote.UserProperties("Type").Value = "Email (Received)"
-            newNote.UserProperties("NoteID").Value = aNote.EntryID
+            newNote.UserProperties("NoteID").Value = MySafeMailItem.EntryID
             newNote.UserProperties.Add("NSContactID", Outlook.OlUserPropertyType.olText, True)
             newNote.UserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True)
             newNote.UserProperties.Add("NSNoteID", Outlook.OlUserPropertyType.olText, True)
@@ -726,11 +726,11 @@ Partial Public Class Form1
             newNote.SentOnBehalfOf = dNewPerson
             newNote.Sender = dNewPerson
             newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
-            newNote.Subject = aNote.Subject
-            If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
-                newNote.HTMLBody = aNote.HTMLBody
+            newNote.Subject = MySafeMailItem.Subject
+            If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
+                newNote.HTMLBody = MySafeMailItem.HTMLBody
             Else
-                newNote.Body = vbCrLf & vbCrLf & aNote.Body
+                newNote.Body = vbCrLf & vbCrLf & MySafeMailItem.Body
             End If
             If NoteExists = True Then
                 newNote.UserProperties("Account Manager").Value = NoteExistsItem.UserProperties("Account Manager").Value
@@ -748,9 +748,9 @@ Partial Public Class Form1
             ' The next line overwrites Now, so Activity Date ends as the sent time. Now remains
             ' only if SentOn cannot be read.
             newNote.UserProperties("Activity Date").Value = Now
-            newNote.UserProperties("Activity Date").Value = aNote.SentOn
-            newNote.UserProperties("Original Sender").Value = aNote.SenderName
-            newNote.UserProperties("Original Sent Time").Value = aNote.SentOn
+            newNote.UserProperties("Activity Date").Value = MySafeMailItem.SentOn
+            newNote.UserProperties("Original Sender").Value = MySafeMailItem.SenderName
+            newNote.UserProperties("Original Sent Time").Value = MySafeMailItem.SentOn
             Err.Clear()
             If Err.Number > 0 Then
                 MsgBox("Note was not saved " & Err.Description)
@@ -799,7 +799,7 @@ Partial Public Class Form1
             If OneDrivePath <> "" Then
                 ' The contact path puts the contact name where the opportunity path puts the
                 ' opportunity name.
-                cFileName = Trim(newNote.UserProperties("Account Name").Value) & "-Received-" & newNote.UserProperties("Contact Name").Value & "-" & newNote.Subject & "-" & WhoAmI & "-" & CStr(aNote.SentOn)
+                cFileName = Trim(newNote.UserProperties("Account Name").Value) & "-Received-" & newNote.UserProperties("Contact Name").Value & "-" & newNote.Subject & "-" & WhoAmI & "-" & CStr(MySafeMailItem.SentOn)
                 cFileName = Replace(cFileName, "\", " ")
                 cFileName = Replace(cFileName, "/", " ")
                 cFileName = Replace(cFileName, "'", " ")
@@ -835,23 +835,23 @@ Partial Public Class Form1
                     cFileName = Mid(cFileName, 1, Len(cFileName) - strTrim)
                 End If
                 Err.Clear()
-                aNote.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
+                MySafeMailItem.SaveAs(OneDrivePath & cFileName & ".eml", Redemption.rdoSaveAsType.olRFC822)
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, True)
                 newNote.UserProperties.Add("OneDriveAttachment", Outlook.OlUserPropertyType.olText, False)
                 newNote.UserProperties("OneDriveAttachment").Value = sFolder & cFileName & ".eml"
-                If aNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
-                    newNote.HTMLBody = "Attachments " & aNote.Attachments.Count & "<BR>" & "File Size " & aNote.Size & "<BR>" & aNote.HTMLBody
+                If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
+                    newNote.HTMLBody = "Attachments " & MySafeMailItem.Attachments.Count & "<BR>" & "File Size " & MySafeMailItem.Size & "<BR>" & MySafeMailItem.HTMLBody
                 Else
-                    newNote.Body = "Attachments " & aNote.Attachments.Count & vbNewLine & "File Size " & aNote.Size & vbNewLine & vbNewLine & aNote.Body
+                    newNote.Body = "Attachments " & MySafeMailItem.Attachments.Count & vbNewLine & "File Size " & MySafeMailItem.Size & vbNewLine & vbNewLine & MySafeMailItem.Body
                 End If
             Else
                 If LargeAttachmentSizeLimit = 0 Then LargeAttachmentSizeLimit = 1200000
                 ' Mail under the limit is embedded whole. Larger mail only lists the names of
                 ' attachments over 1,000 bytes at the top of the body.
-                If aNote.Size < LargeAttachmentSizeLimit Then
-                    newNote.Attachments.Add(aNote, , , aNote.Subject)
+                If MySafeMailItem.Size < LargeAttachmentSizeLimit Then
+                    newNote.Attachments.Add(MySafeMailItem, , , MySafeMailItem.Subject)
                 Else
-                    att = aNote.Attachments
+                    att = MySafeMailItem.Attachments
                     For Each oAttchmnt In att
                         If oAttchmnt.Size > 1000 Then
                             newNote.HTMLBody = oAttchmnt.FileName & "<BR>" & newNote.HTMLBody
@@ -873,19 +873,19 @@ Partial Public Class Form1
                 GoTo NoteExists
             End If
             ' An existing flag is kept, and only unflagged mail is marked complete.
-            If aNote.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
-                aNote.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
+            If MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
             End If
-            If aNote.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
-                aNote.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
+            If MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olNoFlag Then
+                MySafeMailItem.FlagStatus = Outlook.OlFlagStatus.olFlagComplete
             End If
-            aNote.FlagRequest = "SO Auto Filed"
-            aNote.BillingInformation = "SO Auto Filed"
+            MySafeMailItem.FlagRequest = "SO Auto Filed"
+            MySafeMailItem.BillingInformation = "SO Auto Filed"
             Err.Clear()
             ' A failure saving the mail goes to Error_Handler, which reports it and then runs the
             ' common cleanup.
             On Error GoTo Error_Handler
-            aNote.Save()
+            MySafeMailItem.Save()
             On Error Resume Next
             If Err.Number > 0 Then
                 MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
@@ -904,7 +904,7 @@ NoSaveFolder:
 NoteExists:
         objRDOSession.Logoff()
         objRDOSession = Nothing
-        aNote = Nothing
+        MySafeMailItem = Nothing
         objView = Nothing
         newNote = Nothing
         att = Nothing
