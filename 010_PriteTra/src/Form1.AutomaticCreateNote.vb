@@ -41,7 +41,7 @@ Partial Public Class Form1
         Dim MyItems1 As Object
         Dim ObjectExists As Object
         Dim SODBPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
-        Dim oSenderName, oFolder, oContactsFolder, oPrivateFolder, oFolder1 As String
+        Dim oSenderName, AccountID, oContactsFolder, oPrivateFolder, oFolder1 As String
         Dim SOFolder As Outlook.MAPIFolder
         Dim nFolder As Outlook.MAPIFolder
         Dim models As Outlook.Items
@@ -66,7 +66,7 @@ Partial Public Class Form1
         Dim mbFrom As String
         Dim ExchangeSender As String
         Dim enableDesktopSearch As String
-        Dim dNewPerson As Redemption.RDOAddressEntry
+        Dim rdoCurrentUser As Redemption.RDOAddressEntry
         ' CreateSubKey opens the key, creating it if absent. Unset values come back as Nothing,
         ' which Convert.ToString turns into "".
         Dim appReg As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
@@ -365,41 +365,41 @@ Partial Public Class Form1
             ' The subject marker, the opportunity property to search and the reference length come
             ' from the "Opportunity Email" item in Drop Downs. Without that item the defaults
             ' "Quote#", "Quote Number" and 9 apply.
-            Dim mySearchItems As Outlook.PostItem = tFolder.Folders.Item("Drop Downs").Items.Find("[RecordType] = 'Opportunity Email'")
+            Dim MyOppItem As Outlook.PostItem = tFolder.Folders.Item("Drop Downs").Items.Find("[RecordType] = 'Opportunity Email'")
             Dim OppEmailSubject As String
             Dim OppDescBox As String
             Dim OppDescBoxValue As Integer
 
-            If mySearchItems Is Nothing Then
+            If MyOppItem Is Nothing Then
                 OppEmailSubject = "Quote#"
                 OppDescBox = "Quote%20Number"
                 OppDescBoxValue = 9
             Else
-                OppEmailSubject = mySearchItems.Subject
-                OppDescBox = mySearchItems.UserProperties("Other").Value
+                OppEmailSubject = MyOppItem.Subject
+                OppDescBox = MyOppItem.UserProperties("Other").Value
                 OppDescBox = Replace(OppDescBox, " ", "%20")
                 ' The length comes from TextBox1 on the item's custom "Description" page. Those
                 ' controls are reached through the item's inspector.
-                Dim DescPaneForm As Object = mySearchItems.GetInspector.ModifiedFormPages("Description")
+                Dim DescPaneForm As Object = MyOppItem.GetInspector.ModifiedFormPages("Description")
                 Dim SourceBox As Object = DescPaneForm.Controls("TextBox1")
                 OppDescBoxValue = SourceBox.Value
                 DescPaneForm = Nothing
                 SourceBox = Nothing
             End If
-            Dim strSubject As String
+            Dim OpportunityKey As String
             If InStr(MySafeMailItem.Subject, OppEmailSubject) > 0 Then
                 ' The reference is the fixed-length run right after the marker. With subject "Re:
                 ' Quote#12345-AB9 pricing", marker "Quote#" and length 9, InStr gives 5, the start
                 ' is 5 + 6 = 11, and the result is "12345-AB9". A shorter remainder yields fewer
                 ' characters.
-                strSubject = Mid(MySafeMailItem.Subject, InStr(MySafeMailItem.Subject, OppEmailSubject) + Len(OppEmailSubject), OppDescBoxValue)
+                OpportunityKey = Mid(MySafeMailItem.Subject, InStr(MySafeMailItem.Subject, OppEmailSubject) + Len(OppEmailSubject), OppDescBoxValue)
                 Dim OppSearch As Outlook.MAPIFolder = tFolder.Folders.Item("Opportunities")
                 ' The match is a Like with wildcards on both sides, and only the first hit is
                 ' used. A property name read from the Drop Downs item has had its spaces turned
                 ' into %20 so it can sit inside the named-property path.
-                sFilter2 = "@SQL=(""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppDescBox & """ Like '%" & Replace(strSubject, "'", "''") & "%')"
+                sFilter2 = "@SQL=(""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppDescBox & """ Like '%" & Replace(OpportunityKey, "'", "''") & "%')"
                 SearchItems = OppSearch.Items.Restrict(sFilter2)
-                If TypeName(SearchItems) <> "Nothing" AndAlso strSubject <> "" AndAlso SearchItems.Count > 0 Then
+                If TypeName(SearchItems) <> "Nothing" AndAlso OpportunityKey <> "" AndAlso SearchItems.Count > 0 Then
                     NoteExists = True
                     NoteExistsItem = SearchItems.Item(1)
                 End If
@@ -418,7 +418,7 @@ Partial Public Class Form1
                 newNote = ffolder.Items.Add("IPM.Post.Note")
                 On Error Resume Next
                 newNote.UserProperties("AccountID").Value = NoteExistsItem.UserProperties("AccountID").Value
-                oFolder = NoteExistsItem.UserProperties("AccountID").Value
+                AccountID = NoteExistsItem.UserProperties("AccountID").Value
                 newNote.UserProperties("ContactID").Value = NoteExistsItem.UserProperties("ContactID").Value
                 ' The NS fields are added as text user properties on the note and its folder
                 ' before any value is assigned to them.
@@ -434,9 +434,9 @@ Partial Public Class Form1
                 newNote.UserProperties("NoteID").Value = MySafeMailItem.EntryID
                 newNote.UserProperties("Creator").Value = GetUserName()
                 newNote.UserProperties("Last Changed By").Value = GetUserName()
-                dNewPerson = objRDOSession.AddressBook.GetAddressEntryFromID(olapp.Application.Session.CurrentUser.EntryID)
-                newNote.SentOnBehalfOf = dNewPerson
-                newNote.Sender = dNewPerson
+                rdoCurrentUser = objRDOSession.AddressBook.GetAddressEntryFromID(olapp.Application.Session.CurrentUser.EntryID)
+                newNote.SentOnBehalfOf = rdoCurrentUser
+                newNote.Sender = rdoCurrentUser
                 newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
                 newNote.Subject = MySafeMailItem.Subject
                 If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
@@ -705,7 +705,7 @@ Partial Public Class Form1
             newNote = ffolder.Items.Add("IPM.Post.Note")
             On Error Resume Next
             newNote.UserProperties("AccountID").Value = s.UserProperties("AccountID").Value
-            oFolder = s.UserProperties("AccountID").Value
+            AccountID = s.UserProperties("AccountID").Value
             newNote.UserProperties("ContactID").Value = s.UserProperties("ContactID").Value
             newNote.UserProperties("Account Manager").Value = s.UserProperties("Account Manager").Value
             newNote.UserProperties("Team").Value = s.UserProperties("Team").Value
@@ -722,9 +722,9 @@ Partial Public Class Form1
             newNote.UserProperties("Last Changed By").Value = GetUserName()
             newNote.UserProperties("Opportunity Name").Value = OppName
             newNote.UserProperties("OppID").Value = Oppid
-            dNewPerson = objRDOSession.AddressBook.GetAddressEntryFromID(olapp.Application.Session.CurrentUser.EntryID)
-            newNote.SentOnBehalfOf = dNewPerson
-            newNote.Sender = dNewPerson
+            rdoCurrentUser = objRDOSession.AddressBook.GetAddressEntryFromID(olapp.Application.Session.CurrentUser.EntryID)
+            newNote.SentOnBehalfOf = rdoCurrentUser
+            newNote.Sender = rdoCurrentUser
             newNote.BodyFormat = Outlook.OlBodyFormat.olFormatHTML
             newNote.Subject = MySafeMailItem.Subject
             If MySafeMailItem.BodyFormat = Outlook.OlBodyFormat.olFormatHTML Then
