@@ -36,7 +36,7 @@ Partial Public Class Form1
 
         'creates a note
         Dim fm As New frmWait
-        Dim srcDirectory As String
+        Dim NewFileName As String
         Dim senderAddress As String
         Dim PrimarySMTPAddress As String
         Dim ESMPrimaryEmail As String
@@ -426,45 +426,45 @@ Partial Public Class Form1
                             Application.DoEvents()
                             ' The EntryID at the end keeps the file names of different emails
                             ' apart even when account, contact and subject match.
-                            srcDirectory = rdoNote.UserProperties.Item("Account Name").Value & "-" & rdoNote.UserProperties.Item("Contact Name").Value & "-" & safeMailItem.Subject & "-Received-" & WhoAmI & "-" & safeMailItem.EntryID
+                            NewFileName = rdoNote.UserProperties.Item("Account Name").Value & "-" & rdoNote.UserProperties.Item("Contact Name").Value & "-" & safeMailItem.Subject & "-Received-" & WhoAmI & "-" & safeMailItem.EntryID
                             'remove illegal characters from storage file name
-                            srcDirectory = Replace(srcDirectory, "\", " ")
-                            srcDirectory = Replace(srcDirectory, "/", " ")
-                            srcDirectory = Replace(srcDirectory, "'", " ")
-                            srcDirectory = Replace(srcDirectory, ",", " ")
-                            srcDirectory = Replace(srcDirectory, ".", " ")
-                            srcDirectory = Replace(srcDirectory, "  ", " ")
-                            srcDirectory = Replace(srcDirectory, "?", " ")
-                            srcDirectory = Replace(srcDirectory, "&", " ")
-                            srcDirectory = Replace(srcDirectory, "*", " ")
-                            srcDirectory = Replace(srcDirectory, vbCrLf, " ")
-                            srcDirectory = Replace(srcDirectory, "#", " ")
-                            srcDirectory = Replace(srcDirectory, "!", " ")
-                            srcDirectory = Replace(srcDirectory, "+", " ")
-                            srcDirectory = Replace(srcDirectory, "|", " ")
-                            srcDirectory = Replace(srcDirectory, "=", " ")
-                            srcDirectory = Replace(srcDirectory, "$", " ")
-                            srcDirectory = Replace(srcDirectory, "@", " ")
-                            srcDirectory = Replace(srcDirectory, "`", " ")
-                            srcDirectory = Replace(srcDirectory, Chr(34), " ")
-                            srcDirectory = Replace(srcDirectory, "~", " ")
-                            srcDirectory = Replace(srcDirectory, ":", " ")
+                            NewFileName = Replace(NewFileName, "\", " ")
+                            NewFileName = Replace(NewFileName, "/", " ")
+                            NewFileName = Replace(NewFileName, "'", " ")
+                            NewFileName = Replace(NewFileName, ",", " ")
+                            NewFileName = Replace(NewFileName, ".", " ")
+                            NewFileName = Replace(NewFileName, "  ", " ")
+                            NewFileName = Replace(NewFileName, "?", " ")
+                            NewFileName = Replace(NewFileName, "&", " ")
+                            NewFileName = Replace(NewFileName, "*", " ")
+                            NewFileName = Replace(NewFileName, vbCrLf, " ")
+                            NewFileName = Replace(NewFileName, "#", " ")
+                            NewFileName = Replace(NewFileName, "!", " ")
+                            NewFileName = Replace(NewFileName, "+", " ")
+                            NewFileName = Replace(NewFileName, "|", " ")
+                            NewFileName = Replace(NewFileName, "=", " ")
+                            NewFileName = Replace(NewFileName, "$", " ")
+                            NewFileName = Replace(NewFileName, "@", " ")
+                            NewFileName = Replace(NewFileName, "`", " ")
+                            NewFileName = Replace(NewFileName, Chr(34), " ")
+                            NewFileName = Replace(NewFileName, "~", " ")
+                            NewFileName = Replace(NewFileName, ":", " ")
                             ' Keeps OneDrivePath plus the name under 250 characters before "\" and
                             ' ".eml" are added. Example: a path of 60 and a name of 220 make 280,
                             ' so 30 characters are cut from the end of the name, giving 250 and a
                             ' final path of 255.
-                            If Len(OneDrivePath & srcDirectory) >= 250 Then
+                            If Len(OneDrivePath & NewFileName) >= 250 Then
                                 Dim Length0 As Int16
-                                Length0 = Len(OneDrivePath & srcDirectory) - 250
-                                srcDirectory = Mid(srcDirectory, 1, Len(srcDirectory) - Length0)
+                                Length0 = Len(OneDrivePath & NewFileName) - 250
+                                NewFileName = Mid(NewFileName, 1, Len(NewFileName) - Length0)
                             End If
                             ' 1024 is Redemption's RFC822 save type, which matches the .eml
                             ' extension.
-                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", rdoSaveAsType.olRFC822)
+                            rdoMail.SaveAs(OneDrivePath & "\" & NewFileName & ".eml", rdoSaveAsType.olRFC822)
                             rdoNote.UserProperties.Add("OneDriveAttachment", rdoUserPropertyType.olText, True)
                             ' Only the file name is stored; readers must join it with
                             ' OneDrivePath.
-                            rdoNote.UserProperties.Item("OneDriveAttachment").Value = srcDirectory & ".eml"
+                            rdoNote.UserProperties.Item("OneDriveAttachment").Value = NewFileName & ".eml"
 
                         Else 'add attachment back as it becomes too long otherwise
                             If AutoFileEmailsSize = 0 Then AutoFileEmailsSize = 1200000
@@ -695,38 +695,38 @@ Partial Public Class Form1
 
                         If OneDrivePath <> "" Then
                             Application.DoEvents()
-                            srcDirectory = rdoNote.UserProperties.Item("Account Name").Value & "-" & rdoNote.UserProperties.Item("Contact Name").Value & "-" & safeMailItem.Subject & "-Received-" & WhoAmI & "-" & safeMailItem.EntryID
+                            NewFileName = rdoNote.UserProperties.Item("Account Name").Value & "-" & rdoNote.UserProperties.Item("Contact Name").Value & "-" & safeMailItem.Subject & "-Received-" & WhoAmI & "-" & safeMailItem.EntryID
                             'remove illegal characters from storage file name
-                            srcDirectory = Replace(srcDirectory, "\", " ")
-                            srcDirectory = Replace(srcDirectory, "/", " ")
-                            srcDirectory = Replace(srcDirectory, "'", " ")
-                            srcDirectory = Replace(srcDirectory, ",", " ")
-                            srcDirectory = Replace(srcDirectory, ".", " ")
-                            srcDirectory = Replace(srcDirectory, "  ", " ")
-                            srcDirectory = Replace(srcDirectory, "?", " ")
-                            srcDirectory = Replace(srcDirectory, "&", " ")
-                            srcDirectory = Replace(srcDirectory, "*", " ")
-                            srcDirectory = Replace(srcDirectory, vbCrLf, " ")
-                            srcDirectory = Replace(srcDirectory, "#", " ")
-                            srcDirectory = Replace(srcDirectory, "!", " ")
-                            srcDirectory = Replace(srcDirectory, "+", " ")
-                            srcDirectory = Replace(srcDirectory, "|", " ")
-                            srcDirectory = Replace(srcDirectory, "=", " ")
-                            srcDirectory = Replace(srcDirectory, "$", " ")
-                            srcDirectory = Replace(srcDirectory, "@", " ")
-                            srcDirectory = Replace(srcDirectory, "`", " ")
-                            srcDirectory = Replace(srcDirectory, Chr(34), " ")
-                            srcDirectory = Replace(srcDirectory, "~", " ")
-                            srcDirectory = Replace(srcDirectory, ":", " ")
-                            If Len(OneDrivePath & srcDirectory) >= 250 Then
+                            NewFileName = Replace(NewFileName, "\", " ")
+                            NewFileName = Replace(NewFileName, "/", " ")
+                            NewFileName = Replace(NewFileName, "'", " ")
+                            NewFileName = Replace(NewFileName, ",", " ")
+                            NewFileName = Replace(NewFileName, ".", " ")
+                            NewFileName = Replace(NewFileName, "  ", " ")
+                            NewFileName = Replace(NewFileName, "?", " ")
+                            NewFileName = Replace(NewFileName, "&", " ")
+                            NewFileName = Replace(NewFileName, "*", " ")
+                            NewFileName = Replace(NewFileName, vbCrLf, " ")
+                            NewFileName = Replace(NewFileName, "#", " ")
+                            NewFileName = Replace(NewFileName, "!", " ")
+                            NewFileName = Replace(NewFileName, "+", " ")
+                            NewFileName = Replace(NewFileName, "|", " ")
+                            NewFileName = Replace(NewFileName, "=", " ")
+                            NewFileName = Replace(NewFileName, "$", " ")
+                            NewFileName = Replace(NewFileName, "@", " ")
+                            NewFileName = Replace(NewFileName, "`", " ")
+                            NewFileName = Replace(NewFileName, Chr(34), " ")
+                            NewFileName = Replace(NewFileName, "~", " ")
+                            NewFileName = Replace(NewFileName, ":", " ")
+                            If Len(OneDrivePath & NewFileName) >= 250 Then
                                 Dim Length0 As Int16
-                                Length0 = Len(OneDrivePath & srcDirectory) - 250
-                                srcDirectory = Mid(srcDirectory, 1, Len(srcDirectory) - Length0)
+                                Length0 = Len(OneDrivePath & NewFileName) - 250
+                                NewFileName = Mid(NewFileName, 1, Len(NewFileName) - Length0)
                             End If
                             Application.DoEvents()
-                            rdoMail.SaveAs(OneDrivePath & "\" & srcDirectory & ".eml", rdoSaveAsType.olRFC822)
+                            rdoMail.SaveAs(OneDrivePath & "\" & NewFileName & ".eml", rdoSaveAsType.olRFC822)
                             rdoNote.UserProperties.Add("OneDriveAttachment", rdoUserPropertyType.olText, True)
-                            rdoNote.UserProperties.Item("OneDriveAttachment").Value = srcDirectory & ".eml"
+                            rdoNote.UserProperties.Item("OneDriveAttachment").Value = NewFileName & ".eml"
 
                         Else 'add attachment back as it becomes too long otherwise
                             If AutoFileEmailsSize = 0 Then AutoFileEmailsSize = 1200000
