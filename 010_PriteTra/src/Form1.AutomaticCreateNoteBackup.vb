@@ -42,7 +42,7 @@ Partial Public Class Form1
         Dim ESMPrimaryEmail As String
         Dim Success As Boolean
         Dim SearchString As String = ""
-        Dim ContactFolders As Outlook.Items
+        Dim myContactsList As Outlook.Items
         Dim sPath As String = System.Environment.GetEnvironmentVariable("APPDATA") & "\SalesOutlook"
         Dim mfSalesOutlook As Outlook.MAPIFolder
         Dim ContactsFolder As Outlook.MAPIFolder
@@ -79,8 +79,8 @@ Partial Public Class Form1
         Dim SearchText As String
         Dim Length As Integer
         Dim Subject1 As String
-        Dim OppNumber As String
-        Dim OppNumberField As Integer
+        Dim OppCustomField As String
+        Dim OppIDLength As Integer
 
         Dim SaveEmail As String
         Dim NewEmailSaveOppOnly As String
@@ -249,12 +249,12 @@ Partial Public Class Form1
 
 
                     ' If several contacts share the address, only the first one returned is used.
-                    ContactFolders = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
-                    If TypeName(ContactFolders) = "Nothing" Then
+                    myContactsList = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
+                    If TypeName(myContactsList) = "Nothing" Then
                         GoTo exitsub
                     Else
-                        If ContactFolders.Count > 0 Then
-                            ContactItem = CType(ContactFolders.Item(1), Outlook.ContactItem)
+                        If myContactsList.Count > 0 Then
+                            ContactItem = CType(myContactsList.Item(1), Outlook.ContactItem)
                         Else
                             GoTo exitsub
                         End If
@@ -276,36 +276,36 @@ Partial Public Class Form1
                     'Find possible opportunity assoicated with the incoming email
                     'this will loop the opportunity custom form to get the 
                     'length of the opportunity number, set length to 9 if not found
-                    Dim OppFolderPath As Outlook.PostItem
+                    Dim MyOppItem As Outlook.PostItem
 
                     ' This settings record controls the opportunity lookup. Its Subject is the
                     ' marker searched for in the email subject, its "Other" field names the
                     ' opportunity-number property, and a text box on its Description page gives
                     ' the number length. Without the record, "Quote#", "Quote Number" and 9 are
                     ' used.
-                    OppFolderPath = CType(mfSalesOutlook.Folders("Drop Downs").Items.Find("[RecordType] = 'Opportunity Email'"), Outlook.PostItem)
+                    MyOppItem = CType(mfSalesOutlook.Folders("Drop Downs").Items.Find("[RecordType] = 'Opportunity Email'"), Outlook.PostItem)
 
 
-                    If OppFolderPath Is Nothing Then
+                    If MyOppItem Is Nothing Then
                         SearchText = "Quote#"
-                        OppNumber = "Quote%20Number"
-                        OppNumberField = 9
+                        OppCustomField = "Quote%20Number"
+                        OppIDLength = 9
                     Else
 
-                        SearchText = OppFolderPath.Subject
-                        OppNumber = OppFolderPath.UserProperties.Item("Other").Value
+                        SearchText = MyOppItem.Subject
+                        OppCustomField = MyOppItem.UserProperties.Item("Other").Value
 
                         ' The name becomes part of a DASL property path at 277, where spaces must
                         ' be escaped: "Quote Number" becomes "Quote%20Number".
-                        OppNumber = Replace(OppNumber, " ", "%20")
+                        OppCustomField = Replace(OppCustomField, " ", "%20")
 
 
                         ' GetInspector opens the form so the text box can be read. If the value
-                        ' can't be read or converted, Resume Next leaves OppNumberField at 0, and
+                        ' can't be read or converted, Resume Next leaves OppIDLength at 0, and
                         ' Mid then returns an empty number.
-                        oFormPages = OppFolderPath.GetInspector.ModifiedFormPages("Description")
+                        oFormPages = MyOppItem.GetInspector.ModifiedFormPages("Description")
                         oTextbox = oFormPages.Controls("TextBox1")
-                        OppNumberField = oTextbox.Value
+                        OppIDLength = oTextbox.Value
                         oFormPages = Nothing
                         oTextbox = Nothing
                     End If
@@ -317,19 +317,19 @@ Partial Public Class Form1
                     'the opportunity will reflect the opportunity specific details
 
                     If InStr(safeMailItem.Subject, SearchText) > 0 Then
-                        ' Takes OppNumberField characters right after the marker. Example: in the
+                        ' Takes OppIDLength characters right after the marker. Example: in the
                         ' subject "Re: Quote#123456789 update" the marker "Quote#" is found at 5,
                         ' so the number starts at 5 + 6 = 11 and Mid returns "123456789". A space
                         ' after the marker is kept as the first character, and a short subject
                         ' yields fewer characters.
-                        opportunityNumber = Mid(safeMailItem.Subject, (InStr(safeMailItem.Subject, SearchText) + Len(SearchText)), OppNumberField)
+                        opportunityNumber = Mid(safeMailItem.Subject, (InStr(safeMailItem.Subject, SearchText) + Len(SearchText)), OppIDLength)
 
 
                         Dim OpportunitiesFolder As Outlook.MAPIFolder = mfSalesOutlook.Folders("Opportunities")
                         Dim Filter0 As String
                         ' With % on both sides, Like matches any opportunity whose number contains
                         ' the extracted text. Only the first match, at 282, is used.
-                        Filter0 = "@SQL=(" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppNumber & Chr(34) & " Like '%" & Replace(opportunityNumber, "'", "''") & "%')"
+                        Filter0 = "@SQL=(" & Chr(34) & "http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/" & OppCustomField & Chr(34) & " Like '%" & Replace(opportunityNumber, "'", "''") & "%')"
                         Dim oppItems1 As Outlook.Items = OpportunitiesFolder.Items.Restrict(Filter0)
 
                         If TypeName(oppItems1) <> "Nothing" AndAlso opportunityNumber <> "" AndAlso oppItems1.Count > 0 Then
@@ -552,15 +552,15 @@ Partial Public Class Form1
                         ' This branch always uses Like, regardless of EnableDesktopSearch.
                         SearchString = "@SQL=" & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8084001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8094001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%' OR " & Chr(34) & "http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/80a4001f" & Chr(34) & " Like '%" & Replace(senderAddress, "'", "''") & "%'"
 
-                        ContactFolders = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
-                        If TypeName(ContactFolders) = "Nothing" Then
+                        myContactsList = mfSalesOutlook.Folders("Account Contacts").Items.Restrict(SearchString)
+                        If TypeName(myContactsList) = "Nothing" Then
                             ' Cleanup at exitsub logs off the RDO session and closes the wait
                             ' form.
                             GoTo exitsub
                         End If
 
-                        If ContactFolders.Count > 0 Then
-                            ContactItem = CType(ContactFolders.Item(1), Outlook.ContactItem)
+                        If myContactsList.Count > 0 Then
+                            ContactItem = CType(myContactsList.Item(1), Outlook.ContactItem)
                         Else
                             GoTo exitsub
                         End If
