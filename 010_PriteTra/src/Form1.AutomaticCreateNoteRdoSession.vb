@@ -21,7 +21,7 @@ Partial Public Class Form1
         On Error Resume Next
         Dim VeryBigSize As Double = 0
         Dim NewFileName As String = ""
-        Dim LargeSize As Double = 0
+        Dim Filecnt As Double = 0
         Dim OneDriveName As String = ""
         Dim MyWait As frmWait = New frmWait
         Dim SenderEMailAddress As String
@@ -457,8 +457,8 @@ HaveAccountContact:
                     End If
                     ' A folder already holding more than 49,990 .eml files is not used. Clearing
                     ' the path sends the mail down the embed-in-note route instead.
-                    LargeSize = Directory.GetFiles(OneDrivePath, "*.eml").Count
-                    If LargeSize > 49990 Then
+                    Filecnt = Directory.GetFiles(OneDrivePath, "*.eml").Count
+                    If Filecnt > 49990 Then
                         OneDrivePath = ""
                     End If
 
@@ -646,7 +646,7 @@ HaveMeContact:
                     End If
 
 
-                    Dim OppContactID As String
+                    Dim SaveOppID As String
                     Dim OppName As String
 
                     ' With SaveEmailOpportunity set to "1", the note is linked to the contact's
@@ -654,7 +654,7 @@ HaveMeContact:
                     ' contact, OppID and Opportunity Name stay empty.
                     If SaveEmailOpportunity = "1" Then
 
-                        OppContactID = ""
+                        SaveOppID = ""
                         OppName = ""
 
                         rootFolder = ProfileFolder.Folders("Opportunities")
@@ -664,7 +664,7 @@ HaveMeContact:
                         rootFolder = items.Item(1)
                         If TypeName(rootFolder) = "Nothing" Then
                         Else
-                            OppContactID = rootFolder.UserProperties.Item("OppID").Value
+                            SaveOppID = rootFolder.UserProperties.Item("OppID").Value
                             OppName = rootFolder.UserProperties.Item("Opportunity Name").Value
                         End If
 
@@ -700,7 +700,7 @@ HaveMeContact:
                     NewNote.UserProperties.Item("NSContactID").Value = AccountContact.UserProperties.Item("NSContactID").Value
                     NewNote.UserProperties.Item("Last Changed By").Value = GetUserName()
                     NewNote.UserProperties.Item("Opportunity Name").Value = OppName
-                    NewNote.UserProperties.Item("OppID").Value = OppContactID
+                    NewNote.UserProperties.Item("OppID").Value = SaveOppID
 
                     NewNote.ReceivedTime = Now
 
@@ -784,8 +784,8 @@ HaveMeContact:
                     If System.IO.Directory.Exists(OneDrivePath) = False Then
                         System.IO.Directory.CreateDirectory(OneDrivePath)
                     End If
-                    LargeSize = Directory.GetFiles(OneDrivePath, "*.eml").Count
-                    If LargeSize > 49990 Then
+                    Filecnt = Directory.GetFiles(OneDrivePath, "*.eml").Count
+                    If Filecnt > 49990 Then
                         OneDrivePath = ""
                     End If
 
