@@ -55,7 +55,7 @@ Partial Public Class Form1
         Else
             Label1.Text = "Removing All QuickBooks Accounts..."
             dbConnection = New ADODB.Connection
-            ' MARS lets myCommand and myCommandLI stay open on this one connection at the same
+            ' MARS lets rs and rsL stay open on this one connection at the same
             ' time. DataTypeCompatibility=80 makes the native client report newer SQL types in
             ' forms ADO can handle.
             dbConnection.ConnectionString = "Provider=SQLNCLI11;Server=(local);DATABASE=JalviLinQB;Integrated Security=SSPI;DataTypeCompatibility=80;MARS Connection=True"
@@ -117,21 +117,21 @@ Partial Public Class Form1
             nodeList1 = QBActXML.SelectNodes("//CustomerRet")
             'find out how many customer accounts there are in to the QB response node
             count1 = nodeList1.count
-            Dim myCommand As ADODB.Recordset
-            Dim myCommandLI As ADODB.Recordset
+            Dim rs As ADODB.Recordset
+            Dim rsL As ADODB.Recordset
 
             ProgressBar1.Visible = True
             ' The bar runs from 1 to count1. With zero customers the loop below never runs and no
             ' account rows are written.
             ProgressBar1.Maximum = count1
 
-            myCommand = New ADODB.Recordset
+            rs = New ADODB.Recordset
             ' Dynamic cursor with optimistic locking, so AddNew/Update can insert rows. The
             ' recordset stays open for the whole customer loop.
-            myCommand.Open("QBAccounts", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
-            myCommandLI = New ADODB.Recordset
+            rs.Open("QBAccounts", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rsL = New ADODB.Recordset
             ' Kept open across the whole invoice loop; every line item row is appended through it.
-            myCommandLI.Open("QBInvoiceLineitems", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rsL.Open("QBInvoiceLineitems", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             For i = 0 To count1 - 1
 
@@ -309,7 +309,7 @@ Partial Public Class Form1
 
                 Dim accountGUID As Guid
                 accountGUID = Guid.NewGuid()
-                With myCommand
+                With rs
 
                     .AddNew()
                     ' Every value is trimmed before it is stored.
@@ -338,8 +338,8 @@ Partial Public Class Form1
 
             ' The same recordset is reused for invoices by closing and reopening it on QBInvoices.
             ' It is still open on QBInvoices when passed to ProcessSalesReceipts.
-            myCommand.Close()
-            myCommand.Open("QBInvoices", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rs.Close()
+            rs.Open("QBInvoices", dbConnection, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             Label1.Text = "Writing All QuickBooks Invoices..."
 
@@ -373,38 +373,38 @@ Partial Public Class Form1
 
                 ' The new row is started before any field is known. Columns whose element is
                 ' absent keep the table default.
-                myCommand.AddNew()
+                rs.AddNew()
                 For InvoiceItem = 0 To InvoiceQueryList.Item(inv).childNodes.count - 1
                     Select Case InvoiceQueryList.Item(inv).childNodes(InvoiceItem).name
                         Case "CustomerRef"
-                            myCommand.Fields("CustomerRefListID").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).childnodes(0).innertext
-                            myCommand.Fields("CustomerRefFullName").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).childnodes(1).innertext
+                            rs.Fields("CustomerRefListID").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).childnodes(0).innertext
+                            rs.Fields("CustomerRefFullName").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).childnodes(1).innertext
                         Case "TxnID"
-                            myCommand.Fields("TxnID").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
+                            rs.Fields("TxnID").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
                         Case "TxnDate"
-                            myCommand.Fields("TxnDate").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
+                            rs.Fields("TxnDate").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
                         Case "RefNumber"
-                            myCommand.Fields("RefNumber").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
+                            rs.Fields("RefNumber").Value = InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext
                         Case "Subtotal"
 
                             ' Val reads the leading number with "." as the decimal point, e.g.
                             ' "12.50" gives 12.5. Text that doesn't start with a number gives 0.
-                            myCommand.Fields("SubTotal").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
+                            rs.Fields("SubTotal").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
                         Case "SalesTaxTotal"
-                            myCommand.Fields("SalesTaxTotal").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
+                            rs.Fields("SalesTaxTotal").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
                         Case "AppliedAmount"
-                            myCommand.Fields("AppliedAmount").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
+                            rs.Fields("AppliedAmount").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
                         Case "BalanceRemaining"
-                            myCommand.Fields("BalanceRemaining").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
+                            rs.Fields("BalanceRemaining").Value = Val(InvoiceQueryList.Item(inv).childNodes(InvoiceItem).innertext) * 1
                     End Select
                 Next
-                myCommand.Fields("TxnType").Value = "Invoice"
+                rs.Fields("TxnType").Value = "Invoice"
                 ' Read back from the pending row, e.g. SubTotal 100.00 + SalesTaxTotal 8.25 =
                 ' 108.25.
-                myCommand.Fields("Invoice Total").Value = myCommand.Fields("SubTotal").Value + myCommand.Fields("SalesTaxTotal").Value
+                rs.Fields("Invoice Total").Value = rs.Fields("SubTotal").Value + rs.Fields("SalesTaxTotal").Value
                 ' The invoice row stays current after Update. The line item rows below copy
                 ' CustomerRefListID, RefNumber, CustomerRefFullName, TxnDate and TxnID from it.
-                myCommand.Update()
+                rs.Update()
 
                 'okay now we need to do a whole big lot of work to cater for the fact that a query against Line Items is not implemented.
                 'in each of the invoice entries and line items there are a couple of ways that the line item which is part of a group can be interrogated 
@@ -424,7 +424,7 @@ Partial Public Class Form1
                 LocalInvoiceQuery.IncludeLineItems.SetValue(True)
                 ' The lookup is by the TxnID of the invoice row just written, so exactly that
                 ' invoice is returned (GetAt(0) below) and supplies the line items.
-                LocalInvoiceQuery.ORInvoiceQuery.TxnIDList.Add(CStr(myCommand.Fields("TxnID").Value))
+                LocalInvoiceQuery.ORInvoiceQuery.TxnIDList.Add(CStr(rs.Fields("TxnID").Value))
                 LocalobjResp = QBSession.DoRequests(LocalobjReq)
                 Dim LocalResponse As IResponse
                 Dim LocalInvoiceRetList As IInvoiceRetList
@@ -451,17 +451,17 @@ Partial Public Class Form1
                     If LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l).ortype = ENORInvoiceLineRet.orilrInvoiceLineRet Then
                         ' If InvoiceLine is found
                         If Not invoicelineList.GetAt(l).InvoiceLineRet.ItemRef Is Nothing Then
-                            With myCommandLI
+                            With rsL
                                 .AddNew()
                                 'an invoice line is just one thing to hook into our records
                                 Dim InvoiceLine As IORInvoiceLineRet
                                 InvoiceLine = LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l)
 
-                                .Fields("CustomerRefListID").Value = myCommand.Fields("CustomerRefListID").Value
-                                .Fields("RefNumber").Value = myCommand.Fields("RefNumber").Value
-                                .Fields("CustomerRefFullName").Value = myCommand.Fields("CustomerRefFullName").Value
-                                .Fields("TxnDate").Value = myCommand.Fields("TxnDate").Value
-                                .Fields("TxnID").Value = myCommand.Fields("TxnID").Value
+                                .Fields("CustomerRefListID").Value = rs.Fields("CustomerRefListID").Value
+                                .Fields("RefNumber").Value = rs.Fields("RefNumber").Value
+                                .Fields("CustomerRefFullName").Value = rs.Fields("CustomerRefFullName").Value
+                                .Fields("TxnDate").Value = rs.Fields("TxnDate").Value
+                                .Fields("TxnID").Value = rs.Fields("TxnID").Value
                                 If Not InvoiceLine Is Nothing Then
                                     ' TxnLineID and SalesTaxCodeRef are read without a null check.
                                     ' If either is missing, the error is skipped and that column
@@ -490,9 +490,9 @@ Partial Public Class Form1
                                     End If
                                     ' Extra debug output only for lines of the customer named in
                                     ' the query filters.
-                                    If myCommand.Fields("CustomerRefFullName").Value = "Northwind Traders" Then
-                                        Debug.Print(CStr(myCommand.Fields("CustomerRefFullName").Value))
-                                        Debug.Print(CStr(myCommand.Fields("RefNumber").Value))
+                                    If rs.Fields("CustomerRefFullName").Value = "Northwind Traders" Then
+                                        Debug.Print(CStr(rs.Fields("CustomerRefFullName").Value))
+                                        Debug.Print(CStr(rs.Fields("RefNumber").Value))
                                         Debug.Print(InvoiceLine.InvoiceLineRet.TxnLineID.GetValue())
                                         Debug.Print(InvoiceLine.InvoiceLineRet.ItemRef.ListID.GetValue())
                                     End If
@@ -507,16 +507,16 @@ Partial Public Class Form1
                     Else
                         Dim IL As IORInvoiceLineRet
                         IL = LocalInvoiceRet.ORInvoiceLineRetList.GetAt(l)
-                        With myCommandLI
+                        With rsL
                             ' Each child line of a group gets its own row. The group itself gets
                             ' no row.
                             For g As Integer = 0 To IL.InvoiceLineGroupRet.InvoiceLineRetList.Count - 1
                                 .AddNew()
-                                .Fields("CustomerRefListID").Value = myCommand.Fields("CustomerRefListID").Value
-                                .Fields("RefNumber").Value = myCommand.Fields("RefNumber").Value
-                                .Fields("CustomerRefFullName").Value = myCommand.Fields("CustomerRefFullName").Value
-                                .Fields("TxnDate").Value = myCommand.Fields("TxnDate").Value
-                                .Fields("TxnID").Value = myCommand.Fields("TxnID").Value
+                                .Fields("CustomerRefListID").Value = rs.Fields("CustomerRefListID").Value
+                                .Fields("RefNumber").Value = rs.Fields("RefNumber").Value
+                                .Fields("CustomerRefFullName").Value = rs.Fields("CustomerRefFullName").Value
+                                .Fields("TxnDate").Value = rs.Fields("TxnDate").Value
+                                .Fields("TxnID").Value = rs.Fields("TxnID").Value
                                 .Fields("TxnLineID").Value = IL.InvoiceLineGroupRet.InvoiceLineRetList.GetAt(g).TxnLineID.GetValue()
                                 .Fields("LineTaxCode").Value = IL.InvoiceLineGroupRet.InvoiceLineRetList.GetAt(g).SalesTaxCodeRef.ListID.GetValue()
                                 If Not IL.InvoiceLineGroupRet.InvoiceLineRetList.GetAt(g).ItemRef Is Nothing Then
@@ -540,9 +540,9 @@ Partial Public Class Form1
                                     ' sequence is 0, 1, 1, 1.
                                     .Fields("InvoiceLineSeqNo").Value = l
                                 End If
-                                If myCommand.Fields("CustomerRefFullName").Value = "Northwind Traders" Then
-                                    Debug.Print(CStr(myCommand.Fields("CustomerRefFullName").Value))
-                                    Debug.Print(CStr(myCommand.Fields("RefNumber").Value))
+                                If rs.Fields("CustomerRefFullName").Value = "Northwind Traders" Then
+                                    Debug.Print(CStr(rs.Fields("CustomerRefFullName").Value))
+                                    Debug.Print(CStr(rs.Fields("RefNumber").Value))
                                     Debug.Print(IL.InvoiceLineGroupRet.TxnLineID.GetValue())
                                     Debug.Print(CStr(CObj(IL.InvoiceLineGroupRet).ItemRef.ListID.GetValue()))
                                 End If
@@ -558,11 +558,11 @@ Partial Public Class Form1
                 Application.DoEvents()
             Next
 
-            ProcessSalesReceipts(dbConnection, QBSession, myCommand)
+            ProcessSalesReceipts(dbConnection, QBSession, rs)
 
             ' Both recordsets are closed before the connection they use.
-            myCommand.Close()
-            myCommandLI.Close()
+            rs.Close()
+            rsL.Close()
             dbConnection.Close()
 
 

@@ -51,47 +51,47 @@ Partial Public Class Form1
         Next
 
         Label1.Text = "Writing QuickBooks Invoices..."
-        Dim myCommand As New Recordset, myCommandLI As New Recordset
-        myCommand.Open("QBInvoices", dbConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        myCommandLI.Open("QBInvoiceLineitems", dbConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+        Dim rs As New Recordset, rsL As New Recordset
+        rs.Open("QBInvoices", dbConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+        rsL.Open("QBInvoiceLineitems", dbConnection, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         For Each invoice As XmlNode In invoices
-            myCommand.AddNew()
-            myCommand.Fields("CustomerRefListID").Value = QBText(invoice("CustomerRef"), "ListID")
-            myCommand.Fields("CustomerRefFullName").Value = QBText(invoice("CustomerRef"), "FullName")
+            rs.AddNew()
+            rs.Fields("CustomerRefListID").Value = QBText(invoice("CustomerRef"), "ListID")
+            rs.Fields("CustomerRefFullName").Value = QBText(invoice("CustomerRef"), "FullName")
             For Each column In {"TxnID", "TxnDate", "RefNumber", "SalesTaxTotal", "AppliedAmount", "BalanceRemaining"}
-                myCommand.Fields(column).Value = QBText(invoice, column)
+                rs.Fields(column).Value = QBText(invoice, column)
             Next
-            myCommand.Fields("SubTotal").Value = QBText(invoice, "Subtotal")
-            myCommand.Fields("TxnType").Value = "Invoice"
-            myCommand.Fields("Invoice Total").Value = Val(QBText(invoice, "Subtotal")) + Val(QBText(invoice, "SalesTaxTotal"))
-            myCommand.Update()
+            rs.Fields("SubTotal").Value = QBText(invoice, "Subtotal")
+            rs.Fields("TxnType").Value = "Invoice"
+            rs.Fields("Invoice Total").Value = Val(QBText(invoice, "Subtotal")) + Val(QBText(invoice, "SalesTaxTotal"))
+            rs.Update()
             ' as in the full copy, lines inside a group get the group's position
             Dim l As Integer = 0
             For Each line As XmlNode In invoice.ChildNodes
                 If line.Name = "InvoiceLineRet" OrElse line.Name = "InvoiceLineGroupRet" Then
                     For Each InvoiceLine As XmlNode In line.SelectNodes(If(line.Name = "InvoiceLineGroupRet", "InvoiceLineRet", "."))
                         If InvoiceLine("ItemRef") IsNot Nothing Then
-                            myCommandLI.AddNew()
+                            rsL.AddNew()
                             For Each column In {"CustomerRefListID", "RefNumber", "CustomerRefFullName", "TxnDate", "TxnID"}
-                                myCommandLI.Fields(column).Value = myCommand.Fields(column).Value
+                                rsL.Fields(column).Value = rs.Fields(column).Value
                             Next
-                            myCommandLI.Fields("TxnLineID").Value = QBText(InvoiceLine, "TxnLineID")
-                            myCommandLI.Fields("LineTaxCode").Value = QBText(InvoiceLine("SalesTaxCodeRef"), "ListID")
-                            myCommandLI.Fields("InvoiceLineItemRefFullName").Value = QBText(InvoiceLine("ItemRef"), "FullName")
-                            myCommandLI.Fields("InvoiceLineDesc").Value = QBText(InvoiceLine, "Desc")
-                            myCommandLI.Fields("InvoiceLineQuantity").Value = QBText(InvoiceLine, "Quantity")
-                            myCommandLI.Fields("InvoiceLineRate").Value = QBText(InvoiceLine, "Rate")
-                            myCommandLI.Fields("InvoiceLineAmount").Value = QBText(InvoiceLine, "Amount")
-                            myCommandLI.Fields("InvoiceLineSeqNo").Value = l
-                            myCommandLI.Update()
+                            rsL.Fields("TxnLineID").Value = QBText(InvoiceLine, "TxnLineID")
+                            rsL.Fields("LineTaxCode").Value = QBText(InvoiceLine("SalesTaxCodeRef"), "ListID")
+                            rsL.Fields("InvoiceLineItemRefFullName").Value = QBText(InvoiceLine("ItemRef"), "FullName")
+                            rsL.Fields("InvoiceLineDesc").Value = QBText(InvoiceLine, "Desc")
+                            rsL.Fields("InvoiceLineQuantity").Value = QBText(InvoiceLine, "Quantity")
+                            rsL.Fields("InvoiceLineRate").Value = QBText(InvoiceLine, "Rate")
+                            rsL.Fields("InvoiceLineAmount").Value = QBText(InvoiceLine, "Amount")
+                            rsL.Fields("InvoiceLineSeqNo").Value = l
+                            rsL.Update()
                         End If
                     Next
                     l += 1
                 End If
             Next
         Next
-        myCommand.Close()
-        myCommandLI.Close()
+        rs.Close()
+        rsL.Close()
         dbConnection.Close()
         Label1.Text = "Ready..."
     End Sub
