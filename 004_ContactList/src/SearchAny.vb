@@ -140,8 +140,8 @@ Public Class SearchAny
         Dim soRegistry As Microsoft.Win32.RegistryKey
         soRegistry = Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\SalesOutlook")
 
-        Dim top As String
-        Dim SearchName1 As String
+        Dim Retval As String
+        Dim buff As String
         Dim sSize1 As Integer
         Dim findString As String
 
@@ -165,65 +165,65 @@ Public Class SearchAny
         ' per-list ArrayList normally gets one entry, at index 0.
         For i = 0 To UBound(ListDropDown) - 1
             If ListDropDown(i) = SearchList Then
-                SearchName1 = Space(4096)
-                sSize1 = Len(SearchName1)
+                buff = Space(4096)
+                sSize1 = Len(buff)
                 Dim itemIndex As Integer
                 itemIndex = SearchDropDown.Items.Add(ListDropDown(i))
                 itemIndex.ToString()
                 ' GetPrivateProfileString returns the number of characters copied. Substring cuts
                 ' the space-filled 4096-character buffer to that length, and longer values are cut
                 ' off.
-                top = GetPrivateProfileString(ListDropDown(i), "FindDefinition", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                findString = SearchName1.Substring(0, top)
+                Retval = GetPrivateProfileString(ListDropDown(i), "FindDefinition", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                findString = buff.Substring(0, Retval)
                 findString = SearchList
                 SearchDropDowns.Add(ListDropDown(i).ToString())
 
-                top = GetPrivateProfileString(findString, "ColumnName1", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol1Name.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "ColumnName2", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol2Name.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "ColumnName3", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol3Name.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "ColumnName4", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol4Name.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "ColumnName5", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol5Name.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "ColumnName6", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol6Name.Add(SearchName1.Substring(0, top).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName1", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol1Name.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName2", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol2Name.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName3", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol3Name.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName4", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol4Name.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName5", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol5Name.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "ColumnName6", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol6Name.Add(buff.Substring(0, Retval).ToString)
 
-                top = GetPrivateProfileString(findString, "FieldName1", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol1Field.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldName2", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol2Field.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldName3", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol3Field.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldName4", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol4Field.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldName5", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol5Field.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldName6", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol6Field.Add(SearchName1.Substring(0, top).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName1", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol1Field.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName2", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol2Field.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName3", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol3Field.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName4", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol4Field.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName5", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol5Field.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldName6", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol6Field.Add(buff.Substring(0, Retval).ToString)
 
-                top = GetPrivateProfileString(findString, "FieldType1", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol1Type.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldType2", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol2Type.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldType3", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol3Type.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldType4", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol4Type.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldType5", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol5Type.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "FieldType6", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyCol6Type.Add(SearchName1.Substring(0, top).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType1", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol1Type.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType2", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol2Type.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType3", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol3Type.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType4", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol4Type.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType5", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol5Type.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "FieldType6", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyCol6Type.Add(buff.Substring(0, Retval).ToString)
 
 
                 ' Folderpath and RestrictionClause land in MyFolderID and MyRestrictClause at the
                 ' same index as the column settings.
-                top = GetPrivateProfileString(findString, "Folderpath", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyFolderID.Add(SearchName1.Substring(0, top).ToString)
-                top = GetPrivateProfileString(findString, "RestrictionClause", "", SearchName1, sSize1, AppDataPath & "\sosystemfolder.ini")
-                MyRestrictClause.Add(SearchName1.Substring(0, top).ToString)
+                Retval = GetPrivateProfileString(findString, "Folderpath", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyFolderID.Add(buff.Substring(0, Retval).ToString)
+                Retval = GetPrivateProfileString(findString, "RestrictionClause", "", buff, sSize1, AppDataPath & "\sosystemfolder.ini")
+                MyRestrictClause.Add(buff.Substring(0, Retval).ToString)
 
                 ' The columns then size to their content instead of sharing the grid width.
                 If myresize = True Then lstItem.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCellsExceptHeader
@@ -251,7 +251,7 @@ Public Class SearchAny
     End Sub
     ''' <summary>
     ''' Returns the values of every key in the section FolderName, in file order. Passing Nothing as
-    ''' the key name returns all key names of the section, each ended by a null, and top - 1 drops
+    ''' the key name returns all key names of the section, each ended by a null, and Retval - 1 drops
     ''' the last null before splitting. A missing or empty section gives the single value "No Cache
     ''' Values".
     ''' </summary>
@@ -264,15 +264,15 @@ Public Class SearchAny
         keyList = Space(4096)
         sSize = Len(keyList)
 
-        Dim top As Long = GetPrivateProfileString(FolderName, Nothing, "", keyList, sSize, AppDataPath & "\sosystemfolder.ini")
+        Dim Retval As Long = GetPrivateProfileString(FolderName, Nothing, "", keyList, sSize, AppDataPath & "\sosystemfolder.ini")
 
         Dim strfield As Long
         Dim fields() As String
         Dim newarr() As Object
         Dim nfield As String
         Dim nsize As Integer
-        If top > 0 Then
-            keyList = keyList.Substring(0, top - 1)
+        If Retval > 0 Then
+            keyList = keyList.Substring(0, Retval - 1)
             fields = Split(keyList, vbNullChar)
             ReDim newarr(UBound(fields))
             For strfield = 0 To UBound(fields)
