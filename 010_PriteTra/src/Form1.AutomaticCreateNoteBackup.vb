@@ -458,8 +458,7 @@ Partial Public Class Form1
                                 Length0 = Len(OneDrivePath & NewFileName) - 250
                                 NewFileName = Mid(NewFileName, 1, Len(NewFileName) - Length0)
                             End If
-                            ' 1024 is Redemption's RFC822 save type, which matches the .eml
-                            ' extension.
+                            ' The RFC822 save type matches the .eml extension.
                             rdoMail.SaveAs(OneDrivePath & "\" & NewFileName & ".eml", rdoSaveAsType.olRFC822)
                             rdoNote.UserProperties.Add("OneDriveAttachment", rdoUserPropertyType.olText, True)
                             ' Only the file name is stored; readers must join it with
