@@ -89,7 +89,7 @@ Partial Module Module1
         ' Three conditions apply: BillingInformation is empty, received on or after the last run
         ' date, and the message class property is IPM.Note. Already filed items are excluded by
         ' the first condition, not by the date.
-        sqlfilter = "@SQL=(""urn:schemas:contacts:billinginformation"" IS NULL OR ""urn:schemas:contacts:billinginformation"") = ''"
+        sqlfilter = "@SQL=(""urn:schemas:contacts:billinginformation"" IS NULL OR ""urn:schemas:contacts:billinginformation"" = '')"
         ' Only the day is compared, with no time. Mail from the day of the last run is searched
         ' again, and the BillingInformation condition keeps it from being filed twice.
         sqlfilter = sqlfilter & " AND ""urn:schemas:httpmail:datereceived"" >= '" & strRunDate & "'"

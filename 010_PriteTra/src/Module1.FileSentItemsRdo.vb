@@ -74,7 +74,7 @@ Partial Module Module1
         ' Only items whose BillingInformation is null or empty pass this filter. Filing sets that
         ' field, so a filed message never returns in a later run, even though the date filter
         ' overlaps the previous run.
-        Dim strCriteria As String = "@SQL=(""urn:schemas:contacts:billinginformation"" IS NULL OR ""urn:schemas:contacts:billinginformation"") = ''"
+        Dim strCriteria As String = "@SQL=(""urn:schemas:contacts:billinginformation"" IS NULL OR ""urn:schemas:contacts:billinginformation"" = '')"
         strCriteria = strCriteria & " AND ""urn:schemas:httpmail:datereceived"" >= '" & strFirstDate & "'"
         strCriteria = strCriteria & " AND ""http://schemas.microsoft.com/mapi/proptag/0x001a001e"" = 'IPM.Note'"
         oSentItem = oOLSentItem.Items.Restrict(strCriteria)
