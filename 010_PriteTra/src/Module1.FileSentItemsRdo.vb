@@ -223,7 +223,7 @@ Partial Module Module1
                             End If
                             ' If the note target has the same name as the default Inbox, the
                             ' "Notes" subfolder is used instead.
-                            If oInboxFolder.Name = oNameSpace.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Name Then
+                            If oInboxFolder.Name = oApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Name Then
                                 oInboxFolder = oAccountsFolder.Folders("Notes")
                             End If
                             oNewItem = oInboxFolder.Items.Add("IPM.Post.Note")
