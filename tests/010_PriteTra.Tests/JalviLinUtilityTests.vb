@@ -359,6 +359,26 @@ Public Class JalviLinUtilityTests
         Assert.Equal("MAIL1", Field(Folder(doc, "Email").Elements("item").Single(), "NoteID"))
     End Sub
 
+    ' a sent mail to a contact with a private folder, then to another: only the first one's note
+    ' goes to the private folder
+    <Fact>
+    Public Sub FileInboxFilesTheNextRecipientsNoteInEmailAfterAPrivateFolder()
+        SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
+        SetReg("salesoutlook", "FileSentRunDate", Date.Now.AddDays(-1).ToString())
+        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3",
+                       "u:PrivateEntryID=FACCNOTES0000000000000000000000000000000", "u:PrivateStoreID=" & StoreID)
+        ann.Add(New XElement("u", New XAttribute("n", "Private Folder"), New XAttribute("t", 6), "True"))
+        Dim sent = Item("MailItem", "SENT1", "IPM.Note", "Subject=Quote", "SenderEmailAddress=bob@jalvilin.com", "SenderEmailType=SMTP", "SenderName=Bob",
+                        "d:ReceivedTime=" & Date.Now.ToString("o"), "d:SentOn=" & Date.Now.ToString("o"), "HTMLBody=<p>Quote</p>")
+        sent.Add(New XElement("r", New XAttribute("n", "Ann Lee"), New XAttribute("a", "ann@acme.com"), New XAttribute("t", 1)),
+                 New XElement("r", New XAttribute("n", "Tom Smith"), New XAttribute("a", "tom@acme.com"), New XAttribute("t", 1)))
+        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann), ("Sent Items", sent))
+        Assert.Equal(0, Run("FileInbox"))
+        Dim doc = Store()
+        Assert.Equal("C3", Field(Folder(doc, "Notes").Elements("item").Single(), "ContactID"))
+        Assert.Equal("C1", Field(Folder(doc, "Email").Elements("item").Single(), "ContactID"))
+    End Sub
+
     ' FileInbox files the read Inbox mail, then the Sent Items, received since the day of the last
     ' run, of senders (recipients) found among the account contacts or else the leads
     <Fact>
