@@ -404,9 +404,9 @@ Partial Public Class Main
                         MyContactName = myhositem.FirstName + " " + LastName
                         Dim MySearch As com.netsuite.webservices.ReadResponse = Nothing
                         MySearch = NSEntity.GetContactByName(MyContactName)
-                        myhositem.UserProperties("NSAccountID").Value = CType(MySearch.record, com.netsuite.webservices.Contact).internalId
+                        myhositem.UserProperties("NSContactID").Value = CType(MySearch.record, com.netsuite.webservices.Contact).internalId
                         myhositem.Save()
-                        myContactid = myhositem.UserProperties("NSAccountID").Value
+                        myContactid = myhositem.UserProperties("NSContactID").Value
                     End If
                     myhositem.UserProperties("NSContactID").Value = myContactid
                     myhositem.Save()
