@@ -160,8 +160,8 @@ Partial Public Class frmDocument
 
                             Err.Clear()
                             ' Text, check box and dropdown fields are each set through their own
-                            ' member. Every branch also overwrites the bookmark of the same name
-                            ' with the raw text.
+                            ' member. The bookmark of the same name also gets the raw text, except
+                            ' where it holds the check box or dropdown just set.
                             Select Case objApp.ActiveDocument.FormFields(oItm.Subject).Type
                             Case "70" 'Text Field
                                 objApp.ActiveDocument.FormFields(oItm.Subject).Result = strValue
@@ -171,11 +171,15 @@ Partial Public Class frmDocument
                                 ' CBool needs text such as "True", "False" or a number. Any other
                                 ' text fails, and that field is skipped.
                                 objApp.ActiveDocument.FormFields(oItm.Subject).CheckBox.Value = CBool(strValue)
-                                objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.Text = strValue
+                                If objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.FormFields.Count = 0 Then
+                                    objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.Text = strValue
+                                End If
 
                             Case "83" 'Dropdown Field
                                 objApp.ActiveDocument.FormFields(oItm.Subject).DropDown.Value = strValue
-                                objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.Text = strValue
+                                If objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.FormFields.Count = 0 Then
+                                    objApp.ActiveDocument.Bookmarks(oItm.Subject).Range.Text = strValue
+                                End If
 
                             Case Else
 
