@@ -122,6 +122,21 @@ Public Class ConnectTests
         Assert.Equal("Springfield", word.Controls(0).Text)
     End Sub
 
+    ' the document's contact fields, made for one contact and then for another, hold the second's
+    <Fact>
+    Public Sub ReplacesTheDocumentsContactFieldsForTheNextContact()
+        Dim form As New SalesOutlook.frmDocument()
+        Dim word As New Microsoft.Office.Interop.Word.Application()
+        word.Documents.Add()
+        GetType(SalesOutlook.frmDocument).GetField("objApp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, word)
+        For Each address In {"1 Elm St", "9 Bay Rd"}
+            Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".MailingAddress=" & address)
+            form.CreateContactFields(contact, contact)
+        Next
+        Assert.Equal("9 Bay Rd", word.ActiveDocument.CustomDocumentProperties("Mailing Address").Value)
+        form.Dispose()
+    End Sub
+
     ' an Excel template from the spreadsheet-only list, its named cells filled from the
     ' note's account and the user's settings; Excel is left showing it
     <Fact>
