@@ -123,7 +123,7 @@ Partial Public Class frmDocument
             ' In a proptag URN the last four hex digits give the type; 001F asks for the Unicode
             ' string form.
             .Add("Assistant Name", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A30001F"))
-            .Add("Business Telephone2", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+            .Add("Business Telephone2", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A1B001F"))
             ' The mapi/id form addresses a named property by numeric id within the contact GUID,
             ' here 0x8046 with type 001F.
             .Add("Business Address City", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8046001F"))
@@ -133,7 +133,7 @@ Partial Public Class frmDocument
             .Add("Business State", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8047001F"))
             .Add("Business Street", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/8045001F"))
             .Add("Business Fax", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A24001F"))
-            .Add("Business Telephone", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A1B001F"))
+            .Add("Business Telephone", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
             .Add("Company Name", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A16001F"))
             .Add("Department", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A18001F"))
             .Add("First Name", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A06001F"))

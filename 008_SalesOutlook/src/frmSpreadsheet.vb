@@ -1030,7 +1030,7 @@ Public Class frmSpreadsheet
 
             .Add(Name:="Business Telephone2", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
+                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A1B001F"))
 
             .Add(Name:="Business Address City", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
@@ -1062,7 +1062,7 @@ Public Class frmSpreadsheet
 
             .Add(Name:="Business Telephone", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A1B001F"))
+                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A08001F"))
 
             .Add(Name:="Company Name", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _

@@ -137,6 +137,20 @@ Public Class ConnectTests
         form.Dispose()
     End Sub
 
+    ' the contact's business telephone goes to the document's Business Telephone, the second one to Business Telephone2
+    <Fact>
+    Public Sub PutsTheContactsBusinessTelephonesInTheirOwnFields()
+        Dim form As New SalesOutlook.frmDocument()
+        Dim word As New Microsoft.Office.Interop.Word.Application()
+        word.Documents.Add()
+        GetType(SalesOutlook.frmDocument).GetField("objApp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, word)
+        Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".BusinessTelephoneNumber=555-1000", ".Business2TelephoneNumber=555-2000")
+        form.CreateContactFields(contact, contact)
+        Assert.Equal("555-1000", word.ActiveDocument.CustomDocumentProperties("Business Telephone").Value)
+        Assert.Equal("555-2000", word.ActiveDocument.CustomDocumentProperties("Business Telephone2").Value)
+        form.Dispose()
+    End Sub
+
     ' an Excel template from the spreadsheet-only list, its named cells filled from the
     ' note's account and the user's settings; Excel is left showing it
     <Fact>
