@@ -155,7 +155,7 @@ Partial Public Class frmDocument
             .Add("Other Address State", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A62001F"))
             .Add("Other Address Zip", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A61001F"))
             .Add("Other Address Country", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A60001F"))
-            .Add("Other Address PO Box", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/804A001F"))
+            .Add("Other Address PO Box", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A64001F"))
             .Add("Mailing Address", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A15001F"))
             .Add("Spouse", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A48001F"))
             .Add("Title", False, MsoDocProperties.msoPropertyTypeString, myPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x003D001F"))

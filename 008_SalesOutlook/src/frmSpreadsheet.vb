@@ -1146,7 +1146,7 @@ Public Class frmSpreadsheet
 
             .Add(Name:="Other Address PO Box", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
-                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/id/{00062004-0000-0000-C000-000000000046}/804A001F"))
+                Value:=oPA.GetProperty("http://schemas.microsoft.com/mapi/proptag/0x3A64001F"))
 
             .Add(Name:="Mailing Address", LinkToContent:=False, _
                 Type:=MsoDocProperties.msoPropertyTypeString, _
