@@ -108,10 +108,13 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                     oItems = goPersonalContacts.Restrict(strCriteria)
                     oContactItem = oItems.GetFirst
                     If Not oContactItem Is Nothing Then
-                        ' On a name match, the personal contact's ContactID is written into the
-                        ' account item's CustomerID, which links the pair without making a copy.
-                        Item.CustomerID = oContactItem.UserProperties("ContactID").Value
-                        Item.Save()
+                        ' On a name match, the account item's ContactID is written into the
+                        ' personal contact's CustomerID, which links the pair without making a copy.
+                        ' The flag skips the personal change event of this save, so the link alone
+                        ' does not pass the personal contact's fields to the new account contact.
+                        oContactItem.CustomerID = Item.UserProperties("ContactID").Value
+                        AccountContactUpdated = True
+                        oContactItem.Save()
                         GoTo LABELMyMethodExitPoint
                     End If
                 End If
@@ -129,8 +132,9 @@ Partial Public NotInheritable Class SalesOutlook_AddIn
                 oItems = DestFolder.Items.Restrict(strCriteria)
                 oContactItem = oItems.GetFirst
                 If Not oContactItem Is Nothing Then
-                    Item.CustomerID = oContactItem.UserProperties("ContactID").Value
-                    Item.Save()
+                    oContactItem.CustomerID = Item.UserProperties("ContactID").Value
+                    AccountContactUpdated = True
+                    oContactItem.Save()
                     GoTo LABELMyMethodExitPoint
                 End If
                 'Contact does not exist as requested - Copy it now
@@ -179,8 +183,9 @@ LABELMyMethodExitPoint:
 
     Private Sub goPersonalContacts_ItemChange(ByVal Item As Outlook.ContactItem) Handles goPersonalContacts.ItemChange
         On Error Resume Next
-        ' A personal-to-account write sets this flag, and the next personal change event is then
-        ' skipped and clears it, so one sync pass is not answered by another.
+        ' A personal-to-account write (or the link written on a new account contact's personal
+        ' twin) sets this flag, and the next personal change event is then skipped and clears it,
+        ' so one sync pass is not answered by another.
         If AccountContactUpdated Then
             AccountContactUpdated = False
         Else

@@ -424,6 +424,30 @@ Partial Public Class AddInTests
             ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
         End Try
     End Sub
+
+    ' The link is the one contact sync reads: the personal twin keeps the account contact's
+    ' ContactID as its CustomerID; linking alone leaves the account contact's fields as they are.
+    <Fact>
+    Public Sub NewAccountContactLinksItsPersonalTwinByCustomerID()
+        CrmDatabaseChosen()
+        Dim twin As Outlook.ContactItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Add("IPM.Contact")
+        twin.FirstName = "Tia"
+        twin.LastName = "Twin"
+        twin.Save()
+        ContactSync("PDAContactSync", "1", "SyncAllContacts", "1")
+        Try
+            Dim c As Outlook.ContactItem = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
+            c.FirstName = "Tia"
+            c.LastName = "Twin"
+            c.UserProperties("ContactID").Value = "C-TIA"
+            c.JobTitle = "Buyer"
+            c.Save()
+            Assert.Equal("C-TIA", CType(Session.GetItemFromID(twin.EntryID), Outlook.ContactItem).CustomerID)
+            Assert.Equal("Buyer", CType(Session.GetItemFromID(c.EntryID), Outlook.ContactItem).JobTitle)
+        Finally
+            ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
+        End Try
+    End Sub
     ' with AllowBlankGC on and no team calendar of the configured name, a changed CRM
     ' appointment still gets its note, and the change returns (the retry runs once).
     <Fact>
