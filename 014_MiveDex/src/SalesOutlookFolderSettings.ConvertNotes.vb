@@ -153,7 +153,7 @@ Partial Public Class SalesOutlookFolderSettings
                 Application.DoEvents()
                 intnum2 = intnum2 + 1
                 Dim myattachments As Object = myitem.Attachments
-                For attachmentPosition As Integer = 1 To myattachments.Count
+                For attachmentPosition As Integer = myattachments.Count To 1 Step -1
                     If InStr(myattachments.Item(attachmentPosition).FileName, ".msg") > 0 Then
                         ' The folder is created on the first .msg attachment of a note. Above
                         ' 49990 .eml files, only this note's remaining attachments are skipped,
@@ -278,8 +278,6 @@ Partial Public Class SalesOutlookFolderSettings
                                 myattachments.Item(attachmentPosition).Delete()
 
                                 myitem.Save()
-                                myitem = Nothing
-                                myattachments = Nothing
                                 ' Temporary .msg files are cleared after each conversion, and once
                                 ' more after the loop.
                                 Call DeleteMatching(SalesOutlookAppData & "*.msg")
@@ -294,6 +292,8 @@ Partial Public Class SalesOutlookFolderSettings
                     End If
 
                 Next
+                myitem = Nothing
+                myattachments = Nothing
             Next
 
             waitForm.Hide()

@@ -244,6 +244,31 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
+    ' A note with two attached mails gets both saved as .eml and both attachments dropped.
+    <Fact>
+    Public Sub ProcessNotesMovesEachAttachedMail()
+        Dim drive = Path.Combine(F.Dir, "onedrive2")
+        Dim note As Outlook.PostItem = F.Host.Application.Session.GetFolderFromID("FACCNOTES0000000000000000000000000000000").Items.Add("IPM.Post.Note")
+        note.Subject = "Two orders"
+        note.UserProperties("Account Name").Value = "Duo"
+        For Each subject In {"First order", "Second order"}
+            Dim mail As Outlook.MailItem = F.Host.Application.CreateItem(Outlook.OlItemType.olMailItem)
+            mail.Subject = subject
+            note.Attachments.Add(mail, , 1)
+        Next
+        note.Save()
+        Dim window = MappingTests.Settings()
+        Try
+            Ctl(Of TextBox)(window, "OneDrivePath").Text = drive
+            MappingTests.Click(window, "UserInfo")
+            MappingTests.Answering(Sub() MappingTests.Click(window, "ProcessNotes"), "Yes", "No", "OK")
+            Assert.Equal(2, Directory.GetFiles(Path.Combine(drive, "Duo"), "*.eml").Length)
+            Assert.Equal(0, note.Attachments.Count)
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
     ' Key opens the vendor's key generator (it makes no key for any check of this project).
     <Fact>
     Public Sub KeyOpensTheKeyGenerator()
