@@ -65,9 +65,9 @@ Partial Public Class SalesOutlookFolderSettings
         formTask.UserProperties.Add("Inquiry Type", Outlook.OlUserPropertyType.olText, True)
         formTask.UserProperties.Add("NoteID", Outlook.OlUserPropertyType.olText, True)
 
-        formApptItem.UserProperties.Add("NSTaskID", Outlook.OlUserPropertyType.olText, True)
-        formApptItem.UserProperties.Add("NSContactID", Outlook.OlUserPropertyType.olText, True)
-        formApptItem.UserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True)
+        formTask.UserProperties.Add("NSTaskID", Outlook.OlUserPropertyType.olText, True)
+        formTask.UserProperties.Add("NSContactID", Outlook.OlUserPropertyType.olText, True)
+        formTask.UserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True)
 
         formTask.Close(Outlook.OlInspectorClose.olDiscard)
 
@@ -86,9 +86,9 @@ Partial Public Class SalesOutlookFolderSettings
         formEmail.UserProperties.Add("Inquiry Type", Outlook.OlUserPropertyType.olText, True)
         formEmail.UserProperties.Add("NoteID", Outlook.OlUserPropertyType.olText, True)
 
-        formApptItem.UserProperties.Add("NSNoteID", Outlook.OlUserPropertyType.olText, True)
-        formApptItem.UserProperties.Add("NSContactID", Outlook.OlUserPropertyType.olText, True)
-        formApptItem.UserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True)
+        formEmail.UserProperties.Add("NSNoteID", Outlook.OlUserPropertyType.olText, True)
+        formEmail.UserProperties.Add("NSContactID", Outlook.OlUserPropertyType.olText, True)
+        formEmail.UserProperties.Add("NSAccountID", Outlook.OlUserPropertyType.olText, True)
 
         formEmail.Close(Outlook.OlInspectorClose.olDiscard)
 

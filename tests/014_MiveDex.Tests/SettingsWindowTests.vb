@@ -170,6 +170,16 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
+    ' Publish Forms gives the task and mail forms' folders their NetSuite ID fields, not the
+    ' calendar.
+    <Fact>
+    Public Sub PublishFormsPutsTheNetSuiteIDsOnTheirOwnForms()
+        PublishFormsOpensAndClosesTheFormsStore()
+        Dim session = F.Host.Application.Session
+        Assert.Null(session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar).UserDefinedProperties.Find("NSTaskID"))
+        Assert.NotNull(session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderDrafts).UserDefinedProperties.Find("NSNoteID"))
+    End Sub
+
     ' Default personal contacts, alternate inbox and System Folder are picked from the mailbox's
     ' folders and kept where their readers look.
     <Fact>
