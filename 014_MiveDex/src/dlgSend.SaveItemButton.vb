@@ -205,16 +205,17 @@ Partial Public Class dlgSend
 
                 End If
 
-                ' These assignments run after the values copied from a chosen account, so
-                ' ContactID, Account Manager, Team, Alignment, Account Name and CompanyName always
-                ' end up from the sender's domain and the current user. Only the other copied
-                ' fields and the phone and address fallbacks survive from the account.
+                ' The contact always gets its own new ContactID. Account Manager, Team,
+                ' Alignment, Account Name and CompanyName come from the current user and the
+                ' sender's domain only when no account was chosen (no AccountID copied above).
                 objContact.UserProperties.Item("ContactID").Value = NewContactID
-                objContact.UserProperties.Item("Account Manager").Value = GetUserName()
-                objContact.UserProperties.Item("Team").Value = GetUserName()
-                objContact.UserProperties.Item("Alignment").Value = salesAlignment
-                objContact.UserProperties.Item("Account Name").Value = webname
-                objContact.CompanyName = webname
+                If objContact.UserProperties.Item("AccountID").Value = "" Then
+                    objContact.UserProperties.Item("Account Manager").Value = GetUserName()
+                    objContact.UserProperties.Item("Team").Value = GetUserName()
+                    objContact.UserProperties.Item("Alignment").Value = salesAlignment
+                    objContact.UserProperties.Item("Account Name").Value = webname
+                    objContact.CompanyName = webname
+                End If
                 objContact.WebPage = Website
                 objContact.FullName = strFullName
                 objContact.Subject = strFullName
