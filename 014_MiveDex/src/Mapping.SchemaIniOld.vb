@@ -360,11 +360,13 @@ Partial Module Mapping
                 ' Col21.
                 Case Outlook.OlItemType.olAppointmentItem
 
+                    Dim safeAppt = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
+                    safeAppt.item = outlookFolder.Items.Add(Outlook.OlItemType.olAppointmentItem)
                     t = OLSection.Keys.Add("Col" & colnum, "Start_Date DateTime Tag -2147155904")
                     colnum = colnum + 1
                     t = OLSection.Keys.Add("Col" & colnum, "End_Date DateTime Tag -2147090368")
                     colnum = colnum + 1
-                    t = OLSection.Keys.Add("Col" & colnum, "LOCATION Char Width 510 Tag -2147090368")
+                    t = OLSection.Keys.Add("Col" & colnum, "LOCATION Char Width 510 Tag " & (safeAppt.GetIDsFromNames("{00062002-0000-0000-C000-000000000046}", 33288) Or property_dispatch_id))
                     colnum = colnum + 1
                 Case Outlook.OlItemType.olNoteItem
             End Select

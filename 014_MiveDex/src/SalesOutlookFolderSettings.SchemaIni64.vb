@@ -237,11 +237,13 @@ Partial Public Class SalesOutlookFolderSettings
                     j = j + 1
 
                 Case Outlook.OlItemType.olAppointmentItem
+                    Dim oSA = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
+                    oSA.item = objMAPIFolder.Items.Add(Outlook.OlItemType.olAppointmentItem)
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "Start_Date DateTime Tag -2147155904", mypath1 & "\Schema.ini")
                     j = j + 1
                     l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "End_Date DateTime Tag -2147090368", mypath1 & "\Schema.ini")
                     j = j + 1
-                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "LOCATION Char Width 510 Tag -2147090368", mypath1 & "\Schema.ini")
+                    l = WritePrivateProfileString("1 - 1033 - Outlook - " & objMAPIFolder.Name, "Col" & j, "LOCATION Char Width 510 Tag " & (oSA.GetIDsFromNames("{00062002-0000-0000-C000-000000000046}", &H8208) Or &H1E), mypath1 & "\Schema.ini")
                     j = j + 1
 
                 Case Outlook.OlItemType.olNoteItem

@@ -558,11 +558,13 @@ Partial Class SalesOutlookFolderSettings
                         objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "STATUS" & Chr(34) & " Char Width 510 Tag -2108293090")
                         mSingleDataField += 1
                     Case OlItemType.olAppointmentItem
+                        Dim oSafeAppt = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
+                        oSafeAppt.item = mapiFolder2.Items.Add(Outlook.OlItemType.olAppointmentItem)
                         objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "Start_Date" & Chr(34) & " DateTime Tag -2147155904")
                         mSingleDataField += 1
                         objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "End_Date" & Chr(34) & " DateTime Tag -2147090368")
                         mSingleDataField += 1
-                        objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "LOCATION" & Chr(34) & " Char Width 510 Tag -2147090368")
+                        objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "LOCATION" & Chr(34) & " Char Width 510 Tag " & (oSafeAppt.GetIDsFromNames("{00062002-0000-0000-C000-000000000046}", 33288) Or objprops))
                         mSingleDataField += 1
                         objFile.Keys.Add("Col" & mSingleDataField, Chr(34) & "MODIFIED BY" & Chr(34) & " Char Width 510 Tag 1073348638")
                     Case OlItemType.olNoteItem

@@ -429,6 +429,8 @@ Partial Public Class SalesOutlookFolderSettings
                 Case Is = OlItemType.olAppointmentItem
                     ' Appointment columns follow the custom fields in the same way, starting at
                     ' Col21 when there are none.
+                    Dim mSafeAppt As Object = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
+                    mSafeAppt.item = fldr.Items.Add(OlItemType.olAppointmentItem)
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "Start_Date DateTime Tag -2147155904", dirPath & "\Schema.ini")
                     x = x + 1
 
@@ -436,7 +438,7 @@ Partial Public Class SalesOutlookFolderSettings
                     returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "End_Date DateTime Tag -2147090368", dirPath & "\Schema.ini")
                     x = x + 1
 
-                    returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "LOCATION Char Width 510 Tag -2147090368", dirPath & "\Schema.ini")
+                    returnValue = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & x, "LOCATION Char Width 510 Tag " & (mSafeAppt.GetIDsFromNames("{00062002-0000-0000-C000-000000000046}", 33288) Or sendx), dirPath & "\Schema.ini")
                     x = x + 1
 
                 Case Is = OlItemType.olNoteItem

@@ -179,11 +179,13 @@ Partial Public Class SalesOutlookFolderSettings
                     mRetVal = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & mColcnt, "COMPLETE Bit Tag -2145124341", mAppPath & "\Schema.ini")
                     mColcnt += 1
                 Case Outlook.OlItemType.olAppointmentItem
+                    Dim safeappt As Object = CreateObject("SalesOutlookOMG.SafeAppointmentItem")
+                    safeappt.item = fldr.Items.Add(Outlook.OlItemType.olAppointmentItem)
                     mRetVal = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & mColcnt, "Start_Date DateTime Tag -2147155904", mAppPath & "\Schema.ini")
                     mColcnt += 1
                     mRetVal = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & mColcnt, "End_Date DateTime Tag -2147090368", mAppPath & "\Schema.ini")
                     mColcnt += 1
-                    mRetVal = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & mColcnt, "LOCATION Char Width 510 Tag -2147090368", mAppPath & "\Schema.ini")
+                    mRetVal = WritePrivateProfileString("1 - 1033 - Outlook - " & fldr.Name, "Col" & mColcnt, "LOCATION Char Width 510 Tag " & (safeappt.GetIDsFromNames("{00062002-0000-0000-C000-000000000046}", 33288) Or mprofileid), mAppPath & "\Schema.ini")
                     mColcnt += 1
                 Case Outlook.OlItemType.olNoteItem
             End Select
