@@ -1,4 +1,5 @@
 Imports Microsoft.Win32
+Imports System.Security.Cryptography
 
 ' The settings window's Load and the handlers of its designer's controls: each option under the
 ' key, or both product keys, it is read from.
@@ -39,7 +40,7 @@ Partial Public Class SalesOutlookFolderSettings
         DisableWorkFlow.Checked = Value("SOFTWARE\\SalesOutlook", "DisableWorkFlow") = "1"
         PopOut.Checked = Value("SOFTWARE\\SalesOutlook", "BigButtonPopOut") = "1"
         TextBox32.Text = Value("SOFTWARE\\SalesOutlook", "SiteID")
-        CCPassword.Text = Value("SOFTWARE\\SalesOutlook", "PWD")
+        CCPassword.Text = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(Value("SOFTWARE\\SalesOutlook", "PWD")), Nothing, DataProtectionScope.CurrentUser))
         OneDrivePath.Text = Value(OptionsSO, "OneDrivePath")
         CheckBox4.Checked = Value(OptionsSO, "AutoFileAtStartup") = "1"
         CheckBox5.Checked = Value(OptionsSO, "AutoNotesArchive") = "1"

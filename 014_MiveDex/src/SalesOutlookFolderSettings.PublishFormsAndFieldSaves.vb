@@ -1,4 +1,5 @@
 Imports Microsoft.Win32
+Imports System.Security.Cryptography
 
 Imports Microsoft.Office.Interop
 
@@ -327,7 +328,8 @@ Partial Public Class SalesOutlookFolderSettings
 
     Private Sub CCPassword_TextChanged(sender As System.Object, e As System.EventArgs) Handles CCPassword.TextChanged
         Dim SOKey As RegistryKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\\SalesOutlook")
-        SOKey.SetValue("PWD", CCPassword.Text)
+        ' kept encrypted for the current Windows user (Base64 of the protected bytes); Load reads it back
+        SOKey.SetValue("PWD", Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(CCPassword.Text), Nothing, DataProtectionScope.CurrentUser)))
 
         SOKey.Close()
     End Sub

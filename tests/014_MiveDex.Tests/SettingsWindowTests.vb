@@ -98,6 +98,22 @@ Public Class SettingsWindowTests
         End Try
     End Sub
 
+    ' the password typed in User Info is kept encrypted, not as typed, and shown again when the
+    ' window opens.
+    <Fact>
+    Public Sub PasswordIsKeptEncryptedAndShownAgain()
+        Dim window = MappingTests.Settings()
+        Ctl(Of TextBox)(window, "CCPassword").Text = "Tr0ub4dor"
+        window.Close()
+        Assert.DoesNotContain("Tr0ub4dor", Value("SOFTWARE\\SalesOutlook", "PWD"))
+        window = MappingTests.Settings()
+        Try
+            Assert.Equal("Tr0ub4dor", Ctl(Of TextBox)(window, "CCPassword").Text)
+        Finally
+            window.Close()
+        End Try
+    End Sub
+
     ' Select finds the Account Profiles folder in the mailbox, keeps its IDs (under both
     ' product names) and the user's name, and maps it.
     <Fact>
