@@ -355,6 +355,36 @@ Public Class NotesEmailTests
         window.Close()
     End Sub
 
+    ' Snooze over selected rows, one of whose contacts is gone (deleted for good): each
+    ' remaining reminder moves on once.
+    <Fact>
+    Public Sub SnoozeMovesEachReminderOnceWhenARowsContactIsGone()
+        Dim due = Today.AddDays(-1).AddHours(9)
+        Dim flagged = {Contact("Jan Oak", "jan@acme.example"), Contact("Kim Poe", "kim@acme.example")}
+        For Each c In flagged
+            c.PropertyAccessor.SetProperty("urn:schemas:httpmail:messageflag", "Call back")
+            c.ReminderSet = True
+            c.ReminderTime = due
+            c.Save()
+        Next
+        F.Host.Click("CRMReminder")
+        Dim window = Shown(Of MiveDex.ContactReminder)()
+        Dim grid = Find(Of DataGridView)(window, "ContactReminders")
+        grid.ClearSelection()
+        For Each r In grid.Rows.Cast(Of DataGridViewRow)().Where(Function(x) {"Jan Oak", "Kim Poe"}.Contains(CStr(x.Cells(0).Value)))
+            r.Selected = True
+        Next
+        ' the contact of the row Snooze reaches second: to Deleted Items, then out of it
+        Dim gone = flagged.Single(Function(c) c.FullName = CStr(grid.SelectedRows(1).Cells(0).Value))
+        gone.Delete()
+        gone.Delete()
+        Find(Of ComboBox)(window, "SnoozeTime").Text = "1 week"
+        Find(Of Button)(window, "SnoozeButton").PerformClick()
+        Dim kept = flagged.Single(Function(c) c IsNot gone)
+        Assert.Equal(due.AddDays(7), CType(Session.GetItemFromID(kept.EntryID), Outlook.ContactItem).ReminderTime)
+        window.Close()
+    End Sub
+
     ' Templates on an open contact: the template becomes a mail to the contact with its
     ' placeholders filled, shown for sending; a history line heads the contact's notes.
     <Fact>
