@@ -590,18 +590,10 @@ StartUp:
                             System.Windows.Forms.Application.DoEvents()
                             Dim strYear As String
                             strYear = "Notes " & Year(rst.Fields(0).Value)
-                            ' Year folders are looked up by name as siblings of the Notes History
-                            ' folder. When no folder with that exact name comes back, the Notes
-                            ' History folder itself is the target.
-                            archfolder = objMMFolder.Parent.Folders(strYear)
-                            If archfolder.Name <> strYear Then
-                                archfolder = objMMFolder
-                            End If
-                            moveItems(i - 1) = rst.Fields(1).Value
-                            oFile.WriteLine(i & " " & rst.Fields(2).Value & " " & rst.Fields(1).Value & "" & rst.Fields(0).Value)
-
                             ' On the first pass nothing has been collected under an earlier year
-                            ' yet, so no batch is moved.
+                            ' yet, so no batch is moved. At a change of year the batch collected so
+                            ' far goes to the earlier year's folder, still held in archfolder, before
+                            ' this row is taken; this row then starts the next batch at index 0.
                             If strOutFolder = "" Then
                             ElseIf strOutFolder <> strYear Then
 
@@ -612,8 +604,18 @@ StartUp:
                                 objRDOFolder.Items.MoveMultiple(moveItems, archfolder)
                                 ReDim moveItems(0)
                                 ReDim moveItems(archiveQuantity - i - 1)
+                                moveCount = i
 
                             End If
+                            ' Year folders are looked up by name as siblings of the Notes History
+                            ' folder. When no folder with that exact name comes back, the Notes
+                            ' History folder itself is the target.
+                            archfolder = objMMFolder.Parent.Folders(strYear)
+                            If archfolder.Name <> strYear Then
+                                archfolder = objMMFolder
+                            End If
+                            moveItems(i - moveCount) = rst.Fields(1).Value
+                            oFile.WriteLine(i & " " & rst.Fields(2).Value & " " & rst.Fields(1).Value & "" & rst.Fields(0).Value)
                             strOutFolder = strYear
 
                             If Err.Number <> 0 Then
@@ -628,7 +630,7 @@ StartUp:
                             End If
                             ' On the last step the batch still held in the array is moved, because
                             ' no later change of year will send it.
-                            If i = archiveQuantity - 1 And UBound(moveItems) > 0 Then
+                            If i = archiveQuantity - 1 And UBound(moveItems) >= 0 Then
                                 oFile.WriteLine(i & " Archive Folder     " & archfolder.Name & " Archiving records " & UBound(moveItems) & " " & Err.Description)
 
                                 oProgress.Label1.Text = "Archive is in Process. Moving...... " & i + 1 & " items out of " & archiveQuantity    'update form label

@@ -80,6 +80,26 @@ Public Class SarchiveTests
         Assert.Equal({"Note 2023-03", "Note 2023-06"}, Subjects("Notes History"))
     End Sub
 
+    ' The batched form: keep 1 of 7 notes (two more of 2025), move at most 6. At each change of
+    ' year the batch of the earlier year goes to that year's folder, then 2025-05 alone to Notes History.
+    <Fact>
+    Public Sub BatchedArchiveMovesEachYearIntoItsOwnFolder()
+        Prepare("1", 1, 6)
+        Dim notes = New Outlook.Application().Session.GetFolderFromID(Accounts, Store).Folders("Notes")
+        For Each d In {#6/1/2025#, #7/1/2025#}
+            Dim note As Outlook.PostItem = notes.Items.Add("IPM.Post")
+            note.Subject = "Note " & d.ToString("yyyy-MM")
+            note.ReceivedTime = d
+            note.Save()
+        Next
+        ' in a domain of its own: Mono's registry would keep this run's view of the key for later tests
+        Dim domain = AppDomain.CreateDomain("archive", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.DoCallBack(Sub() Call New SOAutoArchive.Class1().AutoArchive())
+        AppDomain.Unload(domain)
+        Assert.Equal({"Note 2024-01", "Note 2024-02"}, Subjects("Notes 2024"))
+        Assert.Equal({"Note 2023-03", "Note 2023-06", "Note 2025-05"}, Subjects("Notes History"))
+    End Sub
+
     <Fact>
     Public Sub TurnedOffLogsItAndMovesNothing()
         Dim log = Prepare("0", 1, 3)
