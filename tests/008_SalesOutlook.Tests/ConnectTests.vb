@@ -122,7 +122,8 @@ Public Class ConnectTests
         Assert.Equal("Springfield", word.Controls(0).Text)
     End Sub
 
-    ' the document's contact fields, made for one contact and then for another, hold the second's
+    ' the document's contact fields, made for one contact and then for another, hold the second's,
+    ' each from its own property (the business telephone and the second one)
     <Fact>
     Public Sub ReplacesTheDocumentsContactFieldsForTheNextContact()
         Dim form As New SalesOutlook.frmDocument()
@@ -130,22 +131,11 @@ Public Class ConnectTests
         word.Documents.Add()
         GetType(SalesOutlook.frmDocument).GetField("objApp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, word)
         For Each address In {"1 Elm St", "9 Bay Rd"}
-            Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".MailingAddress=" & address)
+            Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".MailingAddress=" & address,
+                               ".BusinessTelephoneNumber=555-1000", ".Business2TelephoneNumber=555-2000")
             form.CreateContactFields(contact, contact)
         Next
         Assert.Equal("9 Bay Rd", word.ActiveDocument.CustomDocumentProperties("Mailing Address").Value)
-        form.Dispose()
-    End Sub
-
-    ' the contact's business telephone goes to the document's Business Telephone, the second one to Business Telephone2
-    <Fact>
-    Public Sub PutsTheContactsBusinessTelephonesInTheirOwnFields()
-        Dim form As New SalesOutlook.frmDocument()
-        Dim word As New Microsoft.Office.Interop.Word.Application()
-        word.Documents.Add()
-        GetType(SalesOutlook.frmDocument).GetField("objApp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, word)
-        Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".BusinessTelephoneNumber=555-1000", ".Business2TelephoneNumber=555-2000")
-        form.CreateContactFields(contact, contact)
         Assert.Equal("555-1000", word.ActiveDocument.CustomDocumentProperties("Business Telephone").Value)
         Assert.Equal("555-2000", word.ActiveDocument.CustomDocumentProperties("Business Telephone2").Value)
         form.Dispose()

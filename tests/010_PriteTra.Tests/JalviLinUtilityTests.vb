@@ -342,7 +342,7 @@ Public Class JalviLinUtilityTests
         Assert.Equal("C3", Field(Folder(doc, "Notes").Elements("item").Single(), "ContactID"))
     End Sub
 
-    ' a private folder of one sender is not used for the next sender's mail
+    ' a private folder of one sender (recipient) is not used for the next sender's mail (recipient's note)
     <Fact>
     Public Sub FileInboxFilesTheNextSendersMailInEmailAfterAPrivateFolder()
         SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
@@ -350,33 +350,17 @@ Public Class JalviLinUtilityTests
         Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "CompanyName=Acme Inc", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3",
                        "u:PrivateEntryID=FACCNOTES0000000000000000000000000000000", "u:PrivateStoreID=" & StoreID)
         ann.Add(New XElement("u", New XAttribute("n", "Private Folder"), New XAttribute("t", 6), "True"))
-        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann),
-                ("Inbox", Mail("MAIL2", "ann@acme.com", Date.Now, "Hello")),
-                ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")))
-        Assert.Equal(0, Run("FileInbox"))
-        Dim doc = Store()
-        Assert.Equal("MAIL2", Field(Folder(doc, "Notes").Elements("item").Single(), "NoteID"))
-        Assert.Equal("MAIL1", Field(Folder(doc, "Email").Elements("item").Single(), "NoteID"))
-    End Sub
-
-    ' a sent mail to a contact with a private folder, then to another: only the first one's note
-    ' goes to the private folder
-    <Fact>
-    Public Sub FileInboxFilesTheNextRecipientsNoteInEmailAfterAPrivateFolder()
-        SetReg("salesoutlook", "FileInboxRunDate", Date.Now.AddDays(-1).ToString())
-        SetReg("salesoutlook", "FileSentRunDate", Date.Now.AddDays(-1).ToString())
-        Dim ann = Item("ContactItem", "CONT3", "IPM.Contact", "FullName=Ann Lee", "Email1Address=ann@acme.com", "u:AccountID=A1", "u:ContactID=C3",
-                       "u:PrivateEntryID=FACCNOTES0000000000000000000000000000000", "u:PrivateStoreID=" & StoreID)
-        ann.Add(New XElement("u", New XAttribute("n", "Private Folder"), New XAttribute("t", 6), "True"))
         Dim sent = Item("MailItem", "SENT1", "IPM.Note", "Subject=Quote", "SenderEmailAddress=bob@jalvilin.com", "SenderEmailType=SMTP", "SenderName=Bob",
                         "d:ReceivedTime=" & Date.Now.ToString("o"), "d:SentOn=" & Date.Now.ToString("o"), "HTMLBody=<p>Quote</p>")
         sent.Add(New XElement("r", New XAttribute("n", "Ann Lee"), New XAttribute("a", "ann@acme.com"), New XAttribute("t", 1)),
                  New XElement("r", New XAttribute("n", "Tom Smith"), New XAttribute("a", "tom@acme.com"), New XAttribute("t", 1)))
-        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann), ("Sent Items", sent))
+        Mailbox(("Account Contacts", Tom), ("Account Contacts", ann),
+                ("Inbox", Mail("MAIL2", "ann@acme.com", Date.Now, "Hello")),
+                ("Inbox", Mail("MAIL1", "tom@acme.com", Date.Now, "Pricing")), ("Sent Items", sent))
         Assert.Equal(0, Run("FileInbox"))
         Dim doc = Store()
-        Assert.Equal("C3", Field(Folder(doc, "Notes").Elements("item").Single(), "ContactID"))
-        Assert.Equal("C1", Field(Folder(doc, "Email").Elements("item").Single(), "ContactID"))
+        Assert.Equal({"C3", "C3"}, Folder(doc, "Notes").Elements("item").Select(Function(n) Field(n, "ContactID")))
+        Assert.Equal({"C1", "C1"}, Folder(doc, "Email").Elements("item").Select(Function(n) Field(n, "ContactID")))
     End Sub
 
     ' FileInbox files the read Inbox mail, then the Sent Items, received since the day of the last

@@ -403,7 +403,8 @@ Partial Public Class AddInTests
     End Sub
 
     ' Contact sync rule: an account contact whose personal twin already exists (same first and
-    ' last name) is linked to it, not copied again.
+    ' last name) is linked to it, not copied again: the twin keeps the account contact's ContactID
+    ' as its CustomerID, and linking alone leaves the account contact's fields as they are.
     <Fact>
     Public Sub NewAccountContactWithAPersonalTwinIsNotCopiedAgain()
         CrmDatabaseChosen()
@@ -418,31 +419,10 @@ Partial Public Class AddInTests
             c.FirstName = "Nina"
             c.LastName = "Name"
             c.UserProperties("ContactID").Value = "C-NINA"
-            c.Save()
-            Assert.Single(contacts.Items.Cast(Of Outlook.ContactItem)().Where(Function(x) x.FirstName = "Nina" AndAlso x.LastName = "Name"))
-        Finally
-            ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")
-        End Try
-    End Sub
-
-    ' The link is the one contact sync reads: the personal twin keeps the account contact's
-    ' ContactID as its CustomerID; linking alone leaves the account contact's fields as they are.
-    <Fact>
-    Public Sub NewAccountContactLinksItsPersonalTwinByCustomerID()
-        CrmDatabaseChosen()
-        Dim twin As Outlook.ContactItem = Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items.Add("IPM.Contact")
-        twin.FirstName = "Tia"
-        twin.LastName = "Twin"
-        twin.Save()
-        ContactSync("PDAContactSync", "1", "SyncAllContacts", "1")
-        Try
-            Dim c As Outlook.ContactItem = CrmFolder("FACCACCOUNTCONTACTS000000000000000000000").Items.Add("IPM.Contact.Account Contact")
-            c.FirstName = "Tia"
-            c.LastName = "Twin"
-            c.UserProperties("ContactID").Value = "C-TIA"
             c.JobTitle = "Buyer"
             c.Save()
-            Assert.Equal("C-TIA", CType(Session.GetItemFromID(twin.EntryID), Outlook.ContactItem).CustomerID)
+            Assert.Single(contacts.Items.Cast(Of Outlook.ContactItem)().Where(Function(x) x.FirstName = "Nina" AndAlso x.LastName = "Name"))
+            Assert.Equal("C-NINA", CType(Session.GetItemFromID(twin.EntryID), Outlook.ContactItem).CustomerID)
             Assert.Equal("Buyer", CType(Session.GetItemFromID(c.EntryID), Outlook.ContactItem).JobTitle)
         Finally
             ContactSync("PDAContactSync", "0", "SyncAllContacts", "0")

@@ -331,14 +331,7 @@ Public Class NotesEmailTests
     Public Sub FlagRemindersSnoozeAndDismiss()
         Dim due = Today.AddDays(-1).AddHours(9)
         Dim flagged = {Contact("Hal Ives", "hal@acme.example"), Contact("Ida Ng", "ida@acme.example")}
-        For Each c In flagged
-            c.PropertyAccessor.SetProperty("urn:schemas:httpmail:messageflag", "Call back")
-            c.ReminderSet = True
-            c.ReminderTime = due
-            c.Save()
-        Next
-        F.Host.Click("CRMReminder")
-        Dim window = Shown(Of MiveDex.ContactReminder)()
+        Dim window = ShowReminders(due, flagged)
         Dim grid = Find(Of DataGridView)(window, "ContactReminders")
         Dim pick = Sub(name As String)
                        grid.ClearSelection()
@@ -361,14 +354,7 @@ Public Class NotesEmailTests
     Public Sub SnoozeMovesEachReminderOnceWhenARowsContactIsGone()
         Dim due = Today.AddDays(-1).AddHours(9)
         Dim flagged = {Contact("Jan Oak", "jan@acme.example"), Contact("Kim Poe", "kim@acme.example")}
-        For Each c In flagged
-            c.PropertyAccessor.SetProperty("urn:schemas:httpmail:messageflag", "Call back")
-            c.ReminderSet = True
-            c.ReminderTime = due
-            c.Save()
-        Next
-        F.Host.Click("CRMReminder")
-        Dim window = Shown(Of MiveDex.ContactReminder)()
+        Dim window = ShowReminders(due, flagged)
         Dim grid = Find(Of DataGridView)(window, "ContactReminders")
         grid.ClearSelection()
         For Each r In grid.Rows.Cast(Of DataGridViewRow)().Where(Function(x) {"Jan Oak", "Kim Poe"}.Contains(CStr(x.Cells(0).Value)))
@@ -384,6 +370,18 @@ Public Class NotesEmailTests
         Assert.Equal(due.AddDays(7), CType(Session.GetItemFromID(kept.EntryID), Outlook.ContactItem).ReminderTime)
         window.Close()
     End Sub
+
+    ' the contacts flagged "Call back" with a reminder at due, and the Reminders window shown
+    Private Function ShowReminders(due As Date, flagged As Outlook.ContactItem()) As MiveDex.ContactReminder
+        For Each c In flagged
+            c.PropertyAccessor.SetProperty("urn:schemas:httpmail:messageflag", "Call back")
+            c.ReminderSet = True
+            c.ReminderTime = due
+            c.Save()
+        Next
+        F.Host.Click("CRMReminder")
+        Return Shown(Of MiveDex.ContactReminder)()
+    End Function
 
     ' Templates on an open contact: the template becomes a mail to the contact with its
     ' placeholders filled, shown for sending; a history line heads the contact's notes.
