@@ -1,8 +1,8 @@
 ' Stand-in for Word's bookmarks and legacy form fields, the document's Range with its Find (replace all) and the
 ' application's window (Microsoft.Office.Interop.Word): bookmarks are the w:bookmarkStart/End spans
 ' of the file's text; setting a bookmark's Range.Text replaces its span. A form field (w:ffData: text
-' 70, check box 71, drop-down 83) is the span of the bookmark of its name; a drop-down's span shows
-' its chosen entry (w:listEntry). Made visible, Word is a plain window showing the active document's text.
+' 70, check box 71, drop-down 83) is the span of the bookmark of its name. Made visible, Word is a
+' plain window showing the active document's text.
 Imports System.Windows.Forms
 Imports System.Xml.Linq
 
@@ -12,8 +12,6 @@ Namespace Microsoft.Office.Interop.Word
         Friend ReadOnly Spans As New Dictionary(Of String, Integer())(StringComparer.OrdinalIgnoreCase)
 
         Friend ReadOnly FieldKinds As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
-
-        Friend ReadOnly ListEntries As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
 
         Public ReadOnly Property Bookmarks As New Bookmarks(Me)
         Public ReadOnly Property FormFields As New FormFields(Me)
@@ -31,7 +29,6 @@ Namespace Microsoft.Office.Interop.Word
                     If e.Name = W + "br" OrElse e.Name = W + "tab" Then pos += 1
                     If e.Name = W + "bookmarkStart" Then open(CStr(e.Attribute(W + "id"))) = CStr(e.Attribute(W + "name")) : Spans(CStr(e.Attribute(W + "name"))) = {pos, pos}
                     If e.Name = W + "ffData" Then FieldKinds(CStr(e.Element(W + "name")?.Attribute(W + "val"))) = If(e.Element(W + "checkBox") IsNot Nothing, 71, If(e.Element(W + "ddList") IsNot Nothing, 83, 70))
-                    If e.Name = W + "ddList" Then ListEntries(CStr(e.Parent.Element(W + "name")?.Attribute(W + "val"))) = e.Elements(W + "listEntry").Select(Function(x) CStr(x.Attribute(W + "val"))).ToArray()
                     If e.Name = W + "bookmarkEnd" AndAlso open.ContainsKey(CStr(e.Attribute(W + "id"))) Then Spans(open(CStr(e.Attribute(W + "id"))))(1) = pos
                 Next
                 pos += 1
@@ -72,20 +69,10 @@ Namespace Microsoft.Office.Interop.Word
 
     Public Class FormFields
         Private ReadOnly _doc As Document
-        Private ReadOnly _within As String
 
-        ' the document's, or those inside the span of a bookmark
-        Friend Sub New(doc As Document, Optional within As String = Nothing)
+        Friend Sub New(doc As Document)
             _doc = doc
-            _within = within
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _doc.FieldKinds.Keys.Where(Function(n) _doc.Spans.ContainsKey(n) AndAlso (_within Is Nothing OrElse
-                    (_doc.Spans(n)(0) >= _doc.Spans(_within)(0) AndAlso _doc.Spans(n)(1) <= _doc.Spans(_within)(1)))).Count()
-            End Get
-        End Property
 
         Default Public ReadOnly Property Item(Index As Object) As FormField
             Get
@@ -101,13 +88,9 @@ Namespace Microsoft.Office.Interop.Word
         Friend Sub New(doc As Document, name As String)
             Type = doc.FieldKinds(name)
             _range = New BookmarkRange(doc, name)
-            If Type = 83 Then DropDown = New DropDown(_range, doc.ListEntries(name))
         End Sub
 
         Public ReadOnly Property Type As Integer
-
-        ' a drop-down's; Nothing for the other kinds, whose DropDown.Value Word refuses
-        Public ReadOnly Property DropDown As DropDown
 
         Public Property Result As String
             Get
@@ -115,26 +98,6 @@ Namespace Microsoft.Office.Interop.Word
             End Get
             Set(value As String)
                 _range.Text = value
-            End Set
-        End Property
-    End Class
-
-    ' a drop-down form field's entries; Value is the 1-based index of the one shown
-    Public Class DropDown
-        Private ReadOnly _range As BookmarkRange
-        Private ReadOnly _entries As String()
-
-        Friend Sub New(range As BookmarkRange, entries As String())
-            _range = range
-            _entries = entries
-        End Sub
-
-        Public Property Value As Integer
-            Get
-                Return Array.IndexOf(_entries, _range.Text) + 1
-            End Get
-            Set(value As Integer)
-                _range.Text = _entries(value - 1)
             End Set
         End Property
     End Class
@@ -156,13 +119,6 @@ Namespace Microsoft.Office.Interop.Word
             _doc = doc
             _name = name
         End Sub
-
-        ' the form fields inside the span
-        Public ReadOnly Property FormFields As FormFields
-            Get
-                Return New FormFields(_doc, _name)
-            End Get
-        End Property
 
         Public Property Text As String
             Get

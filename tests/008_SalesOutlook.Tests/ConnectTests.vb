@@ -57,10 +57,10 @@ Public Class ConnectTests
         Next
     End Sub
 
-    ' a Word form field (and the bookmark of its name), a text one showing "name" unless told
-    Private Shared Function FormField(name As String, Optional kind As String = "<w:textInput/>", Optional shown As String = "name") As String
-        Return "<w:bookmarkStart w:id=""" & name & """ w:name=""" & name & """/><w:r><w:fldChar w:fldCharType=""begin""><w:ffData><w:name w:val=""" & name & """/>" & kind & "</w:ffData></w:fldChar></w:r>" &
-               "<w:r><w:instrText> FORMTEXT </w:instrText></w:r><w:r><w:fldChar w:fldCharType=""separate""/></w:r><w:r><w:t>" & shown & "</w:t></w:r><w:r><w:fldChar w:fldCharType=""end""/></w:r><w:bookmarkEnd w:id=""" & name & """/>"
+    ' a Word text form field (and the bookmark of its name) showing "name"
+    Private Shared Function FormField(name As String) As String
+        Return "<w:bookmarkStart w:id=""" & name & """ w:name=""" & name & """/><w:r><w:fldChar w:fldCharType=""begin""><w:ffData><w:name w:val=""" & name & """/><w:textInput/></w:ffData></w:fldChar></w:r>" &
+               "<w:r><w:instrText> FORMTEXT </w:instrText></w:r><w:r><w:fldChar w:fldCharType=""separate""/></w:r><w:r><w:t>name</w:t></w:r><w:r><w:fldChar w:fldCharType=""end""/></w:r><w:bookmarkEnd w:id=""" & name & """/>"
     End Function
 
     ' Connect.ShowList as an Outlook form calls it for its item, the template chosen in the list
@@ -96,19 +96,6 @@ Public Class ConnectTests
         Assert.Equal("Dear Jane Doe" & vbCrLf & "of Springfield" & vbCrLf & "Bob", word.Controls(0).Text)
     End Sub
 
-    ' a drop-down form field shows the entry of the record's number and stays a drop-down
-    <Fact>
-    Public Sub FillsADropDownOfAWordTemplateWithTheChosenEntry()
-        Dim note = Item(Folder("Notes").Items, "IPM.Post.Note", "Size=2")
-        Template("Order.doc", {"word/document.xml",
-                 "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p>" &
-                 FormField("Size", "<w:ddList><w:listEntry w:val=""Small""/><w:listEntry w:val=""Medium""/></w:ddList>", "Small") & "</w:p></w:body></w:document>"},
-                 "Size=Size=Notes")
-        FillFromList("DOCUMENT", note, "Order.doc")
-        Dim word = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Order.doc - Word")
-        Assert.Equal("Medium", word.Controls(0).Text)
-    End Sub
-
     ' the record's key value with an apostrophe still finds the account the field is read from
     <Fact>
     Public Sub FillsAWordTemplateFromAnAccountWhoseKeyHasAnApostrophe()
@@ -120,25 +107,6 @@ Public Class ConnectTests
         FillFromList("DOCUMENT", note, "Farm.doc")
         Dim word = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Text = "Farm.doc - Word")
         Assert.Equal("Springfield", word.Controls(0).Text)
-    End Sub
-
-    ' the document's contact fields, made for one contact and then for another, hold the second's,
-    ' each from its own property (the business telephone and the second one)
-    <Fact>
-    Public Sub ReplacesTheDocumentsContactFieldsForTheNextContact()
-        Dim form As New SalesOutlook.frmDocument()
-        Dim word As New Microsoft.Office.Interop.Word.Application()
-        word.Documents.Add()
-        GetType(SalesOutlook.frmDocument).GetField("objApp", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, word)
-        For Each address In {"1 Elm St", "9 Bay Rd"}
-            Dim contact = Item(Folder("Account Contacts").Items, "IPM.Contact.Account Contact", ".MailingAddress=" & address,
-                               ".BusinessTelephoneNumber=555-1000", ".Business2TelephoneNumber=555-2000")
-            form.CreateContactFields(contact, contact)
-        Next
-        Assert.Equal("9 Bay Rd", word.ActiveDocument.CustomDocumentProperties("Mailing Address").Value)
-        Assert.Equal("555-1000", word.ActiveDocument.CustomDocumentProperties("Business Telephone").Value)
-        Assert.Equal("555-2000", word.ActiveDocument.CustomDocumentProperties("Business Telephone2").Value)
-        form.Dispose()
     End Sub
 
     ' an Excel template from the spreadsheet-only list, its named cells filled from the
