@@ -67,7 +67,7 @@ Public Class SearchAny
     Lib "kernel32.dll" Alias "GetPrivateProfileSectionNamesA" _
     (ByVal lpszReturnBuffer As System.Text.StringBuilder, _
     ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Public gForms2() As String
+    Public gForms2(,) As Object
     Private Shared SearchDropDowns As New ArrayList
 
 

@@ -46,7 +46,7 @@ Public Class SearchAnyForm
     Public MyRestrictClause As New ArrayList
     Public MyFolderID As New ArrayList
     Public CancelLoop As Boolean = False
-    Public gForms2() As String
+    Public gForms2(,) As Object
     ''' <summary>
     ''' Reads every ini section shown in Find and adds one dropdown entry and one set of column,
     ''' field, folder and clause settings for each.

@@ -114,7 +114,7 @@ Partial Public Class MyUserControl
                     myform.Show()
                     ' Closing with olDiscard releases the item without saving the values just
                     ' read.
-                    NODEItem.Close(OlInspectorClose.olDiscard)
+                    If Not ItemIsOpen(NODEItem) Then NODEItem.Close(OlInspectorClose.olDiscard)
                     NODEItem = Nothing
 
                 Case "Opportunities"
@@ -131,7 +131,7 @@ Partial Public Class MyUserControl
 
                     myform.Refresh()
                     myform.Show()
-                    NODEItem.Close(OlInspectorClose.olDiscard)
+                    If Not ItemIsOpen(NODEItem) Then NODEItem.Close(OlInspectorClose.olDiscard)
                     NODEItem = Nothing
 
                 Case "Sticky Notes"
@@ -216,7 +216,7 @@ Partial Public Class MyUserControl
 
                 myform.Refresh()
                 myform.Show()
-                NODEItem.Close(OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(NODEItem) Then NODEItem.Close(OlInspectorClose.olDiscard)
                 NODEItem = Nothing
 
             Case "Opportunities"
@@ -233,7 +233,7 @@ Partial Public Class MyUserControl
 
                 myform.Refresh()
                 myform.Show()
-                NODEItem.Close(OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(NODEItem) Then NODEItem.Close(OlInspectorClose.olDiscard)
                 NODEItem = Nothing
 
             Case "Sticky Notes"

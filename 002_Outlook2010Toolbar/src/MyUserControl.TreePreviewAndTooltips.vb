@@ -78,7 +78,7 @@ Partial Public Class MyUserControl
                 myform.Show()
                 ' olDiscard closes the item without saving, so the preview never writes changes
                 ' back to the note.
-                Note.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(Note) Then Note.Close(Outlook.OlInspectorClose.olDiscard)
                 Note = Nothing
 
             Case "Customer Service"
@@ -121,7 +121,7 @@ Partial Public Class MyUserControl
                 myform.WebBrowser1.DocumentText = myitem.HTMLBody
                 myform.Refresh()
                 myform.Show(Me)
-                myitem.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(myitem) Then myitem.Close(Outlook.OlInspectorClose.olDiscard)
                 myitem = Nothing
         End Select
     End Sub
@@ -160,7 +160,7 @@ Partial Public Class MyUserControl
                 myform.Anchor = AnchorStyles.Left
                 myform.Refresh()
                 myform.Show()
-                Note.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(Note) Then Note.Close(Outlook.OlInspectorClose.olDiscard)
                 Note = Nothing
                 CObj(Note).dispose()
         End Select
@@ -214,7 +214,7 @@ Partial Public Class MyUserControl
                 myform.WebBrowser1.DocumentText = Note.HTMLBody
                 myform.Refresh()
                 myform.Show()
-                Note.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(Note) Then Note.Close(Outlook.OlInspectorClose.olDiscard)
                 Note = Nothing
                 CObj(Note).dispose()
         End Select
@@ -400,5 +400,14 @@ Partial Public Class MyUserControl
     Private Sub PictureBox8_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox8.MouseHover
         PictureBox8ToolTip.Show("New Contact", PictureBox8)
     End Sub
+
+    ' True when an inspector shows the item: it is then the item the user has open, and closing
+    ' it would shut that editor and drop its edits.
+    Private Function ItemIsOpen(item As Object) As Boolean
+        For Each openInspector As Object In Globals.ThisAddIn.Application.Inspectors
+            If openInspector.CurrentItem.EntryID = item.EntryID Then Return True
+        Next
+        Return False
+    End Function
 
 End Class

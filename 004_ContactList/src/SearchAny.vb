@@ -45,7 +45,7 @@ Public Class SearchAny
     ''' set.
     ''' </summary>
     Public CancelLoop As Boolean = False
-    Public gForms2() As String
+    Public gForms2(,) As Object
 
     <DllImport("kernel32.dll", EntryPoint:="GetPrivateProfileSectionNames")> _
     Public Shared Function GetPrivateProfileSectionNames(ByVal lpszReturnBuffer As IntPtr, ByVal nSize As Integer, _

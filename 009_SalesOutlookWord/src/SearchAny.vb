@@ -55,7 +55,7 @@ Public Class SearchAny
     Private Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Long, ByVal lpName As String) As Long
     Private Shared SearchDropDowns As New ArrayList
-    Public gForms2() As String
+    Public gForms2(,) As Object
     Public WhatButtonClicked As String
     Private Declare Ansi Function GetSections Lib "kernel32.dll" Alias "GetPrivateProfileSectionNamesA" (ByVal lpszReturnBuffer As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
 

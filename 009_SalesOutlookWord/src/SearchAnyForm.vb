@@ -44,7 +44,7 @@ Public Class SearchAnyForm
     Private Declare Function WritePrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Long, ByVal lpName As String) As Long
     Private Declare Function GetSections Lib "kernel32.dll" Alias "GetPrivateProfileSectionNamesA" (ByVal lpszReturnBuffer As System.Text.StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-    Public gForms2() As String
+    Public gForms2(,) As Object
     ''' <summary>
     ''' Set by the caller before the form loads. "Insert Account", "Insert Contact" and "Link"
     ''' decide the default search, whether the dropdown is enabled and what a double-click does.

@@ -85,7 +85,7 @@ Partial Public Class SalesOutlookFormRegion
 
                 myform.Show()
                 ' Discard releases the note without saving or prompting.
-                mynote.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(mynote) Then mynote.Close(Outlook.OlInspectorClose.olDiscard)
                 mynote = Nothing
 
             Case "Customer Service"
@@ -141,7 +141,7 @@ Partial Public Class SalesOutlookFormRegion
 
                 ' Shown with the region as owner, unlike the Notes case.
                 myform.Show(Me)
-                myitem.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(myitem) Then myitem.Close(Outlook.OlInspectorClose.olDiscard)
                 myitem = Nothing
         End Select
 
@@ -427,7 +427,7 @@ Partial Public Class SalesOutlookFormRegion
 
         restrictclause = ("@SQL=""http://schemas.microsoft.com/mapi/string/{00020329-0000-0000-C000-000000000046}/AccountID"" = '" + Replace(MyCurrentAccountID, "'", "''") + "'")
         mypostitem = hostfolder.Items.Find(restrictclause)
-        mypostitem.Display()
+        If mypostitem IsNot Nothing Then mypostitem.Display()
         mypostitem = Nothing
     End Sub
     Private Sub TreeView1_MouseLeave(sender As Object, e As EventArgs) Handles TreeView1.MouseLeave
@@ -472,5 +472,14 @@ Partial Public Class SalesOutlookFormRegion
         End Property
 
     End Class
+
+    ' True when an inspector shows the item: it is then the item the user has open, and closing
+    ' it would shut that editor and drop its edits.
+    Private Function ItemIsOpen(item As Object) As Boolean
+        For Each openInspector As Object In Globals.ThisAddIn.Application.Inspectors
+            If openInspector.CurrentItem.EntryID = item.EntryID Then Return True
+        Next
+        Return False
+    End Function
 
 End Class

@@ -107,7 +107,7 @@ Partial Public Class JalviLinContact
                 myform.Refresh()
                 myform.Show()
                 ' olDiscard drops any unsaved changes, since the preview only reads the item.
-                myentry.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(myentry) Then myentry.Close(Outlook.OlInspectorClose.olDiscard)
                 myentry = Nothing
             Case Else
         End Select
@@ -135,7 +135,7 @@ Partial Public Class JalviLinContact
                 myform.Anchor = AnchorStyles.Left
                 myform.Refresh()
                 myform.Show()
-                myentry.Close(Outlook.OlInspectorClose.olDiscard)
+                If Not ItemIsOpen(myentry) Then myentry.Close(Outlook.OlInspectorClose.olDiscard)
                 myentry = Nothing
             Case Else
         End Select
@@ -357,5 +357,14 @@ Partial Public Class JalviLinContact
 #End Region
 
     End Class
+
+    ' True when an inspector shows the item: it is then the item the user has open, and closing
+    ' it would shut that editor and drop its edits.
+    Private Function ItemIsOpen(item As Object) As Boolean
+        For Each openInspector As Object In Globals.JalviLin_AddIn.Application.Inspectors
+            If openInspector.CurrentItem.EntryID = item.EntryID Then Return True
+        Next
+        Return False
+    End Function
 
 End Class

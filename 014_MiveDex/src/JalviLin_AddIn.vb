@@ -155,7 +155,7 @@ Partial Public Class SalesOutlook_AddIn
                     ' task's own folder.
                     redemptionTask = redemptionSession.GetMessageFromID(Item.EntryID, Item.Parent.storeid)
 
-                    redemptionTask.CopyTo(redemptionFolder)
+                    redemptionTask = redemptionTask.CopyTo(redemptionFolder)
                     NewTask = Application.Session.GetItemFromID(redemptionTask.EntryID)
 
                     ' Each property is registered in the folder's field list, which the

@@ -285,7 +285,7 @@ Partial Public Class dlgSend
     Friend WithEvents cbEmailType As System.Windows.Forms.ComboBox
 
     Private Shared ListDropDown() As String
-    Public gForms2() As String
+    Public gForms2(,) As Object
     Public MyEntrID As String
     Public oSafeCurMail As Microsoft.Office.Interop.Outlook.MailItem
 

@@ -292,6 +292,14 @@ Public Class SidePanelTests
         Assert.Equal({CStr(New Date(2026, 3, 2)), "Phone Call", "Called Ann"}, {"ActivityDate", "NoteType", "NoteSubject"}.Select(Function(n) preview.Controls.Find(n, True).Single().Text))
         Raise(t, "OnMouseLeave")
         Assert.False(preview.Visible)
+        ' the note open by a double-click with an edit not saved yet: selecting it again keeps both
+        Raise(t, "OnDoubleClick")
+        Dim note = Shown().Single()
+        note.Subject = "Called Ann twice"
+        t.SelectedNode = t.Nodes(1).Nodes(0)
+        t.SelectedNode = t.Nodes(0).Nodes(0)
+        Assert.Equal({"Called Ann twice"}, Shown().Select(Function(x) CStr(x.Subject)))
+        note.Close(Outlook.OlInspectorClose.olDiscard)
     End Sub
 
     <Fact>

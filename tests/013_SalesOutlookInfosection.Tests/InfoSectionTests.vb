@@ -197,10 +197,17 @@ Public Class InfoSectionTests
         Dim t = Tree(region)
         t.ExpandAll()
         Dim preview = Function() Application.OpenForms.Cast(Of Form)().Single(Function(x) x.Name = "ViewItem")
+        ' the note is open by a double-click with an edit not saved yet: hovering it keeps both
+        t.SelectedNode = t.Nodes(0).Nodes(0)
+        Raise(t, "OnDoubleClick")
+        Dim note = Shown().Single()
+        note.Subject = "Called Ann twice"
         For Each node In {t.Nodes(0).Nodes(0), t.Nodes(4).Nodes(0)}
             Cursor.Position = t.PointToScreen(New Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + 2))
             Raise(t, "OnNodeMouseHover", New TreeNodeMouseHoverEventArgs(node))
         Next
+        Assert.Equal({"Called Ann twice"}, Shown().Select(Function(x) CStr(x.Subject)))
+        note.Close(Outlook.OlInspectorClose.olDiscard)
         Assert.True(preview().Visible)
         Assert.Equal({"Repair", "Broken widget"}, {"NoteType", "NoteSubject"}.Select(Function(n) preview().Controls.Find(n, True).Single().Text))
         Raise(t, "OnMouseLeave")
@@ -223,6 +230,16 @@ Public Class InfoSectionTests
             Raise(link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(link.Links(0)))
         Next
         Assert.Equal({"Ann Smith", "Acme Corp"}, Shown().Select(Function(x) CStr(x.Subject)))
+        ' with no account post of that ID any more, the account link opens nothing
+        _f.Account.UserProperties("AccountID").Value = "A0"
+        _f.Account.Save()
+        Try
+            Raise(Ctl(region, "LinkLabel3"), "OnLinkClicked", New LinkLabelLinkClickedEventArgs(CType(Ctl(region, "LinkLabel3"), LinkLabel).Links(0)))
+        Finally
+            _f.Account.UserProperties("AccountID").Value = "A1"
+            _f.Account.Save()
+        End Try
+        Assert.Equal(2, Shown().Count)
     End Sub
 
     <Fact>
