@@ -86,11 +86,12 @@ Partial Public Class Main
                         Dim source As Outlook.Attachments
                         source = PostItem.Attachments
                         ' Without a OneDrive root, the first attachment is saved as
-                        ' SalesOutlook.eml under APPDATA and that path is sent. Outlook
-                        ' collections start at 1.
+                        ' SalesOutlook.eml under APPDATA and, when that save works, that path
+                        ' is sent. Outlook collections start at 1.
+                        Err.Clear()
                         source.Item(1).SaveAsFile(EmailPath & "SalesOutlook.eml")
 
-                        AttachmentPath = EmailPath & "SalesOutlook.eml"
+                        If Err.Number = 0 Then AttachmentPath = EmailPath & "SalesOutlook.eml"
                     End If
 
                     ' The contact's first e-mail address is found through its ContactID. The value

@@ -411,8 +411,8 @@ Error_Handler:
         Dim sendto As String = ""
         Dim wdDoc As Microsoft.Office.Interop.Word.Document
         Dim i As Integer
-        ' From here on, any failing statement is skipped and execution continues with the next
-        ' one.
+        ' From here on, any failing statement but the Global Tasks lookup and the task save below
+        ' is skipped and execution continues with the next one.
         On Error Resume Next
         If RecurringCampaign.Checked Then
             ' Recurring tasks are saved with no end date, so the dates are confirmed first. Any
@@ -488,12 +488,14 @@ Error_Handler:
             objThisContact.Save()
         End If
         ' The stored folder and store IDs locate the profile folder. Tasks go to the Global Tasks
-        ' folder beside it, under the same parent.
+        ' folder beside it, under the same parent; without it the run goes to Error_Handler.
         objFolder = Globals.JalviLin_AddIn.Application.Session.GetFolderFromID(myAccountProfileFolder, myAccountProfileStore)
 
         Dim rootfolder As Folder
+        On Error GoTo Error_Handler
         rootfolder = objFolder.Parent
         rootfolder = rootfolder.Folders("Global Tasks")
+        On Error Resume Next
 
         i = 0
         ' RowCount - 2 skips the grid's empty new-row entry. Each remaining row becomes one task.
@@ -558,7 +560,11 @@ Error_Handler:
                 ' With no end date, each task repeats indefinitely from its row's date.
                 objRptPattern.NoEndDate = True
             End If
+            ' A task that cannot be saved goes to Error_Handler, not on to the message that the
+            ' campaign is scheduled.
+            On Error GoTo Error_Handler
             op.Save()
+            On Error Resume Next
             op = Nothing
 
 

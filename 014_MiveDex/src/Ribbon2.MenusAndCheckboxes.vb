@@ -108,9 +108,9 @@ Partial Public Class Ribbon2
         sMenu = "<menu xmlns=""http://schemas.microsoft.com/office/2006/01/customui"">"
         Dim i As Integer
         ' Outlook Items collections are 1-based. The ids Type1 to TypeN follow the sort order,
-        ' and the subject goes into the tag that NoteType_onAction reads.
+        ' and the subject, escaped for the markup, goes into the tag that NoteType_onAction reads.
         For i = 1 To objItems.Count
-            sMenu &= "<button id=""Type" & i & """ label=""" & objItems.Item(i).subject & """ tag=""" & objItems.Item(i).subject & """ onAction=""NoteType_onAction""/> "
+            sMenu &= "<button id=""Type" & i & """ label=""" & System.Security.SecurityElement.Escape(objItems.Item(i).subject) & """ tag=""" & System.Security.SecurityElement.Escape(objItems.Item(i).subject) & """ onAction=""NoteType_onAction""/> "
         Next
 
         objItems = Nothing

@@ -351,6 +351,7 @@ Partial Public Class SalesOutlookAppt
         ' The account is looked up by AccountID in the profile folder; Find returns the first
         ' match.
         myrecipient = acctProfileFolder.Items.Find("[AccountID] = '" & OutlookItem.userproperties("AccountID").value & "'")
+        If myrecipient Is Nothing Then Exit Sub
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing
@@ -377,7 +378,7 @@ Partial Public Class SalesOutlookAppt
                 myrecipient = acctProfileFolder.Parent.Folders("Leads").Items.Find("[ContactID] = '" & OutlookItem.userproperties("ContactID").value & "'")
             End If
 
-            myrecipient.Display()
+            If myrecipient IsNot Nothing Then myrecipient.Display()
             myrecipient = Nothing
         Else
             ' With no contact linked, the link creates a new contact instead of opening one.
@@ -400,6 +401,7 @@ Partial Public Class SalesOutlookAppt
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
         acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
         myrecipient = acctProfileFolder.Folders("Opportunities").Items.Find("[OppID] = '" & OutlookItem.userproperties("OppID").value & "'")
+        If myrecipient Is Nothing Then Exit Sub
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing
@@ -417,6 +419,7 @@ Partial Public Class SalesOutlookAppt
         storeID = Convert.ToString(regkey.GetValue("SalesOutlookStoreID"))
         acctProfileFolder = objApp.Session.GetFolderFromID(foldEntryID, storeID)
         myrecipient = acctProfileFolder.Folders("Customer Service").Items.Find("[Inquiry ID] = '" & OutlookItem.userproperties("Inquiry ID").value & "'")
+        If myrecipient Is Nothing Then Exit Sub
         myrecipient.Display()
         System.Runtime.InteropServices.Marshal.ReleaseComObject(myrecipient)
         myrecipient = Nothing

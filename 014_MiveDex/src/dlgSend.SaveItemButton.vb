@@ -392,7 +392,12 @@ CreateNote:
         Attachments = InsertNote.Attachments
         Attachments.Add(oSafeCurMail, , OlAttachmentType.olByValue)
 
+        Err.Clear()
         InsertNote.Post()
+        If Err.Number <> 0 Then
+            MsgBox("The note was not saved. " & Err.Description, vbCritical, "SalesOutlook Create Note")
+            GoTo OnlyAdd
+        End If
 
         ' Only sent mail is marked as filed. An existing flag is left unchanged.
         If oSafeCurMail.Sent = True Then

@@ -177,6 +177,8 @@ Public Class NetSuiteSyncTests
         Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Call", ".Body=Talked about the renewal", "NoteID=N1", "Type=Phone Call", "NSAccountID=7", "NSContactID=5")
         Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Re: offer", "NoteID=N2", "Type=Email", "ContactID=C1", "NSAccountID=7", "NSContactID=5")
         Item(Folder("Notes").Items, "IPM.Post.Note", ".Subject=Visit", ".Body=Met the buyer", "NoteID=N3", "Type=Meeting", "NSAccountID=7", "NSOppID=12")
+        ' an earlier e-mail's saved copy is not sent with this one, which has no attachment
+        File.WriteAllText(Dir & "\SalesOutlook\SalesOutlook.eml", "earlier mail")
         Start()
         Run("CheckContactNotes")
         Run("CheckNotes")
@@ -186,6 +188,7 @@ Public Class NetSuiteSyncTests
         Assert.Equal("12", notes(1).Element("NSOppID").Value)
         Dim mail = Rows("messages").Single()
         Assert.Equal("ann@acme.test", mail.Element("Email").Value)
+        Assert.Equal("", mail.Element("Attachment").Value)
         Assert.Equal(mail.Element("NSID").Value, Prop(Saved("Notes").Items.Find("[NoteID] = 'N2'"), "NSNoteID"))
     End Sub
 

@@ -115,6 +115,10 @@ Public Class FormRegionTests
             Assert.Equal("Kim Orr", appt.UserProperties("Contact Name").Value)
             Assert.StartsWith("Visit Kim Orr Globex", appt.Subject)
             Assert.Equal("Kim Orr", Find(Of Control)(region, "ContactName").Text)
+            ' the Account link of an appointment whose account is not found opens nothing
+            appt.UserProperties("AccountID").Value = "A-none"
+            Dim link = Find(Of LinkLabel)(region, "LinkLabel1")
+            link.GetType().GetMethod("OnLinkClicked", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
         Finally
             Close(appt)
         End Try

@@ -237,13 +237,27 @@ Public Class NotesEmailTests
             Assert.Equal({"Autumn mail"}, Steps("C-Eve Hart").Select(Function(t) t.Subject).ToArray())
             Assert.Contains("Email Campaign 'Autumn' was scheduled.", CType(Session.GetItemFromID(eve.EntryID), Outlook.ContactItem).Body)
             Assert.Single(boxes)
+            ' without a Global Tasks folder beside the profile folder nothing is scheduled, and it says so
+            F.Host.Click("EmailCampaignTemplates")
+            campaign = Shown(Of MiveDex.EmailCampaign)()
+            Find(Of ComboBox)(campaign, "ComboBox1").SelectedItem = "Autumn"
+            Find(Of DataGridView)(campaign, "TemplatesView").EndEdit()
+            Dim key = AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin")
+            Dim profiles = key.GetValue("AccountProfileFolderID")
+            key.SetValue("AccountProfileFolderID", "FACCACCOUNTCONTACTS000000000000000000000")
+            Try
+                boxes = Answering(Sub() Find(Of Button)(campaign, "Button1").PerformClick(), "OK")
+                Assert.StartsWith("Error:", boxes.Single())
+            Finally
+                AddInFixture.Key("SOFTWARE\\Microsoft\\Office\\9.0\\Outlook\\Options\\JalviLin").SetValue("AccountProfileFolderID", profiles)
+            End Try
         Finally
             CType(eve.GetInspector, Outlook._Inspector).Close(Outlook.OlInspectorClose.olDiscard)
         End Try
     End Sub
 
     ' runs a job that asks or tells in message boxes, pressing in each the first of the buttons
-    ' named (a timer of their modal loops does it, once the box has its buttons); their titles
+    ' named (a timer of their modal loops does it, once the box has its buttons); their texts
     Private Shared Function Answering(job As Action, ParamArray buttons As String()) As List(Of String)
         Dim seen As New List(Of String)
         Dim t As New Timer With {.Interval = 300}
@@ -251,7 +265,7 @@ Public Class NotesEmailTests
                                For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(b) b.GetType().Name = "MessageBoxForm").ToList()
                                    Dim press = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) buttons.Contains(b.Text.Replace("&", "")))
                                    If press Is Nothing Then Continue For
-                                   seen.Add(box.Text)
+                                   seen.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(box)))
                                    press.PerformClick()
                                Next
                            End Sub

@@ -587,8 +587,14 @@ Partial Public Class AddInTests
         Dim id = Enumerable.Range(1, 20).Select(Function(i) "Type" & i).First(Function(t) r.Ribbon().GetNoteType(Nothing).Contains("id=""" & t & """ label=""Site Visit"""))
         r.Click(id)
         r.Shown()
-        dropDown.Delete()
         Assert.Equal("Site Visit", GetType(MiveDex.Ribbon2).Assembly.GetType("MiveDex.Mapping").GetField("MyNoteType").GetValue(Nothing))
+        ' a type whose name holds an ampersand is listed and picked too
+        dropDown.Subject = "Q&A Call"
+        dropDown.Save()
+        r.Click("NoteTypeMenu")
+        r.Click(Enumerable.Range(1, 20).Select(Function(i) "Type" & i).First(Function(t) r.Ribbon().GetNoteType(Nothing).Contains("id=""" & t & """ label=""Q&amp;A Call""")))
+        dropDown.Delete()
+        Assert.Equal("Q&A Call", GetType(MiveDex.Ribbon2).Assembly.GetType("MiveDex.Mapping").GetField("MyNoteType").GetValue(Nothing))
     End Sub
 
     ' a report whose name holds an apostrophe is found and saved too
