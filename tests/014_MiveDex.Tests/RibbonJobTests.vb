@@ -488,6 +488,17 @@ Partial Public Class AddInTests
         Assert.Equal("Email (Received)", note.UserProperties("Type").Value)
         Assert.Equal(made.UserProperties("ContactID").Value, note.UserProperties("ContactID").Value)
         Assert.Equal(1, note.Attachments.Count)
+        ' a sent mail's recipient found nowhere becomes the contact, not the sender (the user)
+        Dim sent As Outlook.MailItem = r.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail).Items.Add("IPM.Note")
+        sent.Subject = "Proposal"
+        sent.SenderEmailAddress = "me@mycompany.com"
+        sent.Recipients.Add("fay@farco.com")
+        sent.Save()
+        sent.Display()
+        r.Click("OpenContact", "Yes")
+        made = r.Shown()
+        r.Shown()
+        Assert.Equal("fay@farco.com", made.Email1Address)
     End Sub
 
     ' a personal contact made an account contact (no account picked) and a lead: copies
